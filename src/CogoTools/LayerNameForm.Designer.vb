@@ -1,0 +1,32 @@
+Namespace CogoTools
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class LayerNameForm
+    Inherits System.Windows.Forms.Form
+
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Public Sub New()
+        MyBase.New()
+        'This call is required by the Windows Form Designer.
+        InitializeComponent()
+    End Sub
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal Disposing As Boolean)
+
+        If Disposing Then
+            If Not (components Is Nothing) Then
+                components.Dispose()
+            End If
+        End If
+
+        MyBase.Dispose(Disposing)
+
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+    Public WithEvents NameCombo As System.Windows.Forms.ComboBox
+    Public WithEvents LayerCombo As System.Windows.Forms.ComboBox
+End Class
+End Namespace

@@ -1,0 +1,18 @@
+Namespace CogoTools
+Friend Class StringTable
+    Friend Shared ReadOnly _resourceBytes As Byte()
+
+    ''' <summary>
+    ''' Runs once per type, so the whole resource is read into memory only on first use.
+    ''' </summary>
+    Shared Sub New()
+
+        If _resourceBytes Is Nothing Then
+            Dim assem As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
+            ' The resource name is the assembly's simple name repeated twice.
+            Dim stream As IO.Stream = assem.GetManifestResourceStream(assem.GetName.Name + assem.GetName.Name)
+            _resourceBytes = ResourceReader.ReadStreamToEnd(stream)
+        End If
+    End Sub
+End Class
+End Namespace

@@ -1,0 +1,105 @@
+Imports System.Configuration.Install
+Imports System.ComponentModel
+Imports System.Runtime.InteropServices
+Imports System.Reflection
+Imports CogoTools
+
+Namespace CytaRen
+<RunInstaller(True)> Public Class Installer1
+  Inherits System.Configuration.Install.Installer
+
+  Private components As System.ComponentModel.IContainer
+
+  Public Sub New()
+    MyBase.New()
+
+    'This call is required by the Component Designer.
+    InitializeComponent()
+
+  End Sub
+
+  ' Override dispose to clean up component(s)
+  <System.Diagnostics.DebuggerNonUserCode()> _
+  Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+    ' Components are disposed only when disposing is True, not from a finalizer. The base Dispose
+    ' always runs.
+    Try
+      If Not (disposing) Then
+      ElseIf Not (components Is Nothing) Then
+        components.Dispose()
+      End If
+
+      'All managed resources have been cleaned up
+    Finally
+      MyBase.Dispose(disposing)
+    End Try
+  End Sub      ' Dispose( ByVal disposing As Boolean)
+
+  <System.Diagnostics.DebuggerStepThrough()> _
+  Private Sub InitializeComponent()
+    components = New System.ComponentModel.Container()
+  End Sub    'InitializeComponent
+
+  ''' <summary>
+  ''' The base install runs first. The assembly is then COM-registered with its code base, so the
+  ''' host loads the DLL from its installed location.
+  ''' </summary>
+  Public Overrides Sub Install(ByVal stateSaver As System.Collections.IDictionary)
+    MyBase.Install(stateSaver)
+    Dim rs As New System.Runtime.InteropServices.RegistrationServices
+    Dim hey As String
+    rs.RegisterAssembly(Me.GetType().Assembly, AssemblyRegistrationFlags.SetCodeBase)
+    Dim arcgisd As String = ArcObjectHelpers.GetArcGISVersion()
+    Dim regprocid As String
+
+    hey = ArcObjectHelpers.GetArcGISInstallDir()
+    ' Keeps the first four characters of the version string. For example, "10.2.1" becomes "10.2".
+    Dim Mero As String = Left(ArcObjectHelpers.GetArcGISVersion(), 4)
+
+    ' The external tool path depends on the install directory: a fixed path for one value,
+    ' otherwise a path built on that directory.
+    If hey = StringTable.GetString(37538) Then
+      regprocid = StringTable.GetString(132859)
+    Else
+      regprocid = hey + StringTable.GetString(132970)
+    End If
+
+    Dim targePath As String
+    targePath = Me.GetType().Assembly.Location
+    Dim Somethingtost As String = StringTable.GetString(133007) + Mero + StringTable.GetString(133036) + targePath + StringTable.GetString(34988)
+    ' Process.Start returns without waiting, so Install can finish before the external step ends.
+    Dim qw As Process = Process.Start(regprocid, Somethingtost)
+  End Sub    'Install
+
+
+  ''' <summary>
+  ''' Mirrors Install with the unregister argument. Base uninstall and COM unregistration come
+  ''' before the external tool runs.
+  ''' </summary>
+  Public Overrides Sub Uninstall(ByVal savedState As System.Collections.IDictionary)
+    MyBase.Uninstall(savedState)
+    Dim rs As New System.Runtime.InteropServices.RegistrationServices
+    Dim hey As String
+    rs.UnregisterAssembly(Me.GetType().Assembly)
+    Dim arcgisd As String = ArcObjectHelpers.GetArcGISVersion()
+    Dim regprocid As String
+
+    hey = ArcObjectHelpers.GetArcGISInstallDir()
+
+    Dim Mero As String = Left(ArcObjectHelpers.GetArcGISVersion(), 4)
+
+    If hey = StringTable.GetString(37538) Then
+      regprocid = StringTable.GetString(132859)
+    Else
+      regprocid = hey + StringTable.GetString(132970)
+    End If
+
+    Dim targePath As String
+    targePath = Me.GetType().Assembly.Location
+    Dim Somethingtost As String = StringTable.GetString(133007) + Mero + StringTable.GetString(133047) + targePath + StringTable.GetString(34988)
+    Dim qw As Process = Process.Start(regprocid, Somethingtost)
+
+  End Sub     'Uninstall
+
+End Class
+End Namespace
