@@ -50,11 +50,11 @@ Namespace CogoTools
                 ' The progress text and the cancel check are refreshed only on every lScale-th
                 ' geometry. A cancel can therefore take effect up to lScale - 1 geometries late.
                 lScale = ArcObjectHelpers.fx(lNumGeoms)
-                sTitleMsg = StringTable.avy(13146)
-                sProgMsg = StringTable.avy(13207)
+                sTitleMsg = StringTable.GetString(13146)
+                sProgMsg = StringTable.GetString(13207)
 
                 'Instantiate a new step progressor
-                bEndOK = ArcObjectHelpers.fv(pProgDlg, _
+                bEndOK = ArcObjectHelpers.ET_InitProgDlg(pProgDlg, _
                         pStepProg, _
                         pTrackCancel, _
                         lNumGeoms, _
@@ -67,8 +67,8 @@ Namespace CogoTools
                 For lCtr = 0 To (pGeomCollection.GeometryCount - 1)
                     If lCtr Mod lScale = 0 Then
                         pStepProg.Message = CStr(lCtr) & _
-                            StringTable.avy(11971) & CStr(lNumGeoms) & _
-                            StringTable.avy(12189)
+                            StringTable.GetString(11971) & CStr(lNumGeoms) & _
+                            StringTable.GetString(12189)
                         bEndOK = pTrackCancel.Continue()
                         pStepProg.Position = lCtr
                         If bEndOK = False Then
@@ -142,18 +142,18 @@ Namespace CogoTools
 skipPart:
                 Next lCtr
                 If bEndOK = False Then
-                    MsgBox(StringTable.avy(13248), MsgBoxStyle.OkOnly)
+                    MsgBox(StringTable.GetString(13248), MsgBoxStyle.OkOnly)
                     Return Nothing
                 End If
 
                 Return ET_Pline_List
             Catch ex As Exception
-                MsgBox(Err.Description & StringTable.avy(13319), MsgBoxStyle.OkOnly)
+                MsgBox(Err.Description & StringTable.GetString(13319), MsgBoxStyle.OkOnly)
                 Return Nothing
             Finally
                 ' Runs on every exit path (normal, cancel or exception) with the objects that fv
                 ' filled in.
-                bEndOK = ArcObjectHelpers.fw(pProgDlg, _
+                bEndOK = ArcObjectHelpers.ET_KillProgDlg(pProgDlg, _
                             pStepProg, pTrackCancel)
             End Try
         End Function
@@ -188,9 +188,9 @@ skipPart:
                 Dim l2, begIndex, j2, k2 As Integer
                 'Instantiate a new step progressor
                 lNumPolygons = polygonList.Count : lScale = ArcObjectHelpers.fx(lNumPolygons)
-                sTitleMsg = StringTable.avy(13146)
-                sProgMsg = StringTable.avy(13360)
-                bEndOK = ArcObjectHelpers.fv(pProgDlg, pStepProg, pTrackCancel, lNumPolygons, _
+                sTitleMsg = StringTable.GetString(13146)
+                sProgMsg = StringTable.GetString(13360)
+                bEndOK = ArcObjectHelpers.ET_InitProgDlg(pProgDlg, pStepProg, pTrackCancel, lNumPolygons, _
                         lScale, sTitleMsg, sProgMsg, True)
 
                 Dim sPtNum As Short, iType As Short, bIsComparable As Boolean
@@ -206,8 +206,8 @@ skipPart:
                     If lEndLineCounter Mod lScale = 0 Then
                         'Code to keep the message window alive on slower computers
                         pStepProg.Message = CStr(lEndLineCounter) & _
-                            StringTable.avy(11971) & CStr(lNumPolygons) & _
-                            StringTable.avy(12189)
+                            StringTable.GetString(11971) & CStr(lNumPolygons) & _
+                            StringTable.GetString(12189)
                         bEndOK = pTrackCancel.Continue()
                         pStepProg.Position = lEndLineCounter
                         If bEndOK = False Then
@@ -379,16 +379,16 @@ skipPart:
                     lEndLineCounter = lEndLineCounter + 1
                 Next
                 If bEndOK = False Then
-                    MsgBox(StringTable.avy(13395), MsgBoxStyle.OkOnly)
+                    MsgBox(StringTable.GetString(13395), MsgBoxStyle.OkOnly)
                     Return Nothing
                 End If
                 Return pGeomBagOutter
 
             Catch ex As Exception
-                MsgBox(Err.Description & StringTable.avy(13424), MsgBoxStyle.OkOnly)
+                MsgBox(Err.Description & StringTable.GetString(13424), MsgBoxStyle.OkOnly)
                 Return Nothing
             Finally
-                bEndOK = ArcObjectHelpers.fw(pProgDlg, pStepProg, pTrackCancel)
+                bEndOK = ArcObjectHelpers.ET_KillProgDlg(pProgDlg, pStepProg, pTrackCancel)
             End Try
         End Function
 

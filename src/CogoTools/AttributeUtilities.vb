@@ -483,7 +483,7 @@ Partial Friend Module AttributeUtilities
 
             ' The limit is tested against the whole class's feature count, not against the number
             ' of features in the cursor.
-            If KeyData.ET_IsValid(KeyData.ET_VerInfo()) = False Then
+            If KeyData.CheckLicence(KeyData.GetLicenceLevel()) = False Then
                 If Count >= 100 Then
                     MsgBox("Unregistered version is just for less than 100 features! Please register")
                     Return False

@@ -723,7 +723,7 @@ NextF:
             Dim iCount As Integer
 
             ' dFuzzy is used as a count of decimal places for rounding, not as a distance.
-            iRes = ArcObjectHelpers.ET_ToInteger(dFuzzy)
+            iRes = ArcObjectHelpers.GetDecimalDigits(dFuzzy)
             pStatusBar = pApp.StatusBar
             pStepProg = pStatusBar.ProgressBar
             ' The step is a hundredth of fCount, rounded half to even. For example, 250 gives 2
@@ -991,14 +991,14 @@ nextone:
             m0 = 1
             ' dL is the shapefile duplicate tolerance. It is the distance within which a split
             ' vertex counts as lying on a neighbour.
-            dL = ArcObjectHelpers.ET_GetShapefileDuplicateTolerance(pFC)
+            dL = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFC)
             Dim attDic As Dictionary(Of String, AppContext.attRulesX) = AttributeUtilities.ET_GetAttDic(pFLayer.Name)
 
             Dim pGdsPk As IGeoDataset : pGdsPk = pFC
             pSref = pGdsPk.SpatialReference
 
             m0 = 11
-            pCurs = LayerUtilities.ET_GetFeatureCursor(pPolyline, pFC, pSref, "Shape", StringTable.GetString(287))
+            pCurs = LayerUtilities.ET_SearchByGeometry(pPolyline, pFC, pSref, "Shape", StringTable.GetString(287))
             m0 = 12
             pCurs0 = pFC.Insert(True)
             m0 = 121
@@ -1030,7 +1030,7 @@ nextone:
 
                     ' If the cleave and both inserts worked then delete the original feature
                     If ihDelta Then
-                        If LayerUtilities.ETGetLayerType(pFLayer.FeatureClass) = StringTable.GetString(19950) Then
+                        If LayerUtilities.GetGeometryTypeName(pFLayer.FeatureClass) = StringTable.GetString(19950) Then
                             pACf.Delete()
                         Else
                             pCurs.DeleteFeature()
@@ -1054,7 +1054,7 @@ nextba:
             Loop
             For Each FIDk In idBuf.Keys
                 pPt = idBuf.Item(FIDk)
-                pCurs = LayerUtilities.ET_GetFeatureCursor(pPt, pFLayer.FeatureClass, pSref, "Shape", StringTable.GetString(287))
+                pCurs = LayerUtilities.ET_SearchByGeometry(pPt, pFLayer.FeatureClass, pSref, "Shape", StringTable.GetString(287))
                 pACf = pCurs.NextFeature
                 If pACf IsNot Nothing Then
                     pPgA = pACf.ShapeCopy
@@ -1405,7 +1405,7 @@ nextba:
 
                     If e = 0 Then
                         el_p1 = 34
-                        tht = ArcObjectHelpers.ET_DirnSegment(pLineSeg1)
+                        tht = ArcObjectHelpers.GetLineDirection(pLineSeg1)
                         el_p1 = 35
                         dX0 = pLineSeg1.Length
                         segmLast = pLineSeg1
@@ -1426,7 +1426,7 @@ nextba:
                         Qtype1 = 1
                         ipo = ipo + 1
                     End If
-                    dirs = ArcObjectHelpers.ET_DirnSegment(pLineSeg2)
+                    dirs = ArcObjectHelpers.GetLineDirection(pLineSeg2)
                     dAccumC = dAccumC + dq : dAccumA = dAccumA + ang
                     patt(ipiC).Angle = dq : patt(ipiC).dist = pLineSeg2.Length
                     patt(ipiC).Channel = Qtype1 : patt(ipiC).acum = dAccumC - dAccumA
@@ -1484,7 +1484,7 @@ nextba:
                 pLineSeg2 = CogoFunctions.ET_BearingAngleLengthPolyline(pLineSeg1, 360 - ang, patt(ipiC).dist)
                 ' If the leg built from the snapped angle points more than 80 degrees away from
                 ' the original leg, it is rebuilt on the original bearing.
-                If Math.Abs(dirs - ArcObjectHelpers.ET_DirnSegment(pLineSeg2)) > 80 Then
+                If Math.Abs(dirs - ArcObjectHelpers.GetLineDirection(pLineSeg2)) > 80 Then
                     pLineSeg2 = CogoFunctions.ET_BearingDistancePolyline(pLineSeg1.ToPoint.X, pLineSeg1.ToPoint.Y, dirs, patt(ipiC).dist)
                 End If
                 el_p1 = 69
@@ -1631,7 +1631,7 @@ nextba:
 
                     If e = 0 Then
                         el_p1 = 34
-                        tht = ArcObjectHelpers.ET_DirnSegment(pLineSeg1)
+                        tht = ArcObjectHelpers.GetLineDirection(pLineSeg1)
                         el_p1 = 35
                         dX0 = pLineSeg1.Length
                         segmLast = pLineSeg1
@@ -1678,7 +1678,7 @@ nextba:
                         ipo = ipo + 1
                         iLast = ipiC
                     End If
-                    dirs = ArcObjectHelpers.ET_DirnSegment(pLineSeg2)
+                    dirs = ArcObjectHelpers.GetLineDirection(pLineSeg2)
                     dAccumC = dAccumC + dq : dAccumA = dAccumA + ang
                     patt(ipiC).Angle = dq : patt(ipiC).dist = pLineSeg2.Length
                     patt(ipiC).Channel = Qtype1 : patt(ipiC).acum = dAccumC - dAccumA
@@ -1756,7 +1756,7 @@ nextba:
                 ' If the leg built from the snapped angle turns more than dAngTol away from the
                 ' original leg's direction, the original bearing is used instead, so a bad snap
                 ' cannot swing a leg around.
-                If Math.Abs(dirs - ArcObjectHelpers.ET_DirnSegment(pLineSeg2)) > dAngTol Then
+                If Math.Abs(dirs - ArcObjectHelpers.GetLineDirection(pLineSeg2)) > dAngTol Then
                     pLineSeg2 = CogoFunctions.ET_BearingDistancePolyline(pLineSeg1.ToPoint.X, pLineSeg1.ToPoint.Y, dirs, patt(ipiC).dist)
                 End If
                 pPLi.AddSegment(pLineSeg2)

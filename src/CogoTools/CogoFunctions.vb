@@ -48,9 +48,9 @@ Namespace CogoTools
                 'read the table 
                 Dim lTableCountX As Integer = pFClass.FeatureCount(Nothing)
 
-                If Not KeyData.kb(KeyData.jj()) Then
+                If Not KeyData.CheckLicence(KeyData.GetLicenceLevel()) Then
                     If lTableCountX < 100 Then
-                        Dim Result As MsgBoxResult = MsgBox(StringTable.avy(13737))
+                        Dim Result As MsgBoxResult = MsgBox(StringTable.GetString(13737))
                         ' Return Nothing in a Boolean function yields False.
                         Return Nothing
                     End If
@@ -61,13 +61,13 @@ Namespace CogoTools
 
                 bITs = True
 
-                If LayerUtilities.lp(pFClass) = True Then
+                If LayerUtilities.ET_HasZ(pFClass) = True Then
                     bZAware = True
                 Else
                     bZAware = False
                 End If
 
-                If LayerUtilities.lq(pFClass) = True Then
+                If LayerUtilities.ET_HasM(pFClass) = True Then
                     bMAware = True
                 Else
                     bMAware = False
@@ -149,7 +149,7 @@ Namespace CogoTools
                 ET_CogoInverse = bITs
 
             Catch ex As Exception
-                Dim Result As MsgBoxResult = MsgBox(Err.Description & StringTable.avy(16696))
+                Dim Result As MsgBoxResult = MsgBox(Err.Description & StringTable.GetString(16696))
                 ET_CogoInverse = False
             Finally
                 ArcObjectHelpers.ET_ReleaseObject(pFeatureCursor)
@@ -185,7 +185,7 @@ Namespace CogoTools
                 pLine = New Line
                 pLine.PutCoords(pSegment.FromPoint, pSegment.ToPoint)
 
-                dDirection = ArcObjectHelpers.fn(pLine)
+                dDirection = ArcObjectHelpers.GetLineDirection(pLine)
 
                 dDistance = pLine.Length
 
@@ -210,9 +210,9 @@ Namespace CogoTools
                 dArcLength = pCA.Length
 
                 If pCA.IsCounterClockwise Then
-                    sSide = StringTable.avy(16946)
+                    sSide = StringTable.GetString(16946)
                 Else
-                    sSide = StringTable.avy(16955)
+                    sSide = StringTable.GetString(16955)
                 End If
 
                 Return True
@@ -262,11 +262,11 @@ Namespace CogoTools
                 'read the table 
                 lTableCountX = pFClass.FeatureCount(Nothing)
 
-                If Not KeyData.kb(KeyData.jj()) Then
+                If Not KeyData.CheckLicence(KeyData.GetLicenceLevel()) Then
 
 
                     If lTableCountX < 100 Then
-                        Dim Result As MsgBoxResult = MsgBox(StringTable.avy(13737))
+                        Dim Result As MsgBoxResult = MsgBox(StringTable.GetString(13737))
                         Return False
                     End If
 
@@ -278,20 +278,20 @@ Namespace CogoTools
 
 
                 'add the nine fields
-                ET_AddField(pFClass, StringTable.avy(15508), StringTable.avy(16966), 16, 0, "", 0)
-                ET_AddField(pFClass, StringTable.avy(15527), StringTable.avy(16973), 12, lLinPrec, "", 0)
-                ET_AddField(pFClass, StringTable.avy(16774), StringTable.avy(16973), 8, lAngPrec, "", 0)
-                ET_AddField(pFClass, StringTable.avy(16785), StringTable.avy(16973), 12, lLinPrec, "", 0)
-                ET_AddField(pFClass, StringTable.avy(16798), StringTable.avy(16973), 12, lLinPrec, "", 0)
-                ET_AddField(pFClass, StringTable.avy(16813), StringTable.avy(16973), 12, lLinPrec, "", 0)
-                ET_AddField(pFClass, StringTable.avy(16832), StringTable.avy(16966), 2, 0, "", 0)
-                ET_AddField(pFClass, StringTable.avy(16841), StringTable.avy(16973), 12, lLinPrec, "", 0)
-                ET_AddField(pFClass, StringTable.avy(16854), StringTable.avy(16973), 12, lLinPrec, "", 0)
+                ET_AddField(pFClass, StringTable.GetString(15508), StringTable.GetString(16966), 16, 0, "", 0)
+                ET_AddField(pFClass, StringTable.GetString(15527), StringTable.GetString(16973), 12, lLinPrec, "", 0)
+                ET_AddField(pFClass, StringTable.GetString(16774), StringTable.GetString(16973), 8, lAngPrec, "", 0)
+                ET_AddField(pFClass, StringTable.GetString(16785), StringTable.GetString(16973), 12, lLinPrec, "", 0)
+                ET_AddField(pFClass, StringTable.GetString(16798), StringTable.GetString(16973), 12, lLinPrec, "", 0)
+                ET_AddField(pFClass, StringTable.GetString(16813), StringTable.GetString(16973), 12, lLinPrec, "", 0)
+                ET_AddField(pFClass, StringTable.GetString(16832), StringTable.GetString(16966), 2, 0, "", 0)
+                ET_AddField(pFClass, StringTable.GetString(16841), StringTable.GetString(16973), 12, lLinPrec, "", 0)
+                ET_AddField(pFClass, StringTable.GetString(16854), StringTable.GetString(16973), 12, lLinPrec, "", 0)
 
                 Return True
 
             Catch ex As Exception
-                Dim Result As MsgBoxResult = MsgBox(Err.Description & StringTable.avy(16980))
+                Dim Result As MsgBoxResult = MsgBox(Err.Description & StringTable.GetString(16980))
                 Return False
             End Try
         End Function
@@ -322,23 +322,23 @@ Namespace CogoTools
                     .IsNullable = True
                     .Name = fName
 
-                    If fType = StringTable.avy(16966) Then
+                    If fType = StringTable.GetString(16966) Then
 
                         .Type = esriFieldType.esriFieldTypeString
                         .DefaultValue = dstr
 
-                    ElseIf fType = StringTable.avy(16973) Then
+                    ElseIf fType = StringTable.GetString(16973) Then
 
                         .Type = esriFieldType.esriFieldTypeDouble
                         .Scale = fDec
                         .DefaultValue = dnum
 
-                    ElseIf fType = StringTable.avy(17015) Then
+                    ElseIf fType = StringTable.GetString(17015) Then
 
                         .Type = esriFieldType.esriFieldTypeInteger
                         .DefaultValue = dnum
 
-                    ElseIf fType = StringTable.avy(17022) Then
+                    ElseIf fType = StringTable.GetString(17022) Then
 
                         .Type = esriFieldType.esriFieldTypeSmallInteger
                         .DefaultValue = dnum
@@ -454,7 +454,7 @@ Namespace CogoTools
 
                     pCurrSeg = pSegColl.Segment(i)
 
-                    pNewDir = ArcObjectHelpers.fn(pCurrSeg)
+                    pNewDir = ArcObjectHelpers.GetLineDirection(pCurrSeg)
                     pSegDist = pSegDist + pCurrSeg.Length
 
                     pN = (pCurrSeg.ToPoint.Y - pCurrSeg.FromPoint.Y)
@@ -493,7 +493,7 @@ Namespace CogoTools
                     pCurrSeg = pSegColl.Segment(i)
 
                     ' get current segment stuff
-                    pNewDir = ArcObjectHelpers.fn(pCurrSeg)
+                    pNewDir = ArcObjectHelpers.GetLineDirection(pCurrSeg)
                     pSegDist = pCurrSeg.Length
 
                     pN = (pCurrSeg.ToPoint.Y - pCurrSeg.FromPoint.Y)

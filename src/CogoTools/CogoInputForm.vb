@@ -79,7 +79,7 @@ Namespace CogoTools
 
             ' All three boxes are joined with the same separator, so the caller splits on it. A
             ' value typed with that separator inside it would shift the parts.
-            sResult = Value1TextBox.Text & StringTable.avy(12021) & Value2TextBox.Text & StringTable.avy(12021) & Value3TextBox.Text
+            sResult = Value1TextBox.Text & StringTable.GetString(12021) & Value2TextBox.Text & StringTable.GetString(12021) & Value3TextBox.Text
 
             Me.Close()
             Return sResult

@@ -346,7 +346,7 @@ Namespace CogoTools
                 lLoop = pFeatureClass.FeatureCount(Nothing)
                 ' Unregistered copies refuse any feature class with 100 or more features in total,
                 ' even when only the current extent is searched.
-                If KeyData.IsRegistered(KeyData.GetRegistrationKey()) = False Then
+                If KeyData.CheckLicence(KeyData.GetLicenceLevel()) = False Then
                     If lLoop < 100 Then
                     Else
                         MsgBox(conSELECT_SEARCH_METHOD_WARN)
@@ -487,7 +487,7 @@ Namespace CogoTools
                 lFeatCount = pFeatureClass.FeatureCount(Nothing)
                 ' Unregistered copies refuse any feature class with 100 or more features in total,
                 ' whatever search option is chosen.
-                If KeyData.IsRegistered(KeyData.GetRegistrationKey()) = False Then
+                If KeyData.CheckLicence(KeyData.GetLicenceLevel()) = False Then
                     If lFeatCount < 100 Then
                     Else
                         MsgBox(conSELECT_SEARCH_METHOD_WARN)
@@ -622,7 +622,7 @@ Namespace CogoTools
                 lFeatCount = pFeatureClass.FeatureCount(Nothing)
                 ' Unregistered copies refuse any feature class with 100 or more features in total,
                 ' whatever search option is chosen. Registered copies skip this check.
-                If KeyData.IsRegistered(KeyData.GetRegistrationKey()) = False Then
+                If KeyData.CheckLicence(KeyData.GetLicenceLevel()) = False Then
                     If lFeatCount < 100 Then
                     Else
                         MsgBox(conSELECT_SEARCH_METHOD_WARN)
@@ -633,9 +633,9 @@ Namespace CogoTools
                 End If
 
                 'get min distance per feature class
-                dMinDist = ArcObjectHelpers.FindMinimumDistance(pFeatureClass)
+                dMinDist = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFeatureClass)
                 'get the number of digits 
-                iPrecision = ArcObjectHelpers.FindDefaultPrecision(dMinDist)
+                iPrecision = ArcObjectHelpers.GetDecimalDigits(dMinDist)
                 pDicPoints = New Dictionary(Of String, String)
                 pSpatFilter = New SpatialFilter
                 With pSpatFilter

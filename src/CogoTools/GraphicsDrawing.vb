@@ -147,7 +147,7 @@ Namespace CogoTools
             Dim pScreenDisplay As IScreenDisplay
             Try
                 pEnvelope = pPoint.Envelope
-                pMarkerSymbol = CType(ko(StringTable.avy(9124)), IMarkerSymbol)
+                pMarkerSymbol = CType(ko(StringTable.GetString(9124)), IMarkerSymbol)
                 Dim pApp As IApplication = CType(AppContext.MxApplication, IApplication)
                 pMxDoc = CType(pApp.Document, IMxDocument)
                 pActiveView = CType(pMxDoc.FocusMap, IActiveView)
@@ -166,7 +166,7 @@ Namespace CogoTools
                     pActiveView.PartialRefresh(esriViewDrawPhase.esriViewBackground, Nothing, pEnvelope)
                 End If
             Catch ex As Exception
-                MsgBox(Err.Description & StringTable.avy(68545), MsgBoxStyle.OkOnly)
+                MsgBox(Err.Description & StringTable.GetString(68545), MsgBoxStyle.OkOnly)
             Finally
                 ArcObjectHelpers.ET_ReleaseObject(CObj(pMxDoc))
                 pActiveView = Nothing
@@ -194,7 +194,7 @@ Namespace CogoTools
             Dim pScreenDisplay As IScreenDisplay
             Try
                 pEnvelope = pPolygon.Envelope
-                pFillSymbol = CType(ko(StringTable.avy(9092)), IFillSymbol)
+                pFillSymbol = CType(ko(StringTable.GetString(9092)), IFillSymbol)
                 Dim pTopoOperator As ITopologicalOperator
                 Dim pApp As IApplication = CType(AppContext.MxApplication, IApplication)
                 pMxDoc = CType(pApp.Document, IMxDocument)
@@ -216,7 +216,7 @@ Namespace CogoTools
                     pActiveView.PartialRefresh(esriViewDrawPhase.esriViewBackground, Nothing, pEnvelope)
                 End If
             Catch ex As Exception
-                MsgBox(Err.Description & StringTable.avy(68576), MsgBoxStyle.OkOnly)
+                MsgBox(Err.Description & StringTable.GetString(68576), MsgBoxStyle.OkOnly)
             Finally
                 ArcObjectHelpers.ET_ReleaseObject(CObj(pMxDoc))
                 pActiveView = Nothing
@@ -248,7 +248,7 @@ Namespace CogoTools
             Dim pLineElement As ILineElement
             Dim pScreenDisplay As IScreenDisplay
             Try
-                pLineSymbol = CType(ko(StringTable.avy(9107)), ILineSymbol)
+                pLineSymbol = CType(ko(StringTable.GetString(9107)), ILineSymbol)
                 pEnvelope = pPl.Envelope
                 Dim pApp As IApplication = CType(AppContext.MxApplication, IApplication)
                 pMxDoc = CType(pApp.Document, IMxDocument)
@@ -266,7 +266,7 @@ Namespace CogoTools
                     pActiveView.PartialRefresh(esriViewDrawPhase.esriViewBackground, Nothing, pEnvelope)
                 End If
             Catch ex As Exception
-                MsgBox(Err.Description & StringTable.avy(68605) & CStr(lIndex), MsgBoxStyle.OkOnly)
+                MsgBox(Err.Description & StringTable.GetString(68605) & CStr(lIndex), MsgBoxStyle.OkOnly)
             Finally
                 ArcObjectHelpers.ET_ReleaseObject(CObj(pMxDoc))
                 pActiveView = Nothing
@@ -323,7 +323,7 @@ Namespace CogoTools
                 Loop
                 pActiveView.PartialRefresh(esriViewDrawPhase.esriViewGraphics, Nothing, pEnvelope)
             Catch ex As Exception
-                MsgBox(Err.Description & StringTable.avy(68699), MsgBoxStyle.OkOnly)
+                MsgBox(Err.Description & StringTable.GetString(68699), MsgBoxStyle.OkOnly)
             Finally
                 pActiveView = Nothing
                 pGraphicsContainer = Nothing
@@ -351,15 +351,15 @@ Namespace CogoTools
             Dim pScreenDisplay As IScreenDisplay
             Try
                 pRgbColor = New RgbColorClass
-                If sColor = StringTable.avy(69355) Then
+                If sColor = StringTable.GetString(69355) Then
                     pRgbColor.Red = 255
                     pRgbColor.Green = 0
                     pRgbColor.Blue = 0
-                ElseIf sColor = StringTable.avy(69362) Then
+                ElseIf sColor = StringTable.GetString(69362) Then
                     pRgbColor.Red = 0
                     pRgbColor.Green = 255
                     pRgbColor.Blue = 0
-                ElseIf sColor = StringTable.avy(69373) Then
+                ElseIf sColor = StringTable.GetString(69373) Then
                     pRgbColor.Red = 0
                     pRgbColor.Green = 0
                     pRgbColor.Blue = 255
@@ -396,7 +396,7 @@ Namespace CogoTools
                     pActiveView.PartialRefresh(esriViewDrawPhase.esriViewBackground, Nothing, pEnvelope)
                 End If
             Catch ex As Exception
-                MsgBox(Err.Description & StringTable.avy(68576), MsgBoxStyle.OkOnly)
+                MsgBox(Err.Description & StringTable.GetString(68576), MsgBoxStyle.OkOnly)
             Finally
                 ArcObjectHelpers.ET_ReleaseObject(CObj(pMxDoc))
                 pActiveView = Nothing

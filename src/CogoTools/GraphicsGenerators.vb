@@ -1636,7 +1636,7 @@ Other:
             ' with 99 features passes and one with 100 stops here. FeatureCount(Nothing) counts
             ' the whole class, not a selection or a layer's definition query. The check runs
             ' before the map is read, so a refused call changes nothing.
-            If Not KeyData.IsRegistered(KeyData.GetMachineCode()) Then
+            If Not KeyData.CheckLicence(KeyData.GetLicenceLevel()) Then
                 If lTotalCount >= 100 Then
                     MsgBox(StringTable.GetString(13737))
                     ET_Gr2ShapeDo = False

@@ -67,29 +67,29 @@ Friend Class InputBoxForm
         ' differ only in the caption and third box.
         Select Case sMethod
 
-            Case CStr(StringTable.avy(5623))
+            Case CStr(StringTable.GetString(5623))
                 LeftOptionButton.Visible = False
                 RightOptionButton.Visible = False
                 ThirdLabel.Visible = False
                 ThirdInputBox.Visible = False
 
-                MethodCombo.Items.Add(StringTable.avy(111748))
-                MethodCombo.Items.Add(StringTable.avy(113115))
+                MethodCombo.Items.Add(StringTable.GetString(111748))
+                MethodCombo.Items.Add(StringTable.GetString(113115))
                 MethodCombo.Items.Add( _
-                 StringTable.avy(113144))
-                MethodCombo.Items.Add(StringTable.avy(113155))
+                 StringTable.GetString(113144))
+                MethodCombo.Items.Add(StringTable.GetString(113155))
 
                 ' The sub-status label shows only when the first parameter label equals this one
                 ' string.
                 Select Case sPar
-                    Case CStr(StringTable.avy(113012))
+                    Case CStr(StringTable.GetString(113012))
                         SubStatusLabel.Visible = True
                     Case Else
                         SubStatusLabel.Visible = False
                 End Select
                 CaptionLabel.Visible = False
 
-            Case CStr(StringTable.avy(15439))
+            Case CStr(StringTable.GetString(15439))
                 CaptionLabel.Visible = True
                 SubStatusLabel.Visible = False
                 LeftOptionButton.Visible = True
@@ -97,14 +97,14 @@ Friend Class InputBoxForm
                 ThirdLabel.Visible = True
                 ThirdInputBox.Visible = True
 
-                MethodCombo.Items.Add(StringTable.avy(113162))
-                MethodCombo.Items.Add(StringTable.avy(113185))
-                MethodCombo.Items.Add(StringTable.avy(113204))
-                MethodCombo.Items.Add(StringTable.avy(113229))
-                MethodCombo.Items.Add(StringTable.avy(113248))
-                MethodCombo.Items.Add(StringTable.avy(113269))
+                MethodCombo.Items.Add(StringTable.GetString(113162))
+                MethodCombo.Items.Add(StringTable.GetString(113185))
+                MethodCombo.Items.Add(StringTable.GetString(113204))
+                MethodCombo.Items.Add(StringTable.GetString(113229))
+                MethodCombo.Items.Add(StringTable.GetString(113248))
+                MethodCombo.Items.Add(StringTable.GetString(113269))
 
-            Case CStr(StringTable.avy(112185))
+            Case CStr(StringTable.GetString(112185))
                 CaptionLabel.Visible = False
                 SubStatusLabel.Visible = False
                 LeftOptionButton.Visible = True
@@ -112,12 +112,12 @@ Friend Class InputBoxForm
                 ThirdLabel.Visible = False
                 ThirdInputBox.Visible = False
 
-                MethodCombo.Items.Add(StringTable.avy(113162))
-                MethodCombo.Items.Add(StringTable.avy(113185))
-                MethodCombo.Items.Add(StringTable.avy(113204))
-                MethodCombo.Items.Add(StringTable.avy(113229))
-                MethodCombo.Items.Add(StringTable.avy(113248))
-                MethodCombo.Items.Add(StringTable.avy(113269))
+                MethodCombo.Items.Add(StringTable.GetString(113162))
+                MethodCombo.Items.Add(StringTable.GetString(113185))
+                MethodCombo.Items.Add(StringTable.GetString(113204))
+                MethodCombo.Items.Add(StringTable.GetString(113229))
+                MethodCombo.Items.Add(StringTable.GetString(113248))
+                MethodCombo.Items.Add(StringTable.GetString(113269))
 
             Case Else
                 Dim emptyResult As String = ""

@@ -57,14 +57,14 @@ Namespace CogoTools
             ' The dialog result is not checked. The text is read however the form was closed.
             Dim result As System.Windows.Forms.DialogResult = ShowDialog()
 
-            If m_sType = StringTable.avy(10551) Then
+            If m_sType = StringTable.GetString(10551) Then
                 getModalResult = InputTextBox.Text
             Else
                 ' For any type other than string 10551, text that is not numeric is replaced by
                 ' string 34938.
                 If IsNumeric(InputTextBox.Text) Then
                     getModalResult = InputTextBox.Text
-                Else : getModalResult = StringTable.avy(34938)
+                Else : getModalResult = StringTable.GetString(34938)
                 End If
             End If
 

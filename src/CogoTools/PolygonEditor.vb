@@ -56,7 +56,7 @@ Namespace CogoTools
                 ' Without the extended permission, a layer that already holds 100 or more features
                 ' is refused with a message, and nothing is edited. For example, 99 features pass
                 ' and 100 do not.
-                If Not KeyData.bBigData(KeyData.iBigDataPerm()) Then
+                If Not KeyData.CheckLicence(KeyData.GetLicenceLevel()) Then
                     If iCount >= 100 Then
                         Dim msgret As MsgBoxResult = MsgBox(StringTable.GetString(13737), MsgBoxStyle.OkOnly)
                         Return False
@@ -88,7 +88,7 @@ Namespace CogoTools
                 End If
 
                 lErrNumber = 1003
-                dTolerance = ArcObjectHelpers.ET_ReturnSplitTolerance(pFClass)
+                dTolerance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFClass)
                 ' The new polygon's area is queued for redraw before any mode runs. It is
                 ' therefore redrawn even in mode -1, where it is never stored, and when a later
                 ' step throws.
@@ -110,7 +110,7 @@ Namespace CogoTools
                         lErrNumber = 1
                         ' Counting first avoids opening a cursor when nothing overlaps. The Else
                         ' branch below then handles the no-overlap case for every mode except -2.
-                        iSearchCount = LayerUtilities.ET_CountByGeometry(pNewPolygon, pFClass, pSpatialref, StringTable.GetString(266))
+                        iSearchCount = LayerUtilities.ET_GetFeatureCountByGeometry(pNewPolygon, pFClass, pSpatialref, StringTable.GetString(266))
                         If iSearchCount > 0 Then
                             pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pNewPolygon, pFClass, pSpatialref, StringTable.GetString(266), StringTable.GetString(474))
                             ' This Select has no Case Else. Any iPriority other than -1, 0, 1 or 2
@@ -392,7 +392,7 @@ Namespace CogoTools
                 pFClass = pFLayer.FeatureClass
                 '判断大数据
                 iCount = pFClass.FeatureCount(Nothing)
-                If Not KeyData.bBigData(KeyData.iBigDataPerm()) Then
+                If Not KeyData.CheckLicence(KeyData.GetLicenceLevel()) Then
                     If iCount >= 100 Then
                         Dim msgret As MsgBoxResult = MsgBox(StringTable.GetString(11171), MsgBoxStyle.OkOnly)
                         Return False
@@ -409,7 +409,7 @@ Namespace CogoTools
                 pTopoOperator.IsKnownSimple = False
                 pTopoOperator.Simplify()
 
-                dTolerance = ArcObjectHelpers.ET_ReturnSplitTolerance(pFClass)
+                dTolerance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFClass)
 
                 ' Z and M flags are forced to match the class. A line without Z gets Z 0 on a Z
                 ' class, Z is dropped on a class without Z, and M follows the class flag.
@@ -508,7 +508,7 @@ Namespace CogoTools
                 pFClass = pFLayer.FeatureClass
                 '判断大数据
                 iCount = pFClass.FeatureCount(Nothing)
-                If Not KeyData.bBigData(KeyData.iBigDataPerm()) Then
+                If Not KeyData.CheckLicence(KeyData.GetLicenceLevel()) Then
                     If iCount >= 100 Then
                         MsgBox(StringTable.GetString(13737))
                         Return False
@@ -543,7 +543,7 @@ Namespace CogoTools
                 pTopologicalOperator.IsKnownSimple = False
                 pTopologicalOperator.Simplify()
 
-                dTolerance = ArcObjectHelpers.ET_ReturnSplitTolerance(pFClass)
+                dTolerance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFClass)
 
                 lErrNumber = 12
                 If bAdd = True Then
@@ -934,7 +934,7 @@ Namespace CogoTools
 
             pFClass = pFLayer.FeatureClass
             iCount = pFClass.FeatureCount(Nothing)
-            If Not KeyData.bBigData(KeyData.iBigDataPerm()) Then
+            If Not KeyData.CheckLicence(KeyData.GetLicenceLevel()) Then
                 If iCount >= 100 Then
                     Dim msgret As MsgBoxResult = MsgBox(StringTable.GetString(11171), MsgBoxStyle.OkOnly)
                     Return False
@@ -1139,7 +1139,7 @@ Namespace CogoTools
             Try
 
                 iCount = pFeatureClass.FeatureCount(Nothing)
-                If Not KeyData.bBigData(KeyData.iBigDataPerm()) Then
+                If Not KeyData.CheckLicence(KeyData.GetLicenceLevel()) Then
                     If iCount >= 100 Then
                         Dim msgret As MsgBoxResult = MsgBox(StringTable.GetString(11171), MsgBoxStyle.OkOnly)
                         Return False
@@ -1256,7 +1256,7 @@ Namespace CogoTools
                 Dim iCount As Integer
 
                 iCount = pFeatureClass.FeatureCount(Nothing)
-                If Not KeyData.bBigData(KeyData.iBigDataPerm()) Then
+                If Not KeyData.CheckLicence(KeyData.GetLicenceLevel()) Then
                     If iCount >= 100 Then
                         Dim msgret As MsgBoxResult = MsgBox(StringTable.GetString(11171), MsgBoxStyle.OkOnly)
                         Return False
@@ -1418,7 +1418,7 @@ Namespace CogoTools
                 Dim pInFeature As IFeature
                 Dim pSourceLayer As IFeatureLayer
 
-                pSourceLayer = LayerUtilities.ET_FindLayerByName(sSourceLayerName)
+                pSourceLayer = LayerUtilities.GetFeatureLayerByName(sSourceLayerName)
                 pInFClass = pSourceLayer.FeatureClass
                 pInGeoDataset = pInFClass
                 pInSpatialRef = pInGeoDataset.SpatialReference
@@ -1428,7 +1428,7 @@ Namespace CogoTools
 
                 iCount = pFClass.FeatureCount(Nothing)
                 '判断大数据
-                If Not KeyData.bBigData(KeyData.iBigDataPerm()) Then
+                If Not KeyData.CheckLicence(KeyData.GetLicenceLevel()) Then
                     If iCount >= 100 Then
                         Dim msgret As MsgBoxResult = MsgBox(StringTable.GetString(11171), MsgBoxStyle.OkOnly)
                         Return False
@@ -1548,7 +1548,7 @@ Namespace CogoTools
                                         ' units on each side of the line, 5 units wide.
                                         pInPolygon = pTopologicalOperator.Buffer(dBuffer)
                                         bReturn = AttributeUtilities.ET_CopyPolygonAttributes(pFLayer, pInPolygon, pInFeature, iAttributeMode, pRefresh)
-                                    ElseIf Not ArcObjectHelpers.ET_IsPolylineFromLayer(pGeometryOut) Then
+                                    ElseIf Not ArcObjectHelpers.IsInvalidPolyline(pGeometryOut) Then
                                         bReturn = PolygonBuilder.ET_BuildPolygonFromPolyline(pFLayer, pGeometryOut, pRefresh)
                                     End If
                                 Else
@@ -1618,7 +1618,7 @@ Namespace CogoTools
                 pFClass = pFLayer.FeatureClass
                 '判断大数据
                 iCount = pFClass.FeatureCount(Nothing)
-                If Not KeyData.bBigData(KeyData.iBigDataPerm()) Then
+                If Not KeyData.CheckLicence(KeyData.GetLicenceLevel()) Then
                     If iCount >= 100 Then
                         MsgBox(StringTable.GetString(11171))
                         Return False
@@ -1633,7 +1633,7 @@ Namespace CogoTools
                 pTopoOperator.IsKnownSimple = False
                 pTopoOperator.Simplify()
 
-                dTolerance = ArcObjectHelpers.ET_ReturnSplitTolerance(pFClass)
+                dTolerance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFClass)
 
                 ' Unlike ET_AddPolyline, every vertex's Z is set to 0 on a Z class, even when the
                 ' line already carries Z values.
@@ -1705,7 +1705,7 @@ Namespace CogoTools
             Try
                 pFClass = pFLayer.FeatureClass
                 iCount = pFClass.FeatureCount(Nothing)
-                If Not KeyData.bBigData(KeyData.iBigDataPerm()) Then
+                If Not KeyData.CheckLicence(KeyData.GetLicenceLevel()) Then
                     If iCount >= 100 Then
                         Dim msgret As MsgBoxResult = MsgBox(StringTable.GetString(11171), MsgBoxStyle.OkOnly)
                         Return False
@@ -1783,7 +1783,7 @@ Namespace CogoTools
             '判断大数据
             iCount = pFClass.FeatureCount(Nothing)
 
-            If KeyData.bBigData(KeyData.iBigDataPerm()) = False Then
+            If KeyData.CheckLicence(KeyData.GetLicenceLevel()) = False Then
                 If iCount >= 100 Then
                     MsgBox(StringTable.GetString(11171))
                     Return False
@@ -1795,7 +1795,7 @@ Namespace CogoTools
 
             pTopoOperator = pNewPolygon
             pArea = pNewPolygon
-            dTolerance = ArcObjectHelpers.ET_ReturnSplitTolerance(pFClass)
+            dTolerance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFClass)
             pRefresh.Add(pNewPolygon)
 
             If iPriority = -2 Then '直接添加
@@ -1804,7 +1804,7 @@ Namespace CogoTools
             End If
 
             lErrNumber = 1
-            iSearchCount = LayerUtilities.ET_CountByGeometry(pNewPolygon, pFClass, pSpatialref, StringTable.GetString(266))
+            iSearchCount = LayerUtilities.ET_GetFeatureCountByGeometry(pNewPolygon, pFClass, pSpatialref, StringTable.GetString(266))
             If iSearchCount > 0 Then
                 '搜索图层
                 pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pNewPolygon, pFClass, pSpatialref, StringTable.GetString(266), StringTable.GetString(474))
@@ -2221,7 +2221,7 @@ ErrorHandler:
                 pSpatialref = pGeoDataset.SpatialReference
                 fCount1 = pFClass.FeatureCount(Nothing) '获取要素图层中要素总数
 
-                If KeyData.bBigData(KeyData.iBigDataPerm()) = False Then
+                If KeyData.CheckLicence(KeyData.GetLicenceLevel()) = False Then
                     If fCount1 >= 100 Then
                         MsgBox(StringTable.GetString(11171))
                         Return False

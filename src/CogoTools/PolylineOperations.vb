@@ -64,7 +64,7 @@ Partial Module PolylineOperations
         Try
             pInFeatureClass = pFLayer.FeatureClass
             lFCount = pInFeatureClass.FeatureCount(Nothing)
-            If KeyData.ET_CheckNonLic4All(KeyData.GetCurrentLicenseAll()) = False Then
+            If KeyData.CheckLicence(KeyData.GetLicenceLevel()) = False Then
                 ' Without a licence covering all features, a class of 100 or more features is
                 ' still extended, but the split is switched off after the message. The count is of
                 ' the whole class, not of the selection.
@@ -148,7 +148,7 @@ Partial Module PolylineOperations
             CType(segPLine, ISegmentCollection).AddSegment(segLine)
             pTmpPLine = segPLine
             ' Candidates are the features whose shape meets the tangent line, found in pInSref.
-            pTmpFeatCursor = LayerUtilities.ET_CreateSPFilterFC(pTmpPLine, pFLayer.FeatureClass, pInSref, "", "")
+            pTmpFeatCursor = LayerUtilities.ET_SearchByGeometry(pTmpPLine, pFLayer.FeatureClass, pInSref, "", "")
             pTmpFeat = pTmpFeatCursor.NextFeature()
 
             pMultiPoint = New Multipoint
@@ -214,7 +214,7 @@ Partial Module PolylineOperations
                 ' The split runs only when exactly two features meet there: the extended line and
                 ' the line it reached. Any other count ends with a message and False.
                 If sCount = 2 Then
-                    pFeatureCursor = LayerUtilities.ET_CreateSPFilterFC(pFeatEnv, pFLayer.FeatureClass, pInSref, "", "")
+                    pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pFeatEnv, pFLayer.FeatureClass, pInSref, "", "")
 
                     pInterFeature = Nothing
 
@@ -521,7 +521,7 @@ Partial Module PolylineOperations
             ' ******************************************************************************************
             Dim lFCount As Integer = pFeatureClass.FeatureCount(Nothing)
 
-            If KeyData.ET_CheckNonLic4All(KeyData.GetCurrentLicenseAll()) = False Then
+            If KeyData.CheckLicence(KeyData.GetLicenceLevel()) = False Then
                 If lFCount >= 100 Then
                     MsgBox(My.Resources.str11171)
                     ET_RemoveDupPolylines = False
@@ -539,7 +539,7 @@ Partial Module PolylineOperations
             ' lNumDec is derived from the XY tolerance, so coordinates that agree at that
             ' precision produce the same key.
             iPrec = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFeatureClass)
-            lNumDec = ArcObjectHelpers.ET_GetMinIntDigits(iPrec)
+            lNumDec = ArcObjectHelpers.GetDecimalDigits(iPrec)
             pFeature = pFeatureCursor.NextFeature
             Dim dupKeys As New List(Of String)
             Dim sPoint0 As String
@@ -651,7 +651,7 @@ HaveNextFeature:
             Dim lFCount As Integer = pFeatureClass.FeatureCount(Nothing)
             ' Without a licence covering all features, a class of 100 or more features is refused.
             ' The count covers the whole class.
-            If KeyData.ET_CheckNonLic4All(KeyData.GetCurrentLicenseAll()) = False Then
+            If KeyData.CheckLicence(KeyData.GetLicenceLevel()) = False Then
                 If lFCount >= 100 Then
                     MsgBox(My.Resources.str11171)
                     Exit Function
@@ -667,7 +667,7 @@ HaveNextFeature:
             stepP.StepValue = lStep
 
             Dim iPrec As Double = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFeatureClass)
-            Dim iNumDec As Integer = ArcObjectHelpers.ET_GetMinIntDigits(iPrec)
+            Dim iNumDec As Integer = ArcObjectHelpers.GetDecimalDigits(iPrec)
 
             pFeature = pFeatureCursor.NextFeature
             Do Until pFeature Is Nothing
@@ -943,7 +943,7 @@ HaveNextFeature:
 
             Dim pInFeatureClass As IFeatureClass = pFLayer.FeatureClass
             lFCount = pInFeatureClass.FeatureCount(Nothing)
-            If KeyData.ET_CheckNonLic4All(KeyData.GetCurrentLicenseAll()) = False Then
+            If KeyData.CheckLicence(KeyData.GetLicenceLevel()) = False Then
                 If lFCount >= 100 Then
                     MsgBox(My.Resources.str11171)
                     ET_SelectAndIntersect2 = False
@@ -963,8 +963,8 @@ HaveNextFeature:
             ' distinct when adding steps.
             iJun0 = 101
             Dim attRulesDic As Dictionary(Of String, AppContext.attRulesX) = AttributeUtilities.ET_GetAttDic(pFLayer.Name)
-            dTol = ArcObjectHelpers.ET_SpatRef_GetTolerance(pInFeatureClass)
-            iNumDec = ArcObjectHelpers.ET_GetNumDigits(dTol)
+            dTol = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pInFeatureClass)
+            iNumDec = ArcObjectHelpers.GetDecimalDigits(dTol)
             iJun0 = 1
             featDic = New Dictionary(Of Integer, IFeature)
             iJun0 = 11
@@ -1530,7 +1530,7 @@ HaveNexTk0:
             ' *** Checking featureCount
             ' ******************************************************************************************
             Dim lFCount As Integer = pFeatureClass.FeatureCount(Nothing)
-            If KeyData.ET_CheckNonLic4All(KeyData.GetCurrentLicenseAll()) = False Then
+            If KeyData.CheckLicence(KeyData.GetLicenceLevel()) = False Then
                 If lFCount >= 100 Then
                     MsgBox(My.Resources.str11171)
                     ET_DeleteSelectedDangles = False
@@ -1542,11 +1542,11 @@ HaveNexTk0:
             ' A tolerance of 0 or less lifts the length limit in practice: any line shorter than
             ' 999999999999 units qualifies.
             If dDangTol <= 0 Then dDangTol = 999999999999
-            Dim iFuzzy As Double = ArcObjectHelpers.ET_SpatRef_GetTolerance(pFeatureClass)
+            Dim iFuzzy As Double = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFeatureClass)
 
             ' numDec comes from the spatial reference tolerance, so end points that agree at that
             ' precision share a key.
-            Dim numDec As Integer = ArcObjectHelpers.ET_GetNumDigits(iFuzzy)
+            Dim numDec As Integer = ArcObjectHelpers.GetDecimalDigits(iFuzzy)
 
             ' *** Collecting the features at each end point
             Dim oValueList As New Dictionary(Of String, String)
@@ -1701,7 +1701,7 @@ HaveNexTk0:
             Dim stx As IStatusBar
 
             Dim lFCount0 As Integer = pFeatureClass.FeatureCount(Nothing)
-            If KeyData.ET_CheckNonLic4All(KeyData.GetCurrentLicenseAll()) = False Then
+            If KeyData.CheckLicence(KeyData.GetLicenceLevel()) = False Then
                 If lFCount0 >= 100 Then
                     MsgBox(My.Resources.str11171)
                     ET_RemoveRedundantNodes = False
@@ -1738,7 +1738,7 @@ HaveNexTk0:
             ' ET_GetNumDigits. End points count as one only when they match at that precision.
             fuzzyFilter = 0.000000000000001
 
-            lNumGrad = ArcObjectHelpers.ET_GetNumDigits(fuzzyFilter)
+            lNumGrad = ArcObjectHelpers.GetDecimalDigits(fuzzyFilter)
             iJun0 = 1
             hashJun = New Dictionary(Of Integer, String)
 
@@ -1998,7 +1998,7 @@ HaveNexTk0:
             ' *** Checking featureCount
             ' ******************************************************************************************
             lFCount0 = pInFeatureClass.FeatureCount(Nothing)
-            If KeyData.ET_CheckNonLic4All(KeyData.GetCurrentLicenseAll()) = False Then
+            If KeyData.CheckLicence(KeyData.GetLicenceLevel()) = False Then
                 If lFCount0 >= 100 Then
                     MsgBox(My.Resources.str11171)
                     ET_RemovePseudo = False
@@ -2021,8 +2021,8 @@ HaveNexTk0:
 
             ' *** Getting Spatial Reference Information
             ' ************************************************************************
-            lXTol = ArcObjectHelpers.ET_SpatRef_GetTolerance(pInFeatureClass)
-            lJun1 = ArcObjectHelpers.ET_GetNumDigits(lXTol)
+            lXTol = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pInFeatureClass)
+            lJun1 = ArcObjectHelpers.GetDecimalDigits(lXTol)
 
             etVertexDict = New Dictionary(Of String, String)
             hashPairs = New Dictionary(Of Integer, Integer)
@@ -2469,7 +2469,7 @@ HaveNexTk0:
 
         Try
             uFeature = pFeatureClass.FeatureCount(Nothing)
-            If KeyData.ET_CheckNonLic4All(KeyData.GetCurrentLicenseAll()) = False Then
+            If KeyData.CheckLicence(KeyData.GetLicenceLevel()) = False Then
                 If uFeature >= 100 Then
                     MsgBox(My.Resources.str11171)
                     ET_OffsetDouble = False
@@ -2601,7 +2601,7 @@ HaveNextFeature:
 
         Try
             uFeature = pFeatureClass.FeatureCount(Nothing)
-            If KeyData.ET_CheckNonLic4All(KeyData.GetCurrentLicenseAll()) = False Then
+            If KeyData.CheckLicence(KeyData.GetLicenceLevel()) = False Then
                 If uFeature >= 100 Then
                     MsgBox(My.Resources.str11171)
                     ET_OffsetPolylineMulti = False

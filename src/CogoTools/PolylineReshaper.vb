@@ -17,10 +17,10 @@ Module PolylineReshaper
       Try
          ' Passing Nothing counts every feature in the class, not only those on the cursor.
          iFtrCount = pFeatureClass.FeatureCount(Nothing)
-         If Not KeyData.kb(KeyData.jj()) Then
+         If Not KeyData.CheckLicence(KeyData.GetLicenceLevel()) Then
             ' Without a passing key check, a layer of 100 or more features is refused.
             If iFtrCount >= 100 Then
-               MsgBox(StringTable.avy(11171))
+               MsgBox(StringTable.GetString(11171))
                Return False
             End If
          End If
@@ -48,7 +48,7 @@ Module PolylineReshaper
             pGeometryColl = pReshPolyline
             ' Ensure the reshape line is just one part
             If pGeometryColl.GeometryCount <> 1 Then
-               MsgBox(StringTable.avy(33390))
+               MsgBox(StringTable.GetString(33390))
                Exit Function
             End If
 
@@ -79,7 +79,7 @@ Module PolylineReshaper
 EXIT_Function:
          Return True
       Catch ex As Exception
-         MsgBox(Err.Description & StringTable.avy(21065) & eStep & StringTable.avy(33489))
+         MsgBox(Err.Description & StringTable.GetString(21065) & eStep & StringTable.GetString(33489))
          Return False
       End Try
 
@@ -115,7 +115,7 @@ Jumpto:
          Loop
          Return lNumInsides
       Catch ex As Exception
-         MsgBox(Err.Description & StringTable.avy(21065) & eStep & StringTable.avy(33351))
+         MsgBox(Err.Description & StringTable.GetString(21065) & eStep & StringTable.GetString(33351))
          Return 2
       End Try
    End Function
@@ -153,7 +153,7 @@ Jumpto:
 
          Return Nothing
       Catch ex As Exception
-         MsgBox(Err.Description & StringTable.avy(21065) & eStep & StringTable.avy(33351))
+         MsgBox(Err.Description & StringTable.GetString(21065) & eStep & StringTable.GetString(33351))
          Return Nothing
       End Try
    End Function

@@ -43,7 +43,7 @@ Partial Module PolylineSplitter
 
             ' With a valid key the full rule dictionary is used. Without one, layers of 100 or
             ' more features get the limited dictionary, and smaller layers still get the full one.
-            bRegistered = KeyData.IsValidKey(KeyData.ReadKey())
+            bRegistered = KeyData.CheckLicence(KeyData.GetLicenceLevel())
             If bRegistered Then
                 updateDic = ET_GetAttDic(pFLayer.Name)
             ElseIf pFLayerCount >= 100 Then

@@ -14,5 +14,13 @@ Friend Class StringTable
             _resourceBytes = ResourceReader.ReadStreamToEnd(stream)
         End If
     End Sub
+
+    ''' <summary>
+    ''' String number id of the hidden table. The table's resource is not shipped with this build and
+    ''' no reader of it is written, so every entry is empty.
+    ''' </summary>
+    Friend Shared Function GetString(ByVal id As Integer) As String
+        Return String.Empty
+    End Function
 End Class
 End Namespace

@@ -38,7 +38,7 @@ Module TopologyCleanup
 
             ' Outside an edit session, classes with 100 or more features are refused; with 99 or
             ' fewer, line cleanup continues without one.
-            If Not KeyData.ET_IsEditing(KeyData.ET_GetApplication()) Then
+            If Not KeyData.CheckLicence(KeyData.GetLicenceLevel()) Then
                 If (ipolygonCount >= 100) Then
                     Dim msgResult As MsgBoxResult = _
                     MsgBox("图形实体数超过100个，请在编辑状态下进行修改，否则记录较多，影响系统性能！", _
@@ -66,7 +66,7 @@ Module TopologyCleanup
             Dim sTitle As String = "检查数据集中是否需要补点"
             sMessage = "正在修补线..."
             ' The progressor is set for 2 steps and advanced once before the graph is built.
-            bInit = ArcObjectHelpers.ET_InitProgress(pProgDlg, pStepPro, pTrackCancel, 2, 1, sTitle, sMessage, True)
+            bInit = ArcObjectHelpers.ET_InitProgDlg(pProgDlg, pStepPro, pTrackCancel, 2, 1, sTitle, sMessage, True)
 
             pStepPro.Step()
 
@@ -98,7 +98,7 @@ Module TopologyCleanup
         Finally
             ' Finally runs on every return, including the early ones, so the progress dialog is
             ' always cleared and the graph is released.
-            bInit = ArcObjectHelpers.ET_ClearProgress(pProgDlg, pStepPro, pTrackCancel)
+            bInit = ArcObjectHelpers.ET_KillProgDlg(pProgDlg, pStepPro, pTrackCancel)
             ArcObjectHelpers.ET_ReleaseObject(CObj(pTopoGraph))   '  释放内存 
         End Try
 
@@ -124,7 +124,7 @@ Module TopologyCleanup
 
             ' Same 100-feature limit as for lines, but the edit-state check below still makes this
             ' function return False whenever the editor is not editing, whatever the count.
-            If Not KeyData.ET_IsEditing(KeyData.ET_GetApplication()) Then
+            If Not KeyData.CheckLicence(KeyData.GetLicenceLevel()) Then
                 If (ipolygonCount >= 100) Then
                     Dim msgResult As MsgBoxResult = _
                     MsgBox("图形实体数超过100个，请在编辑状态下进行修改，否则记录较多，影响系统性能！", _
@@ -151,7 +151,7 @@ Module TopologyCleanup
             Dim sMessage As String
             Dim sTitle As String = "检查数据集是否有重叠的面要素"
             sMessage = "正在修补面..."
-            bInit = ArcObjectHelpers.ET_InitProgress(pProgDlg, pStepPro, pTrackCancel, 2, 1, sTitle, sMessage, True)
+            bInit = ArcObjectHelpers.ET_InitProgDlg(pProgDlg, pStepPro, pTrackCancel, 2, 1, sTitle, sMessage, True)
             pStepPro.Step()
             pTopoGraph = TopologyHelper.ET_GetTopoGraph(pFeatureClass, Nothing, pEnv, dFuzzy)
             If pTopoGraph Is Nothing Then Return False
@@ -196,7 +196,7 @@ Module TopologyCleanup
             Dim msgResult As MsgBoxResult = MsgBox(Err.Description & "发生于 " & CStr(iStep), MsgBoxStyle.OkOnly, Nothing)
             Return False
         Finally
-            bInit = ArcObjectHelpers.ET_ClearProgress(pProgDlg, pStepPro, pTrackCancel)
+            bInit = ArcObjectHelpers.ET_KillProgDlg(pProgDlg, pStepPro, pTrackCancel)
             ArcObjectHelpers.ET_ReleaseObject(CObj(pTopoGraph))   '  释放内存 
         End Try
     End Function

@@ -254,7 +254,7 @@ Namespace CytaRen
             a1.SpatialReference = mp.SpatialReference
             a1.Project(sRef1)
 
-            wins = LayerUtilities.getFirstSelFeature(a1, feature_class, sRef1, StringTable.GetString(266))
+            wins = LayerUtilities.ET_GetFeatureCountByGeometry(a1, feature_class, sRef1, StringTable.GetString(266))
             ' A result of zero or less means there is nothing to draw, so no cursor is opened.
             If wins <= 0 Then Exit Sub
             area = CType(a1, IArea)
@@ -268,7 +268,7 @@ Namespace CytaRen
                     a = True
             End Select
 
-            featureCursor = LayerUtilities.getFeatureCursorFromenvelope(a1, feature_class, sRef1, StringTable.GetString(266), StringTable.GetString(474))
+            featureCursor = LayerUtilities.ET_SearchByGeometry(a1, feature_class, sRef1, StringTable.GetString(266), StringTable.GetString(474))
 
             csr = New ESRI.ArcGIS.Framework.MouseCursor
             csr.SetCursor(2)

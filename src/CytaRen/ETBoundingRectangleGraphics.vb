@@ -95,7 +95,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
 
   Public Overrides Sub OnCreate(ByVal hook As Object)
     Try
-      StringTables.InitTables()
+      StringTables.Initialize()
       ' If this check fails, the tool stays disabled and the hook is never stored in AppContext.
       If StringTables.IntTableA(2) + StringTables.IntTableA(5) * 2 + StringTables.IntTableA(8) * 2 + StringTables.IntTableA(9) <> 28 Then
         MyBase.m_enabled = False
@@ -128,12 +128,12 @@ Public NotInheritable Class ETBoundingRectangleGraphics
     Get
 
       If Len(Trim(AppContext.AppSession.LayerSelector.Text)) > 0 Then
-        Dim plds As IFeatureLayer = LayerUtilities.GetFeatureLayer(Trim(AppContext.AppSession.LayerSelector.Text))
+        Dim plds As IFeatureLayer = LayerUtilities.GetFeatureLayerByName(Trim(AppContext.AppSession.LayerSelector.Text))
         If plds Is Nothing Then
           bHasSelectedFeatures = False
           Exit Property
         End If
-        bHasSelectedFeatures = LayerUtilities.CheckLayer(StringTable.GetString(4483), plds)
+        bHasSelectedFeatures = LayerUtilities.FeatureClassHasGeometry(StringTable.GetString(4483), plds)
 
       Else
         bHasSelectedFeatures = False
@@ -229,7 +229,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
       ' The layer and field are read on each press, so selector changes apply to the next drag.
       Dim lyr_name As String = AppContext.AppSession.LayerSelector.Text
       sf_fld = AppContext.AppSession.FieldSelector.Text
-      pFLayer = LayerUtilities.GetFeatureLayer(lyr_name)
+      pFLayer = LayerUtilities.GetFeatureLayerByName(lyr_name)
       If pFLayer Is Nothing Then
         Exit Sub
       End If
@@ -256,7 +256,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
       env_mod.SpatialReference = in_map.SpatialReference
       env_mod.Project(pSpRef)
 
-      fld_idx = LayerUtilities.GetFieldIndex(env_mod, pFC, pSpRef, StringTable.GetString(266))
+      fld_idx = LayerUtilities.ET_GetFeatureCountByGeometry(env_mod, pFC, pSpRef, StringTable.GetString(266))
 
       ' Zero or negative ends quietly, so an index of 0 is treated like not found.
       If fld_idx <= 0 Then
@@ -265,7 +265,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
 
       tr_area = env_mod
 
-      feat_cur = LayerUtilities.SearchFeatures(env_mod, pFC, pSpRef, StringTable.GetString(266), StringTable.GetString(474))
+      feat_cur = LayerUtilities.ET_SearchByGeometry(env_mod, pFC, pSpRef, StringTable.GetString(266), StringTable.GetString(474))
 
       pMouseCursorReset = New MouseCursor
       pMouseCursorReset.SetCursor(2)

@@ -111,7 +111,7 @@ Public NotInheritable Class ETBufferGraphics
 
         Try
             'disable if the extension is not licensed
-            StringTables.ET_LC_TestValidLicense()
+            StringTables.Initialize()
             ' A failed check exits before the hook is stored. The tool stays disabled, and
             ' AppContext.MxApplication is not set here.
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
@@ -141,13 +141,13 @@ Public NotInheritable Class ETBufferGraphics
             ' Enabled only when the layer named in cmb_to exists and has a selection. The text is
             ' trimmed, so a name made only of blanks counts as empty.
             If Len(Trim(AppContext.AppSession.cmb_to.Text)) > 0 Then
-                pFeatLayer = LayerUtilities.GetLayerByName(Trim(AppContext.AppSession.cmb_to.Text))
+                pFeatLayer = LayerUtilities.GetFeatureLayerByName(Trim(AppContext.AppSession.cmb_to.Text))
                 If pFeatLayer Is Nothing Then
                     ET_Boolean_ToolState = False
                     ' Nothing converts to False for a Boolean return.
                     Return Nothing
                 End If
-                ET_Boolean_ToolState = LayerUtilities.GetSelectedCount(StringTable.GetString(64), pFeatLayer)
+                ET_Boolean_ToolState = LayerUtilities.FeatureClassHasGeometry(StringTable.GetString(64), pFeatLayer)
             Else
                 ET_Boolean_ToolState = False
             End If
@@ -297,7 +297,7 @@ Public NotInheritable Class ETBufferGraphics
                 Dim str_Layer_Name_2 As String
                 str_Layer_Name_1 = AppContext.AppSession.cmb_to.Text
                 str_Layer_Name_2 = AppContext.AppSession.cmb_without.Text
-                pFeatLayer = LayerUtilities.GetLayerByName(str_Layer_Name_1)
+                pFeatLayer = LayerUtilities.GetFeatureLayerByName(str_Layer_Name_1)
 
                 If pFeatLayer Is Nothing Then
                     Exit Sub
@@ -318,13 +318,13 @@ Public NotInheritable Class ETBufferGraphics
                 pEnv.SpatialReference = pMap.SpatialReference
                 pEnv.Project(Temp_SpatialRef)
 
-                i_Count = LayerUtilities.SelectFeaturesByEnvelope(pEnv, pFeatClass, Temp_SpatialRef, StringTable.GetString(266))
+                i_Count = LayerUtilities.ET_GetFeatureCountByGeometry(pEnv, pFeatClass, Temp_SpatialRef, StringTable.GetString(266))
 
                 ' With nothing selected no buffers are drawn, and the wait cursor is never set.
                 If i_Count <= 0 Then Exit Sub
 
                 pArea = CType(pEnv, IArea)
-                pFeatCur = LayerUtilities.SelectNeighborsByLocationValue(pEnv, pFeatClass, Temp_SpatialRef, StringTable.GetString(266), StringTable.GetString(474))
+                pFeatCur = LayerUtilities.ET_SearchByGeometry(pEnv, pFeatClass, Temp_SpatialRef, StringTable.GetString(266), StringTable.GetString(474))
 
                 pmxc = New MouseCursor
                 pmxc.SetCursor(2)

@@ -83,7 +83,7 @@ Public NotInheritable Class ETBuildPolygons
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
             'disable if the extension is not licensed
-            StringTables.ET_LC_TestValidLicense()
+            StringTables.Initialize()
             ' A failed check exits before the editor events are wired, so the command stays
             ' disabled.
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
@@ -95,7 +95,7 @@ Public NotInheritable Class ETBuildPolygons
                     'get the hook to the app
                     AppContext.MxApplication = CType(hook, IMxApplication)
                     'get the hook to the editor
-                    m_pEditor = EditorAccess.ESRI_AO_GetEditor()
+                    m_pEditor = EditorAccess.GetEditor()
                     'register the editor with the event sink
                     m_pEditorEvents = CType(m_pEditor, ESRI.ArcGIS.Editor.Editor)
                     ' The handlers were only just attached, so on first creation this is still
@@ -121,7 +121,7 @@ Public NotInheritable Class ETBuildPolygons
     Private Sub ETBuildPolygons_StartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             'enable command
-            ETBoolean_EnableState = LayerUtilities.SetEditState("ET_FeatureClass_Temp_Polygons", False, False)
+            ETBoolean_EnableState = LayerUtilities.IsValidEditLayer("ET_FeatureClass_Temp_Polygons", False, False)
 
         Catch ex As Exception
             ETBoolean_EnableState = False
@@ -138,7 +138,7 @@ Public NotInheritable Class ETBuildPolygons
     Private Sub ETBuildPolygons_StopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
             'disable command
-            ETBoolean_EnableState = LayerUtilities.SetEditState("ET_FeatureClass_Temp_Polygons", False, False)
+            ETBoolean_EnableState = LayerUtilities.IsValidEditLayer("ET_FeatureClass_Temp_Polygons", False, False)
         Catch ex As Exception
             MsgBox("AN ERROR has occurred!" & vbCrLf & _
             "Error Number : " & Err.Number & "     " & vbCrLf & _
@@ -212,7 +212,7 @@ Public NotInheritable Class ETBuildPolygons
             If Temp_Layer_Name = "NONE" Then
                 Temp_Layer_Name = StringTable.GetString(24661)
             End If
-            pFeatLayerCat = LayerUtilities.GetLayerByName(Temp_Layer_Name)
+            pFeatLayerCat = LayerUtilities.GetFeatureLayerByName(Temp_Layer_Name)
             If pFeatLayerCat Is Nothing Then
                 Temp_Layer_Name = StringTable.GetString(24661)
             End If
@@ -223,7 +223,7 @@ Public NotInheritable Class ETBuildPolygons
 
             ' An empty name skips this lookup. It is still caught by the lookup below.
             If Len(ET_Layer_Name_Polygons) > 0 Then
-                pFeatLayerTarget = LayerUtilities.GetLayerByName(ET_Layer_Name_Polygons)
+                pFeatLayerTarget = LayerUtilities.GetFeatureLayerByName(ET_Layer_Name_Polygons)
                 If pFeatLayerTarget Is Nothing Then
                     Exit Sub
                 End If
@@ -234,14 +234,14 @@ Public NotInheritable Class ETBuildPolygons
             End If
             ' The name returned by the dialog selects the source passed to ET_BuildPolygonRun. An
             ' empty or unknown name stops here with a message.
-            pFeatLayerCat = LayerUtilities.GetLayerByName(ET_Layer_Name_Polygons)
+            pFeatLayerCat = LayerUtilities.GetFeatureLayerByName(ET_Layer_Name_Polygons)
             If pFeatLayerCat Is Nothing Then
                 Msgbox_Result = MsgBox("Die Layerdefinition im Extension-Menue ist ungültig!", MsgBoxStyle.OkOnly, Nothing)
                 Exit Sub
             End If
             pFeatClassCat = pFeatLayerCat.FeatureClass
             ' The source feature count is passed to the run.
-            dbl_Count = ArcObjectHelpers.GetFeatureCount(pFeatClassCat)
+            dbl_Count = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFeatClassCat)
             ET_UseSizeCriterion_Polygons = SettingsAccess.Settings.Priority
 
             pInvArea = New InvalidArea

@@ -16,7 +16,7 @@ Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 Imports CogoTools
 Namespace CytaRen
-<Guid("b6f67dba-bf5b-4dc3-9139-e6d1ec025e9d"), ClassInterface(ClassInterfaceType.None), ComClass(ETCentroidGraphics.ClassId, ETCentroidGraphics.InterfaceId, ETCentroidGraphics.EventsId), ProgId("CytaRen.ETCentroidGraphics")> _
+<ComClass(ETCentroidGraphics.ClassId, ETCentroidGraphics.InterfaceId, ETCentroidGraphics.EventsId), ProgId("CytaRen.ETCentroidGraphics")> _
 Public NotInheritable Class ETCentroidGraphics
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool
 
@@ -92,7 +92,7 @@ Public NotInheritable Class ETCentroidGraphics
         Try
 
 
-            Call StringTables.valida()
+            Call StringTables.Initialize()
             ' valida runs before the table is read. If this weighted sum of entries is not 28, the
             ' tool stays disabled and OnCreate returns without storing the hook.
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
@@ -128,11 +128,11 @@ Public NotInheritable Class ETCentroidGraphics
             If Len(Trim(AppContext.AppSession.txtGeoTable.Text)) > 0 Then
                 Dim GeoTable As IFeatureLayer
 
-                GeoTable = LayerUtilities.GetFeatureLayer(Trim(AppContext.AppSession.txtGeoTable.Text))
+                GeoTable = LayerUtilities.GetFeatureLayerByName(Trim(AppContext.AppSession.txtGeoTable.Text))
                 If GeoTable Is Nothing Then
                     m_enabledState = False
                 Else
-                    m_enabledState = LayerUtilities.ValidateLayer(StringTable.GetString(1992), GeoTable)
+                    m_enabledState = LayerUtilities.FeatureClassHasGeometry(StringTable.GetString(1992), GeoTable)
                 End If
             Else
                 m_enabledState = False
@@ -222,7 +222,7 @@ Public NotInheritable Class ETCentroidGraphics
             pActiveView = CType(pMap, IActiveView)
             sGeotable = AppContext.AppSession.txtGeoTable.Text
             sCampo = AppContext.AppSession.txtField.Text
-            pFeatureLayer = LayerUtilities.GetFeatureLayer(sGeotable)
+            pFeatureLayer = LayerUtilities.GetFeatureLayerByName(sGeotable)
             ' A missing layer or feature class ends the click quietly, without a message.
             If pFeatureLayer Is Nothing Then
                 Exit Sub
@@ -246,13 +246,13 @@ Public NotInheritable Class ETCentroidGraphics
             PEnvelope.Project(pSpatialReference)
             ' Features are counted first, so an empty rectangle ends here without opening a cursor
             ' or generating graphics.
-            lFeicoesSelecionadas = LayerUtilities.CountSelectedFeatures(PEnvelope, pClasseFeicaoTarget, pSpatialReference, StringTable.GetString(266))
+            lFeicoesSelecionadas = LayerUtilities.ET_GetFeatureCountByGeometry(PEnvelope, pClasseFeicaoTarget, pSpatialReference, StringTable.GetString(266))
             If lFeicoesSelecionadas <= 0 Then
                 Exit Sub
             End If
 
             pArea = CType(PEnvelope, IArea)
-            pfeaturecursor2 = LayerUtilities.GetSelectedFeatures(PEnvelope, pClasseFeicaoTarget, pSpatialReference, StringTable.GetString(266), StringTable.GetString(474))
+            pfeaturecursor2 = LayerUtilities.ET_SearchByGeometry(PEnvelope, pClasseFeicaoTarget, pSpatialReference, StringTable.GetString(266), StringTable.GetString(474))
             pMouseCursor = New MouseCursor
             pMouseCursor.SetCursor(2)
             ' The count found above goes along with the cursor, so both must come from the same

@@ -122,7 +122,7 @@ Public NotInheritable Class ETChamferAll
 
         Try
 
-            StringTables.ettrackErr()
+            StringTables.Initialize()
 
             ' If this check fails the tool stays disabled, and no hook or editor events are set
             ' up.
@@ -137,14 +137,14 @@ Public NotInheritable Class ETChamferAll
 
                 If Not pMxApp Is Nothing Then
                     AppContext.MxApplication = CType(hook, IMxApplication)
-                    m_pEditor = EditorAccess.getTransientCasEditor()
+                    m_pEditor = EditorAccess.GetEditor()
                     m_pEditorEvents = CType(m_pEditor, Editor)
                     ' The tool is enabled only when an edit session is already active at creation
                     ' and the extension is loaded. Otherwise m_enabled2 keeps its default of
                     ' False.
                     Select Case m_pEditor.EditState
                         Case esriEditState.esriStateEditing
-                            m_enabled2 = LayerUtilities.isExtensionLoaded(ETExtName)
+                            m_enabled2 = LayerUtilities.IsValidEditLayer(ETExtName)
                     End Select
                     MyBase.m_enabled = m_enabled2
                 Else
@@ -167,7 +167,7 @@ Public NotInheritable Class ETChamferAll
 
     Private Sub setEnableState()
         Try
-            m_enabled2 = LayerUtilities.isExtensionLoaded(ETExtNameEdit)
+            m_enabled2 = LayerUtilities.IsValidEditLayer(ETExtNameEdit)
 
         Catch ex As Exception
             m_enabled2 = False
@@ -183,7 +183,7 @@ Public NotInheritable Class ETChamferAll
     Private Sub setEnableStateAtEditStopping()
         Try
             'get the update state
-            m_enabled2 = LayerUtilities.isExtensionLoaded(ETExtNameEdit)
+            m_enabled2 = LayerUtilities.IsValidEditLayer(ETExtNameEdit)
 
         Catch ex As Exception
             Dim Msg As String = C.cERR & CStr(Err.Number) _
@@ -289,7 +289,7 @@ Public NotInheritable Class ETChamferAll
         Dim pRB As ESRI.ArcGIS.Display.IRubberBand
         Try
 
-            pEditor = EditorAccess.getTransientCasEditor()
+            pEditor = EditorAccess.GetEditor()
             m_newTemp = True
 
             Dim pApp As ESRI.ArcGIS.Framework.IApplication = CType(AppContext.MxApplication, ESRI.ArcGIS.Framework.IApplication)
@@ -325,7 +325,7 @@ Public NotInheritable Class ETChamferAll
             pEnv.Project(pSRW)
             ' Exactly one feature must lie in the search box. With zero or several hits the tool
             ' beeps and returns before any edit operation starts, so nothing is changed.
-            Select Case LayerUtilities.QueryItem(pEnv, pFC, pSRW, _
+            Select Case LayerUtilities.ET_GetFeatureCountByGeometry(pEnv, pFC, pSRW, _
                 "FEATURE")
                 Case Is <> 1
                     Beep()
@@ -341,7 +341,7 @@ Public NotInheritable Class ETChamferAll
             pINV.Display = m_pEditor.Display
             bContinue = SettingsAccess.Settings.AddressOver
 
-            pFCur = LayerUtilities.FindCur(pEnv, pFC, pSRW, _
+            pFCur = LayerUtilities.ET_SearchByGeometry(pEnv, pFC, pSRW, _
                 "FEATURE", "ANY")
             ' The first feature is passed together with the cursor it came from.
             Dim pF As IFeature = pFCur.NextFeature

@@ -58,11 +58,11 @@ Public NotInheritable Class ETChamferSingle
 
   Public Sub New()
     MyBase.New()
-    MyBase.m_category = StringTable.avy(71)
-    MyBase.m_caption = StringTable.avy(102385)
-    MyBase.m_message = StringTable.avy(102420)
-    MyBase.m_toolTip = StringTable.avy(102457)
-    MyBase.m_name = StringTable.avy(102613)
+    MyBase.m_category = StringTable.GetString(71)
+    MyBase.m_caption = StringTable.GetString(102385)
+    MyBase.m_message = StringTable.GetString(102420)
+    MyBase.m_toolTip = StringTable.GetString(102457)
+    MyBase.m_name = StringTable.GetString(102613)
     MyBase.m_helpID = 1080
     MyBase.m_helpFile = AppContext.HelpFilePath
     MyBase.m_bitmap = ToolImageResources.chamfer_single
@@ -91,12 +91,12 @@ Public NotInheritable Class ETChamferSingle
   End Sub
 
   Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
-    Dim sKey As String = String.Format(StringTable.avy(1), registerType.GUID)
+    Dim sKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
     MxCommands.Register(sKey)
   End Sub
 
   Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-    Dim sKey As String = String.Format(StringTable.avy(1), registerType.GUID)
+    Dim sKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
     MxCommands.Unregister(sKey)
   End Sub
 #End Region
@@ -110,7 +110,7 @@ Public NotInheritable Class ETChamferSingle
   ''' <remarks></remarks>
   Public Overrides Sub OnCreate(ByVal hook As Object)
     Try
-      Call StringTables.mf()
+      Call StringTables.Initialize()
       ' Exiting here leaves m_isEnabled False and the editor events unwired, so Enabled stays
       ' False for this instance.
       If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
@@ -122,11 +122,11 @@ Public NotInheritable Class ETChamferSingle
         ' Only an ArcMap hook wires the editor; any other host leaves the tool disabled.
         If TypeOf hook Is IMxApplication Then
           AppContext.MxApplication = CType(hook, IMxApplication)
-          m_editor = EditorAccess.io()
+          m_editor = EditorAccess.GetEditor()
           m_pEditorEvents = CType(m_editor, Editor)
           ' If editing has not started yet, the tool stays disabled until OnStartEditing
           ' re-evaluates it.
-          If m_editor.EditState = esriEditState.esriStateEditing Then m_isEnabled = LayerUtilities.lg(StringTable.avy(3024))
+          If m_editor.EditState = esriEditState.esriStateEditing Then m_isEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
           MyBase.m_enabled = m_isEnabled
         Else
           MyBase.m_enabled = False
@@ -134,7 +134,7 @@ Public NotInheritable Class ETChamferSingle
       End If
 
     Catch ex As Exception
-      Dim dummy As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.avy(71))
+      Dim dummy As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.GetString(71))
     End Try
 
   End Sub
@@ -151,18 +151,18 @@ Public NotInheritable Class ETChamferSingle
 
   Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
     Try
-      m_isEnabled = LayerUtilities.lg(StringTable.avy(4483))
+      m_isEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
     Catch ex As Exception
       m_isEnabled = False
-      MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(4492))
+      MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4492))
     End Try
   End Sub
 
   Private Sub m_pEditorEvents_OnStopEditing(ByVal save As Boolean) Handles m_pEditorEvents.OnStopEditing
     Try
-      m_isEnabled = LayerUtilities.lg(StringTable.avy(4483))
+      m_isEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
     Catch ex As Exception
-      Dim dummy As MsgBoxResult = MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(4575))
+      Dim dummy As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575))
     End Try
   End Sub
 
@@ -173,13 +173,13 @@ Public NotInheritable Class ETChamferSingle
   Private Sub m_pActiveViewEvents_AfterDraw(ByVal Display As IDisplay,
    ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
     Try
-      If m_drawStatus = StringTable.avy(94) Then
+      If m_drawStatus = StringTable.GetString(94) Then
         m_activeView.Refresh()
-        m_drawStatus = StringTable.avy(101)
+        m_drawStatus = StringTable.GetString(101)
       End If
 
     Catch ex As Exception
-      Dim dummy As MsgBoxResult = MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(4644))
+      Dim dummy As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4644))
     End Try
   End Sub
 
@@ -220,8 +220,8 @@ Public NotInheritable Class ETChamferSingle
         ' 83 is the S key code; every other key is ignored.
         Case 83 's, Settings
           Dim chamf As Double = SettingsAccess.Settings.Chamfer
-          chamf = gui.getModalResult(StringTable.avy(101924),
-            CStr(chamf), StringTable.avy(6779),
+          chamf = gui.getModalResult(StringTable.GetString(101924),
+            CStr(chamf), StringTable.GetString(6779),
             False, eSearchEnv)
           ' Zero or negative results leave the saved distance unchanged.
           If chamf > 0 Then
@@ -231,7 +231,7 @@ Public NotInheritable Class ETChamferSingle
       End Select
 
     Catch ex As Exception
-      Dim dummy As MsgBoxResult = MsgBox(Err.Description & StringTable.avy(106))
+      Dim dummy As MsgBoxResult = MsgBox(Err.Description & StringTable.GetString(106))
     End Try
 
   End Sub
@@ -266,7 +266,7 @@ Public NotInheritable Class ETChamferSingle
     Dim counter As Integer
 
     Try
-      myEditor = EditorAccess.io()
+      myEditor = EditorAccess.GetEditor()
       m_mouseDownStarted = True
       Dim mxApplication As IApplication
       mxApplication = CType(AppContext.MxApplication, IApplication)
@@ -281,8 +281,8 @@ Public NotInheritable Class ETChamferSingle
       ' A non-positive distance would give no usable cut, so the click is refused before any query
       ' runs.
       If Chamfer <= 0 Then
-        Dim dummy As MsgBoxResult = MsgBox(StringTable.avy(101957),
-                     , StringTable.avy(71))
+        Dim dummy As MsgBoxResult = MsgBox(StringTable.GetString(101957),
+                     , StringTable.GetString(71))
         Exit Sub
       End If
 
@@ -303,7 +303,7 @@ Public NotInheritable Class ETChamferSingle
       ' spatial query compares like coordinates.
       myEnvelope.SpatialReference = myMapSpatialReference
       myEnvelope.Project(mySpatialReference)
-      counter = LayerUtilities.lj(myEnvelope, myFeatureClass, mySpatialReference, StringTable.avy(266))
+      counter = LayerUtilities.ET_GetFeatureCountByGeometry(myEnvelope, myFeatureClass, mySpatialReference, StringTable.GetString(266))
 
       ' Exactly one hit is required; zero or several features only beep, and nothing is edited.
       If counter <> 1 Then
@@ -321,7 +321,7 @@ Public NotInheritable Class ETChamferSingle
 
       pProgressor = SettingsAccess.Settings.AddressOver
 
-      myFeatureCursor = LayerUtilities.lk(myEnvelope, myFeatureClass, mySpatialReference, StringTable.avy(266), StringTable.avy(287))
+      myFeatureCursor = LayerUtilities.ET_SearchByGeometry(myEnvelope, myFeatureClass, mySpatialReference, StringTable.GetString(266), StringTable.GetString(287))
       myFeature = myFeatureCursor.NextFeature()
 
 
@@ -337,13 +337,13 @@ Public NotInheritable Class ETChamferSingle
       m_editor.StartOperation()
       returnState = ChamferTools.ET_ChamferSingleRun(myFeatureCursor, myFeatureClass, myFeature, myMapPoint, myInvalidArea, Chamfer, False, CType(AppContext.MxApplication, AppRef))
       myInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
-      m_editor.StopOperation(StringTable.avy(102364))
+      m_editor.StopOperation(StringTable.GetString(102364))
 
       Call TableWindowHelper.ET_RefreshTable(myLayer)
 
 
     Catch ex As Exception
-      Dim dummy As MsgBoxResult = MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(4711))
+      Dim dummy As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4711))
       Exit Try
     Finally
       ' Finally runs on the early Exit Sub paths too, so the COM objects are released on every
@@ -372,7 +372,7 @@ Public NotInheritable Class ETChamferSingle
       m_mouseX = X
       m_mouseY = Y
     Catch ex As Exception
-      Dim dummy As MsgBoxResult = MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(4754))
+      Dim dummy As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4754))
     End Try
   End Sub
 

@@ -87,7 +87,7 @@ Public NotInheritable Class ETCleanDangles
     ''' <remarks></remarks>
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.mf_Check_Editable_Layer_Exists()
+            StringTables.Initialize()
             Dim i_Error_Check As Integer = (2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8))
             If i_Error_Check <> 28 Then
                 MyBase.m_enabled = False
@@ -106,7 +106,7 @@ Public NotInheritable Class ETCleanDangles
                 Return
             End If
             AppContext.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
-            m_Editor = EditorAccess.mf_Editor()
+            m_Editor = EditorAccess.GetEditor()
             m_pEditorEvents = CType(m_Editor, ESRI.ArcGIS.Editor.Editor)
             MyBase.m_enabled = m_enabled
         Catch ex As Exception
@@ -134,7 +134,7 @@ Public NotInheritable Class ETCleanDangles
     Private Sub m_EditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
 
-            m_enabled = LayerUtilities.mf_GetRegistryStuff(StringTable.GetString(3024))
+            m_enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
 
         Catch
             m_enabled = False
@@ -146,7 +146,7 @@ Public NotInheritable Class ETCleanDangles
     End Sub
     Private Sub m_EditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
-            m_enabled = LayerUtilities.mf_GetRegistryStuff(StringTable.GetString(3024))
+            m_enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575), , Nothing)
             Exit Sub
@@ -200,7 +200,7 @@ Public NotInheritable Class ETCleanDangles
             Select Case keyCode
                 Case Asc("S")
                     Dim dNumberOfFeatures As Double
-                    dNumberOfFeatures = ArcObjectHelpers.ET_Display_Number_Of_Features(pEnv)
+                    dNumberOfFeatures = ArcObjectHelpers.ComputeExtentTolerance(pEnv)
 
 
                 Case Asc("A")
@@ -250,9 +250,9 @@ Public NotInheritable Class ETCleanDangles
         Dim pSpatialRef As ISpatialReference
         Dim MyTempCursor As IMouseCursor
         Try
-            pEditor = EditorAccess.mf_Editor()
+            pEditor = EditorAccess.GetEditor()
             b_Moved_Correctly = True
-            Dim bStartedEditing As Boolean = ArcObjectHelpers.ET_OKToStartEditing(pEditor)
+            Dim bStartedEditing As Boolean = ArcObjectHelpers.ET_IsValidCurrEditSession(pEditor)
 
             Dim CurrentApp As ESRI.ArcGIS.Framework.IApplication = AppContext.MxApplication
             pDoc = CurrentApp.Document
@@ -272,7 +272,7 @@ Public NotInheritable Class ETCleanDangles
             ' A stored value of zero or less means no tolerance was set, so one is derived from
             ' the feature class instead.
             If m_fuzzy <= 0 Then
-                m_fuzzy = ArcObjectHelpers.ET_Calculate_FuzzyTolerance(pFC)
+                m_fuzzy = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFC)
             End If
             pGeoDataset = pFC
             pSpatialRef = pGeoDataset.SpatialReference
@@ -282,7 +282,7 @@ Public NotInheritable Class ETCleanDangles
             pGeometry.Project(pSpatialRef)
 
             Dim i_Selected_Check As Integer
-            i_Selected_Check = LayerUtilities.ET_MultiSelectFeatures(pGeometry, pFC, pSpatialRef, StringTable.GetString(266))
+            i_Selected_Check = LayerUtilities.ET_GetFeatureCountByGeometry(pGeometry, pFC, pSpatialRef, StringTable.GetString(266))
             ' Returning before StartOperation means an empty selection never adds an empty entry
             ' to the undo stack.
             If i_Selected_Check <= 0 Then
@@ -297,7 +297,7 @@ Public NotInheritable Class ETCleanDangles
             pInvalidArea = New InvalidArea
             pInvalidArea.Display = pEditor.Display
 
-            pFeatureCursor = LayerUtilities.ET_GetFeatureCursorIntersectingEnvelope(pGeometry, pFC, pSpatialRef, StringTable.GetString(266), StringTable.GetString(474))
+            pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pGeometry, pFC, pSpatialRef, StringTable.GetString(266), StringTable.GetString(474))
 
             MyTempCursor = New MouseCursor
             MyTempCursor.SetCursor(2)

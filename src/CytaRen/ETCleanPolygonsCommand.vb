@@ -17,12 +17,10 @@ Imports CogoTools
 
 Namespace CytaRen
     ''' <summary>
-    ''' COM identity of the command. The Guid here must equal ClassId so the registered class and
+    ''' COM identity of the command. ComClass makes ClassId the class's GUID, so the registered class and
     ''' the catalogue entry refer to the same object.
     ''' </summary>
-    <Guid("bc73cac2-e4ac-4e9e-bbdf-d2a4004bfe8b"), _
-    ProgId("CytaRen.ETCleanPolygonsCommand"), _
-    ClassInterface(ClassInterfaceType.None), _
+    <ProgId("CytaRen.ETCleanPolygonsCommand"), _
     ComClass(ETCleanPolygonsCommand.ClassId, ETCleanPolygonsCommand.InterfaceId, ETCleanPolygonsCommand.EventsId)> _
     Public NotInheritable Class ETCleanPolygonsCommand
         Inherits BaseCommand
@@ -147,7 +145,7 @@ Namespace CytaRen
             Try
 
                 ' On any error the command is disabled and the error is shown.
-                m_bEnabled = LayerUtilities.IsEditLayerValid(StringTable.GetString(1992))
+                m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992))
 
             Catch
                 m_bEnabled = False
@@ -160,7 +158,7 @@ Namespace CytaRen
 
                 ' Unlike EnabledLocal, a failure here shows the error but leaves the previous
                 ' m_bEnabled unchanged.
-                m_bEnabled = LayerUtilities.CheckEditLayer(StringTable.GetString(1992), False, False)
+                m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
 
             Catch
                 Dim bR As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575))
@@ -212,12 +210,12 @@ Namespace CytaRen
 
                 ' Width of the extent visible at click time, so the value passed to the cleanup
                 ' depends on the current zoom.
-                EnvExtentX = ArcObjectHelpers.GetEnvelopeWidth(pEnvelope)
-                Dim AreaRed As Double = ArcObjectHelpers.GetFeatureClassSize(pTargetFeatureClass)
+                EnvExtentX = ArcObjectHelpers.ComputeExtentTolerance(pEnvelope)
+                Dim AreaRed As Double = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pTargetFeatureClass)
 
                 Dim numpolys As Integer = pTargetFeatureClass.FeatureCount(Nothing)
                 ' One less than the division count derived from the feature class size.
-                Dim n As Integer = ArcObjectHelpers.GetDivisionCount(AreaRed) - 1
+                Dim n As Integer = ArcObjectHelpers.GetDecimalDigits(AreaRed) - 1
                 pFeatCursor = pTargetFeatureClass.Search(Nothing, False)
 
                 ' The layer's attribute rules are read before the edit operation starts, so the

@@ -16,13 +16,11 @@ Imports CogoTools
 
 Namespace CytaRen
     ''' <summary>
-    ''' COM identity of the command. The Guid here must equal ClassId so the registered class and
+    ''' COM identity of the command. ComClass makes ClassId the class's GUID, so the registered class and
     ''' the catalogue entry refer to the same object.
     ''' </summary>
     <ComClass(ETCleanPolylinesCommand.ClassId, ETCleanPolylinesCommand.InterfaceId, ETCleanPolylinesCommand.EventsId), _
-    ClassInterface(ClassInterfaceType.None), _
-    ProgId("CytaRen.ETCleanPolylinesCommand"), _
-    Guid("8612b055-9010-4391-adc5-b57f204d1984")> _
+    ProgId("CytaRen.ETCleanPolylinesCommand")> _
     Public NotInheritable Class ETCleanPolylinesCommand
         Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
 
@@ -141,7 +139,7 @@ Namespace CytaRen
 
                 ' The layer check uses a different string-table id from the polygon command. On
                 ' any error the command is disabled.
-                m_bEnabled = LayerUtilities.IsEditLayerValid(StringTable.GetString(3024))
+                m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
 
             Catch
                 m_bEnabled = False
@@ -153,7 +151,7 @@ Namespace CytaRen
             Try
 
                 ' A failure here shows the error but leaves the previous m_bEnabled unchanged.
-                m_bEnabled = LayerUtilities.CheckEditLayer(StringTable.GetString(3024), False, False)
+                m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024), False, False)
 
             Catch
                 Dim bR As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575))
@@ -201,7 +199,7 @@ Namespace CytaRen
 
                 ' Uses the same width helper as the polygon command, so the value passed to the
                 ' cleanup depends on the zoom at click time.
-                EnvExtentY = ArcObjectHelpers.GetEnvelopeWidth(pEnvelope)
+                EnvExtentY = ArcObjectHelpers.ComputeExtentTolerance(pEnvelope)
                 ' The attribute rules are read before the edit operation starts, so the cleanup
                 ' can keep them on the lines it changes.
                 Dim attRulesX As Dictionary(Of String, AppContext.attRulesX) = AttributeUtilities.ET_GetAttDic(pEditFeatLayer.Name)

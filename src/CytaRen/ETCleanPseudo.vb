@@ -88,7 +88,7 @@ Public NotInheritable Class ETCleanPseudo
         Try
             Dim i As Integer = 0
 
-            StringTables.ET_GetLicInfo_2()
+            StringTables.Initialize()
 
             i = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)
 
@@ -104,7 +104,7 @@ Public NotInheritable Class ETCleanPseudo
                 If TypeOf hook Is ESRI.ArcGIS.ArcMapUI.IMxApplication Then
                     AppContext.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
 
-                    m_pEditor = EditorAccess.ET_EditorReturn()
+                    m_pEditor = EditorAccess.GetEditor()
                     ' Keeping the editor in a WithEvents field is what lets the tool receive
                     ' editor events.
                     m_pEditorEvents = CType(m_pEditor, ESRI.ArcGIS.Editor.Editor)
@@ -127,7 +127,7 @@ Public NotInheritable Class ETCleanPseudo
 
     Private Sub CheckEditor()
         Try
-            m_enabled = LayerUtilities.ET_EditTaskOn_1(StringTable.GetString(3024))
+            m_enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch
             m_enabled = False
             Dim response As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description + StringTable.GetString(357) & Err.Source + StringTable.GetString(4492))
@@ -136,7 +136,7 @@ Public NotInheritable Class ETCleanPseudo
 
     Private Sub CheckEditor2()
         Try
-            m_enabled = LayerUtilities.ET_EditTaskOn_1(StringTable.GetString(3024))
+            m_enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch
             Dim response As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description + StringTable.GetString(357) & Err.Source + StringTable.GetString(4575))
         End Try
@@ -231,10 +231,10 @@ Public NotInheritable Class ETCleanPseudo
             Dim pMxApp As IApplication
             Dim lngFld As Integer
 
-            pEdit = EditorAccess.ET_EditorReturn()
+            pEdit = EditorAccess.GetEditor()
             ' The flag is true only while the rubber band is being dragged.
             m_bgMouse = True
-            Dim pOper As Boolean = ArcObjectHelpers.ET_StartEditOp(pEdit)
+            Dim pOper As Boolean = ArcObjectHelpers.ET_IsValidCurrEditSession(pEdit)
 
 
             pMxApp = AppContext.MxApplication
@@ -261,7 +261,7 @@ Public NotInheritable Class ETCleanPseudo
             pEnv.Project(pSpatialReference)
 
             'get record count
-            lngRecCnt = LayerUtilities.ET_GetRecCount(pEnv, pFeatClass, pSpatialReference, StringTable.GetString(266))
+            lngRecCnt = LayerUtilities.ET_GetFeatureCountByGeometry(pEnv, pFeatClass, pSpatialReference, StringTable.GetString(266))
 
             ' With no lines inside the rectangle the tool exits before any edit operation is
             ' opened.
@@ -274,7 +274,7 @@ Public NotInheritable Class ETCleanPseudo
 
             pInvalidArea.Display = pEdit.Display
 
-            pFeatCur = LayerUtilities.ET_GetFeatures(pEnv, pFeatClass, pSpatialReference, StringTable.GetString(266), StringTable.GetString(474))
+            pFeatCur = LayerUtilities.ET_SearchByGeometry(pEnv, pFeatClass, pSpatialReference, StringTable.GetString(266), StringTable.GetString(474))
 
             Dim szOfficialName As String = SettingsAccess.Settings.PseudoField
 

@@ -54,12 +54,12 @@ Public NotInheritable Class ETCogoGetSegmentDir : Inherits BaseTool
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
         ' The registration key is built by formatting the class GUID into a string-table template.
         ' Unregistration must build the same key.
-        Dim regKey As String = String.Format(StringTable.Commadstring(1), registerType.GUID)
+        Dim regKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Register(regKey)
 
     End Sub
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim regKey As String = String.Format(StringTable.Commadstring(1), registerType.GUID)
+        Dim regKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Unregister(regKey)
 
     End Sub
@@ -68,11 +68,11 @@ Public NotInheritable Class ETCogoGetSegmentDir : Inherits BaseTool
 #End Region
 
     Public Sub New()
-        MyBase.m_category = StringTable.Commadstring(71)
-        MyBase.m_caption = StringTable.Commadstring(4914)
-        MyBase.m_message = StringTable.Commadstring(4953)
-        MyBase.m_toolTip = StringTable.Commadstring(4953)
-        MyBase.m_name = StringTable.Commadstring(4914)
+        MyBase.m_category = StringTable.GetString(71)
+        MyBase.m_caption = StringTable.GetString(4914)
+        MyBase.m_message = StringTable.GetString(4953)
+        MyBase.m_toolTip = StringTable.GetString(4953)
+        MyBase.m_name = StringTable.GetString(4914)
         MyBase.m_helpID = 1009
         MyBase.m_helpFile = AppContext.HelpFilePath
         MyBase.m_bitmap = ToolImageResources.select_inverse
@@ -89,7 +89,7 @@ Public NotInheritable Class ETCogoGetSegmentDir : Inherits BaseTool
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.LoadTables()
+            StringTables.Initialize()
             ' The tool stays disabled unless this weighted sum of table entries equals exactly 28.
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
                 MyBase.m_enabled = False
@@ -106,7 +106,7 @@ Public NotInheritable Class ETCogoGetSegmentDir : Inherits BaseTool
                     ' When the editor is not editing at creation, m_EditEnabled keeps its default
                     ' False.
                     If m_editor.EditState = esriEditState.esriStateEditing Then
-                        m_EditEnabled = LayerUtilities.EditorEditable(StringTable.Commadstring(4483))
+                        m_EditEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
                     End If
                     MyBase.m_enabled = m_EditEnabled
                 Else
@@ -115,7 +115,7 @@ Public NotInheritable Class ETCogoGetSegmentDir : Inherits BaseTool
 
             End If
         Catch ex As Exception
-            Dim res As MsgBoxResult = MsgBox(Err.Description, , StringTable.Commadstring(71))
+            Dim res As MsgBoxResult = MsgBox(Err.Description, , StringTable.GetString(71))
         End Try
 
     End Sub
@@ -134,36 +134,36 @@ Public NotInheritable Class ETCogoGetSegmentDir : Inherits BaseTool
     Private Sub pEditorEvents_OnStartOperation() Handles m_pEditorEvents.OnStartOperation
         Try
 
-            m_EditEnabled = LayerUtilities.EditorEditable(StringTable.Commadstring(4483))
+            m_EditEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch ex As Exception
             m_EditEnabled = False
-            Dim res As MsgBoxResult = MsgBox(StringTable.Commadstring(339) & Err.Number & StringTable.Commadstring(352) & Err.Description & _
-                                             StringTable.Commadstring(357) & Err.Source & StringTable.Commadstring(4492), , Nothing)
+            Dim res As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & _
+                                             StringTable.GetString(357) & Err.Source & StringTable.GetString(4492), , Nothing)
         End Try
     End Sub
 
     Private Sub pEditorEvents_OnStopOperation() Handles m_pEditorEvents.OnStopOperation
         Try
             ' If this check fails, the previous m_EditEnabled value is kept.
-            m_EditEnabled = LayerUtilities.EditorEditable(StringTable.Commadstring(4483))
+            m_EditEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch ex As Exception
-            Dim res As MsgBoxResult = MsgBox(StringTable.Commadstring(339) & Err.Number & StringTable.Commadstring(352) & Err.Description & _
-                                             StringTable.Commadstring(357) & Err.Source & StringTable.Commadstring(4575), , Nothing)
+            Dim res As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & _
+                                             StringTable.GetString(357) & Err.Source & StringTable.GetString(4575), , Nothing)
         End Try
     End Sub
 
     Private Sub m_pActiveViewEvents_AfterDraw(ByVal Display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             Select Case m_MenuName
-                Case StringTable.Commadstring(94)
+                Case StringTable.GetString(94)
                     ' The Refresh raises another AfterDraw. Switching m_MenuName away from the
                     ' matched value keeps that next draw from refreshing again.
                     m_pActiveView.Refresh()
-                    m_MenuName = StringTable.Commadstring(101)
+                    m_MenuName = StringTable.GetString(101)
             End Select
         Catch ex As Exception
-            Dim res As MsgBoxResult = MsgBox(StringTable.Commadstring(339) & Err.Number & StringTable.Commadstring(352) & Err.Description & _
-                                             StringTable.Commadstring(357) & Err.Source & StringTable.Commadstring(4644), , Nothing)
+            Dim res As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & _
+                                             StringTable.GetString(357) & Err.Source & StringTable.GetString(4644), , Nothing)
         End Try
     End Sub
 
@@ -242,7 +242,7 @@ Public NotInheritable Class ETCogoGetSegmentDir : Inherits BaseTool
 
             ' Any status other than 1 beeps and ends the click before the precision fields or the
             ' selection are read.
-            sketchStatus = LayerUtilities.SetSketchTool(pEnv, pFeatCls, pSpatialRef, StringTable.Commadstring(266))
+            sketchStatus = LayerUtilities.ET_GetFeatureCountByGeometry(pEnv, pFeatCls, pSpatialRef, StringTable.GetString(266))
             If sketchStatus <> 1 Then
                 Beep()
                 Return
@@ -266,7 +266,7 @@ Public NotInheritable Class ETCogoGetSegmentDir : Inherits BaseTool
             Else
                 angprec = 2
             End If
-            pFeatCursor = LayerUtilities.SelectByShape(pEnv, pFeatCls, pSpatialRef, StringTable.Commadstring(266), StringTable.Commadstring(474))
+            pFeatCursor = LayerUtilities.ET_SearchByGeometry(pEnv, pFeatCls, pSpatialRef, StringTable.GetString(266), StringTable.GetString(474))
 
             ' want only one feature to be selected
             Dim pFeat As IFeature = pFeatCursor.NextFeature
@@ -279,8 +279,8 @@ Public NotInheritable Class ETCogoGetSegmentDir : Inherits BaseTool
                 status = CogoFunctions.Cogo_GetSegmentDir(pResultShp, pMouse_PointMap, angprec)
             End If
         Catch ex As Exception
-            Dim res As MsgBoxResult = MsgBox(StringTable.Commadstring(339) & Err.Number & StringTable.Commadstring(352) & Err.Description & _
-                                             StringTable.Commadstring(357) & Err.Source & StringTable.Commadstring(4711), , Nothing)
+            Dim res As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & _
+                                             StringTable.GetString(357) & Err.Source & StringTable.GetString(4711), , Nothing)
         Finally
             ' This runs on the early Return and Exit Sub paths too, so the document, map and
             ' cursor are released on every exit.
@@ -307,8 +307,8 @@ Public NotInheritable Class ETCogoGetSegmentDir : Inherits BaseTool
             m_curY = Y
 
         Catch ex As Exception
-            Dim res As MsgBoxResult = MsgBox(StringTable.Commadstring(339) & Err.Number & StringTable.Commadstring(352) & Err.Description & _
-                                             StringTable.Commadstring(357) & Err.Source & StringTable.Commadstring(4754), , Nothing)
+            Dim res As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & _
+                                             StringTable.GetString(357) & Err.Source & StringTable.GetString(4754), , Nothing)
         End Try
     End Sub
 
@@ -320,12 +320,12 @@ Public NotInheritable Class ETCogoGetSegmentDir : Inherits BaseTool
             Dim pMxApp As IApplication = CType(AppContext.MxApplication, IApplication)
             pDoc = pMxApp.Document
             ' When the named bar does not exist, mouse-up does nothing.
-            pBar = CType(pDoc.CommandBars.Find(StringTable.Commadstring(4813), False, False), ICommandBar)
+            pBar = CType(pDoc.CommandBars.Find(StringTable.GetString(4813), False, False), ICommandBar)
             If pBar Is Nothing Then Exit Sub
 
             Dim pcommanditem As ICommandItem
             Dim uid As New UID
-            uid.Value = StringTable.Commadstring(4840)
+            uid.Value = StringTable.GetString(4840)
             pcommanditem = pBar.Find(uid, False)
             ' The item is deleted only if it is found. The bar is then refreshed so the removal
             ' shows at once.
@@ -334,7 +334,7 @@ Public NotInheritable Class ETCogoGetSegmentDir : Inherits BaseTool
                 CType(pBar, ICommandItem).Refresh()
             End If
         Catch ex As Exception
-            MsgBox(Err.Description & StringTable.Commadstring(4907), , Nothing)
+            MsgBox(Err.Description & StringTable.GetString(4907), , Nothing)
         End Try
 
     End Sub

@@ -117,7 +117,7 @@ Public NotInheritable Class ETCogoGetXY
             End If
             If hook Is Nothing Then Exit Sub
             If TypeOf hook Is IMxApplication Then
-                pboolEnabled = LayerUtilities.IsToolEnabled(StringTable.GetString(4483))
+                pboolEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
                 AppContext.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
 
                 pEditor = EditorAccess.GetEditor()
@@ -156,7 +156,7 @@ Public NotInheritable Class ETCogoGetXY
     Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
 
         Try
-            pboolEnabled = LayerUtilities.IsToolEnabled(StringTable.GetString(4483))
+            pboolEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch er As Exception
             Dim intanswer As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) _
               & Err.Description & StringTable.GetString(357) & Err.Source & _
@@ -168,7 +168,7 @@ Public NotInheritable Class ETCogoGetXY
     Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
 
         Try
-            pboolEnabled = LayerUtilities.IsToolEnabled(StringTable.GetString(4483))
+            pboolEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch er As Exception
             Dim intanswer As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) _
               & Err.Description & StringTable.GetString(357) & Err.Source & _

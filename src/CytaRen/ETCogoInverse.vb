@@ -96,7 +96,7 @@ Public NotInheritable Class ETCogoInverse
 #Region "ArcMap Command Overridden Methods"
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.WorkflowSetup()
+            StringTables.Initialize()
             Dim lResultCodeMap As Integer = _
                 (2 * StringTables.IntTableA(5)) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + (2 * StringTables.IntTableA(8))
 
@@ -144,7 +144,7 @@ Public NotInheritable Class ETCogoInverse
 
     Private Sub m_pEditor_OnCreate()
         Try
-            g_Enabled = LayerUtilities.IsLicensed(StringTable.GetString(3024))
+            g_Enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch ex As Exception
             g_Enabled = False
 
@@ -161,7 +161,7 @@ Public NotInheritable Class ETCogoInverse
 
     Private Sub m_pEditor_OnStartEditing()
         Try
-            g_Enabled = LayerUtilities.IsLicensed(StringTable.GetString(3024))
+            g_Enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch ex As Exception
             Dim msg As String = _
                 "Error: " & Err.Number & ControlChars.NewLine & _
@@ -240,7 +240,7 @@ Public NotInheritable Class ETCogoInverse
             Dim m_nmbr_selected_features As Integer
             ' Counting first lets an empty drag end here, again before any edit operation is
             ' opened.
-            m_nmbr_selected_features = LayerUtilities.SpatialSelect(m_Envelope, m_FeatureClass, m_SpatialReference, StringTable.GetString(266))
+            m_nmbr_selected_features = LayerUtilities.ET_GetFeatureCountByGeometry(m_Envelope, m_FeatureClass, m_SpatialReference, StringTable.GetString(266))
 
             ' check whether there are any features in the envelope
             If (m_nmbr_selected_features = 0) Then
@@ -259,11 +259,11 @@ Public NotInheritable Class ETCogoInverse
             Dim m_NmbrPasses As Double
             Dim m_NmbrOfPasses As Integer
 
-            m_NmbrPasses = ArcObjectHelpers.GetPassRatio(m_FeatureClass)
-            m_NmbrOfPasses = ArcObjectHelpers.GetNumberOfPasses(m_NmbrPasses) - 1
+            m_NmbrPasses = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(m_FeatureClass)
+            m_NmbrOfPasses = ArcObjectHelpers.GetDecimalDigits(m_NmbrPasses) - 1
 
             ' define the cursor for the shape work
-            m_FeatureCursor = LayerUtilities.SelectFeatures(m_Envelope, m_FeatureClass, m_SpatialReference, StringTable.GetString(266), StringTable.GetString(474))
+            m_FeatureCursor = LayerUtilities.ET_SearchByGeometry(m_Envelope, m_FeatureClass, m_SpatialReference, StringTable.GetString(266), StringTable.GetString(474))
             ' A failed selection also exits before StartOperation, leaving no open operation
             ' behind.
             If m_FeatureCursor Is Nothing Then

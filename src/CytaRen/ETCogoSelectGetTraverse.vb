@@ -12,8 +12,7 @@ Imports ESRI.ArcGIS.Framework
 Imports CogoTools
 
 Namespace CytaRen
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None), _
-ComClass(ETCogoSelectGetTraverse.ClassId, ETCogoSelectGetTraverse.InterfaceId, ETCogoSelectGetTraverse.EventsId), _
+<ComClass(ETCogoSelectGetTraverse.ClassId, ETCogoSelectGetTraverse.InterfaceId, ETCogoSelectGetTraverse.EventsId), _
 System.Runtime.InteropServices.ProgId("CytaRen.ETCogoSelectGetTraverse")> Public NotInheritable Class ETCogoSelectGetTraverse
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool
 
@@ -83,7 +82,7 @@ Public Const EventsId As String = "fed392ef-3794-4b5d-86e0-2306a2f9d8e9"
         Try
 
             'validation check
-            StringTables.InitializeTables()
+            StringTables.Initialize()
             ' The tool is enabled only when this sum equals 28. On a mismatch OnCreate returns
             ' early and leaves m_enableEvents at its default False, which is the value Enabled
             ' reports.
@@ -110,7 +109,7 @@ Public Const EventsId As String = "fed392ef-3794-4b5d-86e0-2306a2f9d8e9"
                     If m_pEditor.EditState = esriEditState.esriStateEditing Then
                         ' This is queried only while editing is already active. Otherwise
                         ' m_enableEvents keeps its prior value.
-                        m_enableEvents = LayerUtilities.GetEditState("ESRIObjectEditor.Editor")
+                        m_enableEvents = LayerUtilities.IsValidEditLayer("ESRIObjectEditor.Editor")
                     End If
 
                     m_enabled = m_enableEvents
@@ -144,7 +143,7 @@ Public Const EventsId As String = "fed392ef-3794-4b5d-86e0-2306a2f9d8e9"
         Try
             ' Get the editor events
 
-            m_enableEvents = LayerUtilities.GetEditState("ESRIObjectEditor.Editor")
+            m_enableEvents = LayerUtilities.IsValidEditLayer("ESRIObjectEditor.Editor")
 
         Catch ex As Exception
 
@@ -175,7 +174,7 @@ Public Const EventsId As String = "fed392ef-3794-4b5d-86e0-2306a2f9d8e9"
 
         Try
 
-            m_enableEvents = LayerUtilities.GetEditState("ESRIObjectEditor.Editor")
+            m_enableEvents = LayerUtilities.IsValidEditLayer("ESRIObjectEditor.Editor")
 
         Catch ex As Exception
             Dim strErr(6) As String
@@ -312,7 +311,7 @@ Public Const EventsId As String = "fed392ef-3794-4b5d-86e0-2306a2f9d8e9"
 
             'check spatial reference is not nothing
 
-            nRet = LayerUtilities.FindSpatialReference(pEnv, pFClass, pSpatialRef, StringTable.GetString(266))
+            nRet = LayerUtilities.ET_GetFeatureCountByGeometry(pEnv, pFClass, pSpatialRef, StringTable.GetString(266))
             ' A return of 1 ends the click with a beep before any search is made.
             If nRet = 1 Then
                 Beep()
@@ -342,7 +341,7 @@ Public Const EventsId As String = "fed392ef-3794-4b5d-86e0-2306a2f9d8e9"
                 nM = 2
             End If
 
-            pCursor = LayerUtilities.GetFeaturesByEnvelope(pEnv, pFClass, pSpatialRef, StringTable.GetString(266), StringTable.GetString(474))
+            pCursor = LayerUtilities.ET_SearchByGeometry(pEnv, pFClass, pSpatialRef, StringTable.GetString(266), StringTable.GetString(474))
             ' Only the first feature from the cursor is used, and any other hits in the box are
             ' ignored. When nothing is hit, the grid and dialog are left unchanged and no message
             ' is shown.

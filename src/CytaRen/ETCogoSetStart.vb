@@ -17,7 +17,7 @@ Namespace CytaRen
 ''' Map tool for picking a snapped start point. It writes the point's coordinates into the shared
 ''' form and rebuilds the traverse when the grid has rows.
 ''' </summary>
-<Guid("5bf3f0c6-64be-4079-9a13-abcee32eed1a"), ClassInterface(ClassInterfaceType.None), ProgId("CytaRen.ETCogoSetStart"), _
+<ProgId("CytaRen.ETCogoSetStart"), _
  ComClass(ETCogoSetStart.ClassId, ETCogoSetStart.InterfaceId, ETCogoSetStart.EventsId)> _
 Public NotInheritable Class ETCogoSetStart
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool
@@ -118,7 +118,7 @@ Public NotInheritable Class ETCogoSetStart
                 If TypeOf hook Is IMxApplication Then
                     ' Unlike the command, this tool also checks the licence at creation, so it can
                     ' be enabled before an edit session starts.
-                    m_blnEnable = LayerUtilities.CheckLicenseLevel(StringTable.GetString(4483))
+                    m_blnEnable = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
                     AppContext.MxApplication = hook
                     m_editor = EditorAccess.GetEditor()
                     Me.m_pEditorEvents = CType(m_editor, ESRI.ArcGIS.Editor.Editor)
@@ -153,7 +153,7 @@ Public NotInheritable Class ETCogoSetStart
 
         Try
 
-            m_blnEnable = LayerUtilities.CheckLicenseLevel(StringTable.GetString(4483))
+            m_blnEnable = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
 
         Catch ex As Exception
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575))
@@ -165,7 +165,7 @@ Public NotInheritable Class ETCogoSetStart
 
         Try
 
-            m_blnEnable = LayerUtilities.CheckLicenseLevel(StringTable.GetString(4483))
+            m_blnEnable = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
 
         Catch ex As Exception
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575))

@@ -19,9 +19,7 @@ Namespace CytaRen
 ''' COM-visible ArcMap command that opens the shared traverse entry form. It becomes usable only
 ''' after an edit session has started and the licence check in the editor events has passed.
 ''' </summary>
-<Guid("6bed7b2a-a9f7-4155-9d50-0c60433c5577"), _
- ClassInterface(ClassInterfaceType.None), _
- ComClass(ETCogoStart.ClassId, ETCogoStart.InterfaceId, ETCogoStart.EventsId), _
+ <ComClass(ETCogoStart.ClassId, ETCogoStart.InterfaceId, ETCogoStart.EventsId), _
  ProgId("CytaRen.ETCogoStart")> _
 Public NotInheritable Class ETCogoStart
     Inherits BaseCommand
@@ -142,7 +140,7 @@ Public NotInheritable Class ETCogoStart
 
             ' An open form is closed and dropped at each session start, so the next OnClick builds
             ' a new form for this session.
-            m_blnEnable = LayerUtilities.CheckLicenseLevel(StringTable.GetString(4483))
+            m_blnEnable = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
             If Not AppContext.ExtensionHost Is Nothing Then
                 AppContext.ExtensionHost.Close()
                 AppContext.ExtensionHost = Nothing
@@ -160,7 +158,7 @@ Public NotInheritable Class ETCogoStart
 
         Try
 
-            m_blnEnable = LayerUtilities.CheckLicenseLevel(StringTable.GetString(4483))
+            m_blnEnable = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
             If Not AppContext.ExtensionHost Is Nothing Then
                 AppContext.ExtensionHost.Close()
                 AppContext.ExtensionHost = Nothing

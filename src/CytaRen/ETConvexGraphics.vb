@@ -88,7 +88,7 @@ Public NotInheritable Class ETConvexGraphics
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            CogoTools.StringTables.gf_Get_License_File()
+            CogoTools.StringTables.Initialize()
             ' formula 2 * li5 + li2 + li9 + 2 * li8 equals 28
             If (2 * CogoTools.StringTables.IntTableA(5) + CogoTools.StringTables.IntTableA(2) + CogoTools.StringTables.IntTableA(9) + 2 * CogoTools.StringTables.IntTableA(8)) <> 28 Then
                 ' When the table check fails, the tool stays disabled and the application hook is
@@ -124,13 +124,13 @@ Public NotInheritable Class ETConvexGraphics
                 Dim strLayerName As String
                 Dim poLayer As IFeatureLayer
                 strLayerName = Trim$(CogoTools.AppContext.AppSession.cbo_FLayer.Text)
-                poLayer = CogoTools.LayerUtilities.ET_FindLayerFromTOC(strLayerName)
+                poLayer = CogoTools.LayerUtilities.GetFeatureLayerByName(strLayerName)
                 ' Exit Property here returns the Boolean default, False.
                 If poLayer Is Nothing Then
                     m_bLayerValid = False
                     Exit Property
                 End If
-                m_bLayerValid = CogoTools.LayerUtilities.ET_Check_PriorVersion350("FeatureLayer", poLayer)
+                m_bLayerValid = CogoTools.LayerUtilities.FeatureClassHasGeometry("FeatureLayer", poLayer)
             Else
                 m_bLayerValid = False
             End If
@@ -232,7 +232,7 @@ Public NotInheritable Class ETConvexGraphics
             Dim strLayerNameObj As String = CogoTools.AppContext.AppSession.cmb_Selected_Layer.Text
 
             'get feature class
-            pFeatureLayer = CogoTools.LayerUtilities.ET_FindLayerFromTOC(strLayerName)
+            pFeatureLayer = CogoTools.LayerUtilities.GetFeatureLayerByName(strLayerName)
             ' A missing layer or feature class ends the click without any message.
             If pFeatureLayer Is Nothing Then Exit Sub
 
@@ -253,7 +253,7 @@ Public NotInheritable Class ETConvexGraphics
             pEnv.Project(pSpatialRef)
 
             'validate the envelope
-            intPtCount = CogoTools.LayerUtilities.ET_CreateHighlightSelection(pEnv, pFeatureCls, pSpatialRef, "CONTAINS")
+            intPtCount = CogoTools.LayerUtilities.ET_GetFeatureCountByGeometry(pEnv, pFeatureCls, pSpatialRef, "CONTAINS")
             ' Only features lying wholly inside the box are counted. With none, no cursor is
             ' opened.
             If intPtCount <= 0 Then Exit Sub
@@ -269,7 +269,7 @@ Public NotInheritable Class ETConvexGraphics
             End If
 
             'Do convex
-            pFeatCursor = CogoTools.LayerUtilities.ET_ReturnCursorByEnvelope(pEnv, pFeatureCls, pSpatialRef, "CONTAINS", "")
+            pFeatCursor = CogoTools.LayerUtilities.ET_SearchByGeometry(pEnv, pFeatureCls, pSpatialRef, "CONTAINS", "")
             pMouseCursor = New ESRI.ArcGIS.Framework.MouseCursor
 
             pMouseCursor.SetCursor(2)

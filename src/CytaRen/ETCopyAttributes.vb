@@ -110,7 +110,7 @@ Public NotInheritable Class ETCopyAttributes
 
             End If
 
-            StringTables.GetESRILicenseString()
+            StringTables.Initialize()
 
             ' After GetESRILicenseString, this weighted sum of four IntTableA entries must equal
             ' 28, or the tool stays disabled and no editor events are hooked.
@@ -133,7 +133,7 @@ Public NotInheritable Class ETCopyAttributes
                     If currentEditState = 1 Then
                         ' Only set when the editor reports state 1 at creation time; otherwise
                         ' m_enableState stays False until Enabled recomputes it.
-                        m_enableState = LayerUtilities.toolCount(StringTable.GetString(64))
+                        m_enableState = LayerUtilities.IsValidEditLayer(StringTable.GetString(64))
                     End If
                 Else
                     m_enabled = False
@@ -345,7 +345,7 @@ Public NotInheritable Class ETCopyAttributes
             ' retrieve source layer
             Dim pCombobox1 As System.Windows.Forms.ComboBox = AppContext.ModuleHost._cmbSource
             Dim strLayer As String = pCombobox1.Text
-            pSourceLayer = LayerUtilities.GetLayerByLayername(strLayer)
+            pSourceLayer = LayerUtilities.GetFeatureLayerByName(strLayer)
             pCombobox1.Text = strLayer
             If pSourceLayer Is Nothing Then
                 Dim resp As MsgBoxResult = MsgBox(StringTable.GetString(121))
@@ -358,7 +358,7 @@ Public NotInheritable Class ETCopyAttributes
             ' retrieve target layer
             Dim pCombobox2 As System.Windows.Forms.ComboBox = AppContext.ModuleHost._cmbTarget
             strLayer = pCombobox2.Text
-            pTargetLayer = LayerUtilities.GetLayerByLayername(strLayer)
+            pTargetLayer = LayerUtilities.GetFeatureLayerByName(strLayer)
             pCombobox2.Text = strLayer
 
             If pTargetLayer Is Nothing Then
@@ -388,7 +388,7 @@ Public NotInheritable Class ETCopyAttributes
                     pEnv.Project(pSourceSR)
                     ' Counting first lets an empty hit beep and return before a cursor or an edit
                     ' operation is opened.
-                    iReturn = LayerUtilities.ET_getFeatureCountinBoundingBox(pEnv, pTargetFeatureClass, pTargetSR, StringTable.GetString(266))
+                    iReturn = LayerUtilities.ET_GetFeatureCountByGeometry(pEnv, pTargetFeatureClass, pTargetSR, StringTable.GetString(266))
 
                     If iReturn = 0 Then
                         ' No features found
@@ -397,7 +397,7 @@ Public NotInheritable Class ETCopyAttributes
                     End If
 
                     ' Create cursor of the target features in the envelope
-                    pTargetCursor = LayerUtilities.ET_getFeaturesinBoundingBox(pEnv, pTargetFeatureClass, pTargetSR, StringTable.GetString(266), StringTable.GetString(287))
+                    pTargetCursor = LayerUtilities.ET_SearchByGeometry(pEnv, pTargetFeatureClass, pTargetSR, StringTable.GetString(266), StringTable.GetString(287))
 
                     pEditor = EditorAccess.GetEditor()
                     pInvalidArea = New InvalidAreaClass()
@@ -517,7 +517,7 @@ Public NotInheritable Class ETCopyAttributes
             Dim iRValue As Integer
             Dim pSourceFeature As IFeature
 
-            Dim pCursor2 As IFeatureCursor = LayerUtilities.ET_getFeaturesinBoundingBox(pEnv, pLayerFC, pLayerSR, StringTable.GetString(266), StringTable.GetString(474))
+            Dim pCursor2 As IFeatureCursor = LayerUtilities.ET_SearchByGeometry(pEnv, pLayerFC, pLayerSR, StringTable.GetString(266), StringTable.GetString(474))
 
             pSourceFeature = pCursor2.NextFeature()
 
@@ -611,7 +611,7 @@ Public NotInheritable Class ETCopyAttributes
 
         Try
 
-            StringTables.GetESRILicenseString()
+            StringTables.Initialize()
 
             ' Same check as in OnCreate, repeated on every Enabled poll, so the tool can turn
             ' disabled while ArcMap is running, not only at creation.

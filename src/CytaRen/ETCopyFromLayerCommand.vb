@@ -114,7 +114,7 @@ Namespace CytaRen
 
     Private Sub m_pEditorEvents_EditSketchModified()
         Try
-            m_bEditing = LayerUtilities.CheckEditState("esriEditorEditing")
+            m_bEditing = LayerUtilities.IsValidEditLayer("esriEditorEditing")
         Catch
             ' Any failure checking the edit state disables the command.
             m_bEditing = False
@@ -127,7 +127,7 @@ Namespace CytaRen
 
     Private Sub m_pEditorEvents_OnSelectionChanged()
         Try
-            m_bEditing = LayerUtilities.CheckEditState("esriEditorEditing")
+            m_bEditing = LayerUtilities.IsValidEditLayer("esriEditorEditing")
         Catch
             Dim x As MsgBoxResult = MsgBox("Error Number: " & Err.Number & vbCrLf & _
                     "Error Message: " & Err.Description & vbCrLf & _

@@ -102,7 +102,7 @@ Public NotInheritable Class ETCopyShapes
     Public Overrides Sub OnCreate(ByVal hook As Object)
 
         Try
-            StringTables.InitTables()
+            StringTables.Initialize()
             ' OnCreate stops here, with the tool disabled and the hook never read, unless this
             ' weighted sum of table entries equals exactly 28.
             Dim sentinel As Integer = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)

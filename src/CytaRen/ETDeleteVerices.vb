@@ -106,7 +106,7 @@ Public NotInheritable Class ETDeleteVerices
     ''' <param name="hook">Instance of the application</param>
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.LoadCheckValues()
+            StringTables.Initialize()
             ' The weighted sum of these four table entries must equal 28; otherwise the tool is
             ' disabled and never hooks the editor.
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
@@ -152,7 +152,7 @@ Public NotInheritable Class ETDeleteVerices
     Private Sub PopulateHasStorageToolEnabled()
         Try
             ' Enable this command if the current layer is a feature class
-            toolEnabled = LayerUtilities.ET_ToolEnabledForData(StringTable.GetString(4483))
+            toolEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch ex As Exception
             ' On failure the tool is disabled before the error is shown.
             toolEnabled = False
@@ -163,7 +163,7 @@ Public NotInheritable Class ETDeleteVerices
     Private Sub PopulateNeedsEditingToolEnabled()
         Try
             ' Enable this command if the current layer is a feature class
-            toolEnabled = LayerUtilities.ET_ToolEnabledForData(StringTable.GetString(4483))
+            toolEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch ex As Exception
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575), MsgBoxStyle.OkOnly)
 
@@ -236,7 +236,7 @@ Public NotInheritable Class ETDeleteVerices
             m_DeletingByArea = True
             ' Get the first selected feature from Editors
             Dim bo As Boolean
-            bo = ArcObjectHelpers.StartEditingOperation(pEditor)
+            bo = ArcObjectHelpers.ET_IsValidCurrEditSession(pEditor)
 
             ' Get the active view from the ArcMap application
 
@@ -271,7 +271,7 @@ Public NotInheritable Class ETDeleteVerices
 
             ' A field index is returned for the chosen field name and is passed to the deletion
             ' call below.
-            pIndex = LayerUtilities.ReturnFieldIndex(pEnv_, pFeatCls, m_SR, StringTable.GetString(266))
+            pIndex = LayerUtilities.ET_GetFeatureCountByGeometry(pEnv_, pFeatCls, m_SR, StringTable.GetString(266))
 
             ' An index of 0 ends the click before the operation starts and before anything is
             ' deleted.
@@ -288,7 +288,7 @@ Public NotInheritable Class ETDeleteVerices
             pEditor.StartOperation()
 
             'get by area much faster 1/13/2006
-            pFeatCur = LayerUtilities.ReturnFeatureCursor(pEnv_, pFeatCls, m_SR, StringTable.GetString(266), StringTable.GetString(474))
+            pFeatCur = LayerUtilities.ET_SearchByGeometry(pEnv_, pFeatCls, m_SR, StringTable.GetString(266), StringTable.GetString(474))
 
             pMouseCurs_ = New MouseCursor
             pMouseCurs_.SetCursor(2)

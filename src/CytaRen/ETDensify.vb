@@ -13,7 +13,6 @@ Imports ESRI.ArcGIS.Framework
 Imports CogoTools
 
 Namespace CytaRen
-<Guid("5b89afee-7ae0-4ed6-b269-f34ed40acdfd")> _
     <ComClass(ETDensify.ClassId, ETDensify.InterfaceId, ETDensify.EventsId)> _
     Public NotInheritable Class ETDensify
         Inherits BaseTool
@@ -105,7 +104,7 @@ Namespace CytaRen
         ''' <param name="hook">Instance of the application</param>
         Public Overrides Sub OnCreate(ByVal hook As Object)
             Try
-                StringTables.CheckHookAvaibility()
+                StringTables.Initialize()
 
                 Dim intCheck As Integer
 
@@ -135,7 +134,7 @@ Namespace CytaRen
                         CogoTools.AppContext.MxApplication = CType(hook, IMxApplication)
 
                         'Get the IEditor
-                        pEditor = EditorAccess.ET_GetEditor()
+                        pEditor = EditorAccess.GetEditor()
 
                         ' Assigning the editor to the WithEvents field subscribes this tool to its
                         ' OnStartEditing event.
@@ -144,7 +143,7 @@ Namespace CytaRen
                         ' If no edit session is open yet, bEnabled stays False until
                         ' OnStartEditing fires.
                         If pEditor.EditState = esriEditState.esriStateEditing Then
-                            bEnabled = LayerUtilities.ET_CheckExtension("ET_Advanced")
+                            bEnabled = LayerUtilities.IsValidEditLayer("ET_Advanced")
                         End If
 
                         MyBase.m_enabled = bEnabled
@@ -179,7 +178,7 @@ Namespace CytaRen
         Private Sub m_editEvents_OnCurrentEditLayerChanged() Handles m_pEditorEvents.OnStartEditing
             Try
 
-                bEnabled = LayerUtilities.ET_CheckExtension("ET_Advanced")
+                bEnabled = LayerUtilities.IsValidEditLayer("ET_Advanced")
 
             Catch ex As Exception
                 bEnabled = False
@@ -208,7 +207,7 @@ Namespace CytaRen
         End Sub
         Private Sub m_ETDensify_Restart()
             Try
-                bEnabled = LayerUtilities.ET_CheckExtension("ET_Advanced")
+                bEnabled = LayerUtilities.IsValidEditLayer("ET_Advanced")
 
 
             Catch ex As Exception
@@ -349,11 +348,11 @@ Namespace CytaRen
                 Dim dblDensifyTolerance2 As Double
 
 
-                pEditor = EditorAccess.ET_GetEditor()
+                pEditor = EditorAccess.GetEditor()
 
                 MouseDown = True
 
-                bSubProcess = ArcObjectHelpers.ET_CheckEditSession(pEditor)
+                bSubProcess = ArcObjectHelpers.ET_IsValidCurrEditSession(pEditor)
 
                 Dim pApp As IApplication
                 Dim pMapSpRef As ISpatialReference
@@ -437,7 +436,7 @@ Namespace CytaRen
 
                 pEnv.Project(pSpRef)
 
-                pId = LayerUtilities.ET_CheckLayerBySelectionEnvelope(pEnv, pIn, pSpRef, mzSelectionBuffer)
+                pId = LayerUtilities.ET_GetFeatureCountByGeometry(pEnv, pIn, pSpRef, mzSelectionBuffer)
 
                 ' No hit means nothing to densify. Leaving here, before StartOperation, opens no
                 ' edit operation.
@@ -455,7 +454,7 @@ Namespace CytaRen
                     bBoolean = False
                 End If
 
-                pCursor = LayerUtilities.ET_Set_Spatial(pEnv, pIn, pSpRef, mzSelectionBuffer, mzOID)
+                pCursor = LayerUtilities.ET_SearchByGeometry(pEnv, pIn, pSpRef, mzSelectionBuffer, mzOID)
 
 
                 ' StartOperation and StopOperation wrap the densify so the change is recorded as

@@ -135,7 +135,7 @@ Public NotInheritable Class ETDensifyByAngle : Inherits BaseTool
             m_pEditorEvents = pEditor
             ' Outside an edit session mBlnEnabled keeps its default of False.
             If pEditor.EditState = esriEditState.esriStateEditing Then
-                mBlnEnabled = LayerUtilities.IsLayerEditable(Const_edit_layername)
+                mBlnEnabled = LayerUtilities.IsValidEditLayer(Const_edit_layername)
             End If
             m_enabled = mBlnEnabled
         Catch ex As Exception
@@ -155,7 +155,7 @@ Public NotInheritable Class ETDensifyByAngle : Inherits BaseTool
 
     Private Sub m_pEditorEvents_OnCurrentLayerChanged() Handles m_pEditorEvents.OnCurrentLayerChanged
         Try
-            mBlnEnabled = LayerUtilities.IsLayerEditable(Const_edit_layername)
+            mBlnEnabled = LayerUtilities.IsValidEditLayer(Const_edit_layername)
         Catch ex As Exception
             mBlnEnabled = False
             MsgBox("Nr " & Err.Number & vbNewLine & Err.Description & vbNewLine & Err.Source & vbLf & "Error within: OnCurrentLayerChanged", MsgBoxStyle.OkOnly)
@@ -167,7 +167,7 @@ Public NotInheritable Class ETDensifyByAngle : Inherits BaseTool
         Dim errMsg As MsgBoxResult
 
         Try
-            mBlnEnabled = LayerUtilities.IsLayerEditable(Const_edit_layername)
+            mBlnEnabled = LayerUtilities.IsValidEditLayer(Const_edit_layername)
         Catch ex As Exception
             errMsg = MsgBox("Nr " & Err.Number & vbNewLine & Err.Description & vbNewLine & Err.Source & vbLf & "Error within: UpdateEditableState", MsgBoxStyle.OkOnly)
         End Try
@@ -307,7 +307,7 @@ Densify", dTol1, dTol2, "", "", "", "", , , pEnv)
 
             Dim bPolygonDensify As Boolean
             Dim bParameters As Boolean
-            Dim bEditing As Boolean = ArcObjectHelpers.IsEditing(pEditor)
+            Dim bEditing As Boolean = ArcObjectHelpers.ET_IsValidCurrEditSession(pEditor)
 
             Dim ptx As Double
             Dim pty As Double
@@ -394,7 +394,7 @@ Densify", ptx, pty, "", "", "", "", , , rEnv)
 
             ' A result of zero or less exits before StartOperation, so no edit operation is
             ' opened; a positive result is passed on to ET_Densify.
-            ref = LayerUtilities.lf_PreCheck(rEnv, pFeatCls, pRef, "Project")
+            ref = LayerUtilities.ET_GetFeatureCountByGeometry(rEnv, pFeatCls, pRef, "Project")
 
             If ref <= 0 Then
                 Exit Sub
@@ -411,7 +411,7 @@ Densify", ptx, pty, "", "", "", "", , , rEnv)
             End If
 
             'Clip see also Grid-Workarea
-            FeatColl = LayerUtilities.lf_Clip(rEnv, pFeatCls, pRef, "Project", "LayerAndAttributes")
+            FeatColl = LayerUtilities.ET_SearchByGeometry(rEnv, pFeatCls, pRef, "Project", "LayerAndAttributes")
 
             'Doit
             pEditor.StartOperation()

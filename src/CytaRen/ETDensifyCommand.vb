@@ -75,7 +75,7 @@ Public NotInheritable Class ETDensifyCommand
     ''' </summary>
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.CheckAuth()
+            StringTables.Initialize()
             Dim kk As Integer = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)
             ' If the weighted table sum is not 28, the command stays disabled and returns before
             ' the editor is taken.
@@ -117,7 +117,7 @@ Public NotInheritable Class ETDensifyCommand
 
     Private Sub IsSALicensed()
         Try
-            bEnabled = LayerUtilities.CheckLicenseProductCode("StandardArcEditor")
+            bEnabled = LayerUtilities.IsValidEditLayer("StandardArcEditor")
         Catch ex As Exception
             bEnabled = False
             Dim ret As MsgBoxResult = MsgBox(ERROR01 & Err.Number & CRLF & ERROR02 & Err.Description & CRLF & ERROR03 & Err.Source & CRLF & "Enabled", , )
@@ -129,7 +129,7 @@ Public NotInheritable Class ETDensifyCommand
     ''' </summary>
     Private Sub IsAXAvailable()
         Try
-            bEnabled = LayerUtilities.CheckLicenseProductCode("StandardArcEditor")
+            bEnabled = LayerUtilities.IsValidEditLayer("StandardArcEditor")
         Catch ex As Exception
             Dim ret As MsgBoxResult = MsgBox(ERROR01 & Err.Number & CRLF & ERROR02 & Err.Description & CRLF & ERROR03 & Err.Source & CRLF & "IsAXAvailable", , )
         End Try
@@ -173,7 +173,7 @@ Public NotInheritable Class ETDensifyCommand
             pSrRef = pGeoDataset.SpatialReference
 
             ' iWSPos goes in with its default of 0 and is passed on to ET_Densify.
-            pFeatCur = LayerUtilities.getSelectedFeatures(iWSPos, pSelFLyr)
+            pFeatCur = LayerUtilities.ET_GetFeatureCursorFromLayer(iWSPos, pSelFLyr)
 
             ' Returning here starts no edit operation, so there is nothing to undo.
             If pFeatCur Is Nothing Then

@@ -74,7 +74,7 @@ Public NotInheritable Class ETDrawArrows
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.CheckAuth()
+            StringTables.Initialize()
             Dim kk As Integer = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)
             ' If the weighted table sum is not 28, the command stays disabled and no editor events
             ' are hooked.
@@ -126,7 +126,7 @@ Public NotInheritable Class ETDrawArrows
         Dim pActiveView As IActiveView = Nothing
         Dim pMxDoc As IMxDocument = Nothing
         Try
-            bEnabled = LayerUtilities.CheckLicenseProductCode("StandardArcEditor")
+            bEnabled = LayerUtilities.IsValidEditLayer("StandardArcEditor")
             If bArrows = True Then
                 Dim pApp As IApplication
                 pApp = CType(AppContext.MxApplication, IApplication)
@@ -149,7 +149,7 @@ Public NotInheritable Class ETDrawArrows
 
     Private Sub IsAXAvailable()
         Try
-            bEnabled = LayerUtilities.CheckLicenseProductCode("StandardArcEditor")
+            bEnabled = LayerUtilities.IsValidEditLayer("StandardArcEditor")
         Catch ex As Exception
             Dim ret As MsgBoxResult = MsgBox(ERROR01 & Err.Number & CRLF & ERROR02 & Err.Description & CRLF & ERROR03 & Err.Source & CRLF & "IsAXAvailable", , )
         End Try

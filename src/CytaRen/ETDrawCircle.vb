@@ -126,7 +126,7 @@ Namespace CytaRen
                         ' Enabled is only computed here when an edit session is already running.
                         ' Otherwise it waits for an editor event.
                         If m_Editor.EditState = esriEditState.esriStateEditing Then
-                            m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) Or LayerUtilities.IsValidEditLayerType(StringTable.GetString(1992), False, False)
+                            m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) Or LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
                         End If
                         pNewPnt = New ESRI.ArcGIS.Geometry.Point
                         m_psnapenv = m_Editor
@@ -167,7 +167,7 @@ Namespace CytaRen
             Try
                 ' This is recomputed on every feature creation so that Enabled follows the current
                 ' edit target.
-                m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) Or LayerUtilities.IsValidEditLayerType(StringTable.GetString(1992), False, False)
+                m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) Or LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
                 If m_bEnabled = True Then
                     Dim pEdit2 As IEditLayers = m_Editor
                     Dim pFC As IFeatureClass = pEdit2.CurrentLayer.FeatureClass
@@ -190,7 +190,7 @@ Namespace CytaRen
 
         Private Sub m_pEditor_OnSelectionChanged() Handles m_pEditorEvents.OnSelectionChanged
             Try
-                m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) Or LayerUtilities.IsValidEditLayerType(StringTable.GetString(1992), False, False)
+                m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) Or LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
                 If m_bEnabled = True Then
                     Dim pEdit2 As IEditLayers = m_Editor
                     Dim pFC As IFeatureClass = pEdit2.CurrentLayer.FeatureClass
@@ -341,7 +341,7 @@ Namespace CytaRen
                         ' Polygon layers edit the priority, and polyline layers edit the polygon
                         ' action that startDraw reads.
                         If boolMulEnt Then
-                            Dim strPriority As String = ArcObjectHelpers.ToLocalText(CStr(SettingsAccess.Settings.Priority))
+                            Dim strPriority As String = ArcObjectHelpers.FormatPriority(CStr(SettingsAccess.Settings.Priority))
                             strMsg = editLD.getModalResult(StringTable.GetString(1997), StringTable.GetString(2020), strPriority, lenv, _
                             StringTable.GetString(2051))
                             ' An empty reply keeps the stored value. Settings.Save runs either
@@ -349,7 +349,7 @@ Namespace CytaRen
                             If Len(strMsg) <= 0 Then
 
                             Else
-                                SettingsAccess.Settings.Priority = CShort(ArcObjectHelpers.FromLocalText(strMsg))
+                                SettingsAccess.Settings.Priority = CShort(ArcObjectHelpers.ParsePriority(strMsg))
                             End If
                         Else
 
@@ -414,7 +414,7 @@ Namespace CytaRen
             Dim hitEnvlp As IEnvelope
             Dim hitPnt As IPoint
             Try
-                Dim boolTed As Boolean = ArcObjectHelpers.CheckEditVersion(m_Editor)
+                Dim boolTed As Boolean = ArcObjectHelpers.ET_IsValidCurrEditSession(m_Editor)
                 m_pFeedback = New NewCircleFeedback
                 m_pFeedback.Display = m_Editor.Display
                 pStartPoint = pNewPnt
@@ -670,7 +670,7 @@ Namespace CytaRen
                 ClipT.Simplify()
                 ' The feature class code is worked out before StartOperation, so only the feature
                 ' write falls inside the edit operation.
-                lngFC = LayerUtilities.GetFeatureClassCode(polymod, pFeatclass, pTargetSpRef, StringTable.GetString(266))
+                lngFC = LayerUtilities.ET_GetFeatureCountByGeometry(polymod, pFeatclass, pTargetSpRef, StringTable.GetString(266))
                 ' StartOperation and StopOperation group the add into a single undoable edit,
                 ' named by entry 79719.
                 m_Editor.StartOperation()

@@ -128,7 +128,7 @@ Public NotInheritable Class ETDrawCircleDonut
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            Call StringTables.getModuleFileData()
+            Call StringTables.Initialize()
 
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
                 m_enabled = False
@@ -143,7 +143,7 @@ Public NotInheritable Class ETDrawCircleDonut
                     m_pEditorEvents = pEditor
 
                     If pEditor.EditState = esriEditState.esriStateEditing Then
-                        m_CurrentLayerSelected = LayerUtilities.isLayerSelected(GT_LAYERS) Or LayerUtilities.isTypeSelected(glAnno_point, False, False)
+                        m_CurrentLayerSelected = LayerUtilities.IsValidEditLayer(GT_LAYERS) Or LayerUtilities.IsValidEditLayer(glAnno_point, False, False)
                     End If
 
                     m_Point = New Point
@@ -197,7 +197,7 @@ Public NotInheritable Class ETDrawCircleDonut
     Private Sub checkEditEnvironment()
         Try
 
-            m_CurrentLayerSelected = LayerUtilities.isLayerSelected(GT_LAYERS) Or LayerUtilities.isTypeSelected(glAnno_point, False, False)
+            m_CurrentLayerSelected = LayerUtilities.IsValidEditLayer(GT_LAYERS) Or LayerUtilities.IsValidEditLayer(glAnno_point, False, False)
 
             If m_CurrentLayerSelected Then
                 Dim pEditlayers As IEditLayers = pEditor
@@ -225,7 +225,7 @@ Public NotInheritable Class ETDrawCircleDonut
     Private Sub updateEditEnvironment()
         Try
 
-            m_CurrentLayerSelected = LayerUtilities.isLayerSelected(GT_LAYERS) Or LayerUtilities.isTypeSelected(glAnno_point, False, False)
+            m_CurrentLayerSelected = LayerUtilities.IsValidEditLayer(GT_LAYERS) Or LayerUtilities.IsValidEditLayer(glAnno_point, False, False)
 
             If m_CurrentLayerSelected Then
                 Dim pEditlayers As IEditLayers = pEditor
@@ -393,7 +393,7 @@ Public NotInheritable Class ETDrawCircleDonut
                     If IsPolygonLayer = True Then
 
                         Dim z As Short = SettingsAccess.Settings.Priority
-                        MsgStr = ArcObjectHelpers.ET_ReadString(CStr(z))
+                        MsgStr = ArcObjectHelpers.FormatPriority(CStr(z))
                         Msg = GetOption.getModalResult("ETGeoWizards can be used to set a common priority for multiple features.", _
                         "Please choose the PRIORITY setting carefully as this ranking will be used instead of the ranking " & _
                         "that may be assigned to each feature in the attribute data when running the different generalization operations. ", _
@@ -401,7 +401,7 @@ Public NotInheritable Class ETDrawCircleDonut
                         If Len(Msg) > 0 Then
                             ' CShort throws for values outside -32768 to 32767; the outer Catch
                             ' reports it, and the stored priority is left unchanged.
-                            z = CShort(ArcObjectHelpers.ET_WriteString(Msg))
+                            z = CShort(ArcObjectHelpers.ParsePriority(Msg))
                             SettingsAccess.Settings.Priority = z
 
                         End If
@@ -503,7 +503,7 @@ Public NotInheritable Class ETDrawCircleDonut
 
         Try
 
-            EditState = ArcObjectHelpers.IsEditing(pEditor)
+            EditState = ArcObjectHelpers.ET_IsValidCurrEditSession(pEditor)
 
             m_pCircleFeedback = New NewCircleFeedback
             m_pCircleFeedback.Display = pEditor.Display
@@ -828,7 +828,7 @@ Public NotInheritable Class ETDrawCircleDonut
             pInvalidArea = New InvalidArea
             ' True arcs are kept only when the layer type reads as point and True_Arcs is set; in
             ' every other case the curves are densified into straight segments.
-            If LayerUtilities.getFCLayerGeoType(pFClass) = "esriGeometryPoint" Then
+            If LayerUtilities.GetGeometryTypeName(pFClass) = "esriGeometryPoint" Then
                 If TrueArcs = True Then
                     DensPts = False
                 Else
@@ -864,7 +864,7 @@ Public NotInheritable Class ETDrawCircleDonut
 
             ' The field index is looked up before the operation starts, using the shape already in
             ' the layer's spatial reference.
-            idx = LayerUtilities.getFieldIndex(pPolygon, pFClass, pSRef, glCartoICat)
+            idx = LayerUtilities.ET_GetFeatureCountByGeometry(pPolygon, pFClass, pSRef, glCartoICat)
             ' The add routine and the table refresh run inside one edit operation, so a ring is
             ' undone in one step.
             pEditor.StartOperation()

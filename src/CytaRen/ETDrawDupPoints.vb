@@ -114,7 +114,7 @@ Namespace CytaRen
         '***********************************************************************
         Public Overrides Sub OnCreate(ByVal hook As Object)
             Try
-                CogoTools.StringTables.CheckGrants()
+                CogoTools.StringTables.Initialize()
 
                 ' Unless this weighted sum of table entries is 28, the editor is never hooked, no
                 ' editing events arrive, bDoIt stays False and the button stays disabled.
@@ -131,7 +131,7 @@ Namespace CytaRen
 
                             ' Setting the WithEvents field from the editor subscribes
                             ' OnStartEditing and OnStopEditing.
-                            m_pEditor = CogoTools.EditorAccess.GetETEditor()
+                            m_pEditor = CogoTools.EditorAccess.GetEditor()
                             ' Get the Editor Events interface
                             m_pEditorEvents = m_pEditor
                         End If
@@ -167,7 +167,7 @@ Namespace CytaRen
 
             Try
                 ' Get extension state
-                bDoIt = CogoTools.LayerUtilities.ETbToggleEnabled(CogoTools.StringTable.GetString(1085))
+                bDoIt = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(1085))
 
                 ' If the toggle was left on, attach to the current focus map, which may have
                 ' changed, and redraw so markers appear as editing starts.
@@ -204,7 +204,7 @@ Namespace CytaRen
 
             Try
                 ' Get extension state
-                bDoIt = CogoTools.LayerUtilities.ETbToggleEnabled(CogoTools.StringTable.GetString(1085))
+                bDoIt = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(1085))
 
             Catch ex As Exception
                 Dim vbResult As Microsoft.VisualBasic.MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number & CogoTools.StringTable.GetString(352) & Err.Description _

@@ -113,7 +113,7 @@ Namespace CytaRen
         '*********************************************************************************
         Public Overrides Sub OnCreate(ByVal hook As Object)
             Try
-                CogoTools.StringTables.CheckGrants()
+                CogoTools.StringTables.Initialize()
 
                 ' Unless this weighted sum of table entries is 28, the editor is never hooked, no
                 ' editing events arrive and bDoIt stays False.
@@ -126,7 +126,7 @@ Namespace CytaRen
                         If TypeOf hook Is IMxApplication Then
                             CogoTools.AppContext.MxApplication = hook
                             'Get the editor
-                            m_pEditor = CogoTools.EditorAccess.GetETEditor()
+                            m_pEditor = CogoTools.EditorAccess.GetEditor()
                             m_pEditorEvents = m_pEditor
                             ' bDoIt has not been set yet on a new instance, so the base flag
                             ' starts False; the Enabled override below decides anyway.
@@ -170,7 +170,7 @@ Namespace CytaRen
 
             Try
                 ' Get extension state
-                bDoIt = CogoTools.LayerUtilities.ETbToggleEnabled(CogoTools.StringTable.GetString(3024))
+                bDoIt = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024))
 
                 ' If the toggle was left on, attach to the current focus map, which may have
                 ' changed, and redraw so lines appear once editing starts.
@@ -207,7 +207,7 @@ Namespace CytaRen
 
             Try
                 ' Get extension state
-                bDoIt = CogoTools.LayerUtilities.ETbToggleEnabled(CogoTools.StringTable.GetString(3024))
+                bDoIt = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024))
 
             Catch ex As Exception
                 Dim vbResult As Microsoft.VisualBasic.MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number & CogoTools.StringTable.GetString(352) & Err.Description _

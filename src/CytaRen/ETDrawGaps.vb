@@ -109,7 +109,7 @@ Public NotInheritable Class ETDrawGaps
         Try
 
 
-            StringTables.ETCheckKeyString()
+            StringTables.Initialize()
 
             Dim k As Integer
             ' The tool stays disabled unless this weighted sum of table entries is exactly 28; the
@@ -155,7 +155,7 @@ Public NotInheritable Class ETDrawGaps
 
     Private Sub GetEditFeatureOnly()
         Try
-            m_editfeatsonly = LayerUtilities.ETCheckLicensed("arcinfo", False, False)
+            m_editfeatsonly = LayerUtilities.IsValidEditLayer("arcinfo", False, False)
         Catch
             m_editfeatsonly = False
             ' On error the flag is forced to False, so the tool reports itself disabled.
@@ -170,7 +170,7 @@ Public NotInheritable Class ETDrawGaps
 
         Try
             ' Unlike GetEditFeatureOnly, an error here leaves the flag at its previous value.
-            m_editfeatsonly = LayerUtilities.ETCheckLicensed("arcinfo", False, False)
+            m_editfeatsonly = LayerUtilities.IsValidEditLayer("arcinfo", False, False)
         Catch
             MsgBox("Err.Number: " & Err.Number & vbNewLine & _
                        "Err.Description: " & Err.Description & vbNewLine & _
@@ -283,7 +283,7 @@ Public NotInheritable Class ETDrawGaps
             ' envelope first; otherwise the envelope would not be converted into the feature
             ' class's coordinates.
             removePolyEnv.Project(pSpatialRef)  'removePolyEnv is now in the feature class spatial reference
-            idReturn = LayerUtilities.ETSelectedFeatureCount(removePolyEnv, pFC, pSpatialRef, StringTable.GetString(266))
+            idReturn = LayerUtilities.ET_GetFeatureCountByGeometry(removePolyEnv, pFC, pSpatialRef, StringTable.GetString(266))
 
             ' A count of zero or less ends the click without highlighting anything.
             If idReturn <= 0 Then 'special error codes
@@ -346,7 +346,7 @@ Public NotInheritable Class ETDrawGaps
             pFillSym.Outline = pOutline
 
             Dim theOn, theIs As Boolean
-            theOn = ArcObjectHelpers.EVA()
+            theOn = ArcObjectHelpers.IsTopologyEnabled()
             If theOn Then
                 theIs = SettingsAccess.Settings.Map_Topology
             Else

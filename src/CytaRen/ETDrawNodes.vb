@@ -175,7 +175,7 @@ Namespace CytaRen
 
                 'Set our flag if the command is enabled or not
 
-                mEnabled = CogoTools.LayerUtilities.IsCommandEnabled(CogoTools.StringTable.GetString(3024))
+                mEnabled = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024))
 
                 If bToggleMode = True Then
 
@@ -213,7 +213,7 @@ Namespace CytaRen
             Try
 
                 'Set our flag if the command is enabled or not
-                mEnabled = CogoTools.LayerUtilities.IsCommandEnabled(CogoTools.StringTable.GetString(3024))
+                mEnabled = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024))
 
             Catch ex As Exception
 

@@ -17,8 +17,6 @@ Imports CogoTools
 
 Namespace CytaRen
 <ProgId("CytaRen.ETDrawOverlaps"), _
-Guid("675c84e4-6797-40c4-83bc-46f04fbee4fe"), _
-ClassInterface(ClassInterfaceType.None), _
 ComClassAttribute("675c84e4-6797-40c4-83bc-46f04fbee4fe", "11245c19-b19d-4d18-8e62-e543556cfd55", "6d20be02-3618-40b0-a5d6-3ea13bb513c5")> _
 Public NotInheritable Class ETDrawOverlaps
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool
@@ -107,7 +105,7 @@ Public NotInheritable Class ETDrawOverlaps
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.GetLicense()
+            StringTables.Initialize()
 
             ' The tool is disabled unless the values from the table check give the expected total.
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
@@ -144,7 +142,7 @@ Public NotInheritable Class ETDrawOverlaps
 
     Private Sub GetEditSketchEnabled()
         Try
-            m_enabled = LayerUtilities.GetEnabledStatus(StringTable.GetString(1992), False, False)
+            m_enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
         Catch ex As Exception
             m_enabled = False
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4492))
@@ -154,7 +152,7 @@ Public NotInheritable Class ETDrawOverlaps
     Private Sub GetEditEnabled()
         Try
             '''' Get notice when Edit mode is enabled or disabled
-            m_enabled = LayerUtilities.GetEnabledStatus(StringTable.GetString(1992), False, False)
+            m_enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
         Catch ex As Exception
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575))
         End Try
@@ -252,7 +250,7 @@ Public NotInheritable Class ETDrawOverlaps
             pEnv.Project(pSpatialReference)
 
             '''' Check the features of the current layer within the rectangle
-            iOK = LayerUtilities.SelectedCount(pEnv, pCurrentFeatureClass, pSpatialReference, StringTable.GetString(266))
+            iOK = LayerUtilities.ET_GetFeatureCountByGeometry(pEnv, pCurrentFeatureClass, pSpatialReference, StringTable.GetString(266))
             ' With no features of the current layer inside the rectangle there is nothing to draw,
             ' so the method leaves before any symbol is built.
             If iOK <= 0 Then

@@ -59,15 +59,15 @@ Public NotInheritable Class ETDrawPieSegment
         MyBase.New()
 
         ' A descriptive category for the command.
-        m_category = StringTable.GetResourceString(71)
+        m_category = StringTable.GetString(71)
         ' The descriptive name for the command.  Usually this is shown on buttons or as a menuitem name.
-        m_caption = StringTable.GetResourceString(82899)
+        m_caption = StringTable.GetString(82899)
         'The help message appears in the status bar...
-        m_message = StringTable.GetResourceString(82932)
+        m_message = StringTable.GetString(82932)
         'The tool tip appears as a tooltip for an icon and should be short.
-        m_toolTip = StringTable.GetResourceString(83045)
+        m_toolTip = StringTable.GetString(83045)
         'A unique name for this command
-        m_name = StringTable.GetResourceString(83323)
+        m_name = StringTable.GetString(83323)
         'Used for the help system.
         m_helpID = 1090
         m_helpFile = AppContext.HelpFilePath
@@ -94,18 +94,18 @@ Public NotInheritable Class ETDrawPieSegment
     End Sub
 
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As System.Type)
-        Dim sKeyName As String = String.Format(StringTable.GetResourceString(1), registerType.GUID)
+        Dim sKeyName As String = String.Format(StringTable.GetString(1), registerType.GUID)
         ESRI.ArcGIS.ADF.CATIDs.MxCommands.Register(sKeyName)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As System.Type)
-        Dim sKeyName As String = String.Format(StringTable.GetResourceString(1), registerType.GUID)
+        Dim sKeyName As String = String.Format(StringTable.GetString(1), registerType.GUID)
         ESRI.ArcGIS.ADF.CATIDs.MxCommands.Unregister(sKeyName)
     End Sub
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            Call StringTables.lCheckProductAndExtensions()
+            Call StringTables.Initialize()
             ' Unless this weighted sum equals 28, the tool stays disabled and no editor, snap
             ' environment or point is set up.
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
@@ -121,7 +121,7 @@ Public NotInheritable Class ETDrawPieSegment
                     ' Enabled is set here only if an edit session is already running when the tool
                     ' is created. Otherwise it stays False until UpdateOnStartEditing runs.
                     If pEditor.EditState = esriEditState.esriStateEditing Then
-                        m_boolean_Enabled = LayerUtilities.HasLayer(StringTable.GetResourceString(3024)) Or LayerUtilities.HasLayerType(StringTable.GetResourceString(1992), False, False)
+                        m_boolean_Enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) Or LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
                     End If
                     m_Point = New PointClass
                     pSnapEnv = CType(pEditor, ISnapEnvironment)
@@ -130,7 +130,7 @@ Public NotInheritable Class ETDrawPieSegment
                 End If
             End If
         Catch ex As Exception
-            MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.GetResourceString(71))
+            MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.GetString(71))
         End Try
 
     End Sub
@@ -163,7 +163,7 @@ Public NotInheritable Class ETDrawPieSegment
 
     Private Sub UpdateOnStartEditing()
         Try
-            m_boolean_Enabled = LayerUtilities.HasLayer(StringTable.GetResourceString(3024)) Or LayerUtilities.HasLayerType(StringTable.GetResourceString(1992), False, False)
+            m_boolean_Enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) Or LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
             If m_boolean_Enabled Then
                 Dim pEditLayer As IEditLayers = CType(pEditor, IEditLayers)
                 Dim pFeatureClass As IFeatureClass = pEditLayer.CurrentLayer.FeatureClass
@@ -176,13 +176,13 @@ Public NotInheritable Class ETDrawPieSegment
             End If
         Catch ex As Exception
             m_boolean_Enabled = False
-            MsgBox(StringTable.GetResourceString(339) & Err.Number & StringTable.GetResourceString(352) & Err.Description & StringTable.GetResourceString(357) & Err.Source & StringTable.GetResourceString(4492), MsgBoxStyle.OkOnly)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4492), MsgBoxStyle.OkOnly)
         End Try
     End Sub
 
     Private Sub UpdateOnCurrentLayerChanged()
         Try
-            m_boolean_Enabled = LayerUtilities.HasLayer(StringTable.GetResourceString(3024)) Or LayerUtilities.HasLayerType(StringTable.GetResourceString(1992), False, False)
+            m_boolean_Enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) Or LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
             If m_boolean_Enabled Then
                 Dim pEditLayer As IEditLayers = CType(pEditor, IEditLayers)
                 Dim pFeatureClass As IFeatureClass = pEditLayer.CurrentLayer.FeatureClass
@@ -193,7 +193,7 @@ Public NotInheritable Class ETDrawPieSegment
                 End If
             End If
         Catch ex As Exception
-            MsgBox(StringTable.GetResourceString(339) & Err.Number & StringTable.GetResourceString(352) & Err.Description & StringTable.GetResourceString(357) & Err.Source & StringTable.GetResourceString(4575), MsgBoxStyle.OkOnly)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575), MsgBoxStyle.OkOnly)
         End Try
     End Sub
 
@@ -201,12 +201,12 @@ Public NotInheritable Class ETDrawPieSegment
         Try
             ' The refresh itself triggers another draw. Resetting sOpName makes this happen once
             ' per matching operation instead of looping.
-            If sOpName = StringTable.GetResourceString(94) Then
+            If sOpName = StringTable.GetString(94) Then
                 pActiveView.Refresh()
-                sOpName = StringTable.GetResourceString(101)
+                sOpName = StringTable.GetString(101)
             End If
         Catch ex As Exception
-            MsgBox(StringTable.GetResourceString(339) & Err.Number & StringTable.GetResourceString(352) & Err.Description & StringTable.GetResourceString(357) & Err.Source & StringTable.GetResourceString(4644), MsgBoxStyle.OkOnly)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4644), MsgBoxStyle.OkOnly)
         End Try
     End Sub
 
@@ -270,39 +270,39 @@ Public NotInheritable Class ETDrawPieSegment
                     dPieR = SettingsAccess.Settings.PieRadius
                     dPieA = SettingsAccess.Settings.PieAngle
                     dPieDir = SettingsAccess.Settings.PieDir
-                    sValueRequired = pETModalForm.getModalResult(StringTable.GetResourceString(82047), dPieR, dPieA, dPieDir, StringTable.GetResourceString(16785), StringTable.GetResourceString(82082), StringTable.GetResourceString(15508), StringTable.GetResourceString(6779), StringTable.GetResourceString(6779), StringTable.GetResourceString(6779), False, False, False, pSelEnvNew)
+                    sValueRequired = pETModalForm.getModalResult(StringTable.GetString(82047), dPieR, dPieA, dPieDir, StringTable.GetString(16785), StringTable.GetString(82082), StringTable.GetString(15508), StringTable.GetString(6779), StringTable.GetString(6779), StringTable.GetString(6779), False, False, False, pSelEnvNew)
                     ' The prompt returns radius, angle and direction joined by one separator, in
                     ' that order. A field that is not numeric aborts without saving anything.
-                    If IsNumeric(Split(sValueRequired, StringTable.GetResourceString(12021))(0)) Then
-                        dPieR = CDbl(Split(sValueRequired, StringTable.GetResourceString(12021))(0))
+                    If IsNumeric(Split(sValueRequired, StringTable.GetString(12021))(0)) Then
+                        dPieR = CDbl(Split(sValueRequired, StringTable.GetString(12021))(0))
                     Else
-                        MsgBox(StringTable.GetResourceString(25775), MsgBoxStyle.OkOnly)
+                        MsgBox(StringTable.GetString(25775), MsgBoxStyle.OkOnly)
                         Exit Sub
                     End If
 
-                    If IsNumeric(Split(sValueRequired, StringTable.GetResourceString(12021))(1)) Then
-                        Dim dAngleValue As Double = CDbl(Split(sValueRequired, StringTable.GetResourceString(12021))(1))
+                    If IsNumeric(Split(sValueRequired, StringTable.GetString(12021))(1)) Then
+                        Dim dAngleValue As Double = CDbl(Split(sValueRequired, StringTable.GetString(12021))(1))
                         ' An angle outside (0, 360) only shows a message. The previous angle is
                         ' kept, and the radius and direction are still saved.
                         If dAngleValue <= 0 Or dAngleValue >= 360 Then
-                            MsgBox(StringTable.GetResourceString(82101), MsgBoxStyle.OkOnly)
+                            MsgBox(StringTable.GetString(82101), MsgBoxStyle.OkOnly)
                         Else
                             dPieA = dAngleValue
                         End If
                     Else
-                        MsgBox(StringTable.GetResourceString(25775), MsgBoxStyle.OkOnly)
+                        MsgBox(StringTable.GetString(25775), MsgBoxStyle.OkOnly)
                         Exit Sub
                     End If
-                    If IsNumeric(Split(sValueRequired, StringTable.GetResourceString(12021))(2)) Then
-                        dPieDir = CDbl(Split(sValueRequired, StringTable.GetResourceString(12021))(2))
+                    If IsNumeric(Split(sValueRequired, StringTable.GetString(12021))(2)) Then
+                        dPieDir = CDbl(Split(sValueRequired, StringTable.GetString(12021))(2))
                     Else
-                        MsgBox(StringTable.GetResourceString(25775), MsgBoxStyle.OkOnly)
+                        MsgBox(StringTable.GetString(25775), MsgBoxStyle.OkOnly)
                         Exit Sub
                     End If
                     ' Runs before any assignment to Settings, so invalid input leaves all three
                     ' stored values unchanged.
                     If dPieR <= 0 Or dPieA < 0 Or dPieDir < 0 Then
-                        MsgBox(StringTable.GetResourceString(82293), MsgBoxStyle.OkOnly)
+                        MsgBox(StringTable.GetString(82293), MsgBoxStyle.OkOnly)
                         Exit Sub
                     End If
 
@@ -318,20 +318,20 @@ Public NotInheritable Class ETDrawPieSegment
                         'Priority...
                         Dim iPriority As Short = SettingsAccess.Settings.Priority
                         Dim svalue As String = ArcObjectHelpers.FormatPriority(CStr(CInt(iPriority)))
-                        sValueRequired = pModalString.getModalResult(StringTable.GetResourceString(1997), StringTable.GetResourceString(2020), svalue, pSelEnvNew, StringTable.GetResourceString(2051))
+                        sValueRequired = pModalString.getModalResult(StringTable.GetString(1997), StringTable.GetString(2020), svalue, pSelEnvNew, StringTable.GetString(2051))
                         If Strings.Len(sValueRequired) > 0 Then
                             iPriority = CShort(ArcObjectHelpers.ParsePriority(sValueRequired))
                             SettingsAccess.Settings.Priority = iPriority
                         End If
                     Else
                         Dim svalue As String = SettingsAccess.Settings.Pl_PolygonAction
-                        sValueRequired = pModalString.getModalResult(StringTable.GetResourceString(79309), StringTable.GetResourceString(1117), svalue, pSelEnvNew, StringTable.GetResourceString(79348))
+                        sValueRequired = pModalString.getModalResult(StringTable.GetString(79309), StringTable.GetString(1117), svalue, pSelEnvNew, StringTable.GetString(79348))
                         If Strings.Len(sValueRequired) > 0 Then SettingsAccess.Settings.Pl_PolygonAction = sValueRequired
                     End If
                     SettingsAccess.Settings.Save()
             End Select
         Catch ex As Exception
-            MsgBox(Err.Description & StringTable.GetResourceString(106), MsgBoxStyle.OkOnly)
+            MsgBox(Err.Description & StringTable.GetString(106), MsgBoxStyle.OkOnly)
         End Try
 
     End Sub
@@ -356,19 +356,19 @@ Public NotInheritable Class ETDrawPieSegment
             ' Accepted ranges here are radius > 0, angle in (0, 360] and direction in [0, 360].
             ' Any other value stops the click before the edit layer is touched.
             If dPieR <= 0 Then
-                MsgBox(StringTable.GetResourceString(82382), MsgBoxStyle.OkOnly)
+                MsgBox(StringTable.GetString(82382), MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
             If dPieA <= 0 Or dPieA > 360 Then
-                MsgBox(StringTable.GetResourceString(82101), MsgBoxStyle.OkOnly)
+                MsgBox(StringTable.GetString(82101), MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
             If dPieDir < 0 Or dPieDir > 360 Then
-                MsgBox(StringTable.GetResourceString(82532), MsgBoxStyle.OkOnly)
+                MsgBox(StringTable.GetString(82532), MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
 
-            bWithArcs = ArcObjectHelpers.ETQueryEditPermits(pEditor)
+            bWithArcs = ArcObjectHelpers.ET_IsValidCurrEditSession(pEditor)
             Dim pPolygon As IPolygon
             ' This is the snapped point from the latest mouse move. Before any move it is the
             ' empty point created in OnCreate.
@@ -388,7 +388,7 @@ Public NotInheritable Class ETDrawPieSegment
             If Not pPolygon Is Nothing Then bTrue_Arcs = ConstructArcWork(pPolygon)
 
         Catch ex As Exception
-            MsgBox(StringTable.GetResourceString(339) & Err.Number & StringTable.GetResourceString(352) & Err.Description & StringTable.GetResourceString(357) & Err.Source & StringTable.GetResourceString(82716) & lCurrID, MsgBoxStyle.OkOnly)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(82716) & lCurrID, MsgBoxStyle.OkOnly)
         Finally
             ArcObjectHelpers.ET_ReleaseObject(pMxDoc)
         End Try
@@ -454,7 +454,7 @@ Public NotInheritable Class ETDrawPieSegment
                 End If
             End If
         Catch ex As Exception
-            MsgBox(StringTable.GetResourceString(339) & Err.Number & StringTable.GetResourceString(352) & Err.Description & StringTable.GetResourceString(357) & Err.Source & StringTable.GetResourceString(82797), MsgBoxStyle.OkOnly)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(82797), MsgBoxStyle.OkOnly)
         End Try
     End Sub
 
@@ -505,7 +505,7 @@ Public NotInheritable Class ETDrawPieSegment
         Dim pMap As IMap
         Dim pMxDoc As IMxDocument = Nothing
         pMap = Nothing
-        Dim sOperationName As String = StringTable.GetResourceString(2122)
+        Dim sOperationName As String = StringTable.GetString(2122)
 
         Try
             Dim eAction As String
@@ -518,21 +518,21 @@ Public NotInheritable Class ETDrawPieSegment
                 ' bMultiSegmentByUser. An action that matches no case leaves the flag False and
                 ' the name from resource 2122.
                 Select Case eAction
-                    Case StringTable.GetResourceString(2122)
+                    Case StringTable.GetString(2122)
                         bMultiSegmentByUser = True
-                        sOperationName = StringTable.GetResourceString(2122)
-                    Case StringTable.GetResourceString(3029)
+                        sOperationName = StringTable.GetString(2122)
+                    Case StringTable.GetString(3029)
                         bMultiSegmentByUser = False
-                        sOperationName = StringTable.GetResourceString(3029)
-                    Case StringTable.GetResourceString(3040)
+                        sOperationName = StringTable.GetString(3029)
+                    Case StringTable.GetString(3040)
                         bMultiSegmentByUser = True
-                        sOperationName = StringTable.GetResourceString(3029)
-                    Case StringTable.GetResourceString(8948)
+                        sOperationName = StringTable.GetString(3029)
+                    Case StringTable.GetString(8948)
                         bMultiSegmentByUser = False
-                        sOperationName = StringTable.GetResourceString(8948)
-                    Case StringTable.GetResourceString(8959)
+                        sOperationName = StringTable.GetString(8948)
+                    Case StringTable.GetString(8959)
                         bMultiSegmentByUser = True
-                        sOperationName = StringTable.GetResourceString(8948)
+                        sOperationName = StringTable.GetString(8948)
                 End Select
             End If
             fillGapSize = SettingsAccess.Settings.DenTol1
@@ -565,7 +565,7 @@ Public NotInheritable Class ETDrawPieSegment
             m_pTopologicalOperator.IsKnownSimple = False
             m_pTopologicalOperator.Simplify()
 
-            lRet = LayerUtilities.ltaGetVerticesCount(pPathLine, pTargetFeatureClass, pTargetSpatialReference, StringTable.GetResourceString(266))
+            lRet = LayerUtilities.ET_GetFeatureCountByGeometry(pPathLine, pTargetFeatureClass, pTargetSpatialReference, StringTable.GetString(266))
 
             ' Start and stop wrap the add in one edit operation, so a single undo removes it.
             pEditor.StartOperation()
@@ -575,14 +575,14 @@ Public NotInheritable Class ETDrawPieSegment
             Else
                 meBoolOver = PolygonEditor.ET_PolygonAsPolyline(pTargetLayer, CType(pPathLine, IPolygon), pInvalidArea, lRet, bMultiSegmentByUser, sOperationName, bAddressOver)
             End If
-            pEditor.StopOperation(StringTable.GetResourceString(82860))
+            pEditor.StopOperation(StringTable.GetString(82860))
 
             TableWindowHelper.ET_RefreshTable(pTargetLayer)
             ' Redraws only the area the add marked as changed, bypassing the screen cache.
             pInvalidArea.Display = pEditor.Display
             pInvalidArea.Invalidate(CShort(esriScreenCache.esriNoScreenCache))
         Catch ex As System.Exception
-            MsgBox(StringTable.GetResourceString(339) & Err.Number & StringTable.GetResourceString(352) & Err.Description & StringTable.GetResourceString(357) & Err.Source & StringTable.GetResourceString(79746) & CurrID, MsgBoxStyle.OkOnly)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(79746) & CurrID, MsgBoxStyle.OkOnly)
             meBoolOver = False
         Finally
             ArcObjectHelpers.ET_ReleaseObject(pMxDoc)

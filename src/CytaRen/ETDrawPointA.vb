@@ -96,7 +96,7 @@ Public NotInheritable Class ETDrawPointA
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.ETDeclare()
+            StringTables.Initialize()
             ' This weighted sum counts the entries at indexes 5 and 8 twice. If it is anything
             ' other than 28, the tool stays disabled and none of the editor setup below runs.
             Dim checkSum As Integer = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)
@@ -109,12 +109,12 @@ Public NotInheritable Class ETDrawPointA
                 If TypeOf hook Is IMxApplication Then
                     AppContext.MxApplication = CType(hook, IMxApplication)
 
-                    pEditor = EditorAccess.ET_Editor()
+                    pEditor = EditorAccess.GetEditor()
                     m_pEditorEvents = pEditor
                     ' If editing has not started when the tool is created, bEditing stays False
                     ' and Enabled reports False.
                     If pEditor.EditState = esriEditState.esriStateEditing Then
-                        bEditing = LayerUtilities.ET_GetEditing("EXTRACTTOOL")
+                        bEditing = LayerUtilities.IsValidEditLayer("EXTRACTTOOL")
                     End If
 
                     pCurPoint = New PointClass
@@ -148,7 +148,7 @@ Public NotInheritable Class ETDrawPointA
 
     Private Sub SetButtons()
         Try
-            bEditing = LayerUtilities.ET_GetEditing("EXTRACTTOOL")
+            bEditing = LayerUtilities.IsValidEditLayer("EXTRACTTOOL")
             If bEditing Then
                 Dim editLayers As IEditLayers = pEditor
                 Dim pfc As IFeatureClass
@@ -165,7 +165,7 @@ Public NotInheritable Class ETDrawPointA
 
     Private Sub UpdateEditState()
         Try
-            bEditing = LayerUtilities.ET_GetEditing("EXTRACTTOOL")
+            bEditing = LayerUtilities.IsValidEditLayer("EXTRACTTOOL")
             If bEditing Then
                 Dim editLayers As IEditLayers = pEditor
                 Dim pfc As IFeatureClass
@@ -286,8 +286,8 @@ Public NotInheritable Class ETDrawPointA
             Dim pPoint As IPoint = pCurPoint
             ETAttribute(pPoint)
 
-            Dim pEditor As IEditor = EditorAccess.ET_Editor()
-            Dim errFlag As Boolean = ArcObjectHelpers.ET_AllDatumIsSame(pEditor)
+            Dim pEditor As IEditor = EditorAccess.GetEditor()
+            Dim errFlag As Boolean = ArcObjectHelpers.ET_IsValidCurrEditSession(pEditor)
 
             pMxApp = AppContext.MxApplication
             pMxDoc = pMxApp.Document
@@ -432,7 +432,7 @@ Public NotInheritable Class ETDrawPointA
 
     Private Sub FetchFeature(ByVal Envelope As IEnvelope, ByVal toClass As IFeatureClass, ByVal began As ISpatialReference, ByVal fc As IFeatureClass)
         Try
-            Dim pCusor As IFeatureCursor = LayerUtilities.ET_SelectGridCursor(Envelope, toClass, began, StringTable.GetString(266), StringTable.GetString(474))
+            Dim pCusor As IFeatureCursor = LayerUtilities.ET_SearchByGeometry(Envelope, toClass, began, StringTable.GetString(266), StringTable.GetString(474))
             Dim pFeature As IFeature = pCusor.NextFeature
             Do Until pFeature Is Nothing
                 Dim nIndex As Integer

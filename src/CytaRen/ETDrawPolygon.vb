@@ -98,7 +98,7 @@ Public NotInheritable Class ETDrawPolygon
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.LoadTables()
+            StringTables.Initialize()
             ' If the loaded tables do not give the expected sum, the tool stays disabled.
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
                 m_enabled = False
@@ -123,7 +123,7 @@ Public NotInheritable Class ETDrawPolygon
                 ' Enabled returns this cached flag. It is set here only if an edit session is
                 ' already running.
                 If eT_editor.EditState = esriEditState.esriStateEditing Then
-                    eT_Is_Editing = LayerUtilities.IsTargetLayer(StringTable.GetString(3024)) Or LayerUtilities.IsTargetLayerType(StringTable.GetString(1992), False, False)
+                    eT_Is_Editing = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) Or LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
                 End If
                 pMovePoint = New Point
                 snapEnvironment = CType(eT_editor, ISnapEnvironment)
@@ -156,7 +156,7 @@ Public NotInheritable Class ETDrawPolygon
 
     Private Sub ET_GetEditState()
         Try
-            eT_Is_Editing = LayerUtilities.IsTargetLayer(StringTable.GetString(3024)) Or LayerUtilities.IsTargetLayerType(StringTable.GetString(1992), False, False)
+            eT_Is_Editing = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) Or LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
             If Not eT_Is_Editing Then Exit Sub
             Dim pEdit As IEditLayers
             pEdit = CType(eT_editor, IEditLayers)
@@ -181,7 +181,7 @@ Public NotInheritable Class ETDrawPolygon
 
     Private Sub ET_GetEditState_Event()
         Try
-            eT_Is_Editing = LayerUtilities.IsTargetLayer(StringTable.GetString(3024)) Or LayerUtilities.IsTargetLayerType(StringTable.GetString(1992), False, False)
+            eT_Is_Editing = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) Or LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
             If Not eT_Is_Editing Then Exit Sub
             Dim pEdit As IEditLayers
             pEdit = CType(eT_editor, IEditLayers)
@@ -266,14 +266,14 @@ Public NotInheritable Class ETDrawPolygon
                     ' On a polygon layer the prompt edits the priority, shown as a legend. On
                     ' other layers it edits the polygon action.
                     If eT_IsLine Then
-                        vLegend = ArcObjectHelpers.PriorityToLegend(SettingsAccess.Settings.Priority)
+                        vLegend = ArcObjectHelpers.FormatPriority(SettingsAccess.Settings.Priority)
                         passing = wizard.getModalResult(StringTable.GetString(1997), StringTable.GetString(2020), _
                                                         vLegend, _
                                                         env, StringTable.GetString(2051))
                         ' An empty result means the prompt was cancelled, and the saved value
                         ' stays.
                         If Len(passing) > 0 Then
-                            SettingsAccess.Settings.Priority = ArcObjectHelpers.LegendToPriority(passing)
+                            SettingsAccess.Settings.Priority = ArcObjectHelpers.ParsePriority(passing)
                         End If
 
                     Else
@@ -407,7 +407,7 @@ Public NotInheritable Class ETDrawPolygon
             Dim isCut As Boolean
             Dim ls_action As String
             lo_Editor = EditorAccess.GetEditor()
-            lb_IsCutter = ArcObjectHelpers.IsCutterTask(lo_Editor)
+            lb_IsCutter = ArcObjectHelpers.ET_IsValidCurrEditSession(lo_Editor)
             ' eT_IsLine is True for a polygon target layer, and that branch stores the shape as
             ' one polygon feature with the saved priority.
             If eT_IsLine Then
@@ -473,7 +473,7 @@ Public NotInheritable Class ETDrawPolygon
             Dim li_SelectCount = 0
             ' The selection is made from the final, projected polygon before the edit operation
             ' starts. Its count feeds the polyline conversion.
-            li_SelectCount = LayerUtilities.SelectByPolygon(pPolygon, pFeatureClass, _
+            li_SelectCount = LayerUtilities.ET_GetFeatureCountByGeometry(pPolygon, pFeatureClass, _
                                          pSpRef, _
                                          StringTable.GetString(266))
             ' Both feature-creation paths run inside one edit operation, so the result undoes as a

@@ -110,7 +110,7 @@ Public NotInheritable Class ETDrawPolygonA
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
             'check for license 
-            StringTables.CheckLicense()
+            StringTables.Initialize()
             If (2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) = 28) Then
                 If Not (hook Is Nothing) Then
 
@@ -125,7 +125,7 @@ Public NotInheritable Class ETDrawPolygonA
                             Case esriEditState.esriStateEditing
                                 ' The tool is enabled here only if editing is already under way.
                                 ' Otherwise it stays disabled until OnStartEditing.
-                                m_bEnabled = LayerUtilities.IsLayerAvailable(ET_AnnotationClassName, False, False)
+                                m_bEnabled = LayerUtilities.IsValidEditLayer(ET_AnnotationClassName, False, False)
                         End Select
 
                         m_pSketchPoint = New Point
@@ -161,7 +161,7 @@ Public NotInheritable Class ETDrawPolygonA
 
     Private Sub m_pEditorEvents_OnCurrentTaskChanged() Handles m_pEditorEvents.OnCurrentTaskChanged
         Try
-            m_bEnabled = LayerUtilities.IsLayerAvailable(ET_AnnotationClassName, False, False)
+            m_bEnabled = LayerUtilities.IsValidEditLayer(ET_AnnotationClassName, False, False)
             If m_bEnabled Then
                 Dim editLayers As IEditLayers = CType(m_pEditor, IEditLayers)
                 Dim currentLayer As IFeatureClass = editLayers.CurrentLayer.FeatureClass
@@ -181,7 +181,7 @@ Public NotInheritable Class ETDrawPolygonA
 
     Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
-            m_bEnabled = LayerUtilities.IsLayerAvailable(ET_AnnotationClassName, False, False)
+            m_bEnabled = LayerUtilities.IsValidEditLayer(ET_AnnotationClassName, False, False)
             If m_bEnabled Then
                 Dim editLayers As IEditLayers = CType(m_pEditor, IEditLayers)
                 Dim currentLayer As IFeatureClass = editLayers.CurrentLayer.FeatureClass
@@ -270,14 +270,14 @@ Public NotInheritable Class ETDrawPolygonA
 
                 ' Default priority to Priority.
                 DefaultPriority = SettingsAccess.Settings.Priority
-                sPriorityDefault = ArcObjectHelpers.NormalizeText(CStr(CInt(DefaultPriority)))
+                sPriorityDefault = ArcObjectHelpers.FormatPriority(CStr(CInt(DefaultPriority)))
                 sPriority = a_getStringPoint.getModalResult(modCommon.c_sCommandCategory, "Option for default Font", sPriorityDefault, pEnv, _
                                                             "Enter font size and color to use as default.")
 
                 ' Empty input keeps the stored priority. A number outside the Short range fails in
                 ' CShort and is reported below.
                 If (Len(sPriority) > 0) Then
-                    DefaultPriority = CShort(ArcObjectHelpers.ParseValue(sPriority))
+                    DefaultPriority = CShort(ArcObjectHelpers.ParsePriority(sPriority))
                     SettingsAccess.Settings.Priority = DefaultPriority
                 End If
                 ' Settings are saved even when the input was empty.
@@ -443,7 +443,7 @@ Public NotInheritable Class ETDrawPolygonA
             Dim pApp As IApplication
 
             aEditor = EditorAccess.GetEditor()
-            bEditing = ArcObjectHelpers.IsMapEditing(aEditor)
+            bEditing = ArcObjectHelpers.ET_IsValidCurrEditSession(aEditor)
 
             atPriority = SettingsAccess.Settings.Priority
 
@@ -489,7 +489,7 @@ Public NotInheritable Class ETDrawPolygonA
                     pTopoOp.Simplify()
 
                     Dim i As Integer
-                    i = LayerUtilities.GetFieldType(pGeometry, aFeatureClass, aSpatialReference, c_ET_AnnotationField)
+                    i = LayerUtilities.ET_GetFeatureCountByGeometry(pGeometry, aFeatureClass, aSpatialReference, c_ET_AnnotationField)
 
                     Dim dictionary As System.Collections.Generic.Dictionary(Of String, String)
                     dictionary = am_GetAttributes()
@@ -584,7 +584,7 @@ Public NotInheritable Class ETDrawPolygonA
 
         Try
 
-            aFeatureCursor = LayerUtilities.GetFeatureCursor(aEnv, aFeatureClass, aSpatialReference, c_ET_AnnotationField, "*")
+            aFeatureCursor = LayerUtilities.ET_SearchByGeometry(aEnv, aFeatureClass, aSpatialReference, c_ET_AnnotationField, "*")
             aFeature = aFeatureCursor.NextFeature
             If Not (aFeature Is Nothing) Then
                 ' RefreshEdit drops any value still being typed in the current cell, so it cannot

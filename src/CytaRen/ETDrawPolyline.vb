@@ -98,7 +98,7 @@ Public NotInheritable Class ETDrawPolyline
 #Region "ESRI - Overriden Methods"
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            CogoTools.StringTables.LoadTables()
+            CogoTools.StringTables.Initialize()
             ' When this check on the loaded tables fails, the tool stays disabled and the editor
             ' is never hooked up.
             If 2 * CogoTools.StringTables.IntTableA(5) + CogoTools.StringTables.IntTableA(2) + CogoTools.StringTables.IntTableA(9) + 2 * CogoTools.StringTables.IntTableA(8) <> 28 Then
@@ -120,7 +120,7 @@ Public NotInheritable Class ETDrawPolyline
             ' Outside an edit session m_bEnabled stays False until one of the check routines runs.
             Select Case m_pEditor.EditState
                 Case ESRI.ArcGIS.Editor.esriEditState.esriStateEditing
-                    m_bEnabled = CogoTools.LayerUtilities.CheckEditLayer(CogoTools.StringTable.GetString(3024)) Or CogoTools.LayerUtilities.CheckEditLayerEx(CogoTools.StringTable.GetString(1992), False, False)
+                    m_bEnabled = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024)) Or CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(1992), False, False)
             End Select
             m_sketchPoint = New PointClass
             m_SnapEnv = CType(m_pEditor, ISnapEnvironment)
@@ -148,7 +148,7 @@ Public NotInheritable Class ETDrawPolyline
     End Property
     Private Sub chkEnebled()
         Try
-            m_bEnabled = CogoTools.LayerUtilities.CheckEditLayer(CogoTools.StringTable.GetString(3024)) Or CogoTools.LayerUtilities.CheckEditLayerEx(CogoTools.StringTable.GetString(1992), False, False)
+            m_bEnabled = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024)) Or CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(1992), False, False)
             If m_bEnabled Then
 
                 Dim pFeatLayer2 As IEditLayers = CType(m_pEditor, IEditLayers)
@@ -168,7 +168,7 @@ Public NotInheritable Class ETDrawPolyline
 
     Private Sub chkEnebled2()
         Try
-            m_bEnabled = CogoTools.LayerUtilities.CheckEditLayer(CogoTools.StringTable.GetString(3024)) Or CogoTools.LayerUtilities.CheckEditLayerEx(CogoTools.StringTable.GetString(1992), False, False)
+            m_bEnabled = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024)) Or CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(1992), False, False)
             If m_bEnabled Then
 
                 Dim pFeatLayer2 As IEditLayers = CType(m_pEditor, IEditLayers)
@@ -438,7 +438,7 @@ Public NotInheritable Class ETDrawPolyline
 
             Dim pedi As IEditor = CogoTools.EditorAccess.GetEditor()
             Dim suspendSnap As Boolean
-            suspendSnap = CogoTools.ArcObjectHelpers.SuspendSnapping(pedi)
+            suspendSnap = CogoTools.ArcObjectHelpers.ET_IsValidCurrEditSession(pedi)
 
             ' Si Esta activado IntersectNow
             ' y es una poligono , la prioridad la define el archivo XML
@@ -566,7 +566,7 @@ Public NotInheritable Class ETDrawPolyline
 
                         Exit Sub
                     End If
-                    lidx = CogoTools.LayerUtilities.CheckIntersections(pPolyline2, pfclass, M_moverSpatRef, CogoTools.StringTable.GetString(266))
+                    lidx = CogoTools.LayerUtilities.ET_GetFeatureCountByGeometry(pPolyline2, pfclass, M_moverSpatRef, CogoTools.StringTable.GetString(266))
                     ' Only results of 1 or more add a polygon; 0 and negative results add nothing.
                     If lidx >= 1 Then ' si val=0,=-2 ,-3, definiran comportamiento
 
@@ -583,7 +583,7 @@ Public NotInheritable Class ETDrawPolyline
 
                 ' On polyline layers the intersection result is passed on rather than used as a
                 ' gate, so the line is added whatever value comes back.
-                lidx = CogoTools.LayerUtilities.CheckIntersections(pPolyline2, pfclass, M_moverSpatRef, CogoTools.StringTable.GetString(266))
+                lidx = CogoTools.LayerUtilities.ET_GetFeatureCountByGeometry(pPolyline2, pfclass, M_moverSpatRef, CogoTools.StringTable.GetString(266))
 
                 pedi.StartOperation()
                 bRes = CogoTools.PolygonEditor.ET_AddPolyline(pFLoc, CType(pPolyline2, IPolyline), invalA, lidx, bconf, sCamp, esAddressOver, CType(CogoTools.AppContext.MxApplication, AppRef))

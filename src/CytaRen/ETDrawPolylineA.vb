@@ -17,9 +17,7 @@ Namespace CytaRen
 ''' attributes from the feature under the cursor into the side grid, and a double click stores the
 ''' sketch in the current edit layer with the checked grid values.
 ''' </summary>
-<Guid("21b8a576-fdf6-4b19-83d8-ac34f2d76231"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass(ETDrawPolylineA.ClassId, ETDrawPolylineA.InterfaceId, ETDrawPolylineA.EventsId), _
+<ComClass(ETDrawPolylineA.ClassId, ETDrawPolylineA.InterfaceId, ETDrawPolylineA.EventsId), _
 ProgId("CytaRen.ETDrawPolylineA")> _
 Public NotInheritable Class ETDrawPolylineA
     Inherits BaseTool
@@ -36,12 +34,12 @@ Public NotInheritable Class ETDrawPolylineA
     End Sub
 
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
-        Dim regKey As String = String.Format(StringTable.Lang(1), registerType.GUID)
+        Dim regKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Register(regKey)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim regKey As String = String.Format(StringTable.Lang(1), registerType.GUID)
+        Dim regKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Unregister(regKey)
     End Sub
 
@@ -76,11 +74,11 @@ Public NotInheritable Class ETDrawPolylineA
     Public Sub New()
         MyBase.New()
 
-        MyBase.m_category = StringTable.Lang(71)
-        MyBase.m_caption = StringTable.Lang(3141)
-        MyBase.m_message = StringTable.Lang(3190)
-        MyBase.m_toolTip = StringTable.Lang(3255)
-        MyBase.m_name = StringTable.Lang(3943)
+        MyBase.m_category = StringTable.GetString(71)
+        MyBase.m_caption = StringTable.GetString(3141)
+        MyBase.m_message = StringTable.GetString(3190)
+        MyBase.m_toolTip = StringTable.GetString(3255)
+        MyBase.m_name = StringTable.GetString(3943)
         MyBase.m_helpID = 1041
         MyBase.m_helpFile = AppContext.HelpFilePath
 
@@ -100,7 +98,7 @@ Public NotInheritable Class ETDrawPolylineA
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
             ' Initialize Library
-            StringTables.InitSO()
+            StringTables.Initialize()
 
             ' Check Extension
             Dim foutnummer As Integer = (2 * StringTables.IntTableA(5)) + (StringTables.IntTableA(2)) + (StringTables.IntTableA(9)) + (2 * StringTables.IntTableA(8))
@@ -126,7 +124,7 @@ Public NotInheritable Class ETDrawPolylineA
 
                     Select Case m_Editor.EditState
                         Case ESRI.ArcGIS.Editor.esriEditState.esriStateEditing
-                            m_bEditing = LayerUtilities.CheckVersioned(StringTable.Lang(3024))
+                            m_bEditing = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
                     End Select
 
                     'Drawing var
@@ -145,7 +143,7 @@ Public NotInheritable Class ETDrawPolylineA
 
         Catch ex As Exception
             Dim reply As MsgBoxResult
-            reply = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.Lang(71))
+            reply = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.GetString(71))
             Exit Sub
 
         End Try
@@ -183,7 +181,7 @@ Public NotInheritable Class ETDrawPolylineA
     Private Sub m_pEditorEvents_OnCreateFeature() Handles m_pEditorEvents.OnCreateFeature
 
         Try
-            m_bEditing = LayerUtilities.CheckVersioned(StringTable.Lang(3024))
+            m_bEditing = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
 
             If m_bEditing Then
                 Dim tmpEdLayers As IEditLayers = m_Editor
@@ -208,7 +206,7 @@ Public NotInheritable Class ETDrawPolylineA
 
         Try
 
-            m_bEditing = LayerUtilities.CheckVersioned(StringTable.Lang(3024))
+            m_bEditing = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
 
             If m_bEditing Then
                 Dim tmpEdLayers As IEditLayers = m_Editor
@@ -248,9 +246,9 @@ Public NotInheritable Class ETDrawPolylineA
         Try
             ' Refresh causes another AfterDraw, so the state is switched here to keep the refresh
             ' from repeating.
-            If m_DrawState = StringTable.Lang(94) Then
+            If m_DrawState = StringTable.GetString(94) Then
                 m_pActiveView.Refresh()
-                m_DrawState = StringTable.Lang(101)
+                m_DrawState = StringTable.GetString(101)
 
             End If
 
@@ -320,7 +318,7 @@ Public NotInheritable Class ETDrawPolylineA
                 Case 65 ' a = Feature Input
                     PolylineModalResults = SettingsAccess.Settings.Pl_PolylineAction
 
-                    PolylineModalResults = ETfi.getModalResult(StringTable.Lang(1092), StringTable.Lang(1117), PolylineModalResults, tmpEnv, StringTable.Lang(1144))
+                    PolylineModalResults = ETfi.getModalResult(StringTable.GetString(1092), StringTable.GetString(1117), PolylineModalResults, tmpEnv, StringTable.GetString(1144))
 
                     ' An empty answer keeps the stored action. The settings are saved either way.
                     If Len(PolylineModalResults) > 0 Then
@@ -331,7 +329,7 @@ Public NotInheritable Class ETDrawPolylineA
             End Select
 
         Catch ex As Exception
-            MsgBox(Err.Description & StringTable.Lang(106))
+            MsgBox(Err.Description & StringTable.GetString(106))
 
         End Try
 
@@ -416,7 +414,7 @@ Public NotInheritable Class ETDrawPolylineA
 
         Catch ex As Exception
             Dim reply As MsgBoxResult
-            Dim message As String = StringTable.Lang(339) & Err.Number & StringTable.Lang(352) & Err.Description & StringTable.Lang(357) & Err.Source & StringTable.Lang(1214)
+            Dim message As String = StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(1214)
             reply = MsgBox(message, MsgBoxStyle.OkOnly, Nothing)
 
         Finally
@@ -463,7 +461,7 @@ Public NotInheritable Class ETDrawPolylineA
             End If
 
         Catch ex As Exception
-            Dim message As String = StringTable.Lang(339) & Err.Number & StringTable.Lang(352) & Err.Description & StringTable.Lang(357) & Err.Source & StringTable.Lang(443)
+            Dim message As String = StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(443)
             MsgBox(message, MsgBoxStyle.OkOnly, Nothing)
             Exit Sub
 
@@ -532,7 +530,7 @@ Public NotInheritable Class ETDrawPolylineA
         Dim pFeatureCursor As IFeatureCursor = Nothing
 
         Dim pPolyCurve As IPolycurve2
-        Dim strrecordfound As String = StringTable.Lang(2122)
+        Dim strrecordfound As String = StringTable.GetString(2122)
         Dim boolselform As Boolean
         Dim intreturn As Integer
         Dim topooperator As ITopologicalOperator
@@ -544,27 +542,27 @@ Public NotInheritable Class ETDrawPolylineA
 
             Dim POLYVLAG As String
             tmpEditor = EditorAccess.getEditor()
-            bEditing = ArcObjectHelpers.CheckVersioned(tmpEditor)
+            bEditing = ArcObjectHelpers.ET_IsValidCurrEditSession(tmpEditor)
 
             POLYVLAG = SettingsAccess.Settings.Pl_PolylineAction
             ' If the stored action matches none of these cases, boolselform stays False and the
             ' message stays Lang(2122). The third case shows the second case's message but does
             ' show the selection form.
             Select Case POLYVLAG
-                Case StringTable.Lang(2122)
+                Case StringTable.GetString(2122)
                     boolselform = True
                     'Message
-                    strrecordfound = StringTable.Lang(2122)
+                    strrecordfound = StringTable.GetString(2122)
 
-                Case StringTable.Lang(3029)
+                Case StringTable.GetString(3029)
                     boolselform = False
                     'Message
-                    strrecordfound = StringTable.Lang(3029)
+                    strrecordfound = StringTable.GetString(3029)
 
-                Case StringTable.Lang(3040)
+                Case StringTable.GetString(3040)
                     boolselform = True
                     'Message
-                    strrecordfound = StringTable.Lang(3029)
+                    strrecordfound = StringTable.GetString(3029)
             End Select
 
             Dim pApp As IApplication
@@ -615,7 +613,7 @@ Public NotInheritable Class ETDrawPolylineA
             boolOverwiteAddresEntries = SettingsAccess.Settings.AddressOver
 
 
-            intreturn = LayerUtilities.getFieldNr(pPolyCurve, pFClass, pSpatRef, StringTable.Lang(266))
+            intreturn = LayerUtilities.ET_GetFeatureCountByGeometry(pPolyCurve, pFClass, pSpatRef, StringTable.GetString(266))
 
             'Read value datagridview
             Dim dictAdmin As Dictionary(Of String, String)
@@ -637,7 +635,7 @@ Public NotInheritable Class ETDrawPolylineA
                                         dictAdmin, True, CType(AppContext.MxApplication, AppRef))
 
             'stop operation
-            tmpEditor.StopOperation(StringTable.Lang(3063))
+            tmpEditor.StopOperation(StringTable.GetString(3063))
 
             TableWindowHelper.ET_RefreshTable(pFeatLayer)
 
@@ -651,7 +649,7 @@ Public NotInheritable Class ETDrawPolylineA
 
         Catch ex As Exception
             Dim reply As MsgBoxResult
-            Dim message As String = StringTable.Lang(339) & Err.Number & StringTable.Lang(352) & Err.Description & StringTable.Lang(357) & Err.Source & StringTable.Lang(3094)
+            Dim message As String = StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(3094)
             reply = MsgBox(message, MsgBoxStyle.OkOnly, Nothing)
 
         Finally
@@ -721,7 +719,7 @@ Public NotInheritable Class ETDrawPolylineA
             Dim nrfield As Integer
             Dim strfield As String, strvalue As String
 
-            pFeatureCursor = LayerUtilities.getFeatureCursor(env, pFClass, ProjectedSpatRef, StringTable.Lang(266), StringTable.Lang(474))
+            pFeatureCursor = LayerUtilities.ET_SearchByGeometry(env, pFClass, ProjectedSpatRef, StringTable.GetString(266), StringTable.GetString(474))
 
             pFeature = pFeatureCursor.NextFeature()
 
@@ -750,7 +748,7 @@ Public NotInheritable Class ETDrawPolylineA
 
                         strvalue = pFeature.Value(nrfield).ToString()
                         If strvalue Is System.DBNull.Value Then
-                            AppContext.ToolHost.AttributeGrid.Rows(intdgvrow).Cells(2).Value = StringTable.Lang(487)
+                            AppContext.ToolHost.AttributeGrid.Rows(intdgvrow).Cells(2).Value = StringTable.GetString(487)
                         Else
                             ' The copied value is trimmed. Unchecked rows are cleared instead, so
                             ' only checked fields carry values to the new line.

@@ -32,12 +32,12 @@ Public NotInheritable Class ETDrawRectangle
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
         ' The CATID string is built from the type GUID. Registering it under MxCommands lists the
         ' tool in ArcMap's Customize dialog.
-        Dim MxCommandCATID As String = String.Format(CogoTools.StringTable.avy(1), registerType.GUID)
+        Dim MxCommandCATID As String = String.Format(CogoTools.StringTable.GetString(1), registerType.GUID)
         ESRI.ArcGIS.ADF.CATIDs.MxCommands.Register(MxCommandCATID)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim MxCommandCATID As String = String.Format(CogoTools.StringTable.avy(1), registerType.GUID)
+        Dim MxCommandCATID As String = String.Format(CogoTools.StringTable.GetString(1), registerType.GUID)
         ESRI.ArcGIS.ADF.CATIDs.MxCommands.Unregister(MxCommandCATID)
     End Sub
 #End Region
@@ -78,11 +78,11 @@ Public NotInheritable Class ETDrawRectangle
     Public Sub New()
         MyBase.New()
 
-        MyBase.m_category = CogoTools.StringTable.avy(71)       'localizable text
-        MyBase.m_caption = CogoTools.StringTable.avy(30937)     'localizable text
-        MyBase.m_message = CogoTools.StringTable.avy(84771)
-        MyBase.m_toolTip = CogoTools.StringTable.avy(84907)     'localizable text
-        MyBase.m_name = CogoTools.StringTable.avy(85089)        'unique id, non-localizable
+        MyBase.m_category = CogoTools.StringTable.GetString(71)       'localizable text
+        MyBase.m_caption = CogoTools.StringTable.GetString(30937)     'localizable text
+        MyBase.m_message = CogoTools.StringTable.GetString(84771)
+        MyBase.m_toolTip = CogoTools.StringTable.GetString(84907)     'localizable text
+        MyBase.m_name = CogoTools.StringTable.GetString(85089)        'unique id, non-localizable
         MyBase.m_helpID = 1140
         MyBase.m_helpFile = CogoTools.AppContext.HelpFilePath
         MyBase.m_bitmap = CogoTools.ToolImageResources.rect1
@@ -100,7 +100,7 @@ Public NotInheritable Class ETDrawRectangle
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            CogoTools.StringTables.mf()
+            CogoTools.StringTables.Initialize()
 
             ' If this sum differs from 28 the method returns before the editor, snap environment
             ' and snap point are set. Enabled reports m_EnableID, which is still False here, so
@@ -116,13 +116,13 @@ Public NotInheritable Class ETDrawRectangle
                 'code need not litter the code by checking itself.
                 If (TypeOf hook Is ESRI.ArcGIS.ArcMapUI.IMxApplication) Then
                     CogoTools.AppContext.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
-                    Me.m_pEditor = CogoTools.EditorAccess.io()
+                    Me.m_pEditor = CogoTools.EditorAccess.GetEditor()
                     m_pEditorEvents = CType(m_pEditor, ESRI.ArcGIS.Editor.Editor)
                     If m_pEditor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
 
                         ' The flag is computed here only if editing is already running. Otherwise
                         ' it stays False until a task or layer change event recomputes it.
-                        m_EnableID = CogoTools.LayerUtilities.lg(CogoTools.StringTable.avy(3024)) Or CogoTools.LayerUtilities.lh(CogoTools.StringTable.avy(1992), False, False)
+                        m_EnableID = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024)) Or CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(1992), False, False)
 
                     End If
 
@@ -135,7 +135,7 @@ Public NotInheritable Class ETDrawRectangle
                 End If
             End If
         Catch ex As System.Exception
-            Dim X As MsgBoxResult = MsgBox(Err.Description, , CogoTools.StringTable.avy(71))
+            Dim X As MsgBoxResult = MsgBox(Err.Description, , CogoTools.StringTable.GetString(71))
         End Try
 
     End Sub
@@ -180,7 +180,7 @@ Public NotInheritable Class ETDrawRectangle
             ' Polygon layers set m_bCreateTrueArc, which routes adds through
             ' PolygonEditor.ET_AddPolygon and makes the A key edit Priority. Polyline layers clear
             ' it. Other shape types keep the previous value.
-            m_EnableID = CogoTools.LayerUtilities.lg(CogoTools.StringTable.avy(3024)) Or CogoTools.LayerUtilities.lh(CogoTools.StringTable.avy(1992), False, False)
+            m_EnableID = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024)) Or CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(1992), False, False)
             If m_EnableID Then
 
                 Dim FeatureLayer As ESRI.ArcGIS.Editor.IEditLayers = m_pEditor
@@ -198,13 +198,13 @@ Public NotInheritable Class ETDrawRectangle
         Catch ex As System.Exception
             ' On failure the tool is disabled until the next task or layer change.
             m_EnableID = False
-            MsgBox(CogoTools.StringTable.avy(339) & Err.Number & CogoTools.StringTable.avy(352) & Err.Description & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(4492))
+            MsgBox(CogoTools.StringTable.GetString(339) & Err.Number & CogoTools.StringTable.GetString(352) & Err.Description & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(4492))
         End Try
 
     End Sub
     Private Sub m_pEditorEvents_OnCurrentLayerChanged() Handles m_pEditorEvents.OnCurrentLayerChanged
         Try
-            m_EnableID = CogoTools.LayerUtilities.lg(CogoTools.StringTable.avy(3024)) Or CogoTools.LayerUtilities.lh(CogoTools.StringTable.avy(1992), False, False)
+            m_EnableID = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024)) Or CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(1992), False, False)
             If m_EnableID Then
 
                 Dim FeatureLayer As ESRI.ArcGIS.Editor.IEditLayers = m_pEditor
@@ -220,7 +220,7 @@ Public NotInheritable Class ETDrawRectangle
             End If
 
         Catch ex As System.Exception
-            MsgBox(CogoTools.StringTable.avy(339) & Err.Number & CogoTools.StringTable.avy(352) & Err.Description & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(4575))
+            MsgBox(CogoTools.StringTable.GetString(339) & Err.Number & CogoTools.StringTable.GetString(352) & Err.Description & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(4575))
 
         End Try
 
@@ -228,12 +228,12 @@ Public NotInheritable Class ETDrawRectangle
     Private Sub m_pActiveViewEvents_AfterDraw(ByVal pDisplay As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
 
-            If m_SnapHot = CogoTools.StringTable.avy(94) Then
+            If m_SnapHot = CogoTools.StringTable.GetString(94) Then
                 Me.m_pActiveView.Refresh()
-                m_SnapHot = CogoTools.StringTable.avy(101)
+                m_SnapHot = CogoTools.StringTable.GetString(101)
             End If
         Catch ex As System.Exception
-            MsgBox(CogoTools.StringTable.avy(339) & Err.Number & CogoTools.StringTable.avy(352) & Err.Description & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(4644))
+            MsgBox(CogoTools.StringTable.GetString(339) & Err.Number & CogoTools.StringTable.GetString(352) & Err.Description & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(4644))
         End Try
     End Sub
 
@@ -313,21 +313,21 @@ Public NotInheritable Class ETDrawRectangle
                 strAction = CogoTools.SettingsAccess.Settings.rectInsertion
                 dblArc = CogoTools.SettingsAccess.Settings.rectAngle
 
-                pInputForm.Option1.Text = CogoTools.StringTable.avy(17914)
-                pInputForm.Option2.Text = CogoTools.StringTable.avy(17919)
-                pInputForm.Option3.Text = CogoTools.StringTable.avy(83945)
-                pInputForm.Option5.Text = CogoTools.StringTable.avy(17909)
-                pInputForm.Option4.Text = CogoTools.StringTable.avy(17924)
-                pInputForm.OptionGroup.Text = CogoTools.StringTable.avy(83958)
+                pInputForm.Option1.Text = CogoTools.StringTable.GetString(17914)
+                pInputForm.Option2.Text = CogoTools.StringTable.GetString(17919)
+                pInputForm.Option3.Text = CogoTools.StringTable.GetString(83945)
+                pInputForm.Option5.Text = CogoTools.StringTable.GetString(17909)
+                pInputForm.Option4.Text = CogoTools.StringTable.GetString(17924)
+                pInputForm.OptionGroup.Text = CogoTools.StringTable.GetString(83958)
 
                 Select Case UCase(strAction)
-                    Case CogoTools.StringTable.avy(17914)
+                    Case CogoTools.StringTable.GetString(17914)
                         pInputForm.Option1.Checked = True
-                    Case CogoTools.StringTable.avy(17919)
+                    Case CogoTools.StringTable.GetString(17919)
                         pInputForm.Option2.Checked = True
-                    Case CogoTools.StringTable.avy(17909)
+                    Case CogoTools.StringTable.GetString(17909)
                         pInputForm.Option4.Checked = True
-                    Case CogoTools.StringTable.avy(17924)
+                    Case CogoTools.StringTable.GetString(17924)
                         pInputForm.Option5.Checked = True
                     Case Else
                         pInputForm.Option3.Checked = True
@@ -335,57 +335,57 @@ Public NotInheritable Class ETDrawRectangle
 
                 ' The result is one delimited string: field 0 is the width, 1 the height, 2 the
                 ' angle and 3 the insertion choice.
-                strResult = pInputForm.getModalResult(CogoTools.StringTable.avy(82047), CStr(dblWidth), CStr(dblHeight), CStr(dblArc), CogoTools.StringTable.avy(83991), CogoTools.StringTable.avy(84002), CogoTools.StringTable.avy(15461), CogoTools.StringTable.avy(6779), CogoTools.StringTable.avy(6779), CogoTools.StringTable.avy(6779), False, False, False, pEnvelope)
+                strResult = pInputForm.getModalResult(CogoTools.StringTable.GetString(82047), CStr(dblWidth), CStr(dblHeight), CStr(dblArc), CogoTools.StringTable.GetString(83991), CogoTools.StringTable.GetString(84002), CogoTools.StringTable.GetString(15461), CogoTools.StringTable.GetString(6779), CogoTools.StringTable.GetString(6779), CogoTools.StringTable.GetString(6779), False, False, False, pEnvelope)
 
-                If IsNumeric(Split(strResult, CogoTools.StringTable.avy(12021))(0)) Then
-                    dblWidth = CDbl(Split(strResult, CogoTools.StringTable.avy(12021))(0))
+                If IsNumeric(Split(strResult, CogoTools.StringTable.GetString(12021))(0)) Then
+                    dblWidth = CDbl(Split(strResult, CogoTools.StringTable.GetString(12021))(0))
                 Else
-                    MsgBox(CogoTools.StringTable.avy(25775))
+                    MsgBox(CogoTools.StringTable.GetString(25775))
                     Exit Sub
                 End If
 
-                If IsNumeric(Split(strResult, CogoTools.StringTable.avy(12021))(1)) Then
-                    dblHeight = CDbl(Split(strResult, CogoTools.StringTable.avy(12021))(1))
+                If IsNumeric(Split(strResult, CogoTools.StringTable.GetString(12021))(1)) Then
+                    dblHeight = CDbl(Split(strResult, CogoTools.StringTable.GetString(12021))(1))
                 Else
-                    MsgBox(CogoTools.StringTable.avy(25775))
+                    MsgBox(CogoTools.StringTable.GetString(25775))
                     Exit Sub
                 End If
 
-                If IsNumeric(Split(strResult, CogoTools.StringTable.avy(12021))(2)) Then
-                    dblAngle = CDbl(Split(strResult, CogoTools.StringTable.avy(12021))(2))
+                If IsNumeric(Split(strResult, CogoTools.StringTable.GetString(12021))(2)) Then
+                    dblAngle = CDbl(Split(strResult, CogoTools.StringTable.GetString(12021))(2))
                     ' An angle outside 0 to 360 only warns. The previous angle is kept, and the
                     ' other values are still saved.
                     If dblAngle < 0 Or dblAngle > 360 Then
-                        MsgBox(CogoTools.StringTable.avy(84015))
+                        MsgBox(CogoTools.StringTable.GetString(84015))
                     Else
                         dblArc = dblAngle
                     End If
                 Else
-                    MsgBox(CogoTools.StringTable.avy(25775))
+                    MsgBox(CogoTools.StringTable.GetString(25775))
                     Exit Sub
                 End If
 
                 If dblWidth <= 0 Or dblHeight < 0 Then
-                    MsgBox(CogoTools.StringTable.avy(82293))
+                    MsgBox(CogoTools.StringTable.GetString(82293))
                     Exit Sub
                 End If
 
-                strInsertion = Split(strResult, CogoTools.StringTable.avy(12021))(3)
+                strInsertion = Split(strResult, CogoTools.StringTable.GetString(12021))(3)
                 ' An unrecognised insertion falls back to avy(83945), the same default that Case
                 ' Else uses when checking the option buttons.
                 Select Case strInsertion
-                    Case CogoTools.StringTable.avy(34314)
-                        strAction = CogoTools.StringTable.avy(17914)
-                    Case CogoTools.StringTable.avy(34317)
-                        strAction = CogoTools.StringTable.avy(17919)
-                    Case CogoTools.StringTable.avy(70160)
-                        strAction = CogoTools.StringTable.avy(83945)
-                    Case CogoTools.StringTable.avy(70175)
-                        strAction = CogoTools.StringTable.avy(17909)
-                    Case CogoTools.StringTable.avy(70154)
-                        strAction = CogoTools.StringTable.avy(17924)
+                    Case CogoTools.StringTable.GetString(34314)
+                        strAction = CogoTools.StringTable.GetString(17914)
+                    Case CogoTools.StringTable.GetString(34317)
+                        strAction = CogoTools.StringTable.GetString(17919)
+                    Case CogoTools.StringTable.GetString(70160)
+                        strAction = CogoTools.StringTable.GetString(83945)
+                    Case CogoTools.StringTable.GetString(70175)
+                        strAction = CogoTools.StringTable.GetString(17909)
+                    Case CogoTools.StringTable.GetString(70154)
+                        strAction = CogoTools.StringTable.GetString(17924)
                     Case Else
-                        strAction = CogoTools.StringTable.avy(83945)
+                        strAction = CogoTools.StringTable.GetString(83945)
                 End Select
 
                 ' Settings are written only after every numeric check passes. Each early Exit Sub
@@ -399,18 +399,18 @@ Public NotInheritable Class ETDrawRectangle
             ElseIf keyCode = 65 Then
                 If m_bCreateTrueArc Then
                     iPriority = CogoTools.SettingsAccess.Settings.Priority
-                    strValue = CogoTools.ArcObjectHelpers.eu(CStr(iPriority))
+                    strValue = CogoTools.ArcObjectHelpers.FormatPriority(CStr(iPriority))
                     ' An empty result leaves Priority unchanged.
-                    strResult = pOptionsForm.getModalResult(CogoTools.StringTable.avy(1997), CogoTools.StringTable.avy(2020), strValue, pEnvelope, CogoTools.StringTable.avy(2051))
+                    strResult = pOptionsForm.getModalResult(CogoTools.StringTable.GetString(1997), CogoTools.StringTable.GetString(2020), strValue, pEnvelope, CogoTools.StringTable.GetString(2051))
                     If Len(strResult) > 0 Then
                         ' A value outside the Short range makes CShort throw. The Catch below
                         ' reports it, and Priority is left unchanged.
-                        iPriority = CShort(CogoTools.ArcObjectHelpers.et(strResult))
+                        iPriority = CShort(CogoTools.ArcObjectHelpers.ParsePriority(strResult))
                         CogoTools.SettingsAccess.Settings.Priority = iPriority
                     End If
                 Else
                     strValue = CogoTools.SettingsAccess.Settings.Pl_PolygonAction
-                    strResult = pOptionsForm.getModalResult(CogoTools.StringTable.avy(79309), CogoTools.StringTable.avy(1117), strValue, pEnvelope, CogoTools.StringTable.avy(79348))
+                    strResult = pOptionsForm.getModalResult(CogoTools.StringTable.GetString(79309), CogoTools.StringTable.GetString(1117), strValue, pEnvelope, CogoTools.StringTable.GetString(79348))
                     If Len(strResult) > 0 Then CogoTools.SettingsAccess.Settings.Pl_PolygonAction = strResult
                 End If
                 ' Save runs even when the dialog returned nothing.
@@ -418,7 +418,7 @@ Public NotInheritable Class ETDrawRectangle
             End If
 
         Catch ex As System.Exception
-            MsgBox(Err.Description & CogoTools.StringTable.avy(106))
+            MsgBox(Err.Description & CogoTools.StringTable.GetString(106))
         End Try
 
     End Sub
@@ -443,21 +443,21 @@ Public NotInheritable Class ETDrawRectangle
             ' Stored settings are checked before every placement: width and height must be above 0
             ' and the angle must lie from 0 to 360 inclusive.
             If dblX <= 0 Then
-                Dim XC As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(84209), , Nothing)
+                Dim XC As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(84209), , Nothing)
                 Exit Sub
             End If
 
             If dblHeight <= 0 Then
-                Dim C As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(84357), , Nothing)
+                Dim C As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(84357), , Nothing)
                 Exit Sub
             End If
 
             If dblArc < 0 Or dblArc > 360 Then
-                MsgBox(CogoTools.StringTable.avy(84507), Nothing, Nothing)
+                MsgBox(CogoTools.StringTable.GetString(84507), Nothing, Nothing)
                 Exit Sub
             End If
 
-            bResult = CogoTools.ArcObjectHelpers.fj(m_pEditor)
+            bResult = CogoTools.ArcObjectHelpers.ET_IsValidCurrEditSession(m_pEditor)
             ' The feature is placed at the snapped point from the last OnMouseMove, not at the X
             ' and Y of the click. Before any mouse move this is the empty Point created in
             ' OnCreate.
@@ -481,7 +481,7 @@ Public NotInheritable Class ETDrawRectangle
             Exit Sub
 
         Catch
-            MsgBox(CogoTools.StringTable.avy(339) & Err.Number & CogoTools.StringTable.avy(352) & Err.Description & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(82716) & RecordErr)
+            MsgBox(CogoTools.StringTable.GetString(339) & Err.Number & CogoTools.StringTable.GetString(352) & Err.Description & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(82716) & RecordErr)
 
             Exit Sub
         Finally
@@ -555,7 +555,7 @@ Public NotInheritable Class ETDrawRectangle
 
             Exit Sub
         Catch
-            MsgBox(CogoTools.StringTable.avy(339) & Err.Number & CogoTools.StringTable.avy(352) & Err.Description & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(82797))
+            MsgBox(CogoTools.StringTable.GetString(339) & Err.Number & CogoTools.StringTable.GetString(352) & Err.Description & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(82797))
         End Try
     End Sub
 
@@ -606,7 +606,7 @@ Public NotInheritable Class ETDrawRectangle
         Dim bIsKeepDirectionEnabled As Boolean
         Dim bDidCreate As Boolean
         Dim lSREF As Integer
-        Dim strErr As String = CogoTools.StringTable.avy(2122)
+        Dim strErr As String = CogoTools.StringTable.GetString(2122)
         Try
 
             Dim bTrueArcs As Boolean = CogoTools.SettingsAccess.Settings.True_Arcs
@@ -622,21 +622,21 @@ Public NotInheritable Class ETDrawRectangle
                 ' as strErr. Two pairs share a mode and differ only in direction. An unmatched
                 ' value keeps the defaults: direction off and mode avy(2122).
                 Select Case strAction1
-                    Case CogoTools.StringTable.avy(2122)
+                    Case CogoTools.StringTable.GetString(2122)
                         bIsKeepDirectionEnabled = True
-                        strErr = CogoTools.StringTable.avy(2122)
-                    Case CogoTools.StringTable.avy(3029)
+                        strErr = CogoTools.StringTable.GetString(2122)
+                    Case CogoTools.StringTable.GetString(3029)
                         bIsKeepDirectionEnabled = False
-                        strErr = CogoTools.StringTable.avy(3029)
-                    Case CogoTools.StringTable.avy(3040)
+                        strErr = CogoTools.StringTable.GetString(3029)
+                    Case CogoTools.StringTable.GetString(3040)
                         bIsKeepDirectionEnabled = True
-                        strErr = CogoTools.StringTable.avy(3029)
-                    Case CogoTools.StringTable.avy(8948)
+                        strErr = CogoTools.StringTable.GetString(3029)
+                    Case CogoTools.StringTable.GetString(8948)
                         bIsKeepDirectionEnabled = False
-                        strErr = CogoTools.StringTable.avy(8948)
-                    Case CogoTools.StringTable.avy(8959)
+                        strErr = CogoTools.StringTable.GetString(8948)
+                    Case CogoTools.StringTable.GetString(8959)
                         bIsKeepDirectionEnabled = True
-                        strErr = CogoTools.StringTable.avy(8948)
+                        strErr = CogoTools.StringTable.GetString(8948)
                 End Select
 
             End If
@@ -676,7 +676,7 @@ Public NotInheritable Class ETDrawRectangle
 
             ' lj is only needed by the polyline path. It is computed before the edit operation
             ' starts.
-            lSREF = CogoTools.LayerUtilities.lj(pPolygonOrig, pFClass, pTargetSpatialRef, CogoTools.StringTable.avy(266))
+            lSREF = CogoTools.LayerUtilities.ET_GetFeatureCountByGeometry(pPolygonOrig, pFClass, pTargetSpatialRef, CogoTools.StringTable.GetString(266))
 
             ' StartOperation and StopOperation wrap the add as one edit operation, so one undo
             ' removes it.
@@ -688,7 +688,7 @@ Public NotInheritable Class ETDrawRectangle
             Else
                 bDidCreate = CogoTools.PolygonEditor.ET_PolygonAsPolyline(pFLayer, pPolygonOrig, pInvalidArea, lSREF, bIsKeepDirectionEnabled, strErr, AddressOver)
             End If
-            m_pEditor.StopOperation(CogoTools.StringTable.avy(84683))
+            m_pEditor.StopOperation(CogoTools.StringTable.GetString(84683))
 
             Call CogoTools.TableWindowHelper.ET_RefreshTable(pFLayer)
             ' The invalid area is filled by PolygonEditor during the add and needs the editor's
@@ -701,7 +701,7 @@ Public NotInheritable Class ETDrawRectangle
             ET_AddPolygon = bDidCreate
 
         Catch
-            MsgBox(CogoTools.StringTable.avy(339) & Err.Number & CogoTools.StringTable.avy(352) & Err.Description & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(84718) & RecordErr)
+            MsgBox(CogoTools.StringTable.GetString(339) & Err.Number & CogoTools.StringTable.GetString(352) & Err.Description & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(84718) & RecordErr)
 
             ET_AddPolygon = False
 

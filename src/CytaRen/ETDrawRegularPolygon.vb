@@ -44,12 +44,12 @@ Public NotInheritable Class ETDrawRegularPolygon
     End Sub
 
     Private Shared Sub RegisterCategory(ByVal registerType As System.Type)
-        Dim sCatID As String = String.Format(CogoTools.StringTable.avy(1), registerType.GUID)
+        Dim sCatID As String = String.Format(CogoTools.StringTable.GetString(1), registerType.GUID)
         MxCommands.Register(sCatID)
     End Sub
 
     Private Shared Sub UnregisterCategory(ByVal registerType As System.Type)
-        Dim sCatID As String = String.Format(CogoTools.StringTable.avy(1), registerType.GUID)
+        Dim sCatID As String = String.Format(CogoTools.StringTable.GetString(1), registerType.GUID)
         MxCommands.Unregister(sCatID)
     End Sub
 
@@ -90,11 +90,11 @@ Public NotInheritable Class ETDrawRegularPolygon
     ''' stays.
     ''' </summary>
     Public Sub New()
-        MyBase.m_category = CogoTools.StringTable.avy(71)
-        MyBase.m_caption = CogoTools.StringTable.avy(85670)
-        MyBase.m_message = CogoTools.StringTable.avy(85713)
-        MyBase.m_toolTip = CogoTools.StringTable.avy(85843)
-        MyBase.m_name = CogoTools.StringTable.avy(86037)
+        MyBase.m_category = CogoTools.StringTable.GetString(71)
+        MyBase.m_caption = CogoTools.StringTable.GetString(85670)
+        MyBase.m_message = CogoTools.StringTable.GetString(85713)
+        MyBase.m_toolTip = CogoTools.StringTable.GetString(85843)
+        MyBase.m_name = CogoTools.StringTable.GetString(86037)
         MyBase.m_helpID = 1130
         MyBase.m_helpFile = CogoTools.AppContext.HelpFilePath
         MyBase.m_bitmap = CogoTools.ToolImageResources.hex3
@@ -115,7 +115,7 @@ Public NotInheritable Class ETDrawRegularPolygon
     ''' </summary>
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            Call CogoTools.StringTables.mf()
+            Call CogoTools.StringTables.Initialize()
             If (2 * CogoTools.StringTables.IntTableA(5) + CogoTools.StringTables.IntTableA(2) + CogoTools.StringTables.IntTableA(9) + 2 * CogoTools.StringTables.IntTableA(8) <> 28) Then
                 m_enabled = False
                 Exit Sub
@@ -125,12 +125,12 @@ Public NotInheritable Class ETDrawRegularPolygon
                     CogoTools.AppContext.MxApplication = hook
 
                     'get a reference to the editor in order to test for edit mode later
-                    m_pEditor = CogoTools.EditorAccess.io()
+                    m_pEditor = CogoTools.EditorAccess.GetEditor()
                     ' Assigning the editor to the WithEvents field is what wires up OnStartEditing
                     ' and OnSketchFinished.
                     m_pEditorEvents = m_pEditor
                     If m_pEditor.EditState = esriEditState.esriStateEditing Then
-                        m_bEditing = CogoTools.LayerUtilities.lg(CogoTools.StringTable.avy(3024)) Or CogoTools.LayerUtilities.lh(CogoTools.StringTable.avy(1992), False, False)
+                        m_bEditing = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024)) Or CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(1992), False, False)
                     End If
 
                     ' Holds the latest snapped cursor position. OnMouseDown uses it as the polygon
@@ -145,7 +145,7 @@ Public NotInheritable Class ETDrawRegularPolygon
                 End If
             End If
         Catch ex As System.Exception
-            Dim resultMsgBox As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, CogoTools.StringTable.avy(71))
+            Dim resultMsgBox As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, CogoTools.StringTable.GetString(71))
         End Try
     End Sub
 
@@ -191,7 +191,7 @@ Public NotInheritable Class ETDrawRegularPolygon
     ''' </summary>
     Private Sub m_pEditorEvents_OnSketchFinished() Handles m_pEditorEvents.OnSketchFinished
         Try
-            m_bEditing = CogoTools.LayerUtilities.lg(CogoTools.StringTable.avy(3024)) Or CogoTools.LayerUtilities.lh(CogoTools.StringTable.avy(1992), False, False)
+            m_bEditing = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024)) Or CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(1992), False, False)
             If m_bEditing = True Then
                 Dim pEditLayers As IEditLayers
                 Dim pFeatLayer As IFeatureLayer
@@ -207,7 +207,7 @@ Public NotInheritable Class ETDrawRegularPolygon
             End If
         Catch ex As System.Exception
             m_bEditing = False
-            Dim resultMsgBox As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(339) & Err.Number & CogoTools.StringTable.avy(352) & Err.Description & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(4492))
+            Dim resultMsgBox As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number & CogoTools.StringTable.GetString(352) & Err.Description & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(4492))
         End Try
     End Sub
 
@@ -218,7 +218,7 @@ Public NotInheritable Class ETDrawRegularPolygon
     Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
 
-            m_bEditing = CogoTools.LayerUtilities.lg(CogoTools.StringTable.avy(3024)) Or CogoTools.LayerUtilities.lh(CogoTools.StringTable.avy(1992), False, False)
+            m_bEditing = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024)) Or CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(1992), False, False)
 
             If m_bEditing = True Then
                 Dim pEditLayers As IEditLayers
@@ -235,7 +235,7 @@ Public NotInheritable Class ETDrawRegularPolygon
             End If
 
         Catch ex As System.Exception
-            Dim resultMsgBox As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(339) & Err.Number & CogoTools.StringTable.avy(352) & Err.Description & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(4575))
+            Dim resultMsgBox As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number & CogoTools.StringTable.GetString(352) & Err.Description & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(4575))
         End Try
 
     End Sub
@@ -245,13 +245,13 @@ Public NotInheritable Class ETDrawRegularPolygon
         Try
             'clear sketch
             Select Case pCommand
-                Case CogoTools.StringTable.avy(94)
+                Case CogoTools.StringTable.GetString(94)
                     m_pActiveView.Refresh()
-                    pCommand = CogoTools.StringTable.avy(101)
+                    pCommand = CogoTools.StringTable.GetString(101)
             End Select
 
         Catch ex As System.Exception
-            Dim resultMsgBox As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(339) & Err.Number & CogoTools.StringTable.avy(352) & Err.Description & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(4644))
+            Dim resultMsgBox As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number & CogoTools.StringTable.GetString(352) & Err.Description & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(4644))
         End Try
 
     End Sub
@@ -333,21 +333,21 @@ Public NotInheritable Class ETDrawRegularPolygon
                     partype = CogoTools.SettingsAccess.Settings.regPgParType
 
                     With frmET_POLYGON
-                        .Option1.Text = CogoTools.StringTable.avy(85120)
-                        .Option2.Text = CogoTools.StringTable.avy(16832)
-                        .Option3.Text = CogoTools.StringTable.avy(85139)
+                        .Option1.Text = CogoTools.StringTable.GetString(85120)
+                        .Option2.Text = CogoTools.StringTable.GetString(16832)
+                        .Option3.Text = CogoTools.StringTable.GetString(85139)
                         .Option5.Visible = False
                         .Option4.Visible = False
 
-                        .OptionGroup.Text = CogoTools.StringTable.avy(85160)
+                        .OptionGroup.Text = CogoTools.StringTable.GetString(85160)
                         ' Preselects the size-type option from the stored value. Unknown values
                         ' fall back to the second option.
                         Select Case LCase(partype)
-                            Case CogoTools.StringTable.avy(17764)
+                            Case CogoTools.StringTable.GetString(17764)
                                 .Option2.Checked = True
-                            Case CogoTools.StringTable.avy(17773)
+                            Case CogoTools.StringTable.GetString(17773)
                                 .Option1.Checked = True
-                            Case CogoTools.StringTable.avy(17792)
+                            Case CogoTools.StringTable.GetString(17792)
                                 .Option3.Checked = True
                             Case Else
                                 .Option2.Checked = True
@@ -356,56 +356,56 @@ Public NotInheritable Class ETDrawRegularPolygon
 
                     ' The form returns one string whose fields are split on a separator: sides,
                     ' size, angle and size type, in that order.
-                    cmdResult = frmET_POLYGON.getModalResult(CogoTools.StringTable.avy(82047), polySide, polyRadius, polyAngle, CogoTools.StringTable.avy(85193), CogoTools.StringTable.avy(85204), CogoTools.StringTable.avy(15461), CogoTools.StringTable.avy(9946), CogoTools.StringTable.avy(6779), CogoTools.StringTable.avy(6779), False, False, False, CalcExt)
+                    cmdResult = frmET_POLYGON.getModalResult(CogoTools.StringTable.GetString(82047), polySide, polyRadius, polyAngle, CogoTools.StringTable.GetString(85193), CogoTools.StringTable.GetString(85204), CogoTools.StringTable.GetString(15461), CogoTools.StringTable.GetString(9946), CogoTools.StringTable.GetString(6779), CogoTools.StringTable.GetString(6779), False, False, False, CalcExt)
 
-                    If IsNumeric(Split(cmdResult, CogoTools.StringTable.avy(12021))(0)) Then
+                    If IsNumeric(Split(cmdResult, CogoTools.StringTable.GetString(12021))(0)) Then
                         ' Text that is not a whole number is rounded to even, e.g. "3.5" becomes 4
                         ' and "2.5" becomes 2. Fewer than three sides stops here and nothing is
                         ' saved.
-                        polySide = CType(Split(cmdResult, CogoTools.StringTable.avy(12021))(0), Integer)
+                        polySide = CType(Split(cmdResult, CogoTools.StringTable.GetString(12021))(0), Integer)
                         Select Case polySide
                             Case Is >= 3
-                            Case Else : MsgBox(CogoTools.StringTable.avy(85213)) : Exit Sub
+                            Case Else : MsgBox(CogoTools.StringTable.GetString(85213)) : Exit Sub
                         End Select
-                    Else : MsgBox(CogoTools.StringTable.avy(25775)) : Exit Sub
+                    Else : MsgBox(CogoTools.StringTable.GetString(25775)) : Exit Sub
                     End If
-                    If IsNumeric(Split(cmdResult, CogoTools.StringTable.avy(12021))(1)) Then
-                        polyRadius = CDbl(Split(cmdResult, CogoTools.StringTable.avy(12021))(1))
-                    Else : MsgBox(CogoTools.StringTable.avy(25775)) : Exit Sub
+                    If IsNumeric(Split(cmdResult, CogoTools.StringTable.GetString(12021))(1)) Then
+                        polyRadius = CDbl(Split(cmdResult, CogoTools.StringTable.GetString(12021))(1))
+                    Else : MsgBox(CogoTools.StringTable.GetString(25775)) : Exit Sub
                     End If
-                    If IsNumeric(Split(cmdResult, CogoTools.StringTable.avy(12021))(2)) Then
-                        myAngle = CDbl(Split(cmdResult, CogoTools.StringTable.avy(12021))(2))
+                    If IsNumeric(Split(cmdResult, CogoTools.StringTable.GetString(12021))(2)) Then
+                        myAngle = CDbl(Split(cmdResult, CogoTools.StringTable.GetString(12021))(2))
                         ' An angle outside 0 to 360 only warns. The stored angle is kept, and the
                         ' other new values still go on to be saved.
                         If myAngle < 0 Or myAngle > 360 Then
-                            MsgBox(CogoTools.StringTable.avy(84015))
+                            MsgBox(CogoTools.StringTable.GetString(84015))
                         Else
                             polyAngle = myAngle
                         End If
-                    Else : MsgBox(CogoTools.StringTable.avy(25775)) : Exit Sub
+                    Else : MsgBox(CogoTools.StringTable.GetString(25775)) : Exit Sub
                     End If
                     ' A size of zero or less cancels the whole change, so no setting is saved.
                     If polyRadius <= 0 Or polyAngle < 0 Then
-                        MsgBox(CogoTools.StringTable.avy(82293))
+                        MsgBox(CogoTools.StringTable.GetString(82293))
                         Exit Sub
                     End If
 
-                    sInput = Split(cmdResult, CogoTools.StringTable.avy(12021))(3)
-                    If Not LCase(partype) = CogoTools.StringTable.avy(17764) And Not LCase(partype) = CogoTools.StringTable.avy(17773) And Not LCase(partype) = CogoTools.StringTable.avy(17792) Then
-                        partype = CogoTools.StringTable.avy(16832)
+                    sInput = Split(cmdResult, CogoTools.StringTable.GetString(12021))(3)
+                    If Not LCase(partype) = CogoTools.StringTable.GetString(17764) And Not LCase(partype) = CogoTools.StringTable.GetString(17773) And Not LCase(partype) = CogoTools.StringTable.GetString(17792) Then
+                        partype = CogoTools.StringTable.GetString(16832)
                     End If
 
                     ' Maps the chosen option to the stored size-type value. An unmatched choice
                     ' falls back to the same default used when preselecting.
                     Select Case sInput
-                        Case CogoTools.StringTable.avy(34314)
-                            partype = CogoTools.StringTable.avy(17773)
-                        Case CogoTools.StringTable.avy(34317)
-                            partype = CogoTools.StringTable.avy(17764)
-                        Case CogoTools.StringTable.avy(70160)
-                            partype = CogoTools.StringTable.avy(17792)
+                        Case CogoTools.StringTable.GetString(34314)
+                            partype = CogoTools.StringTable.GetString(17773)
+                        Case CogoTools.StringTable.GetString(34317)
+                            partype = CogoTools.StringTable.GetString(17764)
+                        Case CogoTools.StringTable.GetString(70160)
+                            partype = CogoTools.StringTable.GetString(17792)
                         Case Else
-                            partype = CogoTools.StringTable.avy(17764)
+                            partype = CogoTools.StringTable.GetString(17764)
                     End Select
 
                     ' Saved only after every check above passes. OnMouseMove and OnMouseDown read
@@ -425,16 +425,16 @@ Public NotInheritable Class ETDrawRegularPolygon
                         Dim numPriority As Short
                         Dim msgText As String
                         numPriority = CogoTools.SettingsAccess.Settings.Priority
-                        msgText = CogoTools.ArcObjectHelpers.eu(numPriority)
-                        cmdResult = m_pApp.getModalResult(CogoTools.StringTable.avy(1997), CogoTools.StringTable.avy(2020), msgText, CalcExt, CogoTools.StringTable.avy(2051))
+                        msgText = CogoTools.ArcObjectHelpers.FormatPriority(numPriority)
+                        cmdResult = m_pApp.getModalResult(CogoTools.StringTable.GetString(1997), CogoTools.StringTable.GetString(2020), msgText, CalcExt, CogoTools.StringTable.GetString(2051))
                         If Len(cmdResult) > 0 Then
-                            numPriority = CType(CogoTools.ArcObjectHelpers.et(cmdResult), Short)
+                            numPriority = CType(CogoTools.ArcObjectHelpers.ParsePriority(cmdResult), Short)
                             CogoTools.SettingsAccess.Settings.Priority = numPriority
                         End If
 
                     Else
                         Dim msgText As String = CogoTools.SettingsAccess.Settings.Pl_PolygonAction
-                        cmdResult = m_pApp.getModalResult(CogoTools.StringTable.avy(79309), CogoTools.StringTable.avy(1117), msgText, CalcExt, CogoTools.StringTable.avy(79348))
+                        cmdResult = m_pApp.getModalResult(CogoTools.StringTable.GetString(79309), CogoTools.StringTable.GetString(1117), msgText, CalcExt, CogoTools.StringTable.GetString(79348))
                         If Len(cmdResult) <= 0 Then
                         Else
                             CogoTools.SettingsAccess.Settings.Pl_PolygonAction = cmdResult
@@ -446,7 +446,7 @@ Public NotInheritable Class ETDrawRegularPolygon
             End Select
 
         Catch ex As System.Exception
-            Dim resultMsgBox As MsgBoxResult = MsgBox(Err.Description & CogoTools.StringTable.avy(106))
+            Dim resultMsgBox As MsgBoxResult = MsgBox(Err.Description & CogoTools.StringTable.GetString(106))
         End Try
     End Sub
 
@@ -476,16 +476,16 @@ Public NotInheritable Class ETDrawRegularPolygon
 
             Select Case polySide
                 Case Is >= 3
-                Case Else : MsgBox(CogoTools.StringTable.avy(85260)) : Exit Sub
+                Case Else : MsgBox(CogoTools.StringTable.GetString(85260)) : Exit Sub
             End Select
             Select Case polyRadius
-                Case Is <= 0 : MsgBox(CogoTools.StringTable.avy(85414)) : Exit Sub
+                Case Is <= 0 : MsgBox(CogoTools.StringTable.GetString(85414)) : Exit Sub
             End Select
             Select Case polyAngle
-                Case Is < 0, Is > 360 : MsgBox(CogoTools.StringTable.avy(84507)) : Exit Sub
+                Case Is < 0, Is > 360 : MsgBox(CogoTools.StringTable.GetString(84507)) : Exit Sub
             End Select
 
-            vbInput = CogoTools.ArcObjectHelpers.fj(m_pEditor)
+            vbInput = CogoTools.ArcObjectHelpers.ET_IsValidCurrEditSession(m_pEditor)
             ptCenter = m_pMouseLocation
             Dim pApp As IApplication = CogoTools.AppContext.MxApplication
             pMxDoc = pApp.Document
@@ -506,7 +506,7 @@ Public NotInheritable Class ETDrawRegularPolygon
             If pPolygon Is Nothing Then Exit Sub
             Call CopyPolygon(pPolygon)
         Catch
-            Dim resultMsgBox As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(339) & Err.Number & CogoTools.StringTable.avy(352) & Err.Description & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(82716) & m_lSelCount)
+            Dim resultMsgBox As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number & CogoTools.StringTable.GetString(352) & Err.Description & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(82716) & m_lSelCount)
         Finally
             Call CogoTools.ArcObjectHelpers.ET_ReleaseObject(pMxDoc)
         End Try
@@ -579,7 +579,7 @@ Public NotInheritable Class ETDrawRegularPolygon
             End If
 
         Catch ex As System.Exception
-            Dim resultMsgBox As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(339) & Err.Number & CogoTools.StringTable.avy(352) & Err.Description & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(82797))
+            Dim resultMsgBox As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number & CogoTools.StringTable.GetString(352) & Err.Description & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(82797))
         End Try
     End Sub
 
@@ -642,7 +642,7 @@ Public NotInheritable Class ETDrawRegularPolygon
         Dim pnCoincident As Boolean
 
 
-        pMsg = CogoTools.StringTable.avy(2122)
+        pMsg = CogoTools.StringTable.GetString(2122)
         Try
             vbArcs = CogoTools.SettingsAccess.Settings.True_Arcs
             If m_bIsPolygonLayer Then
@@ -653,21 +653,21 @@ Public NotInheritable Class ETDrawRegularPolygon
                 ' a message and differ only in the flag. An unmatched option leaves the flag False
                 ' and keeps the message set before the Try block.
                 Select Case vbOpt
-                    Case CogoTools.StringTable.avy(2122)
+                    Case CogoTools.StringTable.GetString(2122)
                         vbAddress = True
-                        pMsg = CogoTools.StringTable.avy(2122)
-                    Case CogoTools.StringTable.avy(3029)
+                        pMsg = CogoTools.StringTable.GetString(2122)
+                    Case CogoTools.StringTable.GetString(3029)
                         vbAddress = False
-                        pMsg = CogoTools.StringTable.avy(3029)
-                    Case CogoTools.StringTable.avy(3040)
+                        pMsg = CogoTools.StringTable.GetString(3029)
+                    Case CogoTools.StringTable.GetString(3040)
                         vbAddress = True
-                        pMsg = CogoTools.StringTable.avy(3029)
-                    Case CogoTools.StringTable.avy(8948)
+                        pMsg = CogoTools.StringTable.GetString(3029)
+                    Case CogoTools.StringTable.GetString(8948)
                         vbAddress = False
-                        pMsg = CogoTools.StringTable.avy(8948)
-                    Case CogoTools.StringTable.avy(8959)
+                        pMsg = CogoTools.StringTable.GetString(8948)
+                    Case CogoTools.StringTable.GetString(8959)
                         vbAddress = True
-                        pMsg = CogoTools.StringTable.avy(8948)
+                        pMsg = CogoTools.StringTable.GetString(8948)
                 End Select
             End If
             nzTolerance = CogoTools.SettingsAccess.Settings.DenTol1
@@ -697,7 +697,7 @@ Public NotInheritable Class ETDrawRegularPolygon
             IsKnownSimple.IsKnownSimple = False
             IsKnownSimple.Simplify()
             ' Computed before the edit operation starts, and passed only to the polyline path.
-            ID = CogoTools.LayerUtilities.lj(pPolygon, pFeatClass, pSpatRef, CogoTools.StringTable.avy(266))
+            ID = CogoTools.LayerUtilities.ET_GetFeatureCountByGeometry(pPolygon, pFeatClass, pSpatRef, CogoTools.StringTable.GetString(266))
 
             ' Everything between StartOperation and StopOperation becomes one undo step named by
             ' the StopOperation string.
@@ -708,7 +708,7 @@ Public NotInheritable Class ETDrawRegularPolygon
             Else
                 CopyPolygon = CogoTools.PolygonEditor.ET_PolygonAsPolyline(pFeatLayer, pPolygon, pInvalidArea, ID, vbAddress, pMsg, bIsPolygon)
             End If
-            Call m_pEditor.StopOperation(CogoTools.StringTable.avy(85560))
+            Call m_pEditor.StopOperation(CogoTools.StringTable.GetString(85560))
             Call CogoTools.TableWindowHelper.ET_RefreshTable(pFeatLayer)
             ' The add calls collect their changed area into this object, and it is repainted only
             ' after the operation has ended.
@@ -716,7 +716,7 @@ Public NotInheritable Class ETDrawRegularPolygon
             pInvalidArea.Invalidate(CShort(-2))
 
         Catch
-            Dim resultMsgBox As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(339) & Err.Number & CogoTools.StringTable.avy(352) & Err.Description & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(85607) & m_lSelCount)
+            Dim resultMsgBox As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number & CogoTools.StringTable.GetString(352) & Err.Description & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(85607) & m_lSelCount)
             CopyPolygon = False
         Finally
             ' The map document and the map are released each time. The other references are only

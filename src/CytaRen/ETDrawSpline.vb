@@ -116,7 +116,7 @@ Public NotInheritable Class ETDrawSpline
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
 
-            StringTables.ET_GetAppPath()
+            StringTables.Initialize()
             ' The tool stays disabled and no editor hookup is made when this weighted sum of table
             ' entries differs from 28.
             Dim iSumA As Integer = (2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8))
@@ -127,12 +127,12 @@ Public NotInheritable Class ETDrawSpline
             If Not hook Is Nothing Then
                 If TypeOf hook Is ESRI.ArcGIS.ArcMapUI.IMxApplication Then
                     AppContext.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
-                    m_editor = EditorAccess.ET_GetEditor()
+                    m_editor = EditorAccess.GetEditor()
                     m_pEditorEvents = CType(m_editor, ESRI.ArcGIS.Editor.Editor)
                     ' The enabled state is only set here when an edit session is already running
                     ' at creation time.
                     If m_editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
-                        m_bEnabled = LayerUtilities.ET_GetLicense(AUT_EDITOR_ADVANCED) Or LayerUtilities.ET_CheckLicense(AUT_EDITOR, False, False)
+                        m_bEnabled = LayerUtilities.IsValidEditLayer(AUT_EDITOR_ADVANCED) Or LayerUtilities.IsValidEditLayer(AUT_EDITOR, False, False)
                     End If
                     ' Starts with an empty point so Refresh and a first click have a point before
                     ' any mouse move.
@@ -170,7 +170,7 @@ Public NotInheritable Class ETDrawSpline
     ''' </summary>
     Private Sub ET_Get_FeatureData()
         Try
-            m_bEnabled = LayerUtilities.ET_GetLicense(AUT_EDITOR_ADVANCED) Or LayerUtilities.ET_CheckLicense(AUT_EDITOR, False, False)
+            m_bEnabled = LayerUtilities.IsValidEditLayer(AUT_EDITOR_ADVANCED) Or LayerUtilities.IsValidEditLayer(AUT_EDITOR, False, False)
             If m_bEnabled Then
                 Dim m_pEditor As IEditLayers = m_editor
                 Dim m_pSearchFeatureClass As IFeatureClass = m_pEditor.CurrentLayer.FeatureClass
@@ -197,7 +197,7 @@ Public NotInheritable Class ETDrawSpline
     ''' </summary>
     Private Sub ET_GetEditdblDensifyValues()
         Try
-            m_bEnabled = LayerUtilities.ET_GetLicense(AUT_EDITOR_ADVANCED) Or LayerUtilities.ET_CheckLicense(AUT_EDITOR, False, False)
+            m_bEnabled = LayerUtilities.IsValidEditLayer(AUT_EDITOR_ADVANCED) Or LayerUtilities.IsValidEditLayer(AUT_EDITOR, False, False)
             If m_bEnabled Then
                 Dim m_pEditor As IEditLayers = m_editor
                 Dim m_pSearchFeatureClass As IFeatureClass = m_pEditor.CurrentLayer.FeatureClass()
@@ -315,12 +315,12 @@ Public NotInheritable Class ETDrawSpline
                 Case 65
                     If m_bPolyFeature Then
                         Dim sDefVal As Short = SettingsAccess.Settings.Priority
-                        sDefault = ArcObjectHelpers.ET_ShortToString(sDefVal)
+                        sDefault = ArcObjectHelpers.FormatPriority(sDefVal)
                         OpRet = ETPromptForm.getModalResult("Priority: (for Update From to work!) ", "Priority :", sDefault, pEnvelope, "&Done")
                         ' An empty reply keeps the stored value, but the settings are saved either
                         ' way.
                         If Len(OpRet) > 0 Then
-                            sDefVal = ArcObjectHelpers.ET_StringToShort(OpRet)
+                            sDefVal = ArcObjectHelpers.ParsePriority(OpRet)
                             SettingsAccess.Settings.Priority = sDefVal
                         End If
                     Else
@@ -452,7 +452,7 @@ Public NotInheritable Class ETDrawSpline
             Dim lDens1 As Double
             Dim lDens2 As Double
 
-            Dim etEditor As ESRI.ArcGIS.Editor.IEditor = EditorAccess.ET_GetEditor()
+            Dim etEditor As ESRI.ArcGIS.Editor.IEditor = EditorAccess.GetEditor()
             Dim sPriority As Short
             If m_bPolyFeature Then
                 sPriority = SettingsAccess.Settings.Priority
@@ -484,8 +484,8 @@ Public NotInheritable Class ETDrawSpline
 
             ETDataLayer = ETEditLayer.CurrentLayer
             ETFeatureClass = ETDataLayer.FeatureClass
-            Dim dblPrecision As Double = ArcObjectHelpers.ET_PrecisionAndScale(ETFeatureClass)
-            Dim lScale As Integer = ArcObjectHelpers.ET_Precision(dblPrecision)
+            Dim dblPrecision As Double = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(ETFeatureClass)
+            Dim lScale As Integer = ArcObjectHelpers.GetDecimalDigits(dblPrecision)
             ETDataSet = ETDataLayer
             ETSpatialReference = ETDataSet.SpatialReference
 
@@ -552,7 +552,7 @@ Public NotInheritable Class ETDrawSpline
                         bOK = PolygonEditor.ET_AddPolygon(ETDataLayer, pgeom, sPriority, ETInvalidArea)
                     Else
                         Dim bWhereTo As Boolean = SettingsAccess.Settings.AddressOver
-                        GraphicType = LayerUtilities.ET_GetPolyGraphicType(pgeom, ETFeatureClass, ETSpatialReference, spline_tr)
+                        GraphicType = LayerUtilities.ET_GetFeatureCountByGeometry(pgeom, ETFeatureClass, ETSpatialReference, spline_tr)
                         bOK = PolygonEditor.ET_AddPolyline(ETDataLayer, pgeom, ETInvalidArea, GraphicType, bAppend, sDescriptIon, bWhereTo, CType(AppContext.MxApplication, ESRI.ArcGIS.Framework.AppRef))
                     End If
                     etEditor.StopOperation(spline_draw_cap)

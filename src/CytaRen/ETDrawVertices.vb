@@ -75,7 +75,7 @@ Namespace CytaRen
 
         Public Overrides Sub OnCreate(ByVal hook As Object)
             Try
-                StringTables.ET_CheckEditorLicense()
+                StringTables.Initialize()
                 If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
                     Me.m_enabled = False
                     Exit Sub
@@ -113,7 +113,7 @@ Namespace CytaRen
 
             Try
                 ' The layer check runs on every call, even when the display is toggled off.
-                m_layerExists = LayerUtilities.ET_LayerExists("ET_Vertices")
+                m_layerExists = LayerUtilities.IsValidEditLayer("ET_Vertices")
                 If m_checked Then
                     Dim pApp As IApplication = CType(CogoTools.AppContext.MxApplication, IApplication)
                     pMxDoc = CType(pApp.Document, IMxDocument)
@@ -137,7 +137,7 @@ Namespace CytaRen
 
         Private Sub UpdateLayerState()
             Try
-                m_layerExists = LayerUtilities.ET_LayerExists("ET_Vertices")
+                m_layerExists = LayerUtilities.IsValidEditLayer("ET_Vertices")
             Catch ex As Exception
                 MsgBox("Error: " & Err.Number & vbNewLine & Err.Description & vbNewLine & Err.Source & vbNewLine & "ETDrawVertices.UpdateLayerState")
             End Try
@@ -167,7 +167,7 @@ Namespace CytaRen
                     Dim pFeatLayer As IFeatureLayer
                     Dim sLayerName As String = SettingsAccess.Settings.VerticesLayer
 
-                    pFeatLayer = LayerUtilities.ET_GetLayer_FeatureLayer(sLayerName)
+                    pFeatLayer = LayerUtilities.GetFeatureLayerByName(sLayerName)
 
                     If pFeatLayer Is Nothing Then
                         Dim pStringVertex As String
@@ -286,7 +286,7 @@ Namespace CytaRen
 
                     'Get Feature Layer
                     Dim sLayerName As String = SettingsAccess.Settings.VerticesLayer
-                    pFeatLayer = LayerUtilities.ET_GetLayer_FeatureLayer(sLayerName)
+                    pFeatLayer = LayerUtilities.GetFeatureLayerByName(sLayerName)
 
                     'Check that there IS a feature layer
                     If pFeatLayer Is Nothing Then

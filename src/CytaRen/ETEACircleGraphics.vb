@@ -59,12 +59,12 @@ Public NotInheritable Class ETEACircleGraphics
     ''' unregistering leaves the command behind.
     ''' </summary>
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
-        Dim compCatMgr As String = String.Format(StringTable.avy(1), registerType.GUID)
+        Dim compCatMgr As String = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Register(compCatMgr)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim compCatMgr As String = String.Format(StringTable.avy(1), registerType.GUID)
+        Dim compCatMgr As String = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Unregister(compCatMgr)
     End Sub
 
@@ -74,11 +74,11 @@ Public NotInheritable Class ETEACircleGraphics
 
     Public Sub New()
         ' Define a name, category, caption, message and tooltip for the command (menu items, toolbar buttons)
-        m_category = StringTable.avy(&H47)
-        m_caption = StringTable.avy(&H1E19)
-        m_message = StringTable.avy(&H1E68)
-        m_toolTip = StringTable.avy(&H1E68)
-        m_name = StringTable.avy(&H1F62)
+        m_category = StringTable.GetString(&H47)
+        m_caption = StringTable.GetString(&H1E19)
+        m_message = StringTable.GetString(&H1E68)
+        m_toolTip = StringTable.GetString(&H1E68)
+        m_name = StringTable.GetString(&H1F62)
 
         ' Load an image and use for the Command (menu items, toolbar buttons)
         ' Assign a help file and help ID.
@@ -97,9 +97,9 @@ Public NotInheritable Class ETEACircleGraphics
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.mf()
+            StringTables.Initialize()
             ' The tool stays disabled unless 2*A(5) + A(2) + A(9) + 2*A(8) equals 28.
-            ' StringTables.mf is called before any entry is read.
+            ' StringTables.Initialize is called before any entry is read.
             Dim checkSum As Integer = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)
             If checkSum <> 28 Then
                 m_enabled = False
@@ -118,7 +118,7 @@ Public NotInheritable Class ETEACircleGraphics
                 End If
             End If
         Catch ex As Exception
-            MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.avy(&H47))
+            MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.GetString(&H47))
         End Try
     End Sub
 
@@ -128,14 +128,14 @@ Public NotInheritable Class ETEACircleGraphics
             ' This is recomputed on every read from the layer box text. Blank text or a Nothing
             ' layer disables the tool. The result is also kept in enableAll for OnCreate.
             If Len(Trim(AppContext.AppSession.cboLayerSource.Text)) > 0 Then
-                Dim boxLayer As IFeatureLayer = LayerUtilities.ky(Trim(AppContext.AppSession.cboLayerSource.Text))
+                Dim boxLayer As IFeatureLayer = LayerUtilities.GetFeatureLayerByName(Trim(AppContext.AppSession.cboLayerSource.Text))
 
                 If boxLayer Is Nothing Then
                     enableAll = False
                 Else
                     ' Entry &H7C8 is passed here, while the envelope tool passes &H40, so the two
                     ' tools can enable differently for the same layer.
-                    enableAll = LayerUtilities.ln(StringTable.avy(&H7C8), boxLayer)
+                    enableAll = LayerUtilities.FeatureClassHasGeometry(StringTable.GetString(&H7C8), boxLayer)
                 End If
             Else
                 enableAll = False
@@ -150,15 +150,15 @@ Public NotInheritable Class ETEACircleGraphics
         Try
             ' The view is refreshed only while refreshScreen holds the &H5E string. It is then
             ' switched so the draw that Refresh triggers does not refresh again.
-            If refreshScreen = StringTable.avy(&H5E) Then
+            If refreshScreen = StringTable.GetString(&H5E) Then
 
                 '*** Verify correct selection of Layer
                 ' Display Selected Geometry
                 m_pActiveView.Refresh()
-                refreshScreen = StringTable.avy(&H65)
+                refreshScreen = StringTable.GetString(&H65)
             End If
         Catch e As Exception
-            MsgBox(StringTable.avy(&H153) & Err.Number.ToString & StringTable.avy(&H160) & Err.Description & StringTable.avy(&H165) & Err.Source & StringTable.avy(&H1224), MsgBoxStyle.OKOnly)
+            MsgBox(StringTable.GetString(&H153) & Err.Number.ToString & StringTable.GetString(&H160) & Err.Description & StringTable.GetString(&H165) & Err.Source & StringTable.GetString(&H1224), MsgBoxStyle.OKOnly)
         End Try
     End Sub
 
@@ -192,7 +192,7 @@ Public NotInheritable Class ETEACircleGraphics
 
                     '*** Add Help File
 
-                    AppContext.ET_ShowHelp(0, StringTable.avy(&H1751))
+                    AppContext.ET_ShowHelp(0, StringTable.GetString(&H1751))
 
             End Select
         Catch ex As Exception
@@ -239,7 +239,7 @@ Public NotInheritable Class ETEACircleGraphics
             Dim idFieldName As String = AppContext.AppSession.cboIDSource.Text
 
             '*** Get the Layer
-            pFeatureLayer = LayerUtilities.ky(layerName)
+            pFeatureLayer = LayerUtilities.GetFeatureLayerByName(layerName)
             If pFeatureLayer Is Nothing Then Exit Sub
             featureclass = pFeatureLayer.FeatureClass
             If featureclass Is Nothing Then Exit Sub
@@ -257,14 +257,14 @@ Public NotInheritable Class ETEACircleGraphics
             pEnvelope.SpatialReference = pMap.SpatialReference
             pEnvelope.Project(pGeomSpaceRef)
 
-            Value = LayerUtilities.lj(pEnvelope, featureclass, pGeomSpaceRef, StringTable.avy(&H10A))
+            Value = LayerUtilities.ET_GetFeatureCountByGeometry(pEnvelope, featureclass, pGeomSpaceRef, StringTable.GetString(&H10A))
             ' Zero or a negative value ends the click before a cursor is opened. Otherwise the
             ' same value is handed to the generator.
             If Value <= 0 Then Exit Sub
             Dim pArea As IArea = CType(pEnvelope, IArea)
 
 
-            pFeatureCursor = LayerUtilities.lk(pEnvelope, featureclass, pGeomSpaceRef, StringTable.avy(&H10A), StringTable.avy(&H1DA))
+            pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, featureclass, pGeomSpaceRef, StringTable.GetString(&H10A), StringTable.GetString(&H1DA))
             mc = New MouseCursor()
             mc.SetCursor(2)
             Ret = GraphicsGenerators.ET_EACircleGraphics(pFeatureCursor, idFieldName, Value, CType(AppContext.MxApplication, AppRef))
@@ -274,7 +274,7 @@ Public NotInheritable Class ETEACircleGraphics
         Catch e As Exception
             ' The message carries error number, description and source. The Finally block below
             ' still runs.
-            MsgBox(StringTable.avy(&H153) & Err.Number.ToString & StringTable.avy(&H160) & Err.Description & StringTable.avy(&H165) & Err.Source & StringTable.avy(&H4BE), MsgBoxStyle.OKOnly)
+            MsgBox(StringTable.GetString(&H153) & Err.Number.ToString & StringTable.GetString(&H160) & Err.Description & StringTable.GetString(&H165) & Err.Source & StringTable.GetString(&H4BE), MsgBoxStyle.OKOnly)
         Finally
             ' doc, pMap and pFeatureCursor start as Nothing, so this cleanup also works after any
             ' early Exit Sub.
@@ -301,7 +301,7 @@ Public NotInheritable Class ETEACircleGraphics
 
 
         Catch e As Exception
-            MsgBox(StringTable.avy(&H153) & Err.Number.ToString & StringTable.avy(&H160) & Err.Description & StringTable.avy(&H165) & Err.Source & StringTable.avy(&H1292), MsgBoxStyle.OKOnly)
+            MsgBox(StringTable.GetString(&H153) & Err.Number.ToString & StringTable.GetString(&H160) & Err.Description & StringTable.GetString(&H165) & Err.Source & StringTable.GetString(&H1292), MsgBoxStyle.OKOnly)
         End Try
 
     End Sub

@@ -14,8 +14,7 @@ Namespace CytaRen
 ''' Tool that splits multipart features of the editor's current layer inside a dragged rectangle
 ''' into single-part features, as one undoable edit operation.
 ''' </summary>
-<System.Runtime.InteropServices.Guid("6cd5640f-9b81-4b2b-a1db-b7714f626a21"), _
- System.Runtime.InteropServices.ProgId("CytaRen.ETExplode"), _
+ <System.Runtime.InteropServices.ProgId("CytaRen.ETExplode"), _
  Microsoft.VisualBasic.ComClass("6cd5640f-9b81-4b2b-a1db-b7714f626a21", "2a234155-f9a9-4b8f-8b40-d043f5d01c63", "687343b3-41d2-410f-9739-6498184b87dc")> _
 Public NotInheritable Class ETExplode
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool
@@ -82,7 +81,7 @@ Public NotInheritable Class ETExplode
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
 
-            StringTables.CheckLicence()
+            StringTables.Initialize()
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
                 Me.m_enabled = False
                 Exit Sub
@@ -129,7 +128,7 @@ Public NotInheritable Class ETExplode
         Try
 
             'Enable it 
-            vbwYerlesik = LayerUtilities.ProductAuthorization(StringTable.GetString(4483))
+            vbwYerlesik = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch
             vbwYerlesik = False
             Dim stEx As String
@@ -152,7 +151,7 @@ Public NotInheritable Class ETExplode
         Try
 
             'Enable it 
-            vbwYerlesik = LayerUtilities.ProductAuthorization(StringTable.GetString(4483))
+            vbwYerlesik = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch
 
             Dim stEx As String
@@ -226,7 +225,7 @@ Public NotInheritable Class ETExplode
             Dim OwnerCount_ As Integer
             ' The feature count inside the envelope is passed to ET_Explode. When it is zero, the
             ' method returns before the invalid area, cursor or edit operation are created.
-            OwnerCount_ = LayerUtilities.ApplicationOwnerCount(pEnvelope, pFeaturClass, pSpatialRef, StringTable.GetString(266))
+            OwnerCount_ = LayerUtilities.ET_GetFeatureCountByGeometry(pEnvelope, pFeaturClass, pSpatialRef, StringTable.GetString(266))
             If OwnerCount_ = 0 Then Exit Sub
 
 
@@ -241,11 +240,11 @@ Public NotInheritable Class ETExplode
             Dim dFeatureClassCount As Double
             Dim nVertexCount As Integer
 
-            dFeatureClassCount = ArcObjectHelpers.FeatureClassFeatureCount(pFeaturClass)
-            nVertexCount = ArcObjectHelpers.RoundUp(dFeatureClassCount) - 1
+            dFeatureClassCount = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFeaturClass)
+            nVertexCount = ArcObjectHelpers.GetDecimalDigits(dFeatureClassCount) - 1
 
             ' A Nothing cursor only produces a message; no edit operation is open at that point.
-            pFeatureCursor = LayerUtilities.ApplicationLayerFeatures(pEnvelope, pFeaturClass, pSpatialRef, StringTable.GetString(266), StringTable.GetString(474))
+            pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFeaturClass, pSpatialRef, StringTable.GetString(266), StringTable.GetString(474))
 
             If pFeatureCursor Is Nothing Then
                 Dim st As MsgBoxResult = MsgBox(StringTable.GetString(5169))

@@ -15,7 +15,6 @@ Namespace CytaRen
 ''' features, as one undoable edit operation, with no area limit.
 ''' </summary>
 <System.Runtime.InteropServices.ProgId("CytaRen.ETExplodeCommand"), _
- System.Runtime.InteropServices.Guid("7834c053-d7c9-466e-9d9a-0df7f0f7286b"), _
  Microsoft.VisualBasic.ComClass("7834c053-d7c9-466e-9d9a-0df7f0f7286b", "4e8fa39f-cf36-4f2f-9323-1096ca85dd16", "9f65ff7e-cab0-4514-a80b-5cdef37cbf94")> _
 Public NotInheritable Class ETExplodeCommand
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
@@ -82,7 +81,7 @@ Public NotInheritable Class ETExplodeCommand
     ''' <param name="hook">Instance of the application</param>
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.CheckLicence()
+            StringTables.Initialize()
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
                 Me.m_enabled = False
                 Exit Sub
@@ -133,7 +132,7 @@ Public NotInheritable Class ETExplodeCommand
     Private Sub Test()
         Try
             'Enable it 
-            vbwYerlesik = LayerUtilities.ProductAuthorization(StringTable.GetString(4483))
+            vbwYerlesik = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch
             vbwYerlesik = False
             Dim stEx As String
@@ -151,7 +150,7 @@ Public NotInheritable Class ETExplodeCommand
         Try
 
             'Enable it 
-            vbwYerlesik = LayerUtilities.ProductAuthorization(StringTable.GetString(4483))
+            vbwYerlesik = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch
 
             Dim stEx As String
@@ -206,14 +205,14 @@ Public NotInheritable Class ETExplodeCommand
             Dim dFeatureClassCount As Double
             Dim nVertexCount As Integer
 
-            dFeatureClassCount = ArcObjectHelpers.FeatureClassFeatureCount(pFeaturClass)
-            nVertexCount = ArcObjectHelpers.RoundUp(dFeatureClassCount) - 1
+            dFeatureClassCount = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFeaturClass)
+            nVertexCount = ArcObjectHelpers.GetDecimalDigits(dFeatureClassCount) - 1
 
             ' OwnerCount_ starts at 0 here and is passed to LayerFeatures before ET_Explode
             ' receives it.
             Dim OwnerCount_ As Integer
             ' No spatial filter is applied: the cursor comes from the whole current edit layer.
-            pFeatureCursor = LayerUtilities.LayerFeatures(OwnerCount_, pFeaturelayer, StringTable.GetString(287))
+            pFeatureCursor = LayerUtilities.ET_GetFeatureCursorFromLayer(OwnerCount_, pFeaturelayer, StringTable.GetString(287))
 
             ' A Nothing cursor returns before any edit operation is opened.
             If pFeatureCursor Is Nothing Then

@@ -87,7 +87,7 @@ Public NotInheritable Class ETExtendPolyline
         m_name = StringTable.GetString(87223)
 
         m_helpID = 1003                 'help id
-        m_helpFile = AppContext.HelpFile
+        m_helpFile = AppContext.HelpFilePath
 
         m_bitmap = ToolImageResources.extend1
 
@@ -147,7 +147,7 @@ Public NotInheritable Class ETExtendPolyline
         Try
             ' Unlike CheckEditState, a failure here forces the tool off instead of keeping its
             ' previous state.
-            m_toolEnabled = LayerUtilities.GetActiveEditorAndEditStateEnabled(StringTable.GetString(3024))
+            m_toolEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch ex As Exception
             m_toolEnabled = False
             Dim a = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4492))
@@ -155,7 +155,7 @@ Public NotInheritable Class ETExtendPolyline
     End Sub
     Private Sub CheckEditState()
         Try
-            m_toolEnabled = LayerUtilities.GetActiveEditorAndEditStateEnabled(StringTable.GetString(3024))
+            m_toolEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch ex As Exception
             Dim a = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575))
         End Try
@@ -216,7 +216,7 @@ Public NotInheritable Class ETExtendPolyline
 
             Select Case keyCode
                 Case Keys.S
-                    pEnv = ArcObjectHelpers.GetEnvelopeArea(dataFSet)
+                    pEnv = ArcObjectHelpers.ComputeExtentTolerance(dataFSet)
                 Case Keys.A
                     Dim rsut As String
                     strAction = SettingsAccess.Settings.Extend_Action
@@ -294,7 +294,7 @@ Public NotInheritable Class ETExtendPolyline
         Try
             m_isDrawing = False
 
-            editorOk = ArcObjectHelpers.CheckEditor(m_editor)
+            editorOk = ArcObjectHelpers.ET_IsValidCurrEditSession(m_editor)
 
             ' j records the last step reached and is appended to the error message to show where a
             ' failure happened.
@@ -314,7 +314,7 @@ Public NotInheritable Class ETExtendPolyline
             fuz = SettingsAccess.Settings.Fuzzy
             ' A zero or negative saved tolerance falls back to the tolerance read from the feature
             ' class.
-            If fuz <= 0 Then fuz = ArcObjectHelpers.GetFuzzy(pFC)
+            If fuz <= 0 Then fuz = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFC)
 
             pGeoDataset = pLayer
             searchSpatialRef = pGeoDataset.SpatialReference
@@ -335,7 +335,7 @@ Public NotInheritable Class ETExtendPolyline
 
             ' This needs m_endPoint, so it must come after the end point is taken from the mouse
             ' position.
-            fuz = ArcObjectHelpers.GetGeneralizeEqual(m_endPoint, fuz, searchSpatialRef, tpMap.SpatialReference)
+            fuz = ArcObjectHelpers.ET_Calculate_Point_FuzzyTolerance(m_endPoint, fuz, searchSpatialRef, tpMap.SpatialReference)
 
             pMouseCursor = New MouseCursor
             pMouseCursor.SetCursor(2)
@@ -357,7 +357,7 @@ Public NotInheritable Class ETExtendPolyline
             searchEnv.Project(searchSpatialRef)
 
             j = 5
-            rcnt = LayerUtilities.GetFeatureCount(searchEnv, pFC, searchSpatialRef, StringTable.GetString(266))
+            rcnt = LayerUtilities.ET_GetFeatureCountByGeometry(searchEnv, pFC, searchSpatialRef, StringTable.GetString(266))
             ' Exactly one feature must lie under the start point. None or several ends the tool
             ' with a message before any edit operation starts.
             If rcnt = 1 Then
@@ -369,7 +369,7 @@ Public NotInheritable Class ETExtendPolyline
 
             j = 6
 
-            puncho = LayerUtilities.GetFeatureCursor(searchEnv, pFC, searchSpatialRef, StringTable.GetString(266), StringTable.GetString(287))
+            puncho = LayerUtilities.ET_SearchByGeometry(searchEnv, pFC, searchSpatialRef, StringTable.GetString(266), StringTable.GetString(287))
 
             j = 61
             ' Everything between StartOperation and StopOperation becomes a single undo step.

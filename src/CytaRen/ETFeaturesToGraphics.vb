@@ -105,7 +105,7 @@ Namespace CytaRen
 
             Try
 
-                StringTables.PublicFunctions_InitializeReports()
+                StringTables.Initialize()
 
                 ' Rückkehr, falls die Initialisierung fehlschlägt
                 Dim verified As Integer = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)
@@ -147,14 +147,14 @@ Namespace CytaRen
             Get
                 If Len(Trim(CogoTools.AppContext.AppSession.cboLayer.Text)) > 0 Then
                     Dim pQLayer As IFeatureLayer
-                    pQLayer = LayerUtilities.FF_GetLayerbyName(Trim(CogoTools.AppContext.AppSession.cboLayer.Text))
+                    pQLayer = LayerUtilities.GetFeatureLayerByName(Trim(CogoTools.AppContext.AppSession.cboLayer.Text))
                     If (pQLayer Is Nothing) Then
                         _isEnabled = False
                         ' Enabled has not been assigned here, so Exit Property returns its
                         ' default, False.
                         Exit Property
                     End If
-                    _isEnabled = LayerUtilities.FF_isEditable(StringTable.GetString(64), pQLayer)
+                    _isEnabled = LayerUtilities.FeatureClassHasGeometry(StringTable.GetString(64), pQLayer)
                 Else
                     _isEnabled = False
                 End If
@@ -252,7 +252,7 @@ Namespace CytaRen
                 Dim pLayer As String = CogoTools.AppContext.AppSession.cboLayer.Text
                 Dim pLayerET As String = CogoTools.AppContext.AppSession.cboLayerET.Text
 
-                pFeatureLayer = LayerUtilities.FF_GetLayerbyName(pLayer)
+                pFeatureLayer = LayerUtilities.GetFeatureLayerByName(pLayer)
 
                 ' Each of these exits is silent: an unresolved layer name, a layer with no feature
                 ' class, or a cancelled drag ends the click with no message.
@@ -277,13 +277,13 @@ Namespace CytaRen
                 pEnvelope.SpatialReference = pMap.SpatialReference
                 pEnvelope.Project(pSpatialReference)
 
-                lResult = LayerUtilities.FF_IsEnvelope_Or_FeatureIntersected(pEnvelope, pFeatureClass, pSpatialReference, StringTable.GetString(266))
+                lResult = LayerUtilities.ET_GetFeatureCountByGeometry(pEnvelope, pFeatureClass, pSpatialReference, StringTable.GetString(266))
                 ' A zero or negative result means there is nothing to convert, so no cursor is
                 ' opened. A positive count is handed on to ET_FeaturesToGraphicsRun unchanged.
                 If lResult <= 0 Then Exit Sub
 
                 pArea = pEnvelope
-                pFeatureCursor = LayerUtilities.FF_GetSelectedFeatureSetfromEnvelope(pEnvelope, pFeatureClass, pSpatialReference, StringTable.GetString(266), StringTable.GetString(474))
+                pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFeatureClass, pSpatialReference, StringTable.GetString(266), StringTable.GetString(474))
                 pCursor = New MouseCursor
                 pCursor.SetCursor(2)
 

@@ -24,11 +24,11 @@ Public NotInheritable Class ETFillGaps
 
     Public Sub New()
 
-        MyBase.m_category = StringTable.avy(71)
-        MyBase.m_caption = StringTable.avy(87256)
-        MyBase.m_message = StringTable.avy(87402)
-        MyBase.m_toolTip = StringTable.avy(87622)
-        MyBase.m_name = StringTable.avy(87936)
+        MyBase.m_category = StringTable.GetString(71)
+        MyBase.m_caption = StringTable.GetString(87256)
+        MyBase.m_message = StringTable.GetString(87402)
+        MyBase.m_toolTip = StringTable.GetString(87622)
+        MyBase.m_name = StringTable.GetString(87936)
         MyBase.m_helpID = 1021
         MyBase.m_helpFile = CogoTools.AppContext.HelpFilePath
         MyBase.m_bitmap = ToolImageResources.fill_gaps2
@@ -64,11 +64,11 @@ Public NotInheritable Class ETFillGaps
 
 #Region "ArcGIS Component Category Registrar generated code"
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
-        Dim regKey As String = String.Format(StringTable.avy(1), registerType.GUID)
+        Dim regKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Register(regKey)
     End Sub
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim regKey As String = String.Format(StringTable.avy(1), registerType.GUID)
+        Dim regKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Unregister(regKey)
     End Sub
 
@@ -80,7 +80,7 @@ Public NotInheritable Class ETFillGaps
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
 
-            StringTables.mf()
+            StringTables.Initialize()
             ' If this check fails, the tool stays disabled and returns before the application is
             ' stored or editor events are hooked.
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
@@ -102,7 +102,7 @@ Public NotInheritable Class ETFillGaps
                 ' having run with an IMxApplication hook.
                 CogoTools.AppContext.MxApplication = CType(hook, IMxApplication)
 
-                m_editor = EditorAccess.io()
+                m_editor = EditorAccess.GetEditor()
 
                 m_pEditorEvents = CType(m_editor, ESRI.ArcGIS.Editor.Editor)
 
@@ -113,7 +113,7 @@ Public NotInheritable Class ETFillGaps
 
             End If
         Catch ex As Exception
-            Dim s As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.avy(71))
+            Dim s As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.GetString(71))
         End Try
     End Sub
 
@@ -137,12 +137,12 @@ Public NotInheritable Class ETFillGaps
     Private Sub IHelperPublishTabInfoEvents_OnEditorChanged()
 
         Try
-            m_canEnable = LayerUtilities.lh(StringTable.avy(1992), False, False)
+            m_canEnable = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
         Catch ex As Exception
 
 
             m_canEnable = False
-            MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(4492))
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4492))
         End Try
 
     End Sub
@@ -151,10 +151,10 @@ Public NotInheritable Class ETFillGaps
 
         Try
 
-            m_canEnable = LayerUtilities.lh(StringTable.avy(1992), False, False)
+            m_canEnable = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
         Catch ex As Exception
 
-            MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(4575))
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575))
         End Try
 
     End Sub
@@ -164,13 +164,13 @@ Public NotInheritable Class ETFillGaps
         Try
             ' The view refreshes once when the state matches, then the state changes, so the
             ' AfterDraw raised by that refresh does not refresh again.
-            If m_refreshState = StringTable.avy(94) Then
+            If m_refreshState = StringTable.GetString(94) Then
                 m_activeView.Refresh()
-                m_refreshState = StringTable.avy(101)
+                m_refreshState = StringTable.GetString(101)
             End If
 
         Catch ex As Exception
-            MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(4644))
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4644))
         End Try
     End Sub
 #End Region
@@ -216,7 +216,7 @@ Public NotInheritable Class ETFillGaps
                     Dim str As String
                     str = SettingsAccess.Settings.Gaps_Method
                     Dim f As New ComboPromptOptionsForm()
-                    str = f.getModalResult(StringTable.avy(87256), StringTable.avy(87275), str, pEnv, StringTable.avy(87302))
+                    str = f.getModalResult(StringTable.GetString(87256), StringTable.GetString(87275), str, pEnv, StringTable.GetString(87302))
                     ' An empty result keeps the stored method; Save still runs either way.
                     If Len(str) > 0 Then
                         SettingsAccess.Settings.Gaps_Method = str
@@ -227,7 +227,7 @@ Public NotInheritable Class ETFillGaps
             End Select
         Catch ex As Exception
 
-            MsgBox(Err.Description & StringTable.avy(106))
+            MsgBox(Err.Description & StringTable.GetString(106))
 
         End Try
     End Sub
@@ -268,9 +268,9 @@ Public NotInheritable Class ETFillGaps
         Try
 
 
-            pEditor = EditorAccess.io()
+            pEditor = EditorAccess.GetEditor()
             m_isTracking = True
-            pEditor = EditorAccess.io()
+            pEditor = EditorAccess.GetEditor()
 
             pApp = CType(CogoTools.AppContext.MxApplication, IApplication)
             pMxDocument = CType(pApp.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument)
@@ -304,7 +304,7 @@ Public NotInheritable Class ETFillGaps
 
             pEnv.Project(pSpatialReference)
 
-            numfeatures = LayerUtilities.lj(pEnv, pFeatureclass, pSpatialReference, StringTable.avy(266))
+            numfeatures = LayerUtilities.ET_GetFeatureCountByGeometry(pEnv, pFeatureclass, pSpatialReference, StringTable.GetString(266))
 
             Select Case numfeatures
 
@@ -329,7 +329,7 @@ Public NotInheritable Class ETFillGaps
             ' Every change between StartOperation and StopOperation undoes as a single step.
             pEditor.StartOperation()
 
-            pFeatureCursor = LayerUtilities.lk(pEnv, pFeatureclass, pSpatialReference, StringTable.avy(266), StringTable.avy(474))
+            pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pEnv, pFeatureclass, pSpatialReference, StringTable.GetString(266), StringTable.GetString(474))
 
             pMexCrs = New ESRI.ArcGIS.Framework.MouseCursor
             pMexCrs.SetCursor(2)
@@ -338,13 +338,13 @@ Public NotInheritable Class ETFillGaps
 
             ' Redraws the touched area in every screen cache before the operation is closed.
             pRubberEnvelope.Invalidate(ESRI.ArcGIS.Display.esriScreenCache.esriAllScreenCaches)
-            pEditor.StopOperation(StringTable.avy(87379))
+            pEditor.StopOperation(StringTable.GetString(87379))
             ' The attribute table is refreshed only after the operation is stopped.
             TableWindowHelper.ET_RefreshTable(pFeatureLayer)
 
         Catch ex As Exception
 
-            MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(76927) & rcrder)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(76927) & rcrder)
         Finally
 
             ' Finally releases these COM references on every path, including the early Returns.
@@ -376,7 +376,7 @@ Public NotInheritable Class ETFillGaps
             m_mouseY = Y
 
         Catch ex As Exception
-            MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(4754))
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4754))
         End Try
 
     End Sub

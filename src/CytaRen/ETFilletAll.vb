@@ -42,23 +42,23 @@ Public NotInheritable Class ETFilletAll
     End Sub
 
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
-        Dim regKey As String = String.Format(StringTable.avy(1), registerType.GUID)
+        Dim regKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Register(regKey)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim regKey As String = String.Format(StringTable.avy(1), registerType.GUID)
+        Dim regKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Unregister(regKey)
     End Sub
 
 #End Region
 
     Public Sub New()
-        MyBase.m_category = StringTable.avy(71)  'localizable text
-        MyBase.m_caption = StringTable.avy(103147)   'localizable text
-        MyBase.m_message = StringTable.avy(103190)   'localizable text
-        MyBase.m_toolTip = StringTable.avy(103235)   'localizable text
-        MyBase.m_name = StringTable.avy(103393)   'unique name
+        MyBase.m_category = StringTable.GetString(71)  'localizable text
+        MyBase.m_caption = StringTable.GetString(103147)   'localizable text
+        MyBase.m_message = StringTable.GetString(103190)   'localizable text
+        MyBase.m_toolTip = StringTable.GetString(103235)   'localizable text
+        MyBase.m_name = StringTable.GetString(103393)   'unique name
         MyBase.m_helpID = 1100 'Dialog ID
         MyBase.m_helpFile = AppContext.HelpFilePath
         MyBase.m_bitmap = ToolImageResources.fillet_all
@@ -74,7 +74,7 @@ Public NotInheritable Class ETFilletAll
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
             Dim i As Integer
-            Call StringTables.mf()
+            Call StringTables.Initialize()
             i = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)
             ' The tool stays disabled when this sum is not 28. In that case no editor events are
             ' hooked, and Enabled keeps returning False.
@@ -83,12 +83,12 @@ Public NotInheritable Class ETFilletAll
             If (hook Is Nothing) = False Then
                 If TypeOf (hook) Is IMxApplication Then
                     AppContext.MxApplication = CType(hook, IMxApplication)
-                    pEditor = EditorAccess.io()
+                    pEditor = EditorAccess.GetEditor()
                     Me.m_pEditorEvents = CType(pEditor, Editor)
                     Dim cState = pEditor.EditState
                     ' The tool is enabled here only if editing is already under way. Otherwise it
                     ' waits for OnStartEditing.
-                    If cState = esriEditState.esriStateEditing Then _Enabled = LayerUtilities.lg(StringTable.avy(3024))
+                    If cState = esriEditState.esriStateEditing Then _Enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
                     MyBase.m_enabled = _Enabled
                 Else
                     MyBase.m_enabled = False
@@ -96,7 +96,7 @@ Public NotInheritable Class ETFilletAll
             End If
 
         Catch ex As Exception
-            Dim X = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.avy(71))
+            Dim X = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.GetString(71))
         End Try
 
     End Sub
@@ -113,20 +113,20 @@ Public NotInheritable Class ETFilletAll
     End Property
     Private Sub m_pEditorEvents_OnSelectionChanged() Handles m_pEditorEvents.OnSelectionChanged
         Try
-            _Enabled = LayerUtilities.lg(StringTable.avy(4483))
+            _Enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch Ex As Exception
             ' Any failure while re-evaluating the selection disables the tool.
             _Enabled = False
-            MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(4492), MsgBoxStyle.OkOnly)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4492), MsgBoxStyle.OkOnly)
         End Try
 
     End Sub
 
     Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
-            _Enabled = LayerUtilities.lg(StringTable.avy(4483))
+            _Enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch Ex As Exception
-            MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(4575), MsgBoxStyle.OkOnly)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575), MsgBoxStyle.OkOnly)
         End Try
     End Sub
 
@@ -135,13 +135,13 @@ Public NotInheritable Class ETFilletAll
         Try
             ' Operation is reset after one refresh, so the AfterDraw raised by that refresh does
             ' not trigger another one.
-            If Operation = StringTable.avy(94) Then
+            If Operation = StringTable.GetString(94) Then
                 pScreenActiveView.Refresh()
-                Operation = StringTable.avy(101)
+                Operation = StringTable.GetString(101)
             End If
 
         Catch Ex As Exception
-            MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(4644), MsgBoxStyle.OkOnly)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4644), MsgBoxStyle.OkOnly)
         End Try
 
     End Sub
@@ -172,7 +172,7 @@ Public NotInheritable Class ETFilletAll
 
                     '********* Get global data *********
                     Dim dValue As Double = SettingsAccess.Settings.Fillet
-                    dValue = mb.getModalResult(StringTable.avy(102996), CStr(dValue), StringTable.avy(6779), False, pEnv)
+                    dValue = mb.getModalResult(StringTable.GetString(102996), CStr(dValue), StringTable.GetString(6779), False, pEnv)
 
                     ' Only a positive result is stored and saved. Zero or negative input leaves
                     ' the saved radius unchanged.
@@ -182,7 +182,7 @@ Public NotInheritable Class ETFilletAll
 
 
         Catch ex As Exception
-            Dim X = MsgBox(Err.Description & StringTable.avy(106), MsgBoxStyle.OkOnly)
+            Dim X = MsgBox(Err.Description & StringTable.GetString(106), MsgBoxStyle.OkOnly)
         End Try
     End Sub
     Public Overrides Sub OnKeyDown(keyCode As Integer, shift As Integer)
@@ -198,7 +198,7 @@ Public NotInheritable Class ETFilletAll
         Dim pRefreshArea As IInvalidArea, pRubberBand As IRubberBand
         Dim pActiveAreaOn As Boolean, pMouseCursor As IMouseCursor
         Try
-            pEditor = EditorAccess.io()
+            pEditor = EditorAccess.GetEditor()
             Fillet_OK = True
 
             pApp = CType(AppContext.MxApplication, IApplication)
@@ -209,7 +209,7 @@ Public NotInheritable Class ETFilletAll
             pLayers = CType(Me.pEditor, IEditLayers)
             dTolerance = CDbl(SettingsAccess.Settings.Fillet)
             ' A zero or negative radius stops the click before any feature is searched or edited.
-            If dTolerance <= 0 Then MsgBox(StringTable.avy(103027), MsgBoxStyle.OkOnly, StringTable.avy(71)) : Exit Sub
+            If dTolerance <= 0 Then MsgBox(StringTable.GetString(103027), MsgBoxStyle.OkOnly, StringTable.GetString(71)) : Exit Sub
 
             '*********  Convert X, Y - (the point clicked on the map into mappoint units *********
             Dim pPoint = pScreenView.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)
@@ -226,7 +226,7 @@ Public NotInheritable Class ETFilletAll
             ' The spatial reference must be set before Project. Otherwise the box cannot be moved
             ' from map coordinates into the feature class's coordinates used by the query.
             pEnv.Project(pSpatRef)
-            LayerCount = LayerUtilities.lj(pEnv, pFC, pSpatRef, StringTable.avy(266))
+            LayerCount = LayerUtilities.ET_GetFeatureCountByGeometry(pEnv, pFC, pSpatRef, StringTable.GetString(266))
             Select Case LayerCount
                 Case 1 ' correct
                 ' Exactly one feature must lie under the click. With none or several, the tool
@@ -242,8 +242,8 @@ Public NotInheritable Class ETFilletAll
             pRefreshArea.Display = Me.pEditor.Display
             pActiveAreaOn = SettingsAccess.Settings.AddressOver
             ' Get selected features ******
-            pFCur = CType(LayerUtilities.lk(pEnv, pFC, pSpatRef, StringTable.avy(266), _
-                     StringTable.avy(287)), IFeatureCursor)
+            pFCur = CType(LayerUtilities.ET_SearchByGeometry(pEnv, pFC, pSpatRef, StringTable.GetString(266), _
+                     StringTable.GetString(287)), IFeatureCursor)
             ' The first feature is read here, and the same cursor is then handed on with it.
             Dim pFeature = pFCur.NextFeature
             If pFeature Is Nothing Then Beep() : Exit Sub
@@ -255,12 +255,12 @@ Public NotInheritable Class ETFilletAll
             ' The invalidated areas are redrawn after the fillet run, so the screen shows the
             ' rounded corners.
             pRefreshArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
-            Me.pEditor.StopOperation(StringTable.avy(103120))
+            Me.pEditor.StopOperation(StringTable.GetString(103120))
             ' The attribute table is refreshed after the operation closes, so it shows the stored
             ' edits.
             TableWindowHelper.ET_RefreshTable(pLayer)
         Catch ex As Exception
-            MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(4711), MsgBoxStyle.OkOnly)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4711), MsgBoxStyle.OkOnly)
 
         Finally
             ' The Finally block runs on every exit from the Try block, including the early Exit
@@ -288,7 +288,7 @@ Public NotInheritable Class ETFilletAll
             pX = X
             pY = Y
         Catch ex As Exception
-            MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(4754), MsgBoxStyle.OkOnly)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4754), MsgBoxStyle.OkOnly)
         End Try
     End Sub
 

@@ -105,7 +105,7 @@ Public NotInheritable Class ETFilletSingle
 
         Try
 
-            StringTables.ET_SetLicAESEdit()
+            StringTables.Initialize()
 
             ' The tool works only when this sum of table entries equals 28. Otherwise OnCreate
             ' returns before the editor and its events are hooked, so the tool stays disabled for
@@ -122,7 +122,7 @@ Public NotInheritable Class ETFilletSingle
 
             If TypeOf hook Is IMxApplication Then
                 AppContext.MxApplication = CType(hook, IMxApplication)
-                m_editor = EditorAccess.ET_GetEditor()
+                m_editor = EditorAccess.GetEditor()
                 ' Assigning the editor to the WithEvents field wires up OnStartEditing and
                 ' OnCurrentTaskChanged. Without it, m_Enabled is never re-evaluated after
                 ' creation.
@@ -131,7 +131,7 @@ Public NotInheritable Class ETFilletSingle
                 ' This is only true if editing is already under way when the tool is created.
                 ' Otherwise m_Enabled stays False until OnStartEditing sets it.
                 If m_editor.EditState = esriEditState.esriStateEditing Then
-                    m_Enabled = LayerUtilities.ET_ControlLayerTOC("{65B4EA11-C64A-4A60-A4B7-34DD7C98F2DD}")
+                    m_Enabled = LayerUtilities.IsValidEditLayer("{65B4EA11-C64A-4A60-A4B7-34DD7C98F2DD}")
                 End If
 
                 MyBase.m_enabled = m_Enabled
@@ -161,7 +161,7 @@ Public NotInheritable Class ETFilletSingle
     Private Sub m_pEditorEvents_OnCurrentTaskChanged() Handles m_pEditorEvents.OnCurrentTaskChanged
 
         Try
-            m_Enabled = LayerUtilities.ET_ControlLayerTOC(ET_Copyright)
+            m_Enabled = LayerUtilities.IsValidEditLayer(ET_Copyright)
 
         Catch ex As Exception
             m_Enabled = False
@@ -173,7 +173,7 @@ Public NotInheritable Class ETFilletSingle
     Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
 
         Try
-            m_Enabled = LayerUtilities.ET_ControlLayerTOC(ET_Copyright)
+            m_Enabled = LayerUtilities.IsValidEditLayer(ET_Copyright)
 
         Catch ex As Exception
             MsgBox("Danger: " & vbNewLine & " Error Number: " & Err.Number & vbNewLine & "Error Description: " & Err.Description & vbNewLine & _
@@ -279,7 +279,7 @@ Public NotInheritable Class ETFilletSingle
 
         Try
 
-            pEditor = EditorAccess.ET_GetEditor()
+            pEditor = EditorAccess.GetEditor()
 
             Dim pMouseMapLocation As ESRI.ArcGIS.Geometry.IPoint
             Dim pIndex As Integer
@@ -341,7 +341,7 @@ Public NotInheritable Class ETFilletSingle
 
             ' Exactly one matching feature must lie in the box. Zero or several only beep, and no
             ' edit operation has been started at that point.
-            pIndex = LayerUtilities.ET_FeatureCount(pEnvelope, pFeatureClass, pSpatialReference, ET_SQLNodes)
+            pIndex = LayerUtilities.ET_GetFeatureCountByGeometry(pEnvelope, pFeatureClass, pSpatialReference, ET_SQLNodes)
             Select Case pIndex
                 Case Is <> 1
                     Beep()
@@ -361,7 +361,7 @@ Public NotInheritable Class ETFilletSingle
 
             ' This uses the same envelope and filter as the count above, so the first feature is
             ' the single match. The null check covers a result that differs from the count.
-            pFCursor = LayerUtilities.ET_FeatureQuery(pEnvelope, pFeatureClass, pSpatialReference, ET_SQLNodes, "CENTROID")
+            pFCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFeatureClass, pSpatialReference, ET_SQLNodes, "CENTROID")
 
             pFeature = pFCursor.NextFeature
             If pFeature Is Nothing Then

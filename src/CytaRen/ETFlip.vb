@@ -18,7 +18,7 @@ Namespace CytaRen
 ''' Tool that flips the Lk points of the current edit layer inside a dragged rectangle. All flips
 ''' are one undoable operation named "ET Flip".
 ''' </summary>
-<ProgId("CytaRen.ETFlip"), Guid("09044029-0589-4f52-886a-194ad932cdc4"), ClassInterface(ClassInterfaceType.None), ComClass(ETFlip.ClassId, ETFlip.InterfaceId, ETFlip.EventsId)> _
+<ProgId("CytaRen.ETFlip"),ComClass(ETFlip.ClassId, ETFlip.InterfaceId, ETFlip.EventsId)> _
 Public NotInheritable Class ETFlip
     Inherits BaseTool
 
@@ -155,7 +155,7 @@ Public NotInheritable Class ETFlip
         Try
             ' On a failed check the tool is disabled and the message reports that the user lacks
             ' Flip permission.
-            m_isEnabled = LayerUtilities.passchecking_by_Index(ToolImageResources.index_Cad)
+            m_isEnabled = LayerUtilities.IsValidEditLayer(ToolImageResources.index_Cad)
         Catch ex As Exception
             m_isEnabled = False
             MsgBox("Error:" & Err.Number & vbNewLine & "Description:" & Err.Description & vbNewLine & "Source: " & Err.Source & vbNewLine & "当前用户没有Flip权限！")
@@ -165,7 +165,7 @@ Public NotInheritable Class ETFlip
     Private Sub ETActivateTask()
         Try
             ' Unlike Initialize, a failure here leaves m_isEnabled at its previous value.
-            m_isEnabled = LayerUtilities.passchecking_by_Index(ToolImageResources.index_Cad)
+            m_isEnabled = LayerUtilities.IsValidEditLayer(ToolImageResources.index_Cad)
         Catch ex As Exception
             MsgBox("Error:" & Err.Number & vbNewLine & "Description:" & Err.Description & vbNewLine & "Source: " & Err.Source & vbNewLine & "当前用户没有Flip权限！")
         End Try
@@ -233,7 +233,7 @@ Public NotInheritable Class ETFlip
             m_editor = EditorAccess.GetEditor()
             ' mouseDown is True only while the rubber band is being tracked.
             mouseDown = True
-            Dim flag As Boolean = ArcObjectHelpers.IsEditing(m_editor)
+            Dim flag As Boolean = ArcObjectHelpers.ET_IsValidCurrEditSession(m_editor)
 
             'Define Focused Map variable
             Dim pApp As IApplication = CType(AppContext.MxApplication, IApplication)
@@ -257,7 +257,7 @@ Public NotInheritable Class ETFlip
             pEnvelope.SpatialReference = pFocusMap.SpatialReference
             pEnvelope.Project(pSpatialReference)
 
-            Dim aa As Integer = LayerUtilities.ET_search_lk_num(pEnvelope, pFeatureClass, pSpatialReference, "Lk")
+            Dim aa As Integer = LayerUtilities.ET_GetFeatureCountByGeometry(pEnvelope, pFeatureClass, pSpatialReference, "Lk")
             ' Returns before StartOperation when no Lk points are found, so no empty undo step is
             ' recorded.
             If aa <= 0 Then Return
@@ -268,7 +268,7 @@ Public NotInheritable Class ETFlip
             ' Everything between StartOperation and StopOperation undoes as a single "ET Flip"
             ' step.
             m_editor.StartOperation()
-            eFeatureCursor = LayerUtilities.ET_search_Cursor(pEnvelope, pFeatureClass, pSpatialReference, "Lk", "")
+            eFeatureCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFeatureClass, pSpatialReference, "Lk", "")
 
             pMouseCursor = New ESRI.ArcGIS.Framework.MouseCursor
             pMouseCursor.SetCursor(2)

@@ -17,8 +17,6 @@ Namespace CytaRen
 ''' Command that flips every Lk point of the current edit layer, not just the visible extent, as one
 ''' undoable "ETFlip" operation.
 ''' </summary>
-<Guid("46a8644b-f16e-4516-b90d-2b273c388016")> _
-<ClassInterface(ClassInterfaceType.None)> _
 <ProgId("CytaRen.ETFlipCommand")> _
 <ComClass(ETFlipCommand.ClassId, ETFlipCommand.InterfaceId, ETFlipCommand.EventsId)> _
 Public NotInheritable Class ETFlipCommand
@@ -126,7 +124,7 @@ Public NotInheritable Class ETFlipCommand
         Try
             ' On a failed check the command is disabled and the message reports missing Flip
             ' permission.
-            m_isEnabled = LayerUtilities.passchecking_by_Index(ToolImageResources.index_Cad)
+            m_isEnabled = LayerUtilities.IsValidEditLayer(ToolImageResources.index_Cad)
         Catch ex As Exception
             m_isEnabled = False
             MsgBox("Error:" & Err.Number & vbNewLine & "Description:" & Err.Description & vbNewLine & "Source: " & Err.Source & vbNewLine & "当前用户没有Flip权限！")
@@ -136,7 +134,7 @@ Public NotInheritable Class ETFlipCommand
     Private Sub ETActivateTask()
         Try
             ' Unlike Initialize, a failure here leaves m_isEnabled unchanged.
-            m_isEnabled = LayerUtilities.passchecking_by_Index(ToolImageResources.index_Cad)
+            m_isEnabled = LayerUtilities.IsValidEditLayer(ToolImageResources.index_Cad)
         Catch ex As Exception
             MsgBox("Error:" & Err.Number & vbNewLine & "Description:" & Err.Description & vbNewLine & "Source: " & Err.Source & vbNewLine & "当前用户没有Flip权限！")
         End Try
@@ -171,7 +169,7 @@ Public NotInheritable Class ETFlipCommand
             pGeoDataset = pFeatureClass
             Dim m_SpatialReference As ISpatialReference = pGeoDataset.SpatialReference
             'Show all Lk ID
-            pFeatureCursor = LayerUtilities.ET_search_ar_Cursor(number, pFeatureLayer, "Lk")
+            pFeatureCursor = LayerUtilities.ET_GetFeatureCursorFromLayer(number, pFeatureLayer, "Lk")
             ' A Nothing cursor means the layer has no Lk points. The message points to the Dig or
             ' Finger tools, and no edit operation is started.
             If pFeatureCursor Is Nothing Then

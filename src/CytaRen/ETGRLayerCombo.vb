@@ -8,8 +8,6 @@ Namespace CytaRen
     ''' <summary>
     ''' CytaRen ETGRLayerCombo Utility
     ''' </summary>
-    <ClassInterface(ClassInterfaceType.None)> _
-    <Guid("d9d51854-9612-466a-bb81-bc0da08e2a48")> _
     <ComClass("d9d51854-9612-466a-bb81-bc0da08e2a48", "abc11bba-72d2-41f5-b908-79c90847ec52", "0488f930-868e-4ff0-a963-551e3a407342")> _
     <ProgId("CytaRen.ETGRLayerCombo")> _
     Partial Public NotInheritable Class ETGRLayerCombo
@@ -86,7 +84,7 @@ Namespace CytaRen
 
             Try
                 'Before starting, check to make sure you are licensed to use this tool.
-                StringTables.ET_CheckFeaturesInitLic()
+                StringTables.Initialize()
 
                 '02/09/2010
                 If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then

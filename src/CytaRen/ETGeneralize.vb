@@ -57,7 +57,7 @@ Public NotInheritable Class ETGeneralize
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
         ' Registration and unregistration must build the same key from the GUID, or unregistering
         ' leaves the MxCommands entry behind.
-        Dim sKey As String = String.Format(CogoTools.StringTable.avy(1), registerType.GUID)
+        Dim sKey As String = String.Format(CogoTools.StringTable.GetString(1), registerType.GUID)
         ESRI.ArcGIS.ADF.CATIDs.MxCommands.Register(sKey)
     End Sub
 
@@ -66,7 +66,7 @@ Public NotInheritable Class ETGeneralize
     ''' Do not modify the contents of this method with the code editor. 
     ''' </summary> 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim sKey As String = String.Format(CogoTools.StringTable.avy(1), registerType.GUID)
+        Dim sKey As String = String.Format(CogoTools.StringTable.GetString(1), registerType.GUID)
         ESRI.ArcGIS.ADF.CATIDs.MxCommands.Unregister(sKey)
     End Sub
 
@@ -90,11 +90,11 @@ Public NotInheritable Class ETGeneralize
         MyBase.New()
         ' Notice that IDs used here are intended for local testing.
         ' Make sure you have unique IDs for distributing your solution.
-        m_category = CogoTools.StringTable.avy(71) ' localizable text
-        m_caption = CogoTools.StringTable.avy(27401)
-        m_message = CogoTools.StringTable.avy(88455)
-        m_toolTip = CogoTools.StringTable.avy(88631)
-        m_name = CogoTools.StringTable.avy(88911)
+        m_category = CogoTools.StringTable.GetString(71) ' localizable text
+        m_caption = CogoTools.StringTable.GetString(27401)
+        m_message = CogoTools.StringTable.GetString(88455)
+        m_toolTip = CogoTools.StringTable.GetString(88631)
+        m_name = CogoTools.StringTable.GetString(88911)
         m_helpID = 1010
         m_helpFile = CogoTools.AppContext.HelpFilePath
         m_bitmap = CogoTools.ToolImageResources.generalize7
@@ -111,7 +111,7 @@ Public NotInheritable Class ETGeneralize
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            CogoTools.StringTables.mf()
+            CogoTools.StringTables.Initialize()
             ' If this weighted sum of table entries is not 28, m_enabled is cleared and OnCreate
             ' returns before the editor is hooked.
             If 2 * CogoTools.StringTables.IntTableA(5) + CogoTools.StringTables.IntTableA(2) + CogoTools.StringTables.IntTableA(9) + 2 * CogoTools.StringTables.IntTableA(8) <> 28 Then m_enabled = False : Exit Sub
@@ -119,7 +119,7 @@ Public NotInheritable Class ETGeneralize
 
                 If TypeOf hook Is IMxApplication Then
                     CogoTools.AppContext.MxApplication = CType(hook, IMxApplication)
-                    m_editor = CogoTools.EditorAccess.io
+                    m_editor = CogoTools.EditorAccess.GetEditor
 
                     m_pEditorEvents = CType(m_editor, ESRI.ArcGIS.Editor.Editor)
 
@@ -127,7 +127,7 @@ Public NotInheritable Class ETGeneralize
                     ' m_isEnabled is only computed here while an edit session is running.
                     ' Otherwise it keeps its default False.
                     If m_editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
-                        m_isEnabled = CogoTools.LayerUtilities.lg(CogoTools.StringTable.avy(3024))
+                        m_isEnabled = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024))
                     End If
                     m_enabled = m_isEnabled
 
@@ -138,7 +138,7 @@ Public NotInheritable Class ETGeneralize
             End If
 
         Catch ex1 As Exception
-            Dim response As MsgBoxResult = MsgBox(Err.Description, , CogoTools.StringTable.avy(71))
+            Dim response As MsgBoxResult = MsgBox(Err.Description, , CogoTools.StringTable.GetString(71))
         End Try
     End Sub
 
@@ -157,14 +157,14 @@ Public NotInheritable Class ETGeneralize
     Private Sub EditorStateChanged()
         Try
 
-            m_isEnabled = CogoTools.LayerUtilities.lg(CogoTools.StringTable.avy(3024))
+            m_isEnabled = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024))
         Catch ex As System.Exception
 
             m_isEnabled = False
 
-            Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(339) & Err.Number _
-                 & CogoTools.StringTable.avy(352) & Err.Description _
-                 & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(4492))
+            Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number _
+                 & CogoTools.StringTable.GetString(352) & Err.Description _
+                 & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(4492))
 
         End Try
     End Sub
@@ -174,13 +174,13 @@ Public NotInheritable Class ETGeneralize
     ''' </summary>
     Private Sub EditorRefreshed()
         Try
-            m_isEnabled = CogoTools.LayerUtilities.lg(CogoTools.StringTable.avy(3024))
+            m_isEnabled = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024))
 
         Catch ex As System.Exception
 
-            Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(339) & Err.Number _
-                    & CogoTools.StringTable.avy(352) & Err.Description _
-                    & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(4575))
+            Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number _
+                    & CogoTools.StringTable.GetString(352) & Err.Description _
+                    & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(4575))
         End Try
 
     End Sub
@@ -192,17 +192,17 @@ Public NotInheritable Class ETGeneralize
     Private Sub ActiveViewAfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
         Try
 
-            If m_rubberState = CogoTools.StringTable.avy(94) Then
+            If m_rubberState = CogoTools.StringTable.GetString(94) Then
                 m_activeView.Refresh()
-                m_rubberState = CogoTools.StringTable.avy(101)
+                m_rubberState = CogoTools.StringTable.GetString(101)
             End If
 
 
         Catch ex As System.Exception
 
-            Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(339) & Err.Number _
-                    & CogoTools.StringTable.avy(352) & Err.Description _
-                    & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(4644))
+            Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number _
+                    & CogoTools.StringTable.GetString(352) & Err.Description _
+                    & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(4644))
         End Try
 
     End Sub
@@ -238,8 +238,8 @@ Public NotInheritable Class ETGeneralize
             ' nothing.
             If keyCode = System.Windows.Forms.Keys.S Then
                 k_GenTol = CogoTools.SettingsAccess.Settings.GenTol
-                k_GenTol = gdlgtol.getModalResult(CogoTools.StringTable.avy(27355) _
-                                           , k_GenTol, CogoTools.StringTable.avy(6779) _
+                k_GenTol = gdlgtol.getModalResult(CogoTools.StringTable.GetString(27355) _
+                                           , k_GenTol, CogoTools.StringTable.GetString(6779) _
                                            , False, by_Env)
                 ' A non-positive result is dropped without a message, so the stored tolerance
                 ' stays as it was.
@@ -252,7 +252,7 @@ Public NotInheritable Class ETGeneralize
 
         Catch ex As Exception
 
-            Dim response As MsgBoxResult = MsgBox(Err.Description & CogoTools.StringTable.avy(106))
+            Dim response As MsgBoxResult = MsgBox(Err.Description & CogoTools.StringTable.GetString(106))
         End Try
 
     End Sub
@@ -292,12 +292,12 @@ Public NotInheritable Class ETGeneralize
 
         Try
 
-            l_pEditor = CogoTools.EditorAccess.io
+            l_pEditor = CogoTools.EditorAccess.GetEditor
 
             ' This stays True if TrackNew throws, because the reset below only runs after tracking
             ' returns.
             m_restoreRubberBand = True    'Set flag for restore Rubber envelope
-            Dim n_EsriProd As Boolean = CogoTools.ArcObjectHelpers.fj(l_pEditor)
+            Dim n_EsriProd As Boolean = CogoTools.ArcObjectHelpers.ET_IsValidCurrEditSession(l_pEditor)
 
             Dim l_pApp As ESRI.ArcGIS.Framework.IApplication
             l_pApp = CogoTools.AppContext.MxApplication
@@ -337,12 +337,12 @@ Public NotInheritable Class ETGeneralize
 
             ' When GenParEach is off, the saved tolerance is used with no prompt.
             If CogoTools.SettingsAccess.Settings.GenParEach = True Then
-                k_GenTol = by_Dlg.getModalResult(CogoTools.StringTable.avy(27355) _
-                                           , k_GenTol, CogoTools.StringTable.avy(6779) _
+                k_GenTol = by_Dlg.getModalResult(CogoTools.StringTable.GetString(27355) _
+                                           , k_GenTol, CogoTools.StringTable.GetString(6779) _
                                            , False, by_Env)
                 ' A zero or negative tolerance ends the click before anything is saved or edited.
                 If k_GenTol <= 0 Then
-                    Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(25824))
+                    Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(25824))
                     Exit Sub
                 End If
 
@@ -361,7 +361,7 @@ Public NotInheritable Class ETGeneralize
             ' projecting it puts it in the feature class coordinates used for the query.
             by_Env.SpatialReference = fd_SRn
             by_Env.Project(fd_SRc)
-            numdigits = CogoTools.LayerUtilities.lj(by_Env, l_pFeatureClass, fd_SRc, CogoTools.StringTable.avy(266))
+            numdigits = CogoTools.LayerUtilities.ET_GetFeatureCountByGeometry(by_Env, l_pFeatureClass, fd_SRc, CogoTools.StringTable.GetString(266))
             ' A non-positive result from lj ends the click before any edit operation starts.
             If numdigits <= 0 Then Exit Sub
             l_pArea = by_Env
@@ -377,7 +377,7 @@ Public NotInheritable Class ETGeneralize
             End If
 
             ' The cursor covers only features selected by the projected envelope.
-            l_Cursor = CogoTools.LayerUtilities.lk(by_Env, l_pFeatureClass, fd_SRc, CogoTools.StringTable.avy(266), CogoTools.StringTable.avy(287))
+            l_Cursor = CogoTools.LayerUtilities.ET_SearchByGeometry(by_Env, l_pFeatureClass, fd_SRc, CogoTools.StringTable.GetString(266), CogoTools.StringTable.GetString(287))
 
             ' Everything between StartOperation and StopOperation becomes a single undo step.
             l_pEditor.StartOperation()
@@ -390,14 +390,14 @@ Public NotInheritable Class ETGeneralize
             ' All screen caches are invalidated so every layer redraws the edited areas collected
             ' in InvArea.
             InvArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
-            l_pEditor.StopOperation(CogoTools.StringTable.avy(27374))
+            l_pEditor.StopOperation(CogoTools.StringTable.GetString(27374))
             CogoTools.TableWindowHelper.ET_RefreshTable(currentFeatureLayer)
 
         Catch ex1 As Exception
 
-            Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(339) & Err.Number _
-                    & CogoTools.StringTable.avy(352) & Err.Description _
-                    & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(1214))
+            Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number _
+                    & CogoTools.StringTable.GetString(352) & Err.Description _
+                    & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(1214))
         Finally
             ' This also runs on the early Exit Sub paths above.
             CogoTools.ArcObjectHelpers.ET_ReleaseObject(l_pMxDocument)
@@ -428,9 +428,9 @@ Public NotInheritable Class ETGeneralize
 
         Catch ex1 As Exception
 
-            Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(339) & Err.Number _
-                & CogoTools.StringTable.avy(352) & Err.Description _
-                & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(4754))
+            Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number _
+                & CogoTools.StringTable.GetString(352) & Err.Description _
+                & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(4754))
         End Try
     End Sub
 

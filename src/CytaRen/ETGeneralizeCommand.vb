@@ -57,7 +57,7 @@ Public NotInheritable Class ETGeneralizeCommand
     ''' </summary> 
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
         ' Registration and unregistration must build the same key from the GUID.
-        Dim sKey As String = String.Format(CogoTools.StringTable.avy(1), registerType.GUID)
+        Dim sKey As String = String.Format(CogoTools.StringTable.GetString(1), registerType.GUID)
         ESRI.ArcGIS.ADF.CATIDs.MxCommands.Register(sKey)
     End Sub
 
@@ -66,7 +66,7 @@ Public NotInheritable Class ETGeneralizeCommand
     ''' Do not modify the contents of this method with the code editor. 
     ''' </summary> 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim sKey As String = String.Format(CogoTools.StringTable.avy(1), registerType.GUID)
+        Dim sKey As String = String.Format(CogoTools.StringTable.GetString(1), registerType.GUID)
         ESRI.ArcGIS.ADF.CATIDs.MxCommands.Unregister(sKey)
     End Sub
 #End Region
@@ -83,11 +83,11 @@ Public NotInheritable Class ETGeneralizeCommand
         MyBase.New()
         ' Notice that IDs used here are intended for local testing.
         ' Make sure you have unique IDs for distributing your solution.
-        m_category = CogoTools.StringTable.avy(71) ' localizable text
-        m_caption = CogoTools.StringTable.avy(27401)
-        m_message = CogoTools.StringTable.avy(27422)
-        m_toolTip = CogoTools.StringTable.avy(27422)
-        m_name = CogoTools.StringTable.avy(27481)
+        m_category = CogoTools.StringTable.GetString(71) ' localizable text
+        m_caption = CogoTools.StringTable.GetString(27401)
+        m_message = CogoTools.StringTable.GetString(27422)
+        m_toolTip = CogoTools.StringTable.GetString(27422)
+        m_name = CogoTools.StringTable.GetString(27481)
         m_helpID = 1010
         m_helpFile = CogoTools.AppContext.HelpFilePath
         m_checked = False
@@ -100,13 +100,13 @@ Public NotInheritable Class ETGeneralizeCommand
     ''' </summary>
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            CogoTools.StringTables.mf()
+            CogoTools.StringTables.Initialize()
             If 2 * CogoTools.StringTables.IntTableA(5) + CogoTools.StringTables.IntTableA(2) + CogoTools.StringTables.IntTableA(9) + 2 * CogoTools.StringTables.IntTableA(8) <> 28 Then m_enabled = False : Exit Sub
             If Not hook Is Nothing Then
 
                 If TypeOf hook Is IMxApplication Then
                     CogoTools.AppContext.MxApplication = CType(hook, IMxApplication)
-                    m_editor = CogoTools.EditorAccess.io
+                    m_editor = CogoTools.EditorAccess.GetEditor
                     m_pEditorEvents = CType(m_editor, ESRI.ArcGIS.Editor.Editor)
 
                     m_enabled = m_isEnabled
@@ -115,7 +115,7 @@ Public NotInheritable Class ETGeneralizeCommand
                 End If
             End If
         Catch ex1 As Exception
-            Dim response As MsgBoxResult = MsgBox(Err.Description, , CogoTools.StringTable.avy(71))
+            Dim response As MsgBoxResult = MsgBox(Err.Description, , CogoTools.StringTable.GetString(71))
         End Try
     End Sub
 
@@ -130,14 +130,14 @@ Public NotInheritable Class ETGeneralizeCommand
         Try
             ' This uses a different lg argument than the tool, so availability can differ from
             ' ETGeneralize.
-            m_isEnabled = CogoTools.LayerUtilities.lg(CogoTools.StringTable.avy(4483))
+            m_isEnabled = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(4483))
         Catch ex As System.Exception
 
             m_isEnabled = False
 
-            Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(339) & Err.Number _
-                 & CogoTools.StringTable.avy(352) & Err.Description _
-                 & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(4492))
+            Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number _
+                 & CogoTools.StringTable.GetString(352) & Err.Description _
+                 & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(4492))
 
         End Try
     End Sub
@@ -145,12 +145,12 @@ Public NotInheritable Class ETGeneralizeCommand
     Private Sub EditorRefreshed()
         Try
             ' A failure here keeps the previous m_isEnabled value.
-            m_isEnabled = CogoTools.LayerUtilities.lg(CogoTools.StringTable.avy(4483))
+            m_isEnabled = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(4483))
         Catch ex As System.Exception
 
-            Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(339) & Err.Number _
-                    & CogoTools.StringTable.avy(352) & Err.Description _
-                    & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(4575))
+            Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number _
+                    & CogoTools.StringTable.GetString(352) & Err.Description _
+                    & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(4575))
         End Try
     End Sub
 
@@ -197,12 +197,12 @@ Public NotInheritable Class ETGeneralizeCommand
             fd_SRc = by_GeoDsfc.SpatialReference
 
             ' bz_Parts goes to ET_Generalize in the same position where the tool passes numdigits.
-            l_Cursor = CogoTools.LayerUtilities.li(bz_Parts, currentFeatureLayer, CogoTools.StringTable.avy(287))
+            l_Cursor = CogoTools.LayerUtilities.ET_GetFeatureCursorFromLayer(bz_Parts, currentFeatureLayer, CogoTools.StringTable.GetString(287))
 
             ' Without a cursor there is nothing to process. The user is told before any prompt
             ' appears.
             If l_Cursor Is Nothing Then
-                Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(27254))
+                Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(27254))
 
                 Exit Sub
             End If
@@ -213,12 +213,12 @@ Public NotInheritable Class ETGeneralizeCommand
             k_GenTol = CogoTools.SettingsAccess.Settings.GenTol
             Dim n_EveryPar As Boolean = CogoTools.SettingsAccess.Settings.GenParEach
 
-            k_GenTol = by_Dlg.getModalResult(CogoTools.StringTable.avy(27355) _
-                                       , k_GenTol, CogoTools.StringTable.avy(6779) _
+            k_GenTol = by_Dlg.getModalResult(CogoTools.StringTable.GetString(27355) _
+                                       , k_GenTol, CogoTools.StringTable.GetString(6779) _
                                        , False, l_pEnvelope)
             ' A zero or negative tolerance stops before saving or editing.
             If k_GenTol <= 0 Then
-                Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(25824))
+                Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(25824))
                 Exit Sub
             End If
 
@@ -248,14 +248,14 @@ Public NotInheritable Class ETGeneralizeCommand
 
             InvArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
 
-            m_editor.StopOperation(CogoTools.StringTable.avy(27374))
+            m_editor.StopOperation(CogoTools.StringTable.GetString(27374))
             CogoTools.TableWindowHelper.ET_RefreshTable(currentFeatureLayer)
 
         Catch ex1 As System.Exception
 
-            Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.avy(339) & Err.Number _
-                        & CogoTools.StringTable.avy(352) & Err.Description _
-                        & CogoTools.StringTable.avy(357) & Err.Source & CogoTools.StringTable.avy(4275))
+            Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number _
+                        & CogoTools.StringTable.GetString(352) & Err.Description _
+                        & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(4275))
         Finally
 
             ' This runs on every exit path, including the early ones when the cursor or tolerance

@@ -85,7 +85,7 @@ Public NotInheritable Class ETGraphicPointAtDistance
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
             'Check the version
-            StringTables.chkVersion()
+            StringTables.Initialize()
 
             'Check Version
             Dim s As Integer = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)
@@ -121,14 +121,14 @@ Public NotInheritable Class ETGraphicPointAtDistance
         Get
             'If first time then setup drop and text boxes
             If Len(Trim(AppContext.AppSession.textLayer.Text)) > 0 Then
-                Dim pLayer As IFeatureLayer = LayerUtilities.getFeatureLayer(Trim(AppContext.AppSession.textLayer.Text))
+                Dim pLayer As IFeatureLayer = LayerUtilities.GetFeatureLayerByName(Trim(AppContext.AppSession.textLayer.Text))
                 If pLayer Is Nothing Then
                     m_bEnabled = False
                     ' Exit Property without Return makes Enabled return False, the default for
                     ' Boolean.
                     Exit Property
                 Else
-                    m_bEnabled = LayerUtilities.checkLayerEditable("point at distance", pLayer)
+                    m_bEnabled = LayerUtilities.FeatureClassHasGeometry("point at distance", pLayer)
                 End If
             Else
                 m_bEnabled = False
@@ -235,7 +235,7 @@ Public NotInheritable Class ETGraphicPointAtDistance
             sDistanceUnits = AppContext.AppSession.textDistance.Text
 
             'Check for the layer
-            pFLayer = LayerUtilities.getFeatureLayer(sLayer)
+            pFLayer = LayerUtilities.GetFeatureLayerByName(sLayer)
             If pFLayer Is Nothing Then Exit Sub
 
             'Grab the Polyline and the spatial reference
@@ -252,7 +252,7 @@ Public NotInheritable Class ETGraphicPointAtDistance
             lyrEnvelope.Project(lyrSpatialRef)
 
             'Get the features
-            lRet = LayerUtilities.countFeatures(lyrEnvelope, pFC, lyrSpatialRef, "line at distance")
+            lRet = LayerUtilities.ET_GetFeatureCountByGeometry(lyrEnvelope, pFC, lyrSpatialRef, "line at distance")
 
             ' Only exactly one feature under the cursor is accepted; none or several just beep and
             ' end without asking for a distance.
@@ -261,7 +261,7 @@ Public NotInheritable Class ETGraphicPointAtDistance
                 Exit Sub
             End If
 
-            pFCur = LayerUtilities.searchFeatures(lyrEnvelope, pFC, lyrSpatialRef, "line at distance", "")
+            pFCur = LayerUtilities.ET_SearchByGeometry(lyrEnvelope, pFC, lyrSpatialRef, "line at distance", "")
 
             pFLFeature = pFCur.NextFeature
             ' ShapeCopy is used so taking the boundary below does not act on the feature's stored
@@ -307,7 +307,7 @@ Public NotInheritable Class ETGraphicPointAtDistance
             End If
 
             'retrieve the feature on which the mouse will snap
-            pFCur = LayerUtilities.searchFeatures(lyrEnvelope, pFC, lyrSpatialRef, "line at distance", "n/a")
+            pFCur = LayerUtilities.ET_SearchByGeometry(lyrEnvelope, pFC, lyrSpatialRef, "line at distance", "n/a")
 
             pPoint.SpatialReference = pMapSpatialRef
             pPoint.Project(lyrSpatialRef)

@@ -8,9 +8,7 @@ Namespace CytaRen
     ''' <summary>
     ''' CytaRen ETGraphicsToShapes Utility
     ''' </summary>
-    <Guid("e41340de-f2cb-40dd-9ca1-2707630cc787"), _
-     ClassInterface(ClassInterfaceType.None), _
-     ComClass(ETGraphicsToShapes.ClassId, ETGraphicsToShapes.InterfaceId, ETGraphicsToShapes.EventsId), _
+     <ComClass(ETGraphicsToShapes.ClassId, ETGraphicsToShapes.InterfaceId, ETGraphicsToShapes.EventsId), _
      ProgId("CytaRen.ETGraphicsToShapes")> _
     Public NotInheritable Class ETGraphicsToShapes
         Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
@@ -95,7 +93,7 @@ Namespace CytaRen
             Try
 
                 'Before starting, check to make sure you are licensed to use this tool.
-                StringTables.ET_CheckFeaturesInitLic()
+                StringTables.Initialize()
 
                 '02/09/2010
                 If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
@@ -113,7 +111,7 @@ Namespace CytaRen
 
                         ' The editor extension is kept both as IEditor and as the WithEvents
                         ' field, so that OnContextMenu reaches ETSetButtonEnableState_.
-                        pEditor = EditorAccess.ET_GetEditorExt()
+                        pEditor = EditorAccess.GetEditor()
                         m_pEditorEvents = pEditor
 
                         'Disable the command if there is no workspace.  Otherwise enable for now, 
@@ -149,9 +147,9 @@ Namespace CytaRen
             ' Or (not OrElse) runs all three workspace checks every time. The command is enabled
             ' when any one of them passes.
             Try
-                m_bCommandEnable = LayerUtilities.ET_ckEditGeoDBByConnString(g_gWorkspaceConnDirList, False, False) Or _
-                                   LayerUtilities.ET_ckEditGeoDBByConnString(g_gCadWorkspaceConnDirList) Or _
-                                   LayerUtilities.ET_ckEditGeoDBByConnString(g_gDWGCadWorkspaceConnDirList)
+                m_bCommandEnable = LayerUtilities.IsValidEditLayer(g_gWorkspaceConnDirList, False, False) Or _
+                                   LayerUtilities.IsValidEditLayer(g_gCadWorkspaceConnDirList) Or _
+                                   LayerUtilities.IsValidEditLayer(g_gDWGCadWorkspaceConnDirList)
 
             Catch ex As Exception
                 ' On failure the command is disabled before the error is shown.
@@ -170,9 +168,9 @@ Namespace CytaRen
             ' Unlike ETSetButtonEnableState, a failure here leaves m_bCommandEnable at its
             ' previous value.
             Try
-                m_bCommandEnable = LayerUtilities.ET_ckEditGeoDBByConnString(g_gWorkspaceConnDirList, False, False) Or _
-                                   LayerUtilities.ET_ckEditGeoDBByConnString(g_gCadWorkspaceConnDirList) Or _
-                                   LayerUtilities.ET_ckEditGeoDBByConnString(g_gDWGCadWorkspaceConnDirList)
+                m_bCommandEnable = LayerUtilities.IsValidEditLayer(g_gWorkspaceConnDirList, False, False) Or _
+                                   LayerUtilities.IsValidEditLayer(g_gCadWorkspaceConnDirList) Or _
+                                   LayerUtilities.IsValidEditLayer(g_gDWGCadWorkspaceConnDirList)
 
             Catch ex As Exception
                 Dim result As MsgBoxResult
@@ -311,7 +309,7 @@ Namespace CytaRen
             Dim pSpatialReference As ESRI.ArcGIS.Geometry.ISpatialReference
             pSpatialReference = pGeoDataset.SpatialReference
 
-            Dim strType As String = ArcObjectHelpers.ET_GetShapeTypeFromFC(pFeatureClass)
+            Dim strType As String = LayerUtilities.GetGeometryTypeName(pFeatureClass)
 
             ' Long counts and names are written to the labels through implicit conversion to
             ' String.

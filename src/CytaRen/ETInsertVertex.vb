@@ -18,8 +18,6 @@ Namespace CytaRen
 ''' below, so these must stay unchanged once the tool is registered.
 ''' </summary>
 <ComClass(ETInsertVertex.ClassId, ETInsertVertex.InterfaceId, ETInsertVertex.EventsId)> _
-<Guid("38a45c62-0403-47bd-bcbd-e2072bc179d7")> _
-<ClassInterface(ClassInterfaceType.None)> _
 <ProgId("CytaRen.ETInsertVertex")> _
 Public NotInheritable Class ETInsertVertex
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool
@@ -101,7 +99,7 @@ Public NotInheritable Class ETInsertVertex
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.aoinitlib()
+            StringTables.Initialize()
             ' When the weighted sum of these table entries is not 28, the tool stays disabled and
             ' never hooks the editor.
             If (2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)) <> 28 Then
@@ -122,7 +120,7 @@ Public NotInheritable Class ETInsertVertex
                     ' Otherwise g_bEnabled keeps its default False until the start-editing handler
                     ' sets it.
                     If g_pEditor.EditState = esriEditState.esriStateEditing Then
-                        g_bEnabled = LayerUtilities.FirstPrivilege(StringTable.GetString(3024))
+                        g_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
                     End If
                     MyBase.m_enabled = g_bEnabled
                 Else
@@ -147,7 +145,7 @@ Public NotInheritable Class ETInsertVertex
     End Property
     Private Sub SetEnable()
         Try
-            g_bEnabled = LayerUtilities.FirstPrivilege(StringTable.GetString(4483))
+            g_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch ex As Exception
             g_bEnabled = False
             MsgBox("blo Error, perhatikan call stack!" & vbCrLf & "Error Number: " & Err.Number & vbCrLf & "Error Description: " & Err.Description & vbCrLf & "Error Source: " & Err.Source & vbCrLf & "Actor: InsertVertex.SetEnable", , Nothing)
@@ -156,7 +154,7 @@ Public NotInheritable Class ETInsertVertex
 
     Private Sub m_pEditorEvents_OnStartEditing()
         Try
-            g_bEnabled = LayerUtilities.FirstPrivilege(StringTable.GetString(4483))
+            g_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch ex As Exception
             MsgBox("blo Error, perhatikan call stack!" & vbCrLf & "Error Number: " & Err.Number & vbCrLf & "Error Description: " & Err.Description & vbCrLf & "Error Source: " & Err.Source & vbCrLf & "Actor: InsertVertex.OnStartEditing", , Nothing)
         End Try
@@ -265,7 +263,7 @@ Public NotInheritable Class ETInsertVertex
             pEditLayers = g_pEditor
             fuzzyDistance = SettingsAccess.Settings.Fuzzy
             If (fuzzyDistance <= 0) Then
-                fuzzyDistance = ArcObjectHelpers.ComputeFuzzyDistance(pFC)
+                fuzzyDistance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFC)
             End If
             pMouseLocation = pA.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)
             pEnvelope = pMouseLocation.Envelope
@@ -280,14 +278,14 @@ Public NotInheritable Class ETInsertVertex
             pEnvelope.SpatialReference = pMapSR
             ' The pixel-to-map conversion needs both spatial references, so it runs before the
             ' envelope is projected into the layer's reference.
-            fuzzyDistance = ArcObjectHelpers.ConvertPixelsToMapUnits(pMouseLocation, fuzzyDistance, pSR, pMapSR)
+            fuzzyDistance = ArcObjectHelpers.ET_Calculate_Point_FuzzyTolerance(pMouseLocation, fuzzyDistance, pSR, pMapSR)
             ' The envelope was built in map coordinates and must be in the layer's reference
             ' before it is used against the feature class.
             pEnvelope.Project(pSR)
 
             ' The returned count decides the branch below: 1 is a single edge, and 2 is a boundary
             ' shared by two polygons.
-            nExtractedFeatureCount = LayerUtilities.SelectAndExtractEdgesInEnvelope(pEnvelope, pFC, pSR, "")
+            nExtractedFeatureCount = LayerUtilities.ET_GetFeatureCountByGeometry(pEnvelope, pFC, pSR, "")
 
             pMouseLocation.SpatialReference = pMapSR
             ' Projected only after the extraction call, so that call and the envelope both work in
@@ -297,7 +295,7 @@ Public NotInheritable Class ETInsertVertex
 
             invalidArea = New ESRI.ArcGIS.Carto.InvalidAreaClass
             invalidArea.Display = g_pEditor.Display
-            pFy = LayerUtilities.CreateFeatureCursorInEnvelope(pEnvelope, pFC, pSR, "", StringTable.GetString(287))
+            pFy = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFC, pSR, "", StringTable.GetString(287))
             pMouseCursor = New ESRI.ArcGIS.Framework.MouseCursorClass
             pMouseCursor.SetCursor(2)
             pFeature = pFy.NextFeature()

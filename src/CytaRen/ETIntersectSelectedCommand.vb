@@ -18,8 +18,6 @@ Namespace CytaRen
 ''' COM-visible editor command that intersects the selected polygons of the current edit layer.
 ''' </summary>
 <ComClass(ETIntersectSelectedCommand.ClassId, ETIntersectSelectedCommand.InterfaceId, ETIntersectSelectedCommand.EventsId)> _
-<Guid("fa212156-725e-447c-a44f-a7e3823f8fcf")> _
-<ClassInterface(ClassInterfaceType.None)> _
 <ProgId("CytaRen.ETIntersectSelectedCommand")> _
 Public NotInheritable Class ETIntersectSelectedCommand
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
@@ -84,7 +82,7 @@ Public NotInheritable Class ETIntersectSelectedCommand
     Public Overrides Sub OnCreate(ByVal hook As Object)
 
         Try
-            StringTables.aoinitlib()
+            StringTables.Initialize()
             ' When the weighted sum of these table entries is not 28, the command stays disabled
             ' and never hooks the editor.
             If (2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)) <> 28 Then
@@ -126,7 +124,7 @@ Public NotInheritable Class ETIntersectSelectedCommand
     End Property
     Private Sub SetEnable()
         Try
-            g_bEnabled = LayerUtilities.FirstPrivilege(StringTable.GetString(3024))
+            g_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch ex As Exception
             g_bEnabled = False
             MsgBox("blo Error, perhatikan call stack!" & vbCrLf & "Error Number: " & Err.Number & vbCrLf & "Error Description: " & Err.Description & vbCrLf & "Error Source: " & Err.Source & vbCrLf & "Actor: InsertVertex.SetEnable", , Nothing)
@@ -135,7 +133,7 @@ Public NotInheritable Class ETIntersectSelectedCommand
 
     Private Sub m_pEditorEvents_OnStartEditing()
         Try
-            g_bEnabled = LayerUtilities.FirstPrivilege(StringTable.GetString(3024))
+            g_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch ex As Exception
             MsgBox("blo Error, perhatikan call stack!" & vbCrLf & "Error Number: " & Err.Number & vbCrLf & "Error Description: " & Err.Description & vbCrLf & "Error Source: " & Err.Source & vbCrLf & "Actor: InsertVertex.OnStartEditing", , Nothing)
         End Try
@@ -172,7 +170,7 @@ Public NotInheritable Class ETIntersectSelectedCommand
 
             ' A Nothing cursor means there is no selection to work on. That case returns below
             ' before any edit operation is started.
-            pFCursor = LayerUtilities.GetSelectedFeatures(intPolyClass, pFL, StringTable.GetString(474))
+            pFCursor = LayerUtilities.ET_GetFeatureCursorFromLayer(intPolyClass, pFL, StringTable.GetString(474))
 
             If pFCursor Is Nothing Then
                 MsgBox("No features selected", , Nothing)

@@ -54,13 +54,13 @@ Public NotInheritable Class ETMergePolygons
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
         ' Unregister must build the same key from the same format string and GUID, or the category
         ' entry stays behind.
-        Dim regKey As String = String.Format(StringTable.avy(1), registerType.GUID)
+        Dim regKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
         ' Registers with the map commands category so the tool can be added to toolbars and menus.
         MxCommands.Register(regKey)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim regKey As String = String.Format(StringTable.avy(1), registerType.GUID)
+        Dim regKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Unregister(regKey)
     End Sub
 #End Region
@@ -89,11 +89,11 @@ Public NotInheritable Class ETMergePolygons
     Public Sub New()
 
         ' All captions come from StringTable. The message and the tooltip share one entry.
-        MyBase.m_category = StringTable.avy(71)
-        MyBase.m_caption = StringTable.avy(89421)
-        MyBase.m_message = StringTable.avy(89450)
-        MyBase.m_toolTip = StringTable.avy(89450)
-        MyBase.m_name = StringTable.avy(89702)
+        MyBase.m_category = StringTable.GetString(71)
+        MyBase.m_caption = StringTable.GetString(89421)
+        MyBase.m_message = StringTable.GetString(89450)
+        MyBase.m_toolTip = StringTable.GetString(89450)
+        MyBase.m_name = StringTable.GetString(89702)
         MyBase.m_helpID = 1038
         MyBase.m_helpFile = AppContext.HelpFilePath
         MyBase.m_bitmap = ToolImageResources.merge_polygons1
@@ -104,7 +104,7 @@ Public NotInheritable Class ETMergePolygons
             myStream = New IO.MemoryStream(ToolImageResources.sel_new1)
             m_cursor = New System.Windows.Forms.Cursor(myStream)
         Catch ex As Exception
-            Dim result As MsgBoxResult = MsgBox(Err.Description & StringTable.avy(5160), MsgBoxStyle.OkOnly)
+            Dim result As MsgBoxResult = MsgBox(Err.Description & StringTable.GetString(5160), MsgBoxStyle.OkOnly)
         End Try
 
         '====================================================
@@ -116,7 +116,7 @@ Public NotInheritable Class ETMergePolygons
             '================
             'Provera kljuca
             '================
-            StringTables.mf()
+            StringTables.Initialize()
             ' If the check fails, the tool is disabled and returns before the hook is stored. In
             ' that case AppContext.MxApplication and pEditor are not set here.
             If StringTables.IntTableA(5) * 2 + StringTables.IntTableA(2) + StringTables.IntTableA(9) + StringTables.IntTableA(8) * 2 <> 28 Then
@@ -132,7 +132,7 @@ Public NotInheritable Class ETMergePolygons
                 ' there.
                 AppContext.MxApplication = CType(hook, IMxApplication)
 
-                pEditor = EditorAccess.io()
+                pEditor = EditorAccess.GetEditor()
 
                 ' Set up interfaces & Events
                 m_pEditorEvents = CType(pEditor, Editor)
@@ -141,7 +141,7 @@ Public NotInheritable Class ETMergePolygons
             Else : MyBase.m_enabled = False
             End If
         Catch ex As Exception
-            Dim result As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.avy(71))
+            Dim result As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.GetString(71))
         End Try
     End Sub
 
@@ -158,29 +158,29 @@ Public NotInheritable Class ETMergePolygons
         Try
             ' On error Provera1 forces the tool disabled. Provera2 keeps the previous enabled
             ' state.
-            m_enabled = LayerUtilities.lh(StringTable.avy(1992), False, False)
+            m_enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
         Catch
             m_enabled = False
-            Dim result As MsgBoxResult = MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(4492), MsgBoxStyle.OkOnly)
+            Dim result As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4492), MsgBoxStyle.OkOnly)
         End Try
     End Sub
     Private Sub Provera2()
         Try
-            m_enabled = LayerUtilities.lh(StringTable.avy(1992), False, False)
+            m_enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
         Catch
-            Dim result As MsgBoxResult = MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(4575), MsgBoxStyle.OkOnly)
+            Dim result As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575), MsgBoxStyle.OkOnly)
         End Try
     End Sub
     Private Sub MapPaint(ByVal pDisplay As IDisplay, ByVal DrawPhase As esriViewDrawPhase)
         Try
             ' The flag is switched right after the refresh, so one change causes only one refresh.
-            If m_sPromena = StringTable.avy(94) Then
+            If m_sPromena = StringTable.GetString(94) Then
                 m_pActiveView.Refresh()
-                m_sPromena = StringTable.avy(101)
+                m_sPromena = StringTable.GetString(101)
                 Exit Sub
             End If
         Catch
-            Dim result As MsgBoxResult = MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(4644), MsgBoxStyle.OkOnly)
+            Dim result As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4644), MsgBoxStyle.OkOnly)
         End Try
     End Sub
 
@@ -220,10 +220,10 @@ Public NotInheritable Class ETMergePolygons
             env.Expand(1.1, 1.1, True)
             Select Case keyCode
                 Case CInt(System.Windows.Forms.Keys.S)
-                    sl = ArcObjectHelpers.fd(env)
+                    sl = ArcObjectHelpers.ComputeExtentTolerance(env)
                 Case CInt(System.Windows.Forms.Keys.A)
                     action_modal = SettingsAccess.Settings.Extend_Action
-                    action_modal = udFormShow.getModalResult(StringTable.avy(86640), StringTable.avy(1117), action_modal, env, StringTable.avy(86671))
+                    action_modal = udFormShow.getModalResult(StringTable.GetString(86640), StringTable.GetString(1117), action_modal, env, StringTable.GetString(86671))
                     ' An empty result means the prompt was cancelled. The stored setting is then
                     ' left unchanged and nothing is saved.
                     If Len(action_modal) = 0 Then
@@ -234,7 +234,7 @@ Public NotInheritable Class ETMergePolygons
                     End If
             End Select
         Catch
-            Dim result As MsgBoxResult = MsgBox(Err.Description & StringTable.avy(106), MsgBoxStyle.OkOnly)
+            Dim result As MsgBoxResult = MsgBox(Err.Description & StringTable.GetString(106), MsgBoxStyle.OkOnly)
         End Try
     End Sub
 
@@ -251,7 +251,7 @@ Public NotInheritable Class ETMergePolygons
             End If
             Exit Sub
         Catch ex As Exception
-            Dim result As MsgBoxResult = MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(443), MsgBoxStyle.OkOnly)
+            Dim result As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(443), MsgBoxStyle.OkOnly)
             Exit Sub
         End Try
     End Sub
@@ -267,7 +267,7 @@ Public NotInheritable Class ETMergePolygons
             m_pFeedback.Start(m_pDisplayTransformation.ToMapPoint(X, Y))
             m_pPt = m_pDisplayTransformation.ToMapPoint(X, Y)
         Catch
-            Dim result As MsgBoxResult = MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(4711), MsgBoxStyle.OkOnly)
+            Dim result As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4711), MsgBoxStyle.OkOnly)
         Finally
         End Try
     End Sub
@@ -292,7 +292,7 @@ Public NotInheritable Class ETMergePolygons
             ' Tracking is cleared first, so an error below does not leave OnMouseMove moving a
             ' feedback that has already stopped.
             bTracking = False
-            bGreska = ArcObjectHelpers.fj(pEditor)
+            bGreska = ArcObjectHelpers.ET_IsValidCurrEditSession(pEditor)
             '=================================================
             ' Active view is the Map or PageLayout in which we are working
             '=================================================
@@ -333,11 +333,11 @@ Public NotInheritable Class ETMergePolygons
             lngError = 4
             ' Only result 2 allows the merge. Any other result shows a message and exits before
             ' StartOperation, so no edit operation is opened.
-            lngErr = LayerUtilities.lj(pFeedbackLine, pFeatureClassNext, pSpatialReference, StringTable.avy(266))
+            lngErr = LayerUtilities.ET_GetFeatureCountByGeometry(pFeedbackLine, pFeatureClassNext, pSpatialReference, StringTable.GetString(266))
             Select Case lngErr
                 Case 2
                 Case Else
-                    Dim result As MsgBoxResult = MsgBox(StringTable.avy(89246), MsgBoxStyle.OkOnly)
+                    Dim result As MsgBoxResult = MsgBox(StringTable.GetString(89246), MsgBoxStyle.OkOnly)
                     Exit Sub
             End Select
             lngError = 5
@@ -349,12 +349,12 @@ Public NotInheritable Class ETMergePolygons
             bGreska = PolygonBuilder.dq(m_pFLayer, m_pPt, m_pPt2, pInvalidArea, CType(AppContext.MxApplication, AppRef))
 
             lngError = 7
-            pEditor.StopOperation(StringTable.avy(89388))
+            pEditor.StopOperation(StringTable.GetString(89388))
             TableWindowHelper.ET_RefreshTable(m_pFLayer)
             ' Invalidating all screen caches redraws the merged polygons on every cache layer.
             pInvalidArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
         Catch
-            Dim result As MsgBoxResult = MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(86944) & lngError, MsgBoxStyle.OkOnly)
+            Dim result As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(86944) & lngError, MsgBoxStyle.OkOnly)
         Finally
             ' COM references to the document, map and cursor are released explicitly. The other
             ' locals are only set to Nothing.

@@ -42,12 +42,12 @@ Public NotInheritable Class ETMiscToolbar
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
         ' Same key format as the tools, but registered in the command bars category, so the
         ' application lists this class as a toolbar.
-        Dim regKey As String = String.Format(StringTable.avy(1), registerType.GUID)
+        Dim regKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommandBars.Register(regKey)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim regKey As String = String.Format(StringTable.avy(1), registerType.GUID)
+        Dim regKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommandBars.Unregister(regKey)
     End Sub
 #End Region
@@ -56,23 +56,23 @@ Public NotInheritable Class ETMiscToolbar
     Public Sub New()
         ' Items appear in the order they are added. Each entry must resolve to a registered
         ' command, or that slot cannot be created.
-        MyBase.AddItem(StringTable.avy(75567))
-        MyBase.AddItem(StringTable.avy(75626))
-        MyBase.AddItem(StringTable.avy(75689))
+        MyBase.AddItem(StringTable.GetString(75567))
+        MyBase.AddItem(StringTable.GetString(75626))
+        MyBase.AddItem(StringTable.GetString(75689))
         ' BeginGroup puts a separator before the next item. This gives groups of three, three,
         ' four and two commands.
         MyBase.BeginGroup()
-        MyBase.AddItem(StringTable.avy(75738))
-        MyBase.AddItem(StringTable.avy(75791))
-        MyBase.AddItem(StringTable.avy(75844))
+        MyBase.AddItem(StringTable.GetString(75738))
+        MyBase.AddItem(StringTable.GetString(75791))
+        MyBase.AddItem(StringTable.GetString(75844))
         MyBase.BeginGroup()
-        MyBase.AddItem(StringTable.avy(75909))
-        MyBase.AddItem(StringTable.avy(75968))
-        MyBase.AddItem(StringTable.avy(76021))
-        MyBase.AddItem(StringTable.avy(76078))
+        MyBase.AddItem(StringTable.GetString(75909))
+        MyBase.AddItem(StringTable.GetString(75968))
+        MyBase.AddItem(StringTable.GetString(76021))
+        MyBase.AddItem(StringTable.GetString(76078))
         MyBase.BeginGroup()
-        MyBase.AddItem(StringTable.avy(76129))
-        MyBase.AddItem(StringTable.avy(76198))
+        MyBase.AddItem(StringTable.GetString(76129))
+        MyBase.AddItem(StringTable.GetString(76198))
     End Sub
 
     ' This function returns the display name of the toolbar
@@ -80,13 +80,13 @@ Public NotInheritable Class ETMiscToolbar
         Get
             ' Caption is only the display text. The toolbar is identified by Name, so Name must
             ' not change between releases.
-            Return StringTable.avy(75503)
+            Return StringTable.GetString(75503)
         End Get
     End Property
     Public Overrides ReadOnly Property Name() As String
         ' unique identifier of the toolbar  must be unique across application
         Get
-            Return StringTable.avy(75540)
+            Return StringTable.GetString(75540)
         End Get
     End Property
 

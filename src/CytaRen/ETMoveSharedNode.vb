@@ -113,7 +113,7 @@ Public NotInheritable Class ETMoveSharedNode
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.ET_GetLicense()
+            StringTables.Initialize()
 
             ' When this sum is not 28, the tool stays disabled and OnCreate returns before the
             ' editor, events and snap environment are stored.
@@ -126,7 +126,7 @@ Public NotInheritable Class ETMoveSharedNode
                 ' Store the hook (application object: ArcMap) for other procedures to use
                 If TypeOf hook Is IMxApplication Then
                     AppContext.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
-                    m_Editor = EditorAccess.ET_GetBTN_GetEditor()
+                    m_Editor = EditorAccess.GetEditor()
 
                     ' Assigning to the WithEvents field hooks up the current-task handler that
                     ' sets m_EnabledCached.
@@ -163,7 +163,7 @@ Public NotInheritable Class ETMoveSharedNode
 
     Private Sub Get_CurrentLayerMakeup()
         Try
-            m_EnabledCached = LayerUtilities.ET_CheckEditSessionActive(StringTable.GetString(4483))
+            m_EnabledCached = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
 
             If m_EnabledCached Then
 
@@ -196,7 +196,7 @@ Public NotInheritable Class ETMoveSharedNode
     ''' </summary>
     Private Sub m_pEditorEvents_OnCurrentFeatureChanged() Handles m_pEditorEvents.OnCurrentTaskChanged
         Try
-            m_EnabledCached = LayerUtilities.ET_CheckEditSessionActive(StringTable.GetString(4483))
+            m_EnabledCached = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
 
             If m_EnabledCached Then
 
@@ -315,7 +315,7 @@ Public NotInheritable Class ETMoveSharedNode
         Dim pRubberBand As IRubberBand
 
         Try
-            pEditor = EditorAccess.ET_GetBTN_GetEditor()
+            pEditor = EditorAccess.GetEditor()
             m_MouseDown = True
 
             Dim bFiltered As Boolean
@@ -346,7 +346,7 @@ Public NotInheritable Class ETMoveSharedNode
             pEnv.SpatialReference = pMap.SpatialReference
             pEnv.Project(pISR)     'align search geometry with dataset coordinate system
 
-            nHit = LayerUtilities.ET_CountSharedFeature(pEnv, pFeatureClass, pISR, StringTable.GetString(266))
+            nHit = LayerUtilities.ET_GetFeatureCountByGeometry(pEnv, pFeatureClass, pISR, StringTable.GetString(266))
 
             ' With no shared feature under the cursor, the anchor and modes are cleared and the
             ' view is refreshed so the drawn anchor disappears.
@@ -358,7 +358,7 @@ Public NotInheritable Class ETMoveSharedNode
                 Exit Sub
             End If
 
-            pUnsplitCursor = LayerUtilities.ET_GetSharedFeature(pEnv, pFeatureClass, pISR, StringTable.GetString(266), StringTable.GetString(287))
+            pUnsplitCursor = LayerUtilities.ET_SearchByGeometry(pEnv, pFeatureClass, pISR, StringTable.GetString(266), StringTable.GetString(287))
 
             pDicShared = New Dictionary(Of Integer, String)
             pPts = New Multipoint

@@ -47,11 +47,11 @@ Public NotInheritable Class ETOffsetDouble
 #Region "Class Functions"
     Public Sub New()
 
-        MyBase.m_category = StringTable.disptxt(71)
-        MyBase.m_caption = StringTable.disptxt(90459)
-        MyBase.m_message = StringTable.disptxt(90494)
-        MyBase.m_toolTip = StringTable.disptxt(90638)
-        MyBase.m_name = StringTable.disptxt(91078)
+        MyBase.m_category = StringTable.GetString(71)
+        MyBase.m_caption = StringTable.GetString(90459)
+        MyBase.m_message = StringTable.GetString(90494)
+        MyBase.m_toolTip = StringTable.GetString(90638)
+        MyBase.m_name = StringTable.GetString(91078)
         ' A failure to load the help path, bitmap or cursor is ignored, so the tool is still
         ' constructed.
         Try
@@ -78,12 +78,12 @@ Public NotInheritable Class ETOffsetDouble
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
         ' The registry key is built from the type's GUID, so register and unregister must use the
         ' same format string.
-        Dim strRegKey As String = String.Format(StringTable.disptxt(1), registerType.GUID)
+        Dim strRegKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Register(strRegKey)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim strRegKey As String = String.Format(StringTable.disptxt(1), registerType.GUID)
+        Dim strRegKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Unregister(strRegKey)
     End Sub
 #End Region
@@ -96,7 +96,7 @@ Public NotInheritable Class ETOffsetDouble
     ''' <param name="hook">Instance of the application</param>
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.modI2()
+            StringTables.Initialize()
 
             ' If this sum of table values is not 28, the tool stays disabled and returns before
             ' the editor is hooked, so no editor events ever arrive.
@@ -115,7 +115,7 @@ Public NotInheritable Class ETOffsetDouble
                     ' The tool starts enabled only if an edit session is already running and the
                     ' layer exists.
                     If m_Editor.EditState = esriEditState.esriStateEditing Then
-                        m_blnEnabled = LayerUtilities.CheckLayerExist(StringTable.disptxt(3024))
+                        m_blnEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
                     End If
                     MyBase.m_enabled = m_blnEnabled
                 Else
@@ -124,7 +124,7 @@ Public NotInheritable Class ETOffsetDouble
             End If
         Catch
             Dim strErrDes As String = Err.Description
-            Dim Answer As MsgBoxResult = MsgBox(strErrDes, MsgBoxStyle.OkOnly, StringTable.disptxt(71))
+            Dim Answer As MsgBoxResult = MsgBox(strErrDes, MsgBoxStyle.OkOnly, StringTable.GetString(71))
         End Try
     End Sub
 
@@ -140,23 +140,23 @@ Public NotInheritable Class ETOffsetDouble
 
     Private Sub FrmETOffsetDoubleLoad()
         Try
-            m_blnEnabled = LayerUtilities.CheckLayerExist(StringTable.disptxt(3024))
+            m_blnEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch
             m_blnEnabled = False
             Dim sA As String
             Dim Answer As MsgBoxResult
-            sA = StringTable.disptxt(339) & Err.Number & StringTable.disptxt(352) & Err.Description & StringTable.disptxt(357) & Err.Source & StringTable.disptxt(4492)
+            sA = StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4492)
             Answer = MsgBox(sA)
         End Try
     End Sub
 
     Private Sub m_pEditorEvents_OnCreateFeature() Handles m_pEditorEvents.OnCreateFeature
         Try
-            m_blnEnabled = LayerUtilities.CheckLayerExist(StringTable.disptxt(3024))
+            m_blnEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch
             Dim sA As String
             Dim Answer As MsgBoxResult
-            sA = StringTable.disptxt(339) & Err.Number & StringTable.disptxt(352) & Err.Description & StringTable.disptxt(357) & Err.Source & StringTable.disptxt(4575)
+            sA = StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575)
             Answer = MsgBox(sA)
         End Try
     End Sub
@@ -166,15 +166,15 @@ Public NotInheritable Class ETOffsetDouble
         Try
             ' The refresh runs only while the status holds the first value, and then the status
             ' changes, so the redraw it causes does not refresh again.
-            If m_strSketchStatus = StringTable.disptxt(94) Then
+            If m_strSketchStatus = StringTable.GetString(94) Then
                 m_pActview.Refresh()
-                m_strSketchStatus = StringTable.disptxt(101)
+                m_strSketchStatus = StringTable.GetString(101)
             End If
 
         Catch
             Dim sA As String
             Dim Answer As MsgBoxResult
-            sA = StringTable.disptxt(339) & Err.Number & StringTable.disptxt(352) & Err.Description & StringTable.disptxt(357) & Err.Source & StringTable.disptxt(4644)
+            sA = StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4644)
             Answer = MsgBox(sA)
         End Try
     End Sub
@@ -214,7 +214,7 @@ Public NotInheritable Class ETOffsetDouble
                 Case 83
 
                     user_dist = SettingsAccess.Settings.OffDist
-                    user_dist = ap.getModalResult(StringTable.disptxt(90275), CStr(user_dist), StringTable.disptxt(6779), False, pEnv)
+                    user_dist = ap.getModalResult(StringTable.GetString(90275), CStr(user_dist), StringTable.GetString(6779), False, pEnv)
                     ' Only a positive distance is saved; zero or a negative value leaves the
                     ' stored default unchanged.
                     If user_dist > 0 Then
@@ -223,7 +223,7 @@ Public NotInheritable Class ETOffsetDouble
                     End If
             End Select
         Catch
-            Dim Answer As MsgBoxResult = MsgBox(Err.Description & StringTable.disptxt(106), MsgBoxStyle.OkOnly)
+            Dim Answer As MsgBoxResult = MsgBox(Err.Description & StringTable.GetString(106), MsgBoxStyle.OkOnly)
         End Try
     End Sub
 
@@ -251,7 +251,7 @@ Public NotInheritable Class ETOffsetDouble
             Dim Answer As MsgBoxResult
             pEditor = EditorAccess.GetEditor()
             Me.m_DoSketch = True
-            Dim editorReady As Boolean = ArcObjectHelpers.CheckEditor(pEditor)
+            Dim editorReady As Boolean = ArcObjectHelpers.ET_IsValidCurrEditSession(pEditor)
             Dim pApp As IApplication = DirectCast(AppContext.MxApplication, IApplication)
             pMxDoc = DirectCast(pApp.Document, IMxDocument)
             pMap = pMxDoc.FocusMap
@@ -279,9 +279,9 @@ Public NotInheritable Class ETOffsetDouble
             ' the default. A zero or negative answer aborts, and an accepted value becomes the new
             ' default. Otherwise the stored OffDist is used without a prompt.
             If bParallelOffsetEach = True Then
-                dDist = t_pApp.getModalResult(StringTable.disptxt(90275), CStr(dDist), StringTable.disptxt(6779), False, pEnvelope)
+                dDist = t_pApp.getModalResult(StringTable.GetString(90275), CStr(dDist), StringTable.GetString(6779), False, pEnvelope)
                 If dDist <= 0 Then
-                    Answer = MsgBox(StringTable.disptxt(90306))
+                    Answer = MsgBox(StringTable.GetString(90306))
                     Exit Sub
                 End If
                 SettingsAccess.Settings.OffDist = dDist
@@ -297,7 +297,7 @@ Public NotInheritable Class ETOffsetDouble
             ElseIf SettingsAccess.Settings.OffRound = True Then
                 JoinType = 8
             Else
-                Answer = MsgBox(StringTable.disptxt(90377))
+                Answer = MsgBox(StringTable.GetString(90377))
                 Exit Sub
             End If
             pDT = DirectCast(pFeatClass, IGeoDataset)
@@ -308,7 +308,7 @@ Public NotInheritable Class ETOffsetDouble
             pEnvelope.SpatialReference = pOutSpatRef
             pEnvelope.Project(pInSpatRef)
             Dim featurecount As Integer
-            featurecount = LayerUtilities.GetSelectedFeatureCountByLyr(pEnvelope, pFeatClass, pInSpatRef, StringTable.disptxt(266))
+            featurecount = LayerUtilities.ET_GetFeatureCountByGeometry(pEnvelope, pFeatClass, pInSpatRef, StringTable.GetString(266))
             ' An empty selection exits before StartOperation, so no empty operation reaches the
             ' undo stack.
             If featurecount <= 0 Then Exit Sub
@@ -324,10 +324,10 @@ Public NotInheritable Class ETOffsetDouble
                 b_isshift = False
             End If
             'Get the Selected Features
-            If LayerUtilities.GetLayerTyp(pFeatClass) = StringTable.disptxt(19950) Then
-                pDelFCursor = LayerUtilities.GetSelectedFeaturesAsCursor(pEnvelope, pFeatClass, pInSpatRef, StringTable.disptxt(266), StringTable.disptxt(287))
+            If LayerUtilities.GetGeometryTypeName(pFeatClass) = StringTable.GetString(19950) Then
+                pDelFCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFeatClass, pInSpatRef, StringTable.GetString(266), StringTable.GetString(287))
             Else
-                pDelFCursor = LayerUtilities.GetSelectedFeaturesAsCursor(pEnvelope, pFeatClass, pInSpatRef, StringTable.disptxt(266), StringTable.disptxt(474))
+                pDelFCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFeatClass, pInSpatRef, StringTable.GetString(266), StringTable.GetString(474))
             End If
             ' All offset copies are made between StartOperation and StopOperation, so they undo as
             ' one named step.
@@ -338,13 +338,13 @@ Public NotInheritable Class ETOffsetDouble
                                                            pOutSpatRef, DirectCast(AppContext.MxApplication, AppRef))
             ' -2 invalidates all screen caches for the area collected by ET_OffsetDouble.
             pInvalidArea.Invalidate(-2)
-            pEditor.StopOperation(StringTable.disptxt(90426))
+            pEditor.StopOperation(StringTable.GetString(90426))
             TableWindowHelper.ET_RefreshTable(pFeatLayer)
 
         Catch
             Dim sA As String
             Dim Answer As MsgBoxResult
-            sA = StringTable.disptxt(339) & Err.Number & StringTable.disptxt(352) & Err.Description & StringTable.disptxt(357) & Err.Source & StringTable.disptxt(1214)
+            sA = StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(1214)
             Answer = MsgBox(sA)
         Finally
             ' These COM references are released on every path out of the method, including the
@@ -375,7 +375,7 @@ Public NotInheritable Class ETOffsetDouble
             m_MouseX = X
             m_MouseY = Y
         Catch ex As Exception
-            Dim sA As String = StringTable.disptxt(339) & Err.Number & StringTable.disptxt(352) & Err.Description & StringTable.disptxt(357) & Err.Source & StringTable.disptxt(4754)
+            Dim sA As String = StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4754)
             Dim Answer As MsgBoxResult = MsgBox(sA)
         End Try
     End Sub

@@ -95,7 +95,7 @@ Namespace CytaRen
 
         Public Overrides Sub OnCreate(ByVal hook As Object)
             Try
-                StringTables.LoadTables()
+                StringTables.Initialize()
                 ' If this sum of table values is not 28, the tool stays disabled and hook handling
                 ' is skipped.
                 If (2 * StringTables.IntTableA(5)) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + (2 * StringTables.IntTableA(8)) <> 23 + 5 Then
@@ -116,7 +116,7 @@ Namespace CytaRen
                         ' otherwise it stays False until OnStartEditing.
                         Select Case Me.m_pEditor.EditState
                             Case ESRI.ArcGIS.Editor.esriEditState.esriStateEditing
-                                m_bEnabled = LayerUtilities.CheckEditLayerType(StringTable.GetString(3024))
+                                m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
                         End Select
 
                         m_enabled = Me.m_bEnabled
@@ -145,7 +145,7 @@ Namespace CytaRen
 
         Private Sub m_pEditorEvents_OnCurrentTaskChanged() Handles m_pEditorEvents.OnCurrentTaskChanged
             Try
-                Me.m_bEnabled = LayerUtilities.CheckEditLayerType(StringTable.GetString(3024))
+                Me.m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
             Catch ex As Exception
                 Me.m_bEnabled = False
                 MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4492))
@@ -155,7 +155,7 @@ Namespace CytaRen
 
         Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
             Try
-                Me.m_bEnabled = LayerUtilities.CheckEditLayerType(StringTable.GetString(3024))
+                Me.m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
             Catch ex As Exception
                 MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575))
             End Try
@@ -294,7 +294,7 @@ Namespace CytaRen
                 ' This is cleared first so later moves stop driving the feedback even if the rest
                 ' of this handler fails.
                 Me.m_bMouseDown = False
-                Dim bSelectionOk As Boolean = ArcObjectHelpers.CheckEditSelection(Me.m_pEditor)
+                Dim bSelectionOk As Boolean = ArcObjectHelpers.ET_IsValidCurrEditSession(Me.m_pEditor)
                 ' lStep records how far the handler got and is appended to the error message.
                 lStep = 1
                 Dim bExtend As Boolean
@@ -343,7 +343,7 @@ Namespace CytaRen
 
                 ' Exactly one feature must cross the drag line; none or several ends here, before
                 ' any edit operation is opened.
-                Dim lCount As Long = LayerUtilities.CountSelectedByLine(pSearchLine, pFeatureClass, pLayerSpatialRef, StringTable.GetString(266))
+                Dim lCount As Long = LayerUtilities.ET_GetFeatureCountByGeometry(pSearchLine, pFeatureClass, pLayerSpatialRef, StringTable.GetString(266))
                 Select Case lCount
                     Case 1
                     Case Else
@@ -410,7 +410,7 @@ Namespace CytaRen
                 lStep = 3
                 ' The cursor is opened with the same search line and filter value as the count
                 ' above, so it should return the one feature counted.
-                pFeatureCursor = LayerUtilities.SearchByLine(pSearchLine, pFeatureClass, pLayerSpatialRef, StringTable.GetString(266), StringTable.GetString(474))
+                pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pSearchLine, pFeatureClass, pLayerSpatialRef, StringTable.GetString(266), StringTable.GetString(474))
 
                 pMouseCursor = New MouseCursor
                 pMouseCursor.SetCursor(2)

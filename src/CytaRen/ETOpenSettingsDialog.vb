@@ -60,7 +60,7 @@ Public NotInheritable Class ETOpenSettingsDialog
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.InitIntTableA()
+            StringTables.Initialize()
             ' Unless this sum of IntTableA entries equals 28, the command stays disabled and the
             ' hook is not stored.
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
@@ -91,7 +91,7 @@ Public NotInheritable Class ETOpenSettingsDialog
     ''' </summary>
     Public ReadOnly Property hWnd() As Integer Implements IToolControl.hWnd
         Get
-            StringTables.InitIntTableB()
+            StringTables.Initialize()
             If 2 * StringTables.IntTableB(5) + StringTables.IntTableB(2) + StringTables.IntTableB(9) = 10 Then
                 Dim formHandle As Integer = AppContext.CommandForm.Handle.ToInt32()
                 hWnd = AppContext.CommandForm.ToolPanel.Handle.ToInt32()

@@ -155,7 +155,7 @@ Public NotInheritable Class ETQuickDelete
 
     Private Sub getVariable()
         Try
-            pEn = LayerUtilities.getETRegistryNumeric("ET_GeoWorks")
+            pEn = LayerUtilities.IsValidEditLayer("ET_GeoWorks")
         Catch ex As Exception
             ' On failure this resets pEn to False and disables the tool, whereas changeVariable
             ' keeps the previous value.
@@ -172,7 +172,7 @@ Public NotInheritable Class ETQuickDelete
 
     Private Sub changeVariable()
         Try
-            pEn = LayerUtilities.getETRegistryNumeric("ET_GeoWorks")
+            pEn = LayerUtilities.IsValidEditLayer("ET_GeoWorks")
         Catch ex As Exception
             Dim errN As String = CStr(Err.Number)
             Dim errDesc As String = Err.Description
@@ -248,12 +248,12 @@ Public NotInheritable Class ETQuickDelete
 
         Dim lKoorTransZeile As Integer
         Try
-            pEditor = EditorAccess.ArcMapEditor()
+            pEditor = EditorAccess.GetEditor()
 
             ' True only while the rubber band is being tracked.
             m_MouseClick = True
 
-            Dim editing As Boolean = ArcObjectHelpers.CheckEditSession(pEditor)
+            Dim editing As Boolean = ArcObjectHelpers.ET_IsValidCurrEditSession(pEditor)
 
             '----------------------------
             'Find the active view
@@ -297,7 +297,7 @@ Public NotInheritable Class ETQuickDelete
                 SelectMode = Shape_Element_INDEM
             End If
 
-            lKoorTransZeile = LayerUtilities.ET_OP_GeneralKoordinateTransformieren(pEnvelope, pFeatureClass, pSpatialReference, SelectMode)
+            lKoorTransZeile = LayerUtilities.ET_GetFeatureCountByGeometry(pEnvelope, pFeatureClass, pSpatialReference, SelectMode)
 
 
             ' A result of 0 ends the tool before the edit operation starts, so nothing is deleted
@@ -320,7 +320,7 @@ Public NotInheritable Class ETQuickDelete
 
 
 
-            pFeatureCursor = LayerUtilities.ET_OP_FillQueryFilterWithEnvelope(pEnvelope, pFeatureClass, pSpatialReference, SelectMode, PF_FeatureCursor)
+            pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFeatureClass, pSpatialReference, SelectMode, PF_FeatureCursor)
 
             'Punkt, Linie oder Flächenlayer
             mouseData = New MouseCursor
@@ -328,7 +328,7 @@ Public NotInheritable Class ETQuickDelete
             mouseData.SetCursor(2)
 
             ' Point layers pass pntTypeC, and every other geometry type passes fTypeC.
-            If LayerUtilities.ET_OP_LayerType(pFeatureClass) = pntTypeC Then
+            If LayerUtilities.GetGeometryTypeName(pFeatureClass) = pntTypeC Then
                 'Punktlayer
                 del = PolygonEditor.ET_QuickDelete(pFeatureCursor, lKoorTransZeile, pInvalidArea, pntTypeC, AppContext.MxApplication)
             Else

@@ -36,11 +36,11 @@ Namespace CytaRen
     Private m_strNbRandomPts As Integer
 
     Public Sub New()
-      MyBase.m_category = StringTable.es_ch(71)
-      MyBase.m_caption = StringTable.es_ch(9961)
-      MyBase.m_message = StringTable.es_ch(10026)
-      MyBase.m_toolTip = StringTable.es_ch(10026)
-      MyBase.m_name = StringTable.es_ch(10198)
+      MyBase.m_category = StringTable.GetString(71)
+      MyBase.m_caption = StringTable.GetString(9961)
+      MyBase.m_message = StringTable.GetString(10026)
+      MyBase.m_toolTip = StringTable.GetString(10026)
+      MyBase.m_name = StringTable.GetString(10198)
       MyBase.m_helpID = 1056
       MyBase.m_helpFile = AppContext.HelpFilePath
       MyBase.m_bitmap = ToolImageResources.random_pnt_in_pg
@@ -64,12 +64,12 @@ Namespace CytaRen
     End Sub
 
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
-      Dim strKey As String = String.Format(StringTable.es_ch(1), registerType.GUID)
+      Dim strKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
       ' This registers the tool in the ArcMap commands category so it can be added to a toolbar.
       MxCommands.Register(strKey)
     End Sub
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-      Dim strKey As String = String.Format(StringTable.es_ch(1), registerType.GUID)
+      Dim strKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
       MxCommands.Unregister(strKey)
     End Sub
 #End Region
@@ -77,7 +77,7 @@ Namespace CytaRen
     Public Overrides Sub OnCreate(ByVal hook As Object)
 
       Try
-        StringTables.ET_LoadPublicParameters()
+        StringTables.Initialize()
 
         ' The tool stays disabled unless this sum equals 28, and it exits before the hook is
         ' stored, so AppContext.MxApplication is left unset by this tool.
@@ -96,7 +96,7 @@ Namespace CytaRen
         End If
 
       Catch Ex As Exception
-        Dim s As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.es_ch(71))
+        Dim s As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.GetString(71))
       End Try
     End Sub
 
@@ -107,14 +107,14 @@ Namespace CytaRen
         ' attribute check. The result is cached in use_pubic_functions, which OnCreate reads.
         If Len(Trim(AppContext.AppSession.ET_ListeLayers.Text)) > 0 Then
 
-          Dim pFeatLayer As IFeatureLayer = LayerUtilities.ET_Search_FeatureLayer_By_Name(Trim(AppContext.AppSession.ET_ListeLayers.Text))
+          Dim pFeatLayer As IFeatureLayer = LayerUtilities.GetFeatureLayerByName(Trim(AppContext.AppSession.ET_ListeLayers.Text))
 
           If pFeatLayer Is Nothing Then
             use_pubic_functions = False
             ' Leaving here returns the default False.
             Exit Property
           End If
-          use_pubic_functions = LayerUtilities.ET_CheckLayerAttributes(StringTable.es_ch(1992), pFeatLayer)
+          use_pubic_functions = LayerUtilities.FeatureClassHasGeometry(StringTable.GetString(1992), pFeatLayer)
         Else
           use_pubic_functions = False
         End If
@@ -126,16 +126,16 @@ Namespace CytaRen
     Private Sub m_pActiveViewEvents_AfterDraw(ByVal pDisplay As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
       Try
 
-        If m_refreshactive = StringTable.es_ch(94) Then
+        If m_refreshactive = StringTable.GetString(94) Then
           ' Refresh redraws the map and raises AfterDraw again, so the flag is reset right after
           ' to stop an endless refresh loop.
           m_pActiveView.Refresh()
-          m_refreshactive = StringTable.es_ch(101)
+          m_refreshactive = StringTable.GetString(101)
         End If
 
       Catch ex As Exception
-        MsgBox(StringTable.es_ch(339) & Err.Number & StringTable.es_ch(352) _
-               & Err.Description & StringTable.es_ch(357) & Err.Source & StringTable.es_ch(4644))
+        MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) _
+               & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4644))
       End Try
     End Sub
 
@@ -159,7 +159,7 @@ Namespace CytaRen
 
       ' The prompt is seeded with the current count, which is 0 until a positive value is first
       ' accepted.
-      Dim dPC As Double = CF_Set_Parameter_Input.getModalResult(StringTable.es_ch(9919), m_strNbRandomPts, StringTable.es_ch(9946), False, pEnvelope)
+      Dim dPC As Double = CF_Set_Parameter_Input.getModalResult(StringTable.GetString(9919), m_strNbRandomPts, StringTable.GetString(9946), False, pEnvelope)
 
       If dPC > 0 Then
         ' CInt rounds half to even, so an entry of 2.5 gives 2 and 3.5 gives 4. A value above
@@ -167,7 +167,7 @@ Namespace CytaRen
         m_strNbRandomPts = CInt(dPC)
       Else
         ' A zero or negative answer keeps the previous count.
-        Dim s As MsgBoxResult = MsgBox(StringTable.es_ch(6788), MsgBoxStyle.OkOnly)
+        Dim s As MsgBoxResult = MsgBox(StringTable.GetString(6788), MsgBoxStyle.OkOnly)
         Exit Sub
       End If
 
@@ -191,22 +191,22 @@ Namespace CytaRen
           Case Asc("S")
 
             Dim CF_Set_Parameter_Input As New NumericPromptForm
-            Dim dPC As Double = CF_Set_Parameter_Input.getModalResult(StringTable.es_ch(9919), m_strNbRandomPts, StringTable.es_ch(9946), False, pEnv)
+            Dim dPC As Double = CF_Set_Parameter_Input.getModalResult(StringTable.GetString(9919), m_strNbRandomPts, StringTable.GetString(9946), False, pEnv)
 
             If dPC > 0 Then
               m_strNbRandomPts = CInt(dPC)
             Else
-              Dim s As MsgBoxResult = MsgBox(StringTable.es_ch(6788), MsgBoxStyle.OkOnly)
+              Dim s As MsgBoxResult = MsgBox(StringTable.GetString(6788), MsgBoxStyle.OkOnly)
               Exit Sub
             End If
 
           Case Keys.F2
-            AppContext.ET_ShowHelp(0, StringTable.es_ch(5969))
+            AppContext.ET_ShowHelp(0, StringTable.GetString(5969))
 
         End Select
 
       Catch ex As Exception
-        MsgBox(Err.Description & StringTable.es_ch(106))
+        MsgBox(Err.Description & StringTable.GetString(106))
       End Try
 
     End Sub
@@ -241,7 +241,7 @@ Namespace CytaRen
         'get the active layer
         Dim strNameFeatLyr As String = AppContext.AppSession.ET_ListeLayers.Text
         Dim strGroundTypeLyr As String = AppContext.AppSession.ET_ListeTypeField.Text
-        pFeatLayer = LayerUtilities.ET_Search_FeatureLayer_By_Name(strNameFeatLyr)
+        pFeatLayer = LayerUtilities.GetFeatureLayerByName(strNameFeatLyr)
 
         If pFeatLayer Is Nothing Then
           Exit Sub
@@ -272,21 +272,21 @@ Namespace CytaRen
 
         ' Features are counted first, so an empty selection exits before any cursor is opened or
         ' graphics are made.
-        Dim intNbNewGeom As Integer = LayerUtilities.ET_Get_Nb_Element_In_Envelope(pEnvelope, pFeatClass, pFeatClassSR, StringTable.es_ch(266))
+        Dim intNbNewGeom As Integer = LayerUtilities.ET_GetFeatureCountByGeometry(pEnvelope, pFeatClass, pFeatClassSR, StringTable.GetString(266))
 
         If intNbNewGeom <= 0 Then
           Exit Sub
         Else
           Dim pArea As IArea = pEnvelope
-          pFeatCursor = LayerUtilities.ET_Get_Feat_In_Envelope(pEnvelope, pFeatClass, pFeatClassSR, StringTable.es_ch(266), StringTable.es_ch(474))
+          pFeatCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFeatClass, pFeatClassSR, StringTable.GetString(266), StringTable.GetString(474))
           pMouseCursor = New MouseCursor
           pMouseCursor.SetCursor(2)
           Dim echecRandomPoint As Boolean = GraphicsGenerators.ET_RandomGraphicsPg(pFeatCursor, strGroundTypeLyr, intNbNewGeom, m_strNbRandomPts, AppContext.MxApplication)
         End If
 
       Catch ex As Exception
-        MsgBox(StringTable.es_ch(339) & Err.Number & StringTable.es_ch(352) _
-                & Err.Description & StringTable.es_ch(357) & Err.Source & StringTable.es_ch(1214))
+        MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) _
+                & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(1214))
       Finally
         ' Finally also runs on the early Exit Sub paths above, so these references are released
         ' however the method leaves.
@@ -311,7 +311,7 @@ Namespace CytaRen
         mXPos = X
         mYPos = Y
       Catch Ex As Exception
-        MsgBox(StringTable.es_ch(339) & Err.Number & StringTable.es_ch(352) & Err.Description & StringTable.es_ch(357) & Err.Source & StringTable.es_ch(4754))
+        MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4754))
       End Try
     End Sub
     Public Overrides Sub OnMouseUp(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer)

@@ -101,7 +101,7 @@ Public NotInheritable Class ETRandomPntOnPlGraphics
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.Load()
+            StringTables.Initialize()
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
                 Me.m_enabled = False
                 Exit Sub
@@ -135,11 +135,11 @@ Public NotInheritable Class ETRandomPntOnPlGraphics
                 Dim strLayer As String
                 Dim pLayer As IFeatureLayer
                 strLayer = Trim(AppContext.AppSession.txtLayerName.Text)
-                pLayer = LayerUtilities.Search_Layers(strLayer)
+                pLayer = LayerUtilities.GetFeatureLayerByName(strLayer)
                 If pLayer Is Nothing Then
                     m_bEnabled = False
                 Else
-                    m_bEnabled = LayerUtilities.Has_Storage_Rule(StringTable.GetString(4483), pLayer)
+                    m_bEnabled = LayerUtilities.FeatureClassHasGeometry(StringTable.GetString(4483), pLayer)
                 End If
             Else
                 m_bEnabled = False
@@ -274,7 +274,7 @@ Public NotInheritable Class ETRandomPntOnPlGraphics
             tmpLayer = AppContext.AppSession.txtLayerName.Text
             tmpGroup = AppContext.AppSession.txtDiscriminator.Text
 
-            g_pLayer = LayerUtilities.Search_Layers(tmpLayer)
+            g_pLayer = LayerUtilities.GetFeatureLayerByName(tmpLayer)
             If g_pLayer Is Nothing Then Exit Sub
 
             g_pFeatCls = g_pLayer.FeatureClass
@@ -296,7 +296,7 @@ Public NotInheritable Class ETRandomPntOnPlGraphics
 
             ' Counting first lets an empty rectangle exit before a cursor is opened. The count is
             ' also passed to the generator.
-            nNumber = LayerUtilities.Get_FeatureCount(g_pEnvelope, g_pFeatCls, g_pSpatialRef, StringTable.GetString(266))
+            nNumber = LayerUtilities.ET_GetFeatureCountByGeometry(g_pEnvelope, g_pFeatCls, g_pSpatialRef, StringTable.GetString(266))
             If nNumber <= 0 Then
                 Exit Sub
             End If
@@ -305,7 +305,7 @@ Public NotInheritable Class ETRandomPntOnPlGraphics
 
             ' Uses the same envelope, reference and filter string as the count, so both describe
             ' the same features.
-            g_pFeatCur = LayerUtilities.Get_FeatureCursor(g_pEnvelope, g_pFeatCls, g_pSpatialRef, StringTable.GetString(266), StringTable.GetString(474))
+            g_pFeatCur = LayerUtilities.ET_SearchByGeometry(g_pEnvelope, g_pFeatCls, g_pSpatialRef, StringTable.GetString(266), StringTable.GetString(474))
 
             g_pMouseCursor = New ESRI.ArcGIS.Framework.MouseCursor
             g_pMouseCursor.SetCursor(2)

@@ -74,7 +74,7 @@ Public NotInheritable Class ETRectangularArray
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.Load()
+            StringTables.Initialize()
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
                 Me.m_enabled = False
                 Exit Sub
@@ -108,7 +108,7 @@ Public NotInheritable Class ETRectangularArray
     ''' </summary>
     Private Sub updateEnable()
         Try
-            bNonZero = LayerUtilities.Is_Editting_Enabled(StringTable.GetString(64))
+            bNonZero = LayerUtilities.IsValidEditLayer(StringTable.GetString(64))
         Catch ex As Exception
             bNonZero = False
             MsgBox(StringTable.GetString(339) _
@@ -126,7 +126,7 @@ Public NotInheritable Class ETRectangularArray
     ''' </summary>
     Private Sub UpdateEnabledState()
         Try
-            bNonZero = LayerUtilities.Is_Editting_Enabled(StringTable.GetString(64))
+            bNonZero = LayerUtilities.IsValidEditLayer(StringTable.GetString(64))
         Catch ex As Exception
             MsgBox(StringTable.GetString(339) _
                    & CStr(Err.Number) _
@@ -208,7 +208,7 @@ Public NotInheritable Class ETRectangularArray
             gActiveSpatialReference = pGeoDset.SpatialReference
             ' g_nSearchArraySize returns the number of matches. Anything other than exactly one,
             ' including none, shows the same message and stops.
-            g_pFeatCur = LayerUtilities.Search_Features(g_nSearchArraySize, g_pFeatLayer, StringTable.GetString(287))
+            g_pFeatCur = LayerUtilities.ET_GetFeatureCursorFromLayer(g_nSearchArraySize, g_pFeatLayer, StringTable.GetString(287))
 
             If g_pFeatCur Is Nothing Then
                 MsgBox(StringTable.GetString(36958))

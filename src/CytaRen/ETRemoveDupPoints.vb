@@ -56,7 +56,7 @@ Public NotInheritable Class ETRemoveDupPoints
         m_toolTip = StringTable.GetString(104296)
         m_name = StringTable.GetString(104432)
         m_helpID = 1049
-        m_helpFile = AppContext.HelpFile
+        m_helpFile = AppContext.HelpFilePath
 
         'get the bitmap
         m_bitmap = ToolImageResources.delete_dup_points
@@ -151,7 +151,7 @@ Public NotInheritable Class ETRemoveDupPoints
         'Check for toolkit license
 
         Try
-            m_ETlngEnabled = LayerUtilities.IsLicensed(StringTable.GetString(1085))
+            m_ETlngEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(1085))
 
         Catch ex As Exception
             ' On any licence check failure the tool is treated as unlicensed.
@@ -168,7 +168,7 @@ Public NotInheritable Class ETRemoveDupPoints
         'Check for toolkit license
 
         Try
-            m_ETlngEnabled = LayerUtilities.IsLicensed(StringTable.GetString(1085))
+            m_ETlngEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(1085))
 
         Catch ex As Exception
             Dim s As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number _
@@ -228,7 +228,7 @@ Public NotInheritable Class ETRemoveDupPoints
             Select Case keyCode
                 Case System.Windows.Forms.Keys.S
                     'Select the rectangle drawn 
-                    ReturnSelectionCode = ArcObjectHelpers.SelectFeaturesViaRectangle(m_Envelope)
+                    ReturnSelectionCode = ArcObjectHelpers.ComputeExtentTolerance(m_Envelope)
 
             End Select
 
@@ -270,7 +270,7 @@ Public NotInheritable Class ETRemoveDupPoints
             m_Selecting = True
 
             Dim blnEditFeatures As Boolean
-            blnEditFeatures = ArcObjectHelpers.CheckEditFeatures(pEditor)
+            blnEditFeatures = ArcObjectHelpers.ET_IsValidCurrEditSession(pEditor)
 
             Dim pApplication As IApplication = AppContext.HookApplication
             pDoc = pApplication.Document
@@ -293,7 +293,7 @@ Public NotInheritable Class ETRemoveDupPoints
             dblTolerance = SettingsAccess.Settings.Fuzzy
             ' A setting of zero or less means no user tolerance, so the feature class's own fuzzy
             ' distance is used.
-            If dblTolerance <= 0 Then dblTolerance = ArcObjectHelpers.GetFuzzyDistance(pFeatureClass)
+            If dblTolerance <= 0 Then dblTolerance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFeatureClass)
 
             'Get the lngNoOfFeature
             tmpGeoDataset = pFeatureClass
@@ -303,14 +303,14 @@ Public NotInheritable Class ETRemoveDupPoints
             ' the count and search use.
             pEnvelope.SpatialReference = pMap.SpatialReference
             pEnvelope.Project(pSpatialReference)
-            lngNoOfFeature = LayerUtilities.CountFeatures(pEnvelope, pFeatureClass, pSpatialReference, StringTable.GetString(266))
+            lngNoOfFeature = LayerUtilities.ET_GetFeatureCountByGeometry(pEnvelope, pFeatureClass, pSpatialReference, StringTable.GetString(266))
             ' An empty area exits before StartOperation, so no empty edit is placed on the undo
             ' stack.
             If lngNoOfFeature <= 0 Then Exit Sub
             pArea = CType(pEnvelope, IArea)
             ' The tolerance is derived again at the centre of the projected rectangle, using both
             ' the class and map spatial references.
-            dblTolerance = ArcObjectHelpers.GetFuzzyDistanceArea(pArea.Centroid, dblTolerance, pSpatialReference, pMap.SpatialReference)
+            dblTolerance = ArcObjectHelpers.ET_Calculate_Point_FuzzyTolerance(pArea.Centroid, dblTolerance, pSpatialReference, pMap.SpatialReference)
 
             'Hightlight the area
             Invalid = New ESRI.ArcGIS.Carto.InvalidArea
@@ -320,7 +320,7 @@ Public NotInheritable Class ETRemoveDupPoints
             ' Everything up to StopOperation forms a single undoable edit named by string 27888.
             pEditor.StartOperation()
 
-            ppFCursor = LayerUtilities.SearchFeatures(pEnvelope, pFeatureClass, pSpatialReference, StringTable.GetString(266), StringTable.GetString(474))
+            ppFCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFeatureClass, pSpatialReference, StringTable.GetString(266), StringTable.GetString(474))
 
             ProgressBar = New MouseCursor
             ProgressBar.SetCursor(2)

@@ -58,11 +58,11 @@ Public NotInheritable Class ETRemoveDupPolylines
 
     Public Sub New()
         MyBase.New()
-        MyBase.m_category = StringTable.GetText(71)
-        MyBase.m_caption = StringTable.GetText(104467)
-        MyBase.m_message = StringTable.GetText(104520)
-        MyBase.m_toolTip = StringTable.GetText(104662)
-        MyBase.m_name = StringTable.GetText(105016)
+        MyBase.m_category = StringTable.GetString(71)
+        MyBase.m_caption = StringTable.GetString(104467)
+        MyBase.m_message = StringTable.GetString(104520)
+        MyBase.m_toolTip = StringTable.GetString(104662)
+        MyBase.m_name = StringTable.GetString(105016)
         MyBase.m_helpID = 1033
 
         MyBase.m_helpFile = AppContext.HelpFilePath
@@ -82,7 +82,7 @@ Public NotInheritable Class ETRemoveDupPolylines
         'le hook doit etre l'objet Application
         Try
             'verify the license
-            Call StringTables.VerifyLicense()
+            Call StringTables.Initialize()
 
             ' If this check fails, the tool is disabled and no editor events are wired.
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
@@ -97,14 +97,14 @@ Public NotInheritable Class ETRemoveDupPolylines
                 Else
                     'Pointage de l'application ESRI et du IEditor - Pour tous 
                     AppContext.MxApplication = hook
-                    m_ieditor = EditorAccess.ET_GiveEditor
+                    m_ieditor = EditorAccess.GetEditor
                     ' Wiring the editor here is what delivers OnStopEditing to this tool.
                     Me.m_pEditorEvents = m_ieditor
                     m_enabled = m_bEditEnabled
                 End If
             End If
         Catch
-            Dim nReturn As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.GetText(71))
+            Dim nReturn As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.GetString(71))
         End Try
     End Sub
 
@@ -130,7 +130,7 @@ Public NotInheritable Class ETRemoveDupPolylines
     Private Sub CheckEditState()
         'Check whether we have both the ID of the mark layer and an edit session
         Try
-            m_bEditEnabled = LayerUtilities.ET_GiveEditState(StringTable.GetText(3024))
+            m_bEditEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch
             m_bEditEnabled = False
             Dim nReturn As MsgBoxResult = MsgBox("Error Number is " & Err.Number & ". The Error description is " & Err.Description & ". The error source is " & Err.Source & ". in the Procedure 'CheckEditState'.", MsgBoxStyle.OkOnly, )
@@ -139,7 +139,7 @@ Public NotInheritable Class ETRemoveDupPolylines
 
     Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
-            m_bEditEnabled = LayerUtilities.ET_GiveEditState(StringTable.GetText(3024))
+            m_bEditEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch
             Dim nReturn As MsgBoxResult = MsgBox("Error Number is " & Err.Number & ". The Error description is " & Err.Description & ". The error source is " & Err.Source & ". in the Procedure 'm_pEditorEvents_OnStopEditing'.", MsgBoxStyle.OkOnly, )
         End Try
@@ -186,7 +186,7 @@ Public NotInheritable Class ETRemoveDupPolylines
 
             Select Case keyCode
                 Case System.Windows.Forms.Keys.S
-                    plFeatureCount = ArcObjectHelpers.ET_CountFeaturesFromEnvelope(pWorkingEnvelope)
+                    plFeatureCount = ArcObjectHelpers.ComputeExtentTolerance(pWorkingEnvelope)
             End Select
         Catch
             MsgBox(Err.Description & ". in the Procedure 'ET_RemoveDupPolylinesComm_OnKeyUp'", MsgBoxStyle.OkOnly, )
@@ -217,11 +217,11 @@ Public NotInheritable Class ETRemoveDupPolylines
         Dim pInvalidArea As IInvalidArea
         Dim pRubberEnvelope2 As IRubberBand
         Try
-            pIEditor = EditorAccess.ET_GiveEditor
+            pIEditor = EditorAccess.GetEditor
             ' True only while the rubber band is being tracked. It is cleared right after TrackNew
             ' returns.
             m_bCanSearch = True
-            Dim pIsEditing As Boolean = ArcObjectHelpers.ET_CheckEditor(pIEditor)
+            Dim pIsEditing As Boolean = ArcObjectHelpers.ET_IsValidCurrEditSession(pIEditor)
 
             'Instantier l'application ESRI
             Dim pMxApp As IApplication = AppContext.MxApplication
@@ -250,7 +250,7 @@ Public NotInheritable Class ETRemoveDupPolylines
             ' A zero or negative Fuzzy setting means "not set". In that case a distance is
             ' computed from the feature class.
             If pAreaSearchDistance <= 0 Then
-                pAreaSearchDistance = ArcObjectHelpers.ET_CalculateSearchingDistance(pIFeatureClass)
+                pAreaSearchDistance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pIFeatureClass)
             End If
 
             pIGeoDataset = pIFeatureClass
@@ -263,7 +263,7 @@ Public NotInheritable Class ETRemoveDupPolylines
 
             'Selection of the feature class features Intersecting the tracked Envelope
 
-            pSelectedCount = LayerUtilities.ET_SelectFeaturesIntersect(pPoly, pIFeatureClass, pISpatialReference, "mark")
+            pSelectedCount = LayerUtilities.ET_GetFeatureCountByGeometry(pPoly, pIFeatureClass, pISpatialReference, "mark")
 
             ' Nothing intersects, so no edit operation is opened.
             If pSelectedCount <= 0 Then Exit Sub
@@ -272,7 +272,7 @@ Public NotInheritable Class ETRemoveDupPolylines
             ' Runs after projection, so the centroid is in feature-class coordinates. The length
             ' is converted at that centroid because the size of a map unit can vary across the
             ' map.
-            pAreaSearchDistance = ArcObjectHelpers.ET_GiveLengthInMapUnits(pIArea.Centroid, pAreaSearchDistance, pISpatialReference, pIMap.SpatialReference)
+            pAreaSearchDistance = ArcObjectHelpers.ET_Calculate_Point_FuzzyTolerance(pIArea.Centroid, pAreaSearchDistance, pISpatialReference, pIMap.SpatialReference)
 
             pInvalidArea = New InvalidArea
             pInvalidArea.Display = pIEditor.Display
@@ -280,7 +280,7 @@ Public NotInheritable Class ETRemoveDupPolylines
             ' "Remove Duplicated Polylines". The early exits above run before this line, so a
             ' cancelled drag or an empty area adds nothing to the undo stack.
             pIEditor.StartOperation()
-            pIFeatureCursor = LayerUtilities.ETGiveFeatureCursor(pPoly, pIFeatureClass, pISpatialReference, "mark", StringTable.GetText(474))
+            pIFeatureCursor = LayerUtilities.ET_SearchByGeometry(pPoly, pIFeatureClass, pISpatialReference, "mark", StringTable.GetString(474))
 
             pMouseCursor = New MouseCursor
             pMouseCursor.SetCursor(2)

@@ -162,7 +162,7 @@ Public NotInheritable Class ETRemoveRedundant
     Private Sub IsRunning()
         'Update command enabled status based on the presence of an open Edit Session.
         Try
-            m_bEditable = LayerUtilities.EditSessionOn(StringTable.GetString(3024))
+            m_bEditable = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch ex As Exception
             m_bEditable = False
             MsgBox(StringTable.GetString(339) + CStr(Err.Number) + StringTable.GetString(352) + Err.Description + StringTable.GetString(357) + Err.Source + StringTable.GetString(4492), vbOKOnly)
@@ -173,7 +173,7 @@ Public NotInheritable Class ETRemoveRedundant
     Private Sub IsRunning2()
         'Update command enabled status based on the presence of an open Edit Session.
         Try
-            m_bEditable = LayerUtilities.EditSessionOn(StringTable.GetString(3024))
+            m_bEditable = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch ex As Exception
             MsgBox(StringTable.GetString(339) + CStr(Err.Number) + StringTable.GetString(352) + Err.Description + StringTable.GetString(357) + Err.Source + StringTable.GetString(4575), vbOKOnly)
         End Try
@@ -248,7 +248,7 @@ Public NotInheritable Class ETRemoveRedundant
             pEditor = EditorAccess.GetEditor()
 
             m_bBracketsDown = True
-            rtnDataEM = ArcObjectHelpers.CheckEditorState(pEditor)
+            rtnDataEM = ArcObjectHelpers.ET_IsValidCurrEditSession(pEditor)
             'check for critical errors first
             Dim pApp As IApplication = CogoTools.AppContext.MxApplication
 
@@ -278,7 +278,7 @@ Public NotInheritable Class ETRemoveRedundant
             pEnv.SpatialReference = pMap.SpatialReference
             pEnv.Project(pSpatialReference)
 
-            vIntBufferMapUnitsTol = LayerUtilities.GetSearchTolerance(pEnv, pFeatureClass, pSpatialReference, StringTable.GetString(266))
+            vIntBufferMapUnitsTol = LayerUtilities.ET_GetFeatureCountByGeometry(pEnv, pFeatureClass, pSpatialReference, StringTable.GetString(266))
             ' A tolerance of 1 or less ends the click without touching any feature.
             If vIntBufferMapUnitsTol <= 1 Then
                 Exit Sub
@@ -293,7 +293,7 @@ Public NotInheritable Class ETRemoveRedundant
             pEditor.StartOperation()
 
 
-            pFeatureCursor = LayerUtilities.GetFeatureCursorInEnvelope(pEnv, pFeatureClass, pSpatialReference, StringTable.GetString(266), StringTable.GetString(474))
+            pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pEnv, pFeatureClass, pSpatialReference, StringTable.GetString(266), StringTable.GetString(474))
             pMouseCursor = New MouseCursor
             pMouseCursor.SetCursor(2)
 

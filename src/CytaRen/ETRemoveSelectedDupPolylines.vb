@@ -127,7 +127,7 @@ Public NotInheritable Class ETRemoveSelectedDupPolylines
     Private Sub IsRunning()
         'Update command enabled status based on the presence of an open Edit Session.
         Try
-            m_bEditable = LayerUtilities.EditSessionOn(StringTable.GetString(3024))
+            m_bEditable = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch ex As Exception
             m_bEditable = False
             MsgBox(StringTable.GetString(339) + CStr(Err.Number) + StringTable.GetString(352) + Err.Description + StringTable.GetString(357) + Err.Source + StringTable.GetString(4492), vbOKOnly)
@@ -137,7 +137,7 @@ Public NotInheritable Class ETRemoveSelectedDupPolylines
     Private Sub IsRunning2()
         'Update command enabled status based on the presence of an open Edit Session.
         Try
-            m_bEditable = LayerUtilities.EditSessionOn(StringTable.GetString(3024))
+            m_bEditable = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch ex As Exception
             MsgBox(StringTable.GetString(339) + CStr(Err.Number) + StringTable.GetString(352) + Err.Description + StringTable.GetString(357) + Err.Source + StringTable.GetString(4575), vbOKOnly)
         End Try
@@ -179,7 +179,7 @@ Public NotInheritable Class ETRemoveSelectedDupPolylines
             pSpatialRef = pGeoDataset.SpatialReference
             ' lngNumberOfDups and the cursor are passed on together to the removal call below. The
             ' cursor covers only the duplicates found by this helper.
-            pFeatureCursor = LayerUtilities.GetDuplicatePolylineCursor(lngNumberOfDups, pFeatLayer, StringTable.GetString(287))
+            pFeatureCursor = LayerUtilities.ET_GetFeatureCursorFromLayer(lngNumberOfDups, pFeatLayer, StringTable.GetString(287))
 
             ' No cursor means there is nothing to remove. The user is told, and the method exits
             ' before any edit operation is started.

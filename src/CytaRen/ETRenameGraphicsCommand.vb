@@ -17,7 +17,7 @@ Namespace CytaRen
 ''' <summary>
 ''' Command that asks for a graphic's name and hands it to GraphicsDrawing.ChangeGraphicName.
 ''' </summary>
-<Guid("7172b338-9c4b-4c78-a611-671764e0859a"), ClassInterface(ClassInterfaceType.None), ComClass(ETRenameGraphicsCommand.ClassId, ETRenameGraphicsCommand.InterfaceId, ETRenameGraphicsCommand.EventsId), ProgId("CytaRen.ETRenameGraphicsCommand")> _
+<ComClass(ETRenameGraphicsCommand.ClassId, ETRenameGraphicsCommand.InterfaceId, ETRenameGraphicsCommand.EventsId), ProgId("CytaRen.ETRenameGraphicsCommand")> _
 Public NotInheritable Class ETRenameGraphicsCommand
     Inherits BaseCommand
 
@@ -75,7 +75,7 @@ Public NotInheritable Class ETRenameGraphicsCommand
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
             ' Check for Valid License
-            StringTables.LoadTables()
+            StringTables.Initialize()
             ' When this check fails, OnCreate returns before the hook is stored, so this command
             ' never sets AppContext.MxApplication.
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then

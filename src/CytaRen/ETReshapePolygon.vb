@@ -22,8 +22,6 @@ Namespace CytaRen
 ''' sketch and reshapes the single feature in the current edit layer that the sketch's first vertex
 ''' selects.
 ''' </summary>
-<Guid("b64d1f21-9d5b-4418-ac3a-7357266004c3")> _
-<ClassInterface(ClassInterfaceType.None)> _
 <ComClass(ETReshapePolygon.ClassId, ETReshapePolygon.InterfaceId, ETReshapePolygon.EventsId)> _
 <ProgId("CytaRen.ETReshapePolygon")> _
 Public NotInheritable Class ETReshapePolygon
@@ -127,7 +125,7 @@ Public NotInheritable Class ETReshapePolygon
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
             ' Check for Valid License
-            StringTables.LoadTables()
+            StringTables.Initialize()
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
                 ' If the license is not valid do not enable command
                 MyBase.m_enabled = False
@@ -140,14 +138,14 @@ Public NotInheritable Class ETReshapePolygon
                     ' Get reference to application
                     AppContext.MxApplication = hook
                     ' Set Editor
-                    m_editor = EditorAccess.ET_GetEditor()
+                    m_editor = EditorAccess.GetEditor()
                     ' Cast to the Editor class so editor events can be received through
                     ' m_pEditorEvents.
                     m_pEditorEvents = CType(m_editor, Editor)
                     ' If no edit session is active at creation, m_blnCommandEnabled keeps its
                     ' default of False.
                     If m_editor.EditState = esriEditState.esriStateEditing Then
-                        m_blnCommandEnabled = LayerUtilities.gET_CheckLISEdit(StringTable.GetString(1992), False, False)
+                        m_blnCommandEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
                     End If
                     ' snapping
                     m_pLastPoint = New PointClass
@@ -207,7 +205,7 @@ Public NotInheritable Class ETReshapePolygon
     ''' </summary>
     Private Sub ET_GetSketchedData()
         Try
-            m_blnCommandEnabled = LayerUtilities.gET_CheckLISEdit(StringTable.GetString(1992), False, False)
+            m_blnCommandEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
         Catch ex As Exception
             m_blnCommandEnabled = False
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4492))
@@ -220,7 +218,7 @@ Public NotInheritable Class ETReshapePolygon
     ''' </summary>
     Private Sub ET_GetSketchedData2()
         Try
-            m_blnCommandEnabled = LayerUtilities.gET_CheckLISEdit(StringTable.GetString(1992), False, False)
+            m_blnCommandEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
         Catch ex As Exception
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575))
         End Try
@@ -290,12 +288,12 @@ Public NotInheritable Class ETReshapePolygon
 
                     Dim m_priority_new As Short = SettingsAccess.Settings.Reshape_Priority
                     With pInput
-                        srRes = ArcObjectHelpers.ET_ConvStr(m_priority_new)
+                        srRes = ArcObjectHelpers.FormatPriority(m_priority_new)
                         srResult = .getModalResult(StringTable.GetString(93817), StringTable.GetString(2020), srRes, pEnvelope, StringTable.GetString(93848))
                         ' An empty answer keeps the stored priority. Otherwise the answer is
                         ' converted and narrowed to Short.
                         If Len(srResult) > 0 Then
-                            m_priority_new = ArcObjectHelpers.ET_ConvSingle(srResult)
+                            m_priority_new = ArcObjectHelpers.ParsePriority(srResult)
                             SettingsAccess.Settings.Reshape_Priority = m_priority_new
                         End If
                         ' Settings are saved whether or not a new value was entered.
@@ -446,8 +444,8 @@ Public NotInheritable Class ETReshapePolygon
 
         Try
             Dim eB As Boolean
-            pEditor = EditorAccess.ET_GetEditor()
-            eB = ArcObjectHelpers.ET_IsEditWSActive(pEditor)
+            pEditor = EditorAccess.GetEditor()
+            eB = ArcObjectHelpers.ET_IsValidCurrEditSession(pEditor)
 
             ' The priority is read at reshape time, so a change made with the A key applies to the
             ' next reshape.
@@ -489,7 +487,7 @@ Public NotInheritable Class ETReshapePolygon
                 ' The sketch's first vertex decides which feature gets reshaped.
                 newPoint = polygon.FromPoint
 
-                lSelection = LayerUtilities.ET_GetSingleSelection(newPoint, pFeatureClass, pSpatialReference, StringTable.GetString(266))
+                lSelection = LayerUtilities.ET_GetFeatureCountByGeometry(newPoint, pFeatureClass, pSpatialReference, StringTable.GetString(266))
 
                 ' Exactly one feature must be hit. For none or several, a message is shown and the
                 ' method exits before any edit operation starts.

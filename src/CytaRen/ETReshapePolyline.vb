@@ -101,7 +101,7 @@ Public NotInheritable Class ETReshapePolyline
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
 
-            CogoTools.StringTables.et_set_boolean_commands_flag()
+            CogoTools.StringTables.Initialize()
             Dim tmp_val As Integer
             ' The tool stays disabled, and the hook is not read, unless this weighted sum of table
             ' entries equals 28.
@@ -119,7 +119,7 @@ Public NotInheritable Class ETReshapePolyline
                 ' snap environment for OnMouseMove.
                 If TypeOf hook Is IMxApplication Then
                     CogoTools.AppContext.MxApplication = CType(hook, IMxApplication)   'ArcMap application
-                    m_editor = CogoTools.EditorAccess.et_editor()
+                    m_editor = CogoTools.EditorAccess.GetEditor()
                     m_pEditorEvents = m_editor
                     MyBase.m_enabled = m_enabled
                     m_MapPoint = New PointClass
@@ -144,7 +144,7 @@ Public NotInheritable Class ETReshapePolyline
 
     Private Sub set_boolean_command_flag()
         Try
-            m_enabled = CogoTools.LayerUtilities.et_is_superuser("ET_Base_Function")
+            m_enabled = CogoTools.LayerUtilities.IsValidEditLayer("ET_Base_Function")
         Catch ex As Exception
             ' Unlike reset_command_flag, a failure here disables the command. reset_command_flag
             ' leaves m_enabled unchanged on failure.
@@ -159,7 +159,7 @@ Public NotInheritable Class ETReshapePolyline
 
     Private Sub reset_command_flag()
         Try
-            m_enabled = CogoTools.LayerUtilities.et_is_superuser("ET_Base_Function")
+            m_enabled = CogoTools.LayerUtilities.IsValidEditLayer("ET_Base_Function")
         Catch ex As Exception
             MsgBox("Error Num:" & Err.Number & vbCrLf & _
                    "Error Msg:" & Err.Description & vbCrLf & _
@@ -366,7 +366,7 @@ Public NotInheritable Class ETReshapePolyline
             Dim pEtEditor As IEditor
             Dim pApp As IApplication
 
-            pEtEditor = CogoTools.EditorAccess.et_editor()
+            pEtEditor = CogoTools.EditorAccess.GetEditor()
             inflg = CogoTools.ArcObjectHelpers.ET_IsValidCurrEditSession(pEtEditor)
 
             pApp = CogoTools.AppContext.MxApplication
@@ -378,9 +378,9 @@ Public NotInheritable Class ETReshapePolyline
 
             ' The pixel tolerance is taken from the edited feature class and is used to count
             ' reshape candidates.
-            dbl_Search_Tol_Poly = CogoTools.ArcObjectHelpers.ET_Pixel_Tolerance(pFeatCls)
+            dbl_Search_Tol_Poly = CogoTools.ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFeatCls)
             'Store the current nums reshape feats
-            NumReshpFeats = CogoTools.ArcObjectHelpers.ET_GetNumReshapeFeats(dbl_Search_Tol_Poly)
+            NumReshpFeats = CogoTools.ArcObjectHelpers.GetDecimalDigits(dbl_Search_Tol_Poly)
             'storing the current snap tolerance
             dbl_Search_Tol_Point = pMxDoc.SearchTolerance
             pInvalidArea = New InvalidArea
@@ -404,14 +404,14 @@ Public NotInheritable Class ETReshapePolyline
 
                 pPolycurve.Project(pFeatLayerSpaRef)
                 'Does any existing feature intersect with this line feature?
-                NumFoundFeats = CogoTools.LayerUtilities.ET_SearchFeatureHasIntersect(pPolycurve, pFeatCls, pFeatLayerSpaRef, CogoTools.StringTable.GetString(266))
+                NumFoundFeats = CogoTools.LayerUtilities.ET_GetFeatureCountByGeometry(pPolycurve, pFeatCls, pFeatLayerSpaRef, CogoTools.StringTable.GetString(266))
 
                 ' If no feature crosses the sketch, the method leaves without starting an edit
                 ' operation, and the sketch is discarded.
                 If NumFoundFeats = 0 Then
                     Exit Sub
                 Else
-                    pFeatCursor = CogoTools.LayerUtilities.ET_Search_Feature_By_Envelope_By_Editor(pPolycurve, pFeatCls, pFeatLayerSpaRef, CogoTools.StringTable.GetString(266), CogoTools.StringTable.GetString(287))
+                    pFeatCursor = CogoTools.LayerUtilities.ET_SearchByGeometry(pPolycurve, pFeatCls, pFeatLayerSpaRef, CogoTools.StringTable.GetString(266), CogoTools.StringTable.GetString(287))
                 End If
                 'test to see if more than one intersecting featuers found
                 Select Case NumFoundFeats
@@ -427,7 +427,7 @@ Public NotInheritable Class ETReshapePolyline
                             Case 1
                                 ' Feature cursors only move forward, so the same query runs again
                                 ' before ET_GetReshFeature walks the matches.
-                                pFeatCursor = CogoTools.LayerUtilities.ET_Search_Feature_By_Envelope_By_Editor(pPolycurve, pFeatCls, pFeatLayerSpaRef, CogoTools.StringTable.GetString(266), CogoTools.StringTable.GetString(287))
+                                pFeatCursor = CogoTools.LayerUtilities.ET_SearchByGeometry(pPolycurve, pFeatCls, pFeatLayerSpaRef, CogoTools.StringTable.GetString(266), CogoTools.StringTable.GetString(287))
                                 pFeat = CogoTools.PolylineReshaper.ET_GetReshFeature(pFeatCursor, pPolycurve)
 
                             ' Either no candidate or several equally close candidates remain, so

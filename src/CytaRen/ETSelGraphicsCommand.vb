@@ -33,11 +33,11 @@ Public NotInheritable Class ETSelGraphicsCommand
 
     Public Sub New()
         MyBase.New()
-        Me.m_category = StringTable.GeoLong(71)    'localizable text 
-        Me.m_caption = StringTable.GeoLong(10771)    'localizable text
-        Me.m_message = StringTable.GeoLong(10771)    'localizable text
-        Me.m_toolTip = StringTable.GeoLong(10771)    'localizable text 
-        Me.m_name = StringTable.GeoLong(10838)
+        Me.m_category = StringTable.GetString(71)    'localizable text 
+        Me.m_caption = StringTable.GetString(10771)    'localizable text
+        Me.m_message = StringTable.GetString(10771)    'localizable text
+        Me.m_toolTip = StringTable.GetString(10771)    'localizable text 
+        Me.m_name = StringTable.GetString(10838)
         'HelpContextID
         m_helpID = 1055
         'HelpFile
@@ -61,13 +61,13 @@ Public NotInheritable Class ETSelGraphicsCommand
         Dim strSuffix As String
         ' Must match the format used in ArcGISCategoryUnregistration so the same category entry is
         ' removed.
-        strSuffix = String.Format(StringTable.GeoLong(1), registerType.GUID)
+        strSuffix = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Register(strSuffix)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
         Dim strSuffix As String
-        strSuffix = String.Format(StringTable.GeoLong(1), registerType.GUID)
+        strSuffix = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Unregister(strSuffix)
     End Sub
 #End Region
@@ -75,7 +75,7 @@ Public NotInheritable Class ETSelGraphicsCommand
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
             Dim ival As Integer
-            StringTables.GetGeoInit()
+            StringTables.Initialize()
             ' Same table check as the select tool. The command stays disabled unless the sum is
             ' 28.
             ival = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + (2 * StringTables.IntTableA(8))
@@ -98,7 +98,7 @@ Public NotInheritable Class ETSelGraphicsCommand
                 m_enabled = False
             End If
         Catch ex As Exception
-            Dim Response As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.GeoLong(71))
+            Dim Response As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.GetString(71))
             Exit Sub
         End Try
     End Sub
@@ -117,7 +117,7 @@ Public NotInheritable Class ETSelGraphicsCommand
             GraphicsDrawing.ET_PopulateGraphicsDialog()
             Exit Sub
         Catch ex As Exception
-            Dim Response As MsgBoxResult = MsgBox(StringTable.GeoLong(339) & Err.Number & StringTable.GeoLong(352) & Err.Description & StringTable.GeoLong(357) & Err.Source & StringTable.GeoLong(4275), MsgBoxStyle.OkOnly)
+            Dim Response As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4275), MsgBoxStyle.OkOnly)
             Exit Sub
         End Try
     End Sub

@@ -83,11 +83,11 @@ Namespace CytaRen
             ' when the tool is loaded.
             MyBase.New()
 
-            MyBase.m_category = StringTable.GetLocalizeString(71)
-            MyBase.m_caption = StringTable.GetLocalizeString(95659)
-            MyBase.m_message = StringTable.GetLocalizeString(95686)
-            MyBase.m_toolTip = StringTable.GetLocalizeString(95882)
-            MyBase.m_name = StringTable.GetLocalizeString(96208)
+            MyBase.m_category = StringTable.GetString(71)
+            MyBase.m_caption = StringTable.GetString(95659)
+            MyBase.m_message = StringTable.GetString(95686)
+            MyBase.m_toolTip = StringTable.GetString(95882)
+            MyBase.m_name = StringTable.GetString(96208)
             MyBase.m_helpID = 1022
             MyBase.m_helpFile = AppContext.HelpFilePath
 
@@ -152,7 +152,7 @@ Namespace CytaRen
 
         Public Overrides Sub OnCreate(ByVal hook As Object)
             Try
-                StringTables.InitializeTables()
+                StringTables.Initialize()
 
                 ' Unless this weighted sum of table entries equals 28, the tool is disabled and
                 ' the rest of setup is skipped, so no editor hookup happens.
@@ -168,7 +168,7 @@ Namespace CytaRen
 
                         AppContext.MxApplication = CType(hook, IMxApplication)
 
-                        m_pEditor = EditorAccess.ETGetIEditorFromHkHelper()
+                        m_pEditor = EditorAccess.GetEditor()
 
                         ' Casting to the coclass is what wires up m_pEditorEvents' WithEvents
                         ' handlers.
@@ -177,8 +177,8 @@ Namespace CytaRen
                         ' Layer availability is checked only when an edit session is already
                         ' active at creation time.
                         If m_pEditor.EditState = esriEditState.esriStateEditing Then
-                            Me.m_isEnabled = LayerUtilities.ETFeatureLayerExistsInDocument(StringTable.GetLocalizeString(3024)) Or _
-                                LayerUtilities.ETFeatureLayerorFeatureLayersExistInDocument(StringTable.GetLocalizeString(1992), False, False)
+                            Me.m_isEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) Or _
+                                LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
                         End If
 
                         MyBase.m_enabled = m_isEnabled
@@ -188,7 +188,7 @@ Namespace CytaRen
                     End If
                 End If
             Catch Ex As Exception
-                Dim res As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.GetLocalizeString(71))
+                Dim res As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.GetString(71))
             End Try
         End Sub
 
@@ -212,8 +212,8 @@ Namespace CytaRen
                 '*************************************
                 'Check About the Layer  selection
                 '**************************************
-                Me.m_isEnabled = LayerUtilities.ETFeatureLayerExistsInDocument(StringTable.GetLocalizeString(3024)) _
-                Or LayerUtilities.ETFeatureLayerorFeatureLayersExistInDocument(StringTable.GetLocalizeString(1992), False, False)
+                Me.m_isEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) _
+                Or LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
 
                 If Me.m_isEnabled = True Then
 
@@ -231,8 +231,8 @@ Namespace CytaRen
 
             Catch ex As Exception
                 Me.m_isEnabled = False
-                MsgBox(StringTable.GetLocalizeString(339) & Err.Number & StringTable.GetLocalizeString(352) & Err.Description _
-                    & StringTable.GetLocalizeString(357) & Err.Source & StringTable.GetLocalizeString(4492), MsgBoxStyle.OkOnly, Nothing)
+                MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description _
+                    & StringTable.GetString(357) & Err.Source & StringTable.GetString(4492), MsgBoxStyle.OkOnly, Nothing)
             End Try
 
         End Sub
@@ -247,8 +247,8 @@ Namespace CytaRen
                 '*************************************
                 'Check About the Layer  selection
                 '**************************************
-                Me.m_isEnabled = LayerUtilities.ETFeatureLayerExistsInDocument(StringTable.GetLocalizeString(3024)) _
-                Or LayerUtilities.ETFeatureLayerorFeatureLayersExistInDocument(StringTable.GetLocalizeString(1992), False, False)
+                Me.m_isEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) _
+                Or LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
 
                 If Me.m_isEnabled Then
 
@@ -263,8 +263,8 @@ Namespace CytaRen
                 End If
 
             Catch ex As Exception
-                Dim RES As MsgBoxResult = MsgBox(StringTable.GetLocalizeString(339) & Err.Number & StringTable.GetLocalizeString(352) & Err.Description _
-                    & StringTable.GetLocalizeString(357) & Err.Source & StringTable.GetLocalizeString(4575), MsgBoxStyle.OkOnly, Nothing)
+                Dim RES As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description _
+                    & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575), MsgBoxStyle.OkOnly, Nothing)
             End Try
 
         End Sub
@@ -275,14 +275,14 @@ Namespace CytaRen
         ''' </summary>
         Private Sub getStatus(ByVal display As IDisplay, ByVal viewDrawPhase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
             Try
-                If Me.m_status = StringTable.GetLocalizeString(94) Then
+                If Me.m_status = StringTable.GetString(94) Then
                     Me.m_activeView.Refresh()
-                    Me.m_status = StringTable.GetLocalizeString(101)
+                    Me.m_status = StringTable.GetString(101)
                 End If
             Catch ex As Exception
                 ' Display the error message in a box and return
-                Dim RES As MsgBoxResult = MsgBox(StringTable.GetLocalizeString(339) & Err.Number & StringTable.GetLocalizeString(352) & Err.Description _
-                    & StringTable.GetLocalizeString(357) & Err.Source & StringTable.GetLocalizeString(4644), MsgBoxStyle.OkOnly, Nothing)
+                Dim RES As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description _
+                    & StringTable.GetString(357) & Err.Source & StringTable.GetString(4644), MsgBoxStyle.OkOnly, Nothing)
             End Try
         End Sub
 
@@ -332,8 +332,8 @@ Namespace CytaRen
 
                         ' This value marks that no source layer has been chosen yet, so there is
                         ' nothing to set options for.
-                        If sourcelayerName = StringTable.GetLocalizeString(24620) Then
-                            Dim res As MsgBoxResult = MsgBox(StringTable.GetLocalizeString(24688))
+                        If sourcelayerName = StringTable.GetString(24620) Then
+                            Dim res As MsgBoxResult = MsgBox(StringTable.GetString(24688))
 
                             Exit Sub
                         End If
@@ -347,13 +347,13 @@ Namespace CytaRen
                         'get the featureClass for schema
                         Dim tfc As IFeatureClass
                         Dim fl As IFeatureLayer
-                        fl = LayerUtilities.ETFindLayerByName(sourcelayerName)
+                        fl = LayerUtilities.GetFeatureLayerByName(sourcelayerName)
                         If fl Is Nothing Then
-                            Dim res As MsgBoxResult = MsgBox(StringTable.GetLocalizeString(4039))
+                            Dim res As MsgBoxResult = MsgBox(StringTable.GetString(4039))
                             Exit Sub
 
                         ElseIf fl.Name = currentLayer.Name Then
-                            Dim res As MsgBoxResult = MsgBox(StringTable.GetLocalizeString(25299))
+                            Dim res As MsgBoxResult = MsgBox(StringTable.GetString(25299))
                             Exit Sub
                         End If
 
@@ -368,11 +368,11 @@ Namespace CytaRen
 
                                     sourcelayerName = SettingsAccess.Settings.Polyline_To_Polygon
 
-                                    newValue = frm.getModalResult(StringTable.GetLocalizeString(95535), _
-                                                                  StringTable.GetLocalizeString(1117), _
+                                    newValue = frm.getModalResult(StringTable.GetString(95535), _
+                                                                  StringTable.GetString(1117), _
                                                                   sourcelayerName, _
                                                                   tmpEnv, _
-                                                                  StringTable.GetLocalizeString(83568))
+                                                                  StringTable.GetString(83568))
 
                                     ' An empty answer means the prompt was dismissed, so the
                                     ' stored setting is kept.
@@ -385,15 +385,15 @@ Namespace CytaRen
                                     ' Priority is stored as a Short. It is turned into its display
                                     ' text for the prompt and converted back from the chosen text
                                     ' before saving.
-                                    sourcelayerName = ArcObjectHelpers.ETIntegerToPriority(CStr(SettingsAccess.Settings.Priority))
-                                    newValue = frm.getModalResult(StringTable.GetLocalizeString(95574), _
-                                                                  StringTable.GetLocalizeString(2020), _
+                                    sourcelayerName = ArcObjectHelpers.FormatPriority(CStr(SettingsAccess.Settings.Priority))
+                                    newValue = frm.getModalResult(StringTable.GetString(95574), _
+                                                                  StringTable.GetString(2020), _
                                                                   sourcelayerName, _
                                                                   tmpEnv, _
-                                                                  StringTable.GetLocalizeString(2051))
+                                                                  StringTable.GetString(2051))
 
                                     If Len(newValue) > 0 Then
-                                        SettingsAccess.Settings.Priority = CShort((ArcObjectHelpers.ETStringToPriority(newValue)))
+                                        SettingsAccess.Settings.Priority = CShort((ArcObjectHelpers.ParsePriority(newValue)))
                                     End If
                             End Select
 
@@ -402,21 +402,21 @@ Namespace CytaRen
                             Select Case tfc.ShapeType
                                 Case esriGeometryType.esriGeometryPolyline
                                     sourcelayerName = SettingsAccess.Settings.Pl_PolylineAction
-                                    newValue = frm.getModalResult(StringTable.GetLocalizeString(95599), _
-                                                                  StringTable.GetLocalizeString(1117), _
+                                    newValue = frm.getModalResult(StringTable.GetString(95599), _
+                                                                  StringTable.GetString(1117), _
                                                                   sourcelayerName, _
                                                                   tmpEnv, _
-                                                                  StringTable.GetLocalizeString(1144))
+                                                                  StringTable.GetString(1144))
                                     If Len(newValue) > 0 Then
                                         SettingsAccess.Settings.Pl_PolylineAction = newValue
                                     End If
                                 Case Else
                                     sourcelayerName = SettingsAccess.Settings.Pl_PolygonAction
-                                    newValue = frm.getModalResult(StringTable.GetLocalizeString(79309), _
-                                                                  StringTable.GetLocalizeString(1117), _
+                                    newValue = frm.getModalResult(StringTable.GetString(79309), _
+                                                                  StringTable.GetString(1117), _
                                                                   sourcelayerName, _
                                                                   tmpEnv, _
-                                                                  StringTable.GetLocalizeString(79348))
+                                                                  StringTable.GetString(79348))
                                     If Len(newValue) > 0 Then
                                         SettingsAccess.Settings.Pl_PolygonAction = newValue
                                     End If
@@ -435,28 +435,28 @@ Namespace CytaRen
                         sourcelayerName = SettingsAccess.Settings.Source_Layer
                         ' When no source is set, the prompt opens on this default entry instead of
                         ' the sentinel value.
-                        If sourcelayerName = StringTable.GetLocalizeString(24620) Then
-                            sourcelayerName = StringTable.GetLocalizeString(24661)
+                        If sourcelayerName = StringTable.GetString(24620) Then
+                            sourcelayerName = StringTable.GetString(24661)
                         End If
 
-                        newValue = fSource.getModalResult(StringTable.GetLocalizeString(25272), _
-                                                          StringTable.GetLocalizeString(9579), _
+                        newValue = fSource.getModalResult(StringTable.GetString(25272), _
+                                                          StringTable.GetString(9579), _
                                                           sourcelayerName, _
                                                           tmpEnv, _
-                                                          StringTable.GetLocalizeString(4030), False, True)
+                                                          StringTable.GetString(4030), False, True)
 
                         ' A name that doesn't match a layer exits without saving, so the previous
                         ' source stays. An empty answer resets the source to the value from entry
                         ' 4005.
                         If Len(newValue) > 0 Then
                             Dim fl As IFeatureLayer
-                            fl = LayerUtilities.ETFindLayerByName(newValue)
+                            fl = LayerUtilities.GetFeatureLayerByName(newValue)
                             If fl Is Nothing Then
                                 Exit Sub
                             End If
                             SettingsAccess.Settings.Source_Layer = newValue
                         Else
-                            SettingsAccess.Settings.Source_Layer = StringTable.GetLocalizeString(4005)
+                            SettingsAccess.Settings.Source_Layer = StringTable.GetString(4005)
                         End If
                         SettingsAccess.Settings.Save()
 
@@ -464,7 +464,7 @@ Namespace CytaRen
 
             Catch ex As Exception
 
-                Dim res As MsgBoxResult = MsgBox(Err.Description & StringTable.GetLocalizeString(106))
+                Dim res As MsgBoxResult = MsgBox(Err.Description & StringTable.GetString(106))
 
             End Try
         End Sub
@@ -504,7 +504,7 @@ Namespace CytaRen
 
             Try
 
-                pEditor = EditorAccess.ETGetIEditorFromHkHelper()
+                pEditor = EditorAccess.GetEditor()
                 Dim mxdoc As ESRI.ArcGIS.Framework.IApplication = AppContext.MxApplication
 
                 fMapDoc = mxdoc.Document
@@ -518,9 +518,9 @@ Namespace CytaRen
                 layerName = SettingsAccess.Settings.Source_Layer
                 ' Every check below returns before StartOperation, so an early exit leaves no open
                 ' edit operation.
-                If layerName = StringTable.GetLocalizeString(24620) Then
+                If layerName = StringTable.GetString(24620) Then
 
-                    Dim res As MsgBoxResult = MsgBox(StringTable.GetLocalizeString(24688))
+                    Dim res As MsgBoxResult = MsgBox(StringTable.GetString(24688))
 
                     Exit Sub
                 End If
@@ -528,16 +528,16 @@ Namespace CytaRen
                 currentLayer = editlayers.CurrentLayer
 
                 'source 
-                fl = LayerUtilities.ETFindLayerByName(layerName)
+                fl = LayerUtilities.GetFeatureLayerByName(layerName)
 
 
                 If fl Is Nothing Then
-                    Dim res As MsgBoxResult = MsgBox(StringTable.GetLocalizeString(4039))
+                    Dim res As MsgBoxResult = MsgBox(StringTable.GetString(4039))
                     Exit Sub
                 Else
                     If fl.Name = currentLayer.Name Then
 
-                        Dim res As MsgBoxResult = MsgBox(StringTable.GetLocalizeString(25299))
+                        Dim res As MsgBoxResult = MsgBox(StringTable.GetString(25299))
 
                         Exit Sub
                     End If
@@ -566,7 +566,7 @@ Namespace CytaRen
                 'check points selected
                 'found some points                    
                 Dim numSelectedpoints As Integer
-                numSelectedpoints = LayerUtilities.ETFindNumberOfFeatureSelected(pEnvelope, pfeatClass, pSpatialRefactor, StringTable.GetLocalizeString(266))
+                numSelectedpoints = LayerUtilities.ET_GetFeatureCountByGeometry(pEnvelope, pfeatClass, pSpatialRefactor, StringTable.GetString(266))
 
                 ' With no features inside the rectangle, the tool stops before any prompt or edit
                 ' operation.
@@ -588,7 +588,7 @@ Namespace CytaRen
 
                     Select Case pfeatClass.ShapeType
                         Case esriGeometryType.esriGeometryPolyline
-                            If polyline_to_polygon = StringTable.GetLocalizeString(9038) Then
+                            If polyline_to_polygon = StringTable.GetString(9038) Then
 
                                 ' The buffer prompt appears only when the stored distance isn't
                                 ' positive. A positive stored value is reused silently, and a
@@ -596,9 +596,9 @@ Namespace CytaRen
                                 If buffer_distance <= 0 Then
 
                                     Dim frm As New NumericPromptForm
-                                    Dim nBuffer_Distance As Double = frm.getModalResult(StringTable.GetLocalizeString(6748), _
+                                    Dim nBuffer_Distance As Double = frm.getModalResult(StringTable.GetString(6748), _
                                                                                          CStr(buffer_distance), _
-                                                                                         StringTable.GetLocalizeString(6779), _
+                                                                                         StringTable.GetString(6779), _
                                                                                          False, _
                                                                                        Me.m_promptEnvelope)
                                     If CDbl(nBuffer_Distance) > 0 Then
@@ -607,7 +607,7 @@ Namespace CytaRen
                                     Else
                                         ' A zero or negative answer cancels the copy, since
                                         ' conversion needs a positive buffer.
-                                        Dim res As MsgBoxResult = MsgBox(StringTable.GetLocalizeString(6788))
+                                        Dim res As MsgBoxResult = MsgBox(StringTable.GetString(6788))
                                         'Error needs to be larger than 0
                                         Exit Sub
                                     End If
@@ -648,13 +648,13 @@ Namespace CytaRen
 
                 'Clean up
                 invalidArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
-                pEditor.StopOperation(StringTable.GetLocalizeString(95626))
+                pEditor.StopOperation(StringTable.GetString(95626))
 
                 ' Refresh the attribute table so the copied rows show without reopening it.
                 TableWindowHelper.ET_RefreshTable(currentLayer)
             Catch ex As Exception
-                MsgBox(StringTable.GetLocalizeString(339) & Err.Number & StringTable.GetLocalizeString(352) & Err.Description _
-                    & StringTable.GetLocalizeString(357) & Err.Source & StringTable.GetLocalizeString(1214), MsgBoxStyle.OkOnly, Nothing)
+                MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description _
+                    & StringTable.GetString(357) & Err.Source & StringTable.GetString(1214), MsgBoxStyle.OkOnly, Nothing)
             Finally
                 ' Inside Finally, so COM references are released on every Exit Sub and on errors
                 ' too.
@@ -689,8 +689,8 @@ Namespace CytaRen
                 Me.m_mouseY = Y
 
             Catch ex As Exception
-                MsgBox(StringTable.GetLocalizeString(339) & Err.Number & StringTable.GetLocalizeString(352) & Err.Description _
-                    & StringTable.GetLocalizeString(357) & Err.Source & StringTable.GetLocalizeString(4754), MsgBoxStyle.OkOnly, Nothing)
+                MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description _
+                    & StringTable.GetString(357) & Err.Source & StringTable.GetString(4754), MsgBoxStyle.OkOnly, Nothing)
             End Try
         End Sub
 

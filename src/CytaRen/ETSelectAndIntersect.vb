@@ -15,13 +15,11 @@ Imports CogoTools
 
 Namespace CytaRen
 ''' <summary>
-''' The Guid here must equal ClassId, because registration builds its registry key from
+''' ComClass makes ClassId the class's GUID, and registration builds its registry key from
 ''' registerType.GUID.
 ''' </summary>
 <ComClass(ETSelectAndIntersect.ClassId, ETSelectAndIntersect.InterfaceId, ETSelectAndIntersect.EventsId)> _
-<ClassInterface(ClassInterfaceType.None)> _
 <ProgId("CytaRen.ETSelectAndIntersect")> _
-<Guid("0db6cc66-b35b-4ebe-8aba-6d361b8f4254")> _
 Public NotInheritable Class ETSelectAndIntersect
     Inherits BaseTool
 
@@ -49,12 +47,12 @@ Public NotInheritable Class ETSelectAndIntersect
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
         ' The component category key is the msgs(1) format with this type's GUID filled in.
         ' Unregistration must build the same key.
-        Dim regKey As String = String.Format(StringTable.msgs(1), registerType.GUID)
+        Dim regKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Register(regKey)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim regKey As String = String.Format(StringTable.msgs(1), registerType.GUID)
+        Dim regKey As String = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Unregister(regKey)
     End Sub
 #End Region
@@ -74,11 +72,11 @@ Public NotInheritable Class ETSelectAndIntersect
 #End Region
 
     Public Sub New()
-        MyBase.m_category = StringTable.msgs(71)  'sets the category in the customize dialog
-        MyBase.m_caption = StringTable.msgs(76353)
-        MyBase.m_message = StringTable.msgs(96264)
-        MyBase.m_toolTip = StringTable.msgs(96385)
-        MyBase.m_name = StringTable.msgs(76886)
+        MyBase.m_category = StringTable.GetString(71)  'sets the category in the customize dialog
+        MyBase.m_caption = StringTable.GetString(76353)
+        MyBase.m_message = StringTable.GetString(96264)
+        MyBase.m_toolTip = StringTable.GetString(96385)
+        MyBase.m_name = StringTable.GetString(76886)
 
         MyBase.m_helpID = 1004
         MyBase.m_helpFile = AppContext.HelpFilePath
@@ -105,7 +103,7 @@ Public NotInheritable Class ETSelectAndIntersect
         'add any initialization code here
         Try
             'deterime if the module is exclusive to a product
-            Call StringTables.ET_ProductID()
+            Call StringTables.Initialize()
 
             ' If this sum is not 28, the tool is disabled and OnCreate returns before it stores
             ' the application or the editor.
@@ -137,7 +135,7 @@ Public NotInheritable Class ETSelectAndIntersect
             End If
 
         Catch ex As Exception
-            Dim ret As MsgBoxResult = MsgBox(Err.Description, , StringTable.msgs(71))
+            Dim ret As MsgBoxResult = MsgBox(Err.Description, , StringTable.GetString(71))
             Exit Sub
         End Try
     End Sub
@@ -153,13 +151,13 @@ Public NotInheritable Class ETSelectAndIntersect
 
     Private Sub Et_SelectAndInteresct_Products_in_Use()
         Try
-            m_bEnabled = LayerUtilities.ET_ProductCheck(StringTable.msgs(3024))
+            m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch ex As Exception
             ' A failed product check here forces the tool off. The variant below leaves m_bEnabled
             ' unchanged on error.
             m_bEnabled = False
 
-            Dim ret As MsgBoxResult = MsgBox(StringTable.msgs(339) & Err.Number & StringTable.msgs(352) & Err.Description & StringTable.msgs(357) & Err.Source & StringTable.msgs(4492))
+            Dim ret As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4492))
 
             Exit Sub
         End Try
@@ -167,9 +165,9 @@ Public NotInheritable Class ETSelectAndIntersect
 
     Private Sub Et_SelectAndInteresct_Max_Products()
         Try
-            m_bEnabled = LayerUtilities.ET_ProductCheck(StringTable.msgs(3024))
+            m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch ex As Exception
-            Dim ret As MsgBoxResult = MsgBox(StringTable.msgs(339) & Err.Number & StringTable.msgs(352) & Err.Description & StringTable.msgs(357) & Err.Source & StringTable.msgs(4575))
+            Dim ret As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575))
 
             Exit Sub
         End Try
@@ -180,12 +178,12 @@ Public NotInheritable Class ETSelectAndIntersect
 
             ' The view refreshes once after the msgs(94) marker is seen. Resetting the marker
             ' stops later draws from refreshing again.
-            If m_pLastTool = StringTable.msgs(94) Then
+            If m_pLastTool = StringTable.GetString(94) Then
                 p_AView.Refresh()
-                m_pLastTool = StringTable.msgs(101)
+                m_pLastTool = StringTable.GetString(101)
             End If
         Catch ex As Exception
-            Dim ret As MsgBoxResult = MsgBox(StringTable.msgs(339) & Err.Number & StringTable.msgs(352) & Err.Description & StringTable.msgs(357) & Err.Source & StringTable.msgs(4644))
+            Dim ret As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4644))
 
             Exit Sub
         End Try
@@ -220,10 +218,10 @@ Public NotInheritable Class ETSelectAndIntersect
             pBox.Expand(1.1, 1.1, True)
             Select Case keyCode
                 Case 83 'S key pressed
-                    iD = ArcObjectHelpers.CRect(pBox)
+                    iD = ArcObjectHelpers.ComputeExtentTolerance(pBox)
             End Select
         Catch ex As Exception
-            Dim ret As MsgBoxResult = MsgBox(Err.Description & StringTable.msgs(106))
+            Dim ret As MsgBoxResult = MsgBox(Err.Description & StringTable.GetString(106))
         End Try
 
     End Sub
@@ -260,7 +258,7 @@ Public NotInheritable Class ETSelectAndIntersect
             pEditor = EditorAccess.GetEditor()
             ' mbAbort stays True only while the rubber band is being tracked.
             mbAbort = True
-            Dim bEditEnabled As Boolean = ArcObjectHelpers.ET_IsEditingEnabled(pEditor)
+            Dim bEditEnabled As Boolean = ArcObjectHelpers.ET_IsValidCurrEditSession(pEditor)
 
             Dim pMxApp As IApplication
             pMxApp = AppContext.MxApplication
@@ -288,7 +286,7 @@ Public NotInheritable Class ETSelectAndIntersect
             ' A tolerance of zero or less in the settings means it is derived from the feature
             ' class instead.
             If Fuzzy <= 0 Then
-                Fuzzy = ArcObjectHelpers.FuzzyDistance(pFeatClass)
+                Fuzzy = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFeatClass)
             End If
 
 
@@ -304,7 +302,7 @@ Public NotInheritable Class ETSelectAndIntersect
 
             ' The features are counted first. With no hits, no edit operation is started and no
             ' undo entry is created.
-            FeatCnt = LayerUtilities.ET_PadCountSelectedFeatures(pBox, pFeatClass, pSpRef, StringTable.msgs(266))
+            FeatCnt = LayerUtilities.ET_GetFeatureCountByGeometry(pBox, pFeatClass, pSpRef, StringTable.GetString(266))
 
 
             If FeatCnt > 0 Then
@@ -312,7 +310,7 @@ Public NotInheritable Class ETSelectAndIntersect
 
                 ' Fuzzy is replaced by the value returned for the box centroid, using both spatial
                 ' references.
-                Fuzzy = ArcObjectHelpers.ET_Point_Intersect_LineBuffer(pApp.Centroid, Fuzzy, pSpRef, pSpatRef)
+                Fuzzy = ArcObjectHelpers.ET_Calculate_Point_FuzzyTolerance(pApp.Centroid, Fuzzy, pSpRef, pSpatRef)
 
                 pInvalidArea = New InvalidArea
                 pInvalidArea.Display = pEditor.Display
@@ -322,7 +320,7 @@ Public NotInheritable Class ETSelectAndIntersect
                 ' Everything up to StopOperation becomes one undoable edit, named by msgs(96239).
                 ' StopOperation is reached only on the normal path.
                 pEditor.StartOperation()
-                pFeatCurs = LayerUtilities.ET_PadGetSelectedFeatures(pBox, pFeatClass, pSpRef, StringTable.msgs(266), StringTable.msgs(474))
+                pFeatCurs = LayerUtilities.ET_SearchByGeometry(pBox, pFeatClass, pSpRef, StringTable.GetString(266), StringTable.GetString(474))
 
                 pMouseSet = New MouseCursor
                 pMouseSet.SetCursor(2)
@@ -333,13 +331,13 @@ Public NotInheritable Class ETSelectAndIntersect
                 ' This redraws the area that the intersect routine added to pInvalidArea, before
                 ' the operation is closed.
                 pInvalidArea.Invalidate(-2)
-                pEditor.StopOperation(StringTable.msgs(96239))
+                pEditor.StopOperation(StringTable.GetString(96239))
                 ' The open attribute table is refreshed so it shows the edited features.
                 Call TableWindowHelper.ET_RefreshTable(pLayer)
             End If
 
         Catch ex As Exception
-            MsgBox(StringTable.msgs(339) & Err.Number & StringTable.msgs(352) & Err.Description & StringTable.msgs(357) & Err.Source & StringTable.msgs(1214))
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(1214))
         Finally
             ' Only these three objects are released explicitly. The others are just dropped.
             ArcObjectHelpers.ET_ReleaseObject(pMxDoc)
@@ -366,7 +364,7 @@ Public NotInheritable Class ETSelectAndIntersect
             mX = X
             mY = Y
         Catch ex As Exception
-            Dim ret As MsgBoxResult = MsgBox(StringTable.msgs(339) & Err.Number & StringTable.msgs(352) & Err.Description & StringTable.msgs(357) & Err.Source & StringTable.msgs(4754))
+            Dim ret As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4754))
 
             Exit Sub
         End Try

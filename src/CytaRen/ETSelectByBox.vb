@@ -27,8 +27,7 @@ Imports CogoTools
 
 Namespace CytaRen
 <ComClass(ETSelectByBox.ClassId, ETSelectByBox.InterfaceId, ETSelectByBox.EventsId), _
- ProgId("CytaRen.ETSelectByBox"), _
- ClassInterface(ClassInterfaceType.None)> _
+ ProgId("CytaRen.ETSelectByBox")> _
 Public NotInheritable Class ETSelectByBox
     Inherits BaseTool
 
@@ -100,7 +99,7 @@ Public NotInheritable Class ETSelectByBox
     Public Overrides Sub OnCreate(ByVal hook As Object)  ' hook can be either ArcGIS.framework.IApplication or ESRI.ArcGIS.Controls.IToolbarController(?)
         Try
 
-            StringTables.ETCheckLibrary()
+            StringTables.Initialize()
             If (StringTables.IntTableA(5) * 2) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + (StringTables.IntTableA(8) * 2) <> 28 Then
                 MyBase.m_enabled = False
                 Exit Sub
@@ -245,7 +244,7 @@ Public NotInheritable Class ETSelectByBox
                     End Select
 
                 Case Else
-                    pFeatCurLayer = LayerUtilities.getFeatureClass(bFoundLayer)
+                    pFeatCurLayer = LayerUtilities.GetFeatureLayerByName(bFoundLayer)
                     If pFeatCurLayer Is Nothing Then
                         SettingsAccess.Settings.Selection_Layer = "<none>"
                         SettingsAccess.Settings.Save()

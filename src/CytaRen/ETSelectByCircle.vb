@@ -93,7 +93,7 @@ Namespace CytaRen
 
             'Einsprungpunkt für das HilfesystemId
             MyBase.m_helpID = 1026
-            MyBase.m_helpFile = AppContext.HelpFile
+            MyBase.m_helpFile = AppContext.HelpFilePath
 
             'hier einen IconString aus einer Ressource erzeugen
             MyBase.m_bitmap = ToolImageResources.select_by_circle
@@ -115,7 +115,7 @@ Namespace CytaRen
 
                 'Enterprise Lizenzcode prüfen
                 '**********Enterprise******************************
-                StringTables.LoadTables()
+                StringTables.Initialize()
                 If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
                     'Lizenzversletzung
                     m_enabled = False

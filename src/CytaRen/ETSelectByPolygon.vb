@@ -48,14 +48,14 @@ Public NotInheritable Class ETSelectByPolygon
         Dim regKey As String
         ' The category key is built from the type's GUID, which the ComClass attribute ties to
         ' ClassId.
-        regKey = String.Format(StringTable.avy(1), registerType.GUID)
+        regKey = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Register(regKey)
 
     End Sub
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As System.Type)
 
         Dim regKey As String
-        regKey = String.Format(StringTable.avy(1), registerType.GUID)
+        regKey = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Unregister(regKey)
 
     End Sub
@@ -66,11 +66,11 @@ Public NotInheritable Class ETSelectByPolygon
     'A class constructor for creating a toolbar item
     Public Sub New()
 
-        MyBase.m_category = StringTable.avy(71)
-        MyBase.m_caption = StringTable.avy(97560)
-        MyBase.m_message = StringTable.avy(97560)
-        MyBase.m_toolTip = StringTable.avy(97595)
-        MyBase.m_name = StringTable.avy(97704)
+        MyBase.m_category = StringTable.GetString(71)
+        MyBase.m_caption = StringTable.GetString(97560)
+        MyBase.m_message = StringTable.GetString(97560)
+        MyBase.m_toolTip = StringTable.GetString(97595)
+        MyBase.m_name = StringTable.GetString(97704)
         MyBase.m_helpID = 1026
         MyBase.m_helpFile = AppContext.HelpFilePath
         MyBase.m_bitmap = ToolImageResources.select_by_polygon
@@ -88,7 +88,7 @@ Public NotInheritable Class ETSelectByPolygon
     '<param name="hook">Instance of the application</param>
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.mf()
+            StringTables.Initialize()
             Dim productCode As Integer = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)
             ' Any other sum leaves the tool disabled, and the editor and its events are never
             ' wired up.
@@ -100,7 +100,7 @@ Public NotInheritable Class ETSelectByPolygon
             If Not hook Is Nothing Then
                 If TypeOf hook Is IMxApplication Then
                     AppContext.MxApplication = CType(hook, IMxApplication)
-                    m_editor = EditorAccess.io()
+                    m_editor = EditorAccess.GetEditor()
                     m_pEditorEvents = CType(m_editor, ESRI.ArcGIS.Editor.Editor)
                     MyBase.m_enabled = m_isEnabled
                 Else
@@ -109,7 +109,7 @@ Public NotInheritable Class ETSelectByPolygon
 
             End If
         Catch ex As Exception
-            MsgBox(Err.Description, , StringTable.avy(71))
+            MsgBox(Err.Description, , StringTable.GetString(71))
         End Try
     End Sub
 
@@ -137,23 +137,23 @@ Public NotInheritable Class ETSelectByPolygon
                 pPoint = v_Display.DisplayTransformation.ToMapPoint(m_mouseX, m_mouseY)
                 pEnv = pPoint.Envelope
                 pEnv.Expand(1.1, 1.1, True)
-                By_Filter_SQL = myForm.getModalResult(StringTable.avy(96707), StringTable.avy(96720), Selection_Layer_Name, pEnv, StringTable.avy(69472), True, True)
+                By_Filter_SQL = myForm.getModalResult(StringTable.GetString(96707), StringTable.GetString(96720), Selection_Layer_Name, pEnv, StringTable.GetString(69472), True, True)
                 ' An empty answer, from cancel or a blank entry, falls back to the default value
                 ' and never stores an empty layer name.
                 If Len(By_Filter_SQL) = 0 Then
-                    SettingsAccess.Settings.Selection_Layer = StringTable.avy(96755)
+                    SettingsAccess.Settings.Selection_Layer = StringTable.GetString(96755)
                 Else
                     SettingsAccess.Settings.Selection_Layer = By_Filter_SQL
                 End If
             ElseIf keyCode = Keys.D Then
-                SettingsAccess.Settings.Selection_Layer = StringTable.avy(96755)
+                SettingsAccess.Settings.Selection_Layer = StringTable.GetString(96755)
             End If
 
             ' Saves after every key release handled here, including keys other than S and D.
             SettingsAccess.Settings.Save()
 
         Catch ex As Exception
-            Dim result As MsgBoxResult = MsgBox(Err.Description & StringTable.avy(96796), , Nothing)
+            Dim result As MsgBoxResult = MsgBox(Err.Description & StringTable.GetString(96796), , Nothing)
         Finally
             v_Display = Nothing
             pPoint = Nothing
@@ -195,7 +195,7 @@ Public NotInheritable Class ETSelectByPolygon
         Dim Env_Exp As IEnvelope
 
         Try
-            v_Editor = EditorAccess.io()
+            v_Editor = EditorAccess.GetEditor()
             Dim v_App As IApplication = CType(AppContext.MxApplication, IApplication)
             v_doc = CType(v_App.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument)
             v_Map = v_doc.FocusMap
@@ -209,23 +209,23 @@ Public NotInheritable Class ETSelectByPolygon
 
             ' This settings value means no layer was chosen. Selection then goes to the layer
             ' being edited, and an edit session is required.
-            If Selection_Layer_Name = StringTable.avy(96755) Then
+            If Selection_Layer_Name = StringTable.GetString(96755) Then
                 If v_Editor.EditState = esriEditState.esriStateEditing Then
                     EditLayer = currentEditLayer
                 Else
-                    Dim result As MsgBoxResult = MsgBox(StringTable.avy(96841), , Nothing)
+                    Dim result As MsgBoxResult = MsgBox(StringTable.GetString(96841), , Nothing)
                     Exit Sub
                 End If
             Else
                 ' The chosen layer is looked up by the stored value. If it is absent, the setting
                 ' is reset and saved so later clicks stop retrying it, and the current edit layer
                 ' is used when there is one.
-                EditLayer = LayerUtilities.ky(Selection_Layer_Name)
+                EditLayer = LayerUtilities.GetFeatureLayerByName(Selection_Layer_Name)
                 If EditLayer Is Nothing Then
-                    SettingsAccess.Settings.Selection_Layer = StringTable.avy(96755)
+                    SettingsAccess.Settings.Selection_Layer = StringTable.GetString(96755)
                     SettingsAccess.Settings.Save()
                     If currentEditLayer Is Nothing Then
-                        Dim result As MsgBoxResult = MsgBox(StringTable.avy(96841), , Nothing)
+                        Dim result As MsgBoxResult = MsgBox(StringTable.GetString(96841), , Nothing)
                         Exit Sub
                     Else
                         EditLayer = currentEditLayer
@@ -235,7 +235,7 @@ Public NotInheritable Class ETSelectByPolygon
 
             ' Hidden layers are refused so features the user cannot see are not selected.
             If EditLayer.Visible = False Then
-                MsgBox(StringTable.avy(96900), , Nothing)
+                MsgBox(StringTable.GetString(96900), , Nothing)
                 Exit Sub
             End If
 
@@ -300,7 +300,7 @@ Public NotInheritable Class ETSelectByPolygon
             v_Av.PartialRefresh(esriViewDrawPhase.esriViewGeography, Nothing, Env_Exp)
 
         Catch ex As Exception
-            Dim result As MsgBoxResult = MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(97249), , Nothing)
+            Dim result As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(97249), , Nothing)
         Finally
 
             ' These run in Finally so the COM references are released even after the early Exit
@@ -335,7 +335,7 @@ Public NotInheritable Class ETSelectByPolygon
             m_mouseX = X
             m_mouseY = Y
         Catch ex As Exception
-            Dim result As MsgBoxResult = MsgBox(StringTable.avy(339) & Err.Number & StringTable.avy(352) & Err.Description & StringTable.avy(357) & Err.Source & StringTable.avy(97318), , Nothing)
+            Dim result As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(97318), , Nothing)
         End Try
     End Sub
     Public Overrides Sub OnMouseUp(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer)

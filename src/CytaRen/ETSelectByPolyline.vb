@@ -51,11 +51,11 @@ Public NotInheritable Class ETSelectByPolyline
 
     Public Sub New()
         MyBase.New()
-        Me.m_category = StringTable.GeoLong(71)    'localizable text 
-        Me.m_caption = StringTable.GeoLong(97739)   'localizable text
-        Me.m_message = StringTable.GeoLong(97739) 'localizable text
-        Me.m_toolTip = StringTable.GeoLong(97776)    'localizable text 
-        Me.m_name = StringTable.GeoLong(97887)
+        Me.m_category = StringTable.GetString(71)    'localizable text 
+        Me.m_caption = StringTable.GetString(97739)   'localizable text
+        Me.m_message = StringTable.GetString(97739) 'localizable text
+        Me.m_toolTip = StringTable.GetString(97776)    'localizable text 
+        Me.m_name = StringTable.GetString(97887)
         'HelpContextID
         m_helpID = 1026
         'HelpFile
@@ -91,13 +91,13 @@ Public NotInheritable Class ETSelectByPolyline
         Dim strSuffix As String
         ' Register and Unregister must build the suffix the same way, or the unregister step
         ' leaves the category entry behind.
-        strSuffix = String.Format(StringTable.GeoLong(1), registerType.GUID)
+        strSuffix = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Register(strSuffix)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
         Dim strSuffix As String
-        strSuffix = String.Format(StringTable.GeoLong(1), registerType.GUID)
+        strSuffix = String.Format(StringTable.GetString(1), registerType.GUID)
         MxCommands.Unregister(strSuffix)
     End Sub
 #End Region
@@ -105,7 +105,7 @@ Public NotInheritable Class ETSelectByPolyline
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
             Dim ival As Integer
-            StringTables.GetGeoInit()
+            StringTables.Initialize()
             ' The weighted sum of the four table entries must equal 28. On any other result the
             ' tool is disabled and the hook is never stored.
             ival = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + (2 * StringTables.IntTableA(8))
@@ -121,7 +121,7 @@ Public NotInheritable Class ETSelectByPolyline
                 Exit Sub
             ElseIf TypeOf hook Is IMxApplication Then
                 AppContext.MxApplication = CType(hook, IMxApplication)
-                m_pEditor = EditorAccess.GetMyEditor()
+                m_pEditor = EditorAccess.GetEditor()
                 m_pEditorEvents = CType(m_pEditor, Editor)
                 m_enabled = isOKtoStartQuery
             Else
@@ -129,7 +129,7 @@ Public NotInheritable Class ETSelectByPolyline
             End If
             Exit Sub
         Catch ex As Exception
-            Dim Response As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.GeoLong(71))
+            Dim Response As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, StringTable.GetString(71))
             Exit Sub
         End Try
     End Sub
@@ -159,24 +159,24 @@ Public NotInheritable Class ETSelectByPolyline
                     pPoint = pScreenDisplay.DisplayTransformation.ToMapPoint(currMouseX, currMouseY)
                     newEnvelope = pPoint.Envelope
                     newEnvelope.Expand(1.1, 1.1, True)
-                    strSaveMode = energyAreaQuery.getModalResult(StringTable.GeoLong(96707), StringTable.GeoLong(96720), pFeatureLayerName, newEnvelope, StringTable.GeoLong(69472), True, True)
+                    strSaveMode = energyAreaQuery.getModalResult(StringTable.GetString(96707), StringTable.GetString(96720), pFeatureLayerName, newEnvelope, StringTable.GetString(69472), True, True)
                     ' An empty result, such as a cancelled dialog, stores the same value as the D
                     ' key. OnMouseDown then falls back to the edit layer.
                     If Len(strSaveMode) > 0 Then
                         SettingsAccess.Settings.Selection_Layer = strSaveMode
                     Else
-                        SettingsAccess.Settings.Selection_Layer = StringTable.GeoLong(96755)
+                        SettingsAccess.Settings.Selection_Layer = StringTable.GetString(96755)
                     End If
                     ' Exit Select still reaches the Save below.
                     Exit Select
                 Case 68 ' Set to LAYER_DONT_SELECT
-                    SettingsAccess.Settings.Selection_Layer = StringTable.GeoLong(96755)
+                    SettingsAccess.Settings.Selection_Layer = StringTable.GetString(96755)
                 Case Else
             End Select
             ' Runs for every key, including keys that changed nothing.
             SettingsAccess.Settings.Save()
         Catch ex As Exception
-            Dim Response As MsgBoxResult = MsgBox(Err.Description + StringTable.GeoLong(96796), MsgBoxStyle.OkOnly)
+            Dim Response As MsgBoxResult = MsgBox(Err.Description + StringTable.GetString(96796), MsgBoxStyle.OkOnly)
         Finally
             pScreenDisplay = Nothing
             pPoint = Nothing
@@ -225,7 +225,7 @@ Public NotInheritable Class ETSelectByPolyline
         Dim pLayer As IFeatureLayer
 
         Try
-            pEditor = EditorAccess.GetMyEditor()
+            pEditor = EditorAccess.GetEditor()
             Dim pApp As IApplication = CType(AppContext.MxApplication, IApplication)
             pDoc = CType(pApp.Document, IMxDocument)
             pMap = pDoc.FocusMap
@@ -237,22 +237,22 @@ Public NotInheritable Class ETSelectByPolyline
             Select Case layerName
                 ' No named layer means selecting on the edit layer, which requires an active edit
                 ' session.
-                Case StringTable.GeoLong(96755)
+                Case StringTable.GetString(96755)
                     If pEditor.EditState <> esriEditState.esriStateEditing Then
-                        MsgBox(StringTable.GeoLong(96841), MsgBoxStyle.OkOnly, Nothing)
+                        MsgBox(StringTable.GetString(96841), MsgBoxStyle.OkOnly, Nothing)
                         Exit Sub
                     End If
                     pLayer = pFeatureLayer
                 Case Else
-                    pLayer = LayerUtilities.FindFeatureLayer(layerName)
+                    pLayer = LayerUtilities.GetFeatureLayerByName(layerName)
                     ' A named layer no longer in the map resets and saves the setting, so later
                     ' clicks skip the search. It falls back to the edit layer without checking the
                     ' edit state.
                     If pLayer Is Nothing Then
-                        SettingsAccess.Settings.Selection_Layer = StringTable.GeoLong(96755)
+                        SettingsAccess.Settings.Selection_Layer = StringTable.GetString(96755)
                         SettingsAccess.Settings.Save()
                         If pFeatureLayer Is Nothing Then
-                            Dim noLayerResponse As MsgBoxResult = MsgBox(StringTable.GeoLong(96841), MsgBoxStyle.OkOnly, Nothing)
+                            Dim noLayerResponse As MsgBoxResult = MsgBox(StringTable.GetString(96841), MsgBoxStyle.OkOnly, Nothing)
                             Exit Sub
                         Else
                             pLayer = pFeatureLayer
@@ -261,7 +261,7 @@ Public NotInheritable Class ETSelectByPolyline
             End Select
             ' Hidden layers are refused so the user never selects features they cannot see.
             If pLayer.Visible = False Then
-                Dim Response As MsgBoxResult = MsgBox(StringTable.GeoLong(96900), MsgBoxStyle.OkOnly)
+                Dim Response As MsgBoxResult = MsgBox(StringTable.GetString(96900), MsgBoxStyle.OkOnly)
                 Return
             End If
 
@@ -328,7 +328,7 @@ Public NotInheritable Class ETSelectByPolyline
 
             Exit Sub
         Catch ex As Exception
-            MsgBox(StringTable.GeoLong(339) & Err.Number & StringTable.GeoLong(352) & Err.Description & StringTable.GeoLong(357) & Err.Source & StringTable.GeoLong(97249), MsgBoxStyle.OkOnly, Nothing)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(97249), MsgBoxStyle.OkOnly, Nothing)
         Finally
             ' Runs on every exit path, including the early Exit Sub and Return statements above.
             ArcObjectHelpers.ET_ReleaseObject(CObj(pDoc))
@@ -354,7 +354,7 @@ Public NotInheritable Class ETSelectByPolyline
             currMouseX = X
             currMouseY = Y
         Catch ex As Exception
-            MsgBox(StringTable.GeoLong(339) & Err.Number & StringTable.GeoLong(352) & Err.Description & StringTable.GeoLong(357) & Err.Source & StringTable.GeoLong(97318), MsgBoxStyle.OkOnly, Nothing)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(97318), MsgBoxStyle.OkOnly, Nothing)
         End Try
     End Sub
 

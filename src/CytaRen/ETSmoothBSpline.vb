@@ -103,7 +103,7 @@ Namespace CytaRen
         ''' <param name="hook">Instance of the application</param>
         Public Overrides Sub OnCreate(ByVal hook As Object)
             Try
-                StringTables.Rem2012mRefresh()
+                StringTables.Initialize()
                 ' If this weighted sum of table entries is not 28, the tool stays disabled and
                 ' returns before the editor is hooked or any state is set.
                 If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) = 28 Then
@@ -122,7 +122,7 @@ Namespace CytaRen
                     If state = esriEditState.esriStateEditing Then
                         ' The workspace is only validated when an edit session is already running
                         ' at creation time. Otherwise m_editEnabled keeps its default of False.
-                        m_editEnabled = LayerUtilities.ValidateEditWorkspace_SLow(StringTable.GetString(3024))
+                        m_editEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
                     End If
                     m_enabled = m_editEnabled
                 Else
@@ -146,7 +146,7 @@ Namespace CytaRen
         Private Sub SetEditorStatus()
 
             Try
-                m_editEnabled = LayerUtilities.ValidateEditWorkspace_SLow(StringTable.GetString(3024))
+                m_editEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
 
             Catch planErr As Exception
                 m_editEnabled = False
@@ -161,7 +161,7 @@ Namespace CytaRen
         Private Sub Set_CadEditor_Status()
 
             Try
-                m_editEnabled = LayerUtilities.ValidateEditWorkspace_SLow(StringTable.GetString(3024))
+                m_editEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
 
             Catch planErr As Exception
                 Dim intRes = _
@@ -293,7 +293,7 @@ Namespace CytaRen
                 pCadEditor = EditorAccess.GetEditor()
                 ' LeftMouseDown is True only while TrackNew is tracking the rectangle.
                 LeftMouseDown = True
-                Dim boolFC As Boolean = ArcObjectHelpers.CheckEditor(pCadEditor)
+                Dim boolFC As Boolean = ArcObjectHelpers.ET_IsValidCurrEditSession(pCadEditor)
                 Dim pApp As IApplication = AppContext.MxApplication
                 theMxDocument = pApp.Document
                 FocusMap = theMxDocument.FocusMap
@@ -353,7 +353,7 @@ Namespace CytaRen
 
                 ' A non-positive tolerance ends the tool before StartOperation, so no empty edit
                 ' operation is left on the undo stack.
-                Dim bufferDistance As Integer = LayerUtilities.GetTolerance_mu(theEnv, CurrentFeatureClass, CurrentSR, StringTable.GetString(266))
+                Dim bufferDistance As Integer = LayerUtilities.ET_GetFeatureCountByGeometry(theEnv, CurrentFeatureClass, CurrentSR, StringTable.GetString(266))
                 If bufferDistance <= 0 Then Exit Sub
 
                 Dim SelArea As ESRI.ArcGIS.Geometry.IArea = theEnv
@@ -366,7 +366,7 @@ Namespace CytaRen
 
                 ' The cursor is opened before the operation starts, so a failure here leaves no
                 ' open edit operation behind.
-                focusCursor = LayerUtilities.FeaturesInDistance(theEnv, CurrentFeatureClass, CurrentSR, StringTable.GetString(266), StringTable.GetString(287))
+                focusCursor = LayerUtilities.ET_SearchByGeometry(theEnv, CurrentFeatureClass, CurrentSR, StringTable.GetString(266), StringTable.GetString(287))
 
                 ' StartOperation and StopOperation wrap every feature changed by ET_SmoothRun. The
                 ' whole drag then undoes as one step named by string 28334.

@@ -69,7 +69,7 @@ Public NotInheritable Class ETSmoothBSplineCommand
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.Check_Extensions()
+            StringTables.Initialize()
             ' If this table check fails, the command stays disabled and no editor or event hook is
             ' set up.
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
@@ -80,7 +80,7 @@ Public NotInheritable Class ETSmoothBSplineCommand
             Else
                 If TypeOf hook Is IMxApplication Then
                     AppContext.MxApplication = CType(hook, IMxApplication)
-                    m_pEditor = EditorAccess.GET_Editor()
+                    m_pEditor = EditorAccess.GetEditor()
                     m_pEditorEvents = CType(m_pEditor, Editor)
                     ' m_bEnabled is still False here, so the command starts disabled until an
                     ' editor event has run the licence check.
@@ -106,7 +106,7 @@ Public NotInheritable Class ETSmoothBSplineCommand
     ''' </summary>
     Private Sub m_ETEBSmoothInstalled() Handles m_pEditorEvents.OnEndOperation
         Try
-            m_bEnabled = LayerUtilities.CheckLicense("FETEBSmoothCommand")
+            m_bEnabled = LayerUtilities.IsValidEditLayer("FETEBSmoothCommand")
         Catch
             ' A failed licence check disables the command rather than leaving its previous state.
             m_bEnabled = False
@@ -116,7 +116,7 @@ Public NotInheritable Class ETSmoothBSplineCommand
 
     Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
-            m_bEnabled = LayerUtilities.CheckLicense("FETEBSmoothCommand")
+            m_bEnabled = LayerUtilities.IsValidEditLayer("FETEBSmoothCommand")
         Catch
             MsgBox("Error Number " & Err.Number & ": " & Err.Description & vbNewLine & Err.Source & " Module_ETCommand")
         End Try
@@ -142,7 +142,7 @@ Public NotInheritable Class ETSmoothBSplineCommand
             pGDS = pFeatureClass
             pSRC = pGDS.SpatialReference
             ' A Nothing cursor means there is no selection on the current edit layer.
-            pFeatureCursor = LayerUtilities.GET_Selection(lock, pFeatLayer, "")
+            pFeatureCursor = LayerUtilities.ET_GetFeatureCursorFromLayer(lock, pFeatLayer, "")
             If pFeatureCursor Is Nothing Then
                 Dim msgResult As MsgBoxResult = MsgBox("No Features Selected.  Please Pick a Feature Layer, Make A Selection, and Try Again.")
                 Exit Sub

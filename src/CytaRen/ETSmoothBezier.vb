@@ -16,8 +16,7 @@ Imports System.IO
 Imports CogoTools
 
 Namespace CytaRen
-<Guid("d5864c20-1f69-482d-a45d-cc5fd46ef757"), _
-    ComClass("d5864c20-1f69-482d-a45d-cc5fd46ef757", "3eef4183-18f2-442b-83c0-760becc1aa5b", "3d36b732-c315-4a83-8ed1-486a5218e1e3"), _
+<ComClass("d5864c20-1f69-482d-a45d-cc5fd46ef757", "3eef4183-18f2-442b-83c0-760becc1aa5b", "3d36b732-c315-4a83-8ed1-486a5218e1e3"), _
     ProgId("CytaRen.ETSmoothBezier")>
 Public NotInheritable Class ETSmoothBezier
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool
@@ -53,7 +52,7 @@ Public NotInheritable Class ETSmoothBezier
         m_helpID = 1011
 
         'Name of the Help File
-        m_helpFile = AppContext.HelpFile
+        m_helpFile = AppContext.HelpFilePath
         'Image associated with the Tool
         m_bitmap = ToolImageResources.bezier7
 
@@ -151,7 +150,7 @@ Public NotInheritable Class ETSmoothBezier
                     ' pBool is only computed when an edit session is already running. Otherwise it
                     ' keeps its previous value, False on first creation.
                     If den.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
-                        pBool = LayerUtilities.DoesClassExist(sCross_Section_Pts)
+                        pBool = LayerUtilities.IsValidEditLayer(sCross_Section_Pts)
                     End If
 
                     m_enabled = pBool
@@ -176,7 +175,7 @@ Public NotInheritable Class ETSmoothBezier
 
     Private Sub m_pEditor_OnStopEditing()
         Try
-            pBool = LayerUtilities.DoesClassExist(sCross_Section_Pts)
+            pBool = LayerUtilities.IsValidEditLayer(sCross_Section_Pts)
 
         Catch ex As Exception
             ' Any error while checking for the class leaves the tool disabled.
@@ -193,7 +192,7 @@ Public NotInheritable Class ETSmoothBezier
     ''' </summary>
     Private Sub RefreshEnabledState()
         Try
-            pBool = LayerUtilities.DoesClassExist(sCross_Section_Pts)
+            pBool = LayerUtilities.IsValidEditLayer(sCross_Section_Pts)
 
         Catch ex As Exception
             Dim pResp As MsgBoxResult
@@ -337,7 +336,7 @@ Public NotInheritable Class ETSmoothBezier
             DisplayBoth = True
 
             'Do we Have Edit Lock??
-            Dim hasEditLock As Boolean = ArcObjectHelpers.ET_EditLockOn(pEditor)
+            Dim hasEditLock As Boolean = ArcObjectHelpers.ET_IsValidCurrEditSession(pEditor)
 
             Dim pApp As IApplication = AppContext.HookApplication
             pDoc = pApp.Document
@@ -397,7 +396,7 @@ Public NotInheritable Class ETSmoothBezier
 
             pEnvelope.Project(pSpRefClass)
 
-            numPolys = LayerUtilities.ET_GetLine_FeatureCount(pEnvelope, pFC, pSpRefClass, System_Strings.FL_Longest)
+            numPolys = LayerUtilities.ET_GetFeatureCountByGeometry(pEnvelope, pFC, pSpRefClass, System_Strings.FL_Longest)
             ' Exits before StartOperation, so an empty selection leaves no empty edit operation
             ' behind.
             If numPolys <= 0 Then Exit Sub
@@ -415,7 +414,7 @@ Public NotInheritable Class ETSmoothBezier
 
             End If
 
-            pFeatCursor = LayerUtilities.ET_Get_FeatCursor_FromPoly(pEnvelope, pFC, pSpRefClass, System_Strings.FL_Longest, System_Strings.AddLower)
+            pFeatCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFC, pSpRefClass, System_Strings.FL_Longest, System_Strings.AddLower)
 
             ' Smoothing runs between StartOperation and StopOperation, so all features changed by
             ' one drag undo as a single step named by StopOperation.

@@ -11,7 +11,7 @@ Imports ESRI.ArcGIS.Display
 Imports ESRI.ArcGIS.Editor
 Imports CogoTools
 Namespace CytaRen
-<Guid("3af5daea-9bf8-4cdb-afa3-ee9f856add38"), ClassInterface(ClassInterfaceType.None), ProgId("CytaRen.ETSmoothBezierCommand"), ComClass(ETSmoothBezierCommand.ClassId, ETSmoothBezierCommand.InterfaceId, ETSmoothBezierCommand.EventsId)> _
+<ProgId("CytaRen.ETSmoothBezierCommand"), ComClass(ETSmoothBezierCommand.ClassId, ETSmoothBezierCommand.InterfaceId, ETSmoothBezierCommand.EventsId)> _
 Public NotInheritable Class ETSmoothBezierCommand
     Inherits BaseCommand
 
@@ -86,7 +86,7 @@ Public NotInheritable Class ETSmoothBezierCommand
     '************************************************************************************************
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.InitializeTables()
+            StringTables.Initialize()
             Dim iCheckSum As Integer = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)
             ' Any other sum leaves the editor unhooked, so no editor events arrive and the command
             ' stays disabled.
@@ -123,7 +123,7 @@ Public NotInheritable Class ETSmoothBezierCommand
     ''' </summary>
     Private Sub ArcMap_onEditorChanged() Handles m_pEditorEvents.OnSetupChanged
         Try
-            bEnableIt = LayerUtilities.hasEditor(c_sToolBookSmoothBezier)
+            bEnableIt = LayerUtilities.IsValidEditLayer(c_sToolBookSmoothBezier)
         Catch
             bEnableIt = False
             MsgBox("Unexpected Error:  " & Err.Number & "   " & Err.Description & vbCrLf & "Source:  " & Err.Source & vbCrLf & "Enablement Error for some QuadaLia", MsgBoxStyle.OkOnly)
@@ -132,7 +132,7 @@ Public NotInheritable Class ETSmoothBezierCommand
     End Sub
     Private Sub ArcMap_onSetupChanged() Handles m_pEditorEvents.OnStartEditing
         Try
-            bEnableIt = LayerUtilities.hasEditor(c_sToolBookSmoothBezier)
+            bEnableIt = LayerUtilities.IsValidEditLayer(c_sToolBookSmoothBezier)
         Catch
             MsgBox("Unexpected Error:  " & Err.Number & "   " & Err.Description & vbCrLf & "Source:  " & Err.Source & vbCrLf & "Enablement Error for some QuadaLia", MsgBoxStyle.OkOnly)
         End Try
@@ -179,7 +179,7 @@ Public NotInheritable Class ETSmoothBezierCommand
 
             ' This is a cursor over the selected features of the current edit layer. Nothing means
             ' there is nothing to smooth, so we stop before prompting.
-            pPolylineFeatureCursor = LayerUtilities.ETFeatureCursorSelected(lFieldIndex, pPolyLineLayer, "")
+            pPolylineFeatureCursor = LayerUtilities.ET_GetFeatureCursorFromLayer(lFieldIndex, pPolyLineLayer, "")
 
             If pPolylineFeatureCursor Is Nothing Then
                 MsgBox("Please select a Target Layer Data Set in the Topic Manager...")

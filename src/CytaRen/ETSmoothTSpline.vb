@@ -20,9 +20,7 @@ Imports CogoTools
 Imports CytaRen.ETGlobalsLink
 
 Namespace CytaRen
-<Guid("679f2a46-e7eb-45c7-af2b-2c6a39aef3a1"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass(ETSmoothTSpline.ClassId, ETSmoothTSpline.InterfaceId, ETSmoothTSpline.EventsId), _
+<ComClass(ETSmoothTSpline.ClassId, ETSmoothTSpline.InterfaceId, ETSmoothTSpline.EventsId), _
 ProgId("CytaRen.ETSmoothTSpline")> _
 Public NotInheritable Class ETSmoothTSpline
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool
@@ -92,7 +90,7 @@ Public NotInheritable Class ETSmoothTSpline
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            Call StringTables.ETCheckExtensions()
+            Call StringTables.Initialize()
             ' Unless this sum comes to the expected value, the tool stays disabled and returns
             ' before the editor events are hooked.
             Dim x As Integer = (2 * StringTables.IntTableA(5)) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + +(2 * StringTables.IntTableA(8))
@@ -107,12 +105,12 @@ Public NotInheritable Class ETSmoothTSpline
                 If Not m_pApp Is Nothing Then
                     'Variables required for this subrutine
                     AppContext.MxApplication = DirectCast(hook, IMxApplication)
-                    ghmmPE = EditorAccess.pEditor()
+                    ghmmPE = EditorAccess.GetEditor()
                     m_pEditorEvents = CType(ghmmPE, Editor)
                     ' The license is checked only if an edit session is already running. Otherwise
                     ' eg_blnEnabled stays False.
                     If ghmmPE.EditState = esriEditState.esriStateEditing Then
-                        eg_blnEnabled = LayerUtilities.ET_CheckEditorLicense("Jmap")
+                        eg_blnEnabled = LayerUtilities.IsValidEditLayer("Jmap")
                     End If
                     m_enabled = eg_blnEnabled
                 Else
@@ -134,7 +132,7 @@ Public NotInheritable Class ETSmoothTSpline
 
     Private Sub ET_CheckLicenses()
         Try
-            eg_blnEnabled = LayerUtilities.ET_CheckEditorLicense("Jmap")
+            eg_blnEnabled = LayerUtilities.IsValidEditLayer("Jmap")
         Catch ex As Exception
             eg_blnEnabled = False
             Dim strMsg As String
@@ -147,7 +145,7 @@ Public NotInheritable Class ETSmoothTSpline
 
     Private Sub ET_CheckLicensesWS()
         Try
-            eg_blnEnabled = LayerUtilities.ET_CheckEditorLicense("Jmap")
+            eg_blnEnabled = LayerUtilities.IsValidEditLayer("Jmap")
         Catch ex As Exception
             Dim strMsg As String
             strMsg = ENG_ErrorText & Err.Number
@@ -270,10 +268,10 @@ Public NotInheritable Class ETSmoothTSpline
         pFeatCursor = Nothing
 
         Try
-            pEd = EditorAccess.pEditor()
+            pEd = EditorAccess.GetEditor()
             eg_blnWorking = True
             'Verify if Shift key is pressed
-            Dim blnShift As Boolean = ArcObjectHelpers.ET_IsShiftKeyPressed(pEd)
+            Dim blnShift As Boolean = ArcObjectHelpers.ET_IsValidCurrEditSession(pEd)
             'Define a map and activeview
             Dim pApp As IApplication
             pApp = AppContext.MxApplication
@@ -334,7 +332,7 @@ Public NotInheritable Class ETSmoothTSpline
             pEnv.SpatialReference = pSRef
             pEnv.Project(pSpRefFc)
             'Find out all the features that intersects and find out also how many features are there
-            intFeatCount = LayerUtilities.ET_FindFeaturesCountInEnvelope(pEnv, pFc, pSpRefFc, ENG_GeneratorFLSearchPattern)
+            intFeatCount = LayerUtilities.ET_GetFeatureCountByGeometry(pEnv, pFc, pSpRefFc, ENG_GeneratorFLSearchPattern)
             ' Nothing is selected, so exit before StartOperation and leave no empty undo step.
             If intFeatCount <= 0 Then Exit Sub
             Dim pArea As IArea
@@ -350,7 +348,7 @@ Public NotInheritable Class ETSmoothTSpline
             End Select
 
             'Define is PreScreening query is needed
-            pFeatCursor = LayerUtilities.ET_CheckForQuery(pEnv, pFc, pSpRefFc, ENG_GeneratorFLSearchPattern, ENG_LC_asjmap)
+            pFeatCursor = LayerUtilities.ET_SearchByGeometry(pEnv, pFc, pSpRefFc, ENG_GeneratorFLSearchPattern, ENG_LC_asjmap)
 
             'Start the process
             pEd.StartOperation()

@@ -87,7 +87,7 @@ Public NotInheritable Class ETSmoothTSplineCommand
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
 
-            StringTables.ET_RunTimeConfigCheck()
+            StringTables.Initialize()
             ' After ET_RunTimeConfigCheck the weighted sum 2*A(5) + A(2) + A(9) + 2*A(8) must
             ' equal 28. Any other total disables the command and returns before the editor is
             ' hooked.
@@ -101,7 +101,7 @@ Public NotInheritable Class ETSmoothTSplineCommand
                     AppContext.MxApplication = CType(hook, IMxApplication)
 
                     'Get the Editor
-                    etEditor = EditorAccess.ET_GetEditor
+                    etEditor = EditorAccess.GetEditor
                     ' Keeping the editor in a WithEvents field keeps its events connected for the
                     ' life of the command.
                     m_pEditorEvents = CType(etEditor, Editor)
@@ -133,7 +133,7 @@ Public NotInheritable Class ETSmoothTSplineCommand
     ''' </summary>
     Private Sub ET_Enabled()
         Try
-            m_blnEnabled = LayerUtilities.ET_CheckEtExtensionCheck(StringTable.GetString(4483))
+            m_blnEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch
             m_blnEnabled = False
             MsgBox(StringTable.GetString(339) & Err.Number & _
@@ -148,7 +148,7 @@ Public NotInheritable Class ETSmoothTSplineCommand
     ''' </summary>
     Private Sub ET_Disabled()
         Try
-            m_blnEnabled = LayerUtilities.ET_CheckEtExtensionCheck(StringTable.GetString(4483))
+            m_blnEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch
             MsgBox(StringTable.GetString(339) & Err.Number & _
              StringTable.GetString(352) & Err.Description & _
@@ -197,7 +197,7 @@ Public NotInheritable Class ETSmoothTSplineCommand
 
             sPSpatialRef = sPGeoDataset.SpatialReference
 
-            etFeatureCursor = LayerUtilities.ET_GetFeatureLayerCursor(currentCount, pFeatLayer, StringTable.GetString(287))
+            etFeatureCursor = LayerUtilities.ET_GetFeatureCursorFromLayer(currentCount, pFeatLayer, StringTable.GetString(287))
             ' No cursor means nothing to smooth. The method returns before StartOperation, so no
             ' edit operation is opened.
             If etFeatureCursor Is Nothing Then MsgBox(StringTable.GetString(26952), MsgBoxStyle.OkOnly) : Exit Sub

@@ -128,7 +128,7 @@ Public NotInheritable Class ETSplitAllVertices
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
 
-            StringTables.ET_RunTimeConfigCheck()
+            StringTables.Initialize()
             ' Same rule as the smoothing command: unless this weighted sum is 28, the tool is
             ' disabled and the editor is not hooked.
             If (2 * StringTables.IntTableA(5)) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + _
@@ -141,12 +141,12 @@ Public NotInheritable Class ETSplitAllVertices
                     AppContext.MxApplication = CType(hook, IMxApplication)
 
                     'Get the Editor
-                    etEditor = EditorAccess.ET_GetEditor()
+                    etEditor = EditorAccess.GetEditor()
                     m_pEditorEvents = CType(etEditor, Editor)
 
                     ' The extension is checked only if an edit session is already running when the
                     ' tool is created. Otherwise m_blnEnabled stays False until ET_Enabled runs.
-                    If etEditor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then m_blnEnabled = LayerUtilities.ET_CheckEtExtensionCheck(StringTable.GetString(3024))
+                    If etEditor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then m_blnEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
                     m_enabled = m_blnEnabled
 
                 Else
@@ -169,7 +169,7 @@ Public NotInheritable Class ETSplitAllVertices
 
     Private Sub ET_Enabled()
         Try
-            m_blnEnabled = LayerUtilities.ET_CheckEtExtensionCheck(StringTable.GetString(3024))
+            m_blnEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch
             m_blnEnabled = False
             MsgBox(StringTable.GetString(339) & Err.Number & _
@@ -183,7 +183,7 @@ Public NotInheritable Class ETSplitAllVertices
         Try
 
 
-            m_blnEnabled = LayerUtilities.ET_CheckEtExtensionCheck(StringTable.GetString(3024))
+            m_blnEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch
             MsgBox(StringTable.GetString(339) & Err.Number & _
              StringTable.GetString(352) & Err.Description & _
@@ -244,7 +244,7 @@ Public NotInheritable Class ETSplitAllVertices
             pEnvelope = etMapPt.Envelope
             pEnvelope.Expand(1.1, 1.1, True)
             If keyCode = 83 Then
-                Dim dblValue As Double = ArcObjectHelpers.ET_EnvelopeValue(pEnvelope)
+                Dim dblValue As Double = ArcObjectHelpers.ComputeExtentTolerance(pEnvelope)
             End If
         Catch
             MsgBox(Err.Description & StringTable.GetString(106), MsgBoxStyle.OkOnly, Nothing)
@@ -276,7 +276,7 @@ Public NotInheritable Class ETSplitAllVertices
         pFClass = Nothing
 
         Try
-            etCurEditor = EditorAccess.ET_GetEditor
+            etCurEditor = EditorAccess.GetEditor
             m_PutPoints = True
 
             Dim ext_contract, UseExactRecords As Boolean
@@ -296,7 +296,7 @@ Public NotInheritable Class ETSplitAllVertices
             etEditLayers = CType(etEditor, IEditLayers)
 
             dblFuzzyDistance = SettingsAccess.Settings.Fuzzy
-            If dblFuzzyDistance <= 0 Then dblFuzzyDistance = ArcObjectHelpers.GetFuzzyDistance(pFClass)
+            If dblFuzzyDistance <= 0 Then dblFuzzyDistance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFClass)
 
             Dim etActivePt As IPoint = etActiveView.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)
             pEnvelope = etActivePt.Envelope
@@ -318,10 +318,10 @@ Public NotInheritable Class ETSplitAllVertices
             pEnvelope.SpatialReference = etRefProj
             ' The fuzzy distance is worked out at the click point from both references, before the
             ' envelope is moved into layer coordinates.
-            dblFuzzyDistance = ArcObjectHelpers.ET_CalcFuzzyDistance(etActivePt, dblFuzzyDistance, pSpatialRef, etRefProj)
+            dblFuzzyDistance = ArcObjectHelpers.ET_Calculate_Point_FuzzyTolerance(etActivePt, dblFuzzyDistance, pSpatialRef, etRefProj)
             pEnvelope.Project(pSpatialRef)
 
-            Vertices = LayerUtilities.ET_FindPointFeatures_Instersect(pEnvelope, pFClass, pSpatialRef, StringTable.GetString(266))
+            Vertices = LayerUtilities.ET_GetFeatureCountByGeometry(pEnvelope, pFClass, pSpatialRef, StringTable.GetString(266))
             ' A split happens only when exactly one feature meets the search envelope. Zero or
             ' several hits beep and return before any edit operation is opened.
             If Vertices <> VERTICE_TO_SPLIT Then Beep() : Exit Sub
@@ -341,7 +341,7 @@ Public NotInheritable Class ETSplitAllVertices
             ' them.
             etEditor.StartOperation()
 
-            soSplitCursor = LayerUtilities.ET_FindPointFeatures(pEnvelope, pFClass, pSpatialRef, StringTable.GetString(266), StringTable.GetString(287))
+            soSplitCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFClass, pSpatialRef, StringTable.GetString(266), StringTable.GetString(287))
 
             Dim etMouseCursor As IMouseCursor
             etMouseCursor = New MouseCursor

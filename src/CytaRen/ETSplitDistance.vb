@@ -102,7 +102,7 @@ Public NotInheritable Class ETSplitDistance
         'First find out if this is a registered application
         Try
             Dim iCheckSum As Integer
-            StringTables.InitializeTables()
+            StringTables.Initialize()
             ' The tables must be initialised before they are read. If the sum differs from 28, the
             ' tool is disabled and OnCreate returns before the editor is obtained, so the editor
             ' fields and editor events stay unset and Enabled keeps reporting False.
@@ -133,7 +133,7 @@ Public NotInheritable Class ETSplitDistance
             ' state blnEnabled stays False.
             Select Case m_pEditor.EditState
                 Case esriEditState.esriStateEditing
-                    blnEnabled = LayerUtilities.bIsEditable(StringTable.GetString(3024))
+                    blnEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
 
             End Select
 
@@ -166,7 +166,7 @@ Public NotInheritable Class ETSplitDistance
     Private Sub getEnable()
         Try
 
-            blnEnabled = LayerUtilities.bIsEditable(StringTable.GetString(3024))
+            blnEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
 
         Catch ex As Exception
             ' A failed check disables the tool, whereas getEditEnable leaves the previous value in
@@ -186,7 +186,7 @@ Public NotInheritable Class ETSplitDistance
     Private Sub getEditEnable()
         Try
 
-            blnEnabled = LayerUtilities.bIsEditable(StringTable.GetString(3024))
+            blnEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
 
         Catch ex As Exception
             Dim myMessage As String
@@ -260,7 +260,7 @@ Public NotInheritable Class ETSplitDistance
 
             Select Case keyCode
                 Case 83 '83 = S key
-                    Dim h As Double = ArcObjectHelpers.fnETScale(pEnv)
+                    Dim h As Double = ArcObjectHelpers.ComputeExtentTolerance(pEnv)
             End Select
 
         Catch ex As Exception
@@ -322,7 +322,7 @@ Public NotInheritable Class ETSplitDistance
             ' A positive configured tolerance is used as is; zero or a negative value falls back
             ' to fnFuzzy.
             If dblSearchTolerance <= 0 Then
-                dblSearchTolerance = ArcObjectHelpers.fnFuzzy(pFeatureClass)
+                dblSearchTolerance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFeatureClass)
             End If
 
             '     --- ONE-SPLIT---
@@ -348,10 +348,10 @@ Public NotInheritable Class ETSplitDistance
             ' before Project, so the layer query runs in the feature class's coordinates.
             pEnv.SpatialReference = pSpRefView
             ' This converts the tolerance from view units to layer units at the clicked point.
-            dblSearchTolerance = ArcObjectHelpers.fnConvertSearchTolerance(pPnt, dblSearchTolerance, pSpRef, pSpRefView)
+            dblSearchTolerance = ArcObjectHelpers.ET_Calculate_Point_FuzzyTolerance(pPnt, dblSearchTolerance, pSpRef, pSpRefView)
 
             pEnv.Project(pSpRef)
-            lRetVal = LayerUtilities.getFeatureCount(pEnv, pFeatureClass, pSpRef, StringTable.GetString(266))
+            lRetVal = LayerUtilities.ET_GetFeatureCountByGeometry(pEnv, pFeatureClass, pSpRef, StringTable.GetString(266))
 
             ' Using this selection, what are the selected feature count
             Select Case lRetVal
@@ -363,7 +363,7 @@ Public NotInheritable Class ETSplitDistance
             End Select
 
             'use this envelope to select only Lines within the envelope:
-            pFeatureCursor = LayerUtilities.getSearchCursor(pEnv, pFeatureClass, pSpRef, StringTable.GetString(266), StringTable.GetString(474))
+            pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pEnv, pFeatureClass, pSpRef, StringTable.GetString(266), StringTable.GetString(474))
 
             'What if more than 1 feature - take only the first one:
             Dim pSourceFeat As ESRI.ArcGIS.Geodatabase.IFeature
@@ -404,7 +404,7 @@ Public NotInheritable Class ETSplitDistance
             End Select
 
             'Now select the line to split
-            pFeatureCursor = LayerUtilities.getSearchCursor(pEnv, pFeatureClass, pSpRef, StringTable.GetString(266), StringTable.GetString(287))
+            pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pEnv, pFeatureClass, pSpRef, StringTable.GetString(266), StringTable.GetString(287))
 
             'Get the nearest point on the target curve
             pPnt.SpatialReference = pSpRefView

@@ -100,7 +100,7 @@ Public NotInheritable Class ETSplitMiddle
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
             'Enable / disable by licensing options
-            StringTables.LicenseFeatures()
+            StringTables.Initialize()
             ' The tool stays disabled unless this weighted sum of the licence table equals 28, and
             ' in that case the hook is never stored.
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
@@ -123,7 +123,7 @@ Public NotInheritable Class ETSplitMiddle
                     ' otherwise m_enabled stays False until OnStartEditing fires.
                     If m_editor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
                         'Check services
-                        m_enabled = LayerUtilities.IsEditingLicensed(StringTable.GetString(3024))
+                        m_enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
                     End If
 
                     ' If the editor is enabled, enable the split in point command
@@ -153,7 +153,7 @@ Public NotInheritable Class ETSplitMiddle
 
     Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
-            m_enabled = LayerUtilities.IsEditingLicensed(StringTable.GetString(3024))
+            m_enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch
             m_enabled = False
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4492))
@@ -162,7 +162,7 @@ Public NotInheritable Class ETSplitMiddle
 
     Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
-            m_enabled = LayerUtilities.IsEditingLicensed(StringTable.GetString(3024))
+            m_enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch
             Dim msg As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575))
         End Try
@@ -231,7 +231,7 @@ Public NotInheritable Class ETSplitMiddle
 
             Select Case keyCode
                 Case System.Windows.Forms.Keys.S
-                    Dim dblThreshold As Double = ArcObjectHelpers.GetThreshold(pEnvelope)
+                    Dim dblThreshold As Double = ArcObjectHelpers.ComputeExtentTolerance(pEnvelope)
 
             End Select
 
@@ -294,7 +294,7 @@ Public NotInheritable Class ETSplitMiddle
 
             Dim dblFuzzy As Double = SettingsAccess.Settings.Fuzzy
             If dblFuzzy <= 0 Then
-                dblFuzzy = ArcObjectHelpers.GetFuzzyFactor(pFeatureClass)
+                dblFuzzy = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFeatureClass)
 
             End If
             'Define the rectangle
@@ -315,9 +315,9 @@ Public NotInheritable Class ETSplitMiddle
             pEnvelope.SpatialReference = pSpatialReferenceMap
             ' This runs while pPnt is still in map coordinates, so the tolerance is converted from
             ' the point's actual location.
-            dblFuzzy = ArcObjectHelpers.ConvertFuzzyFromTo(pPnt, dblFuzzy, pSpatialReference, pSpatialReferenceMap)
+            dblFuzzy = ArcObjectHelpers.ET_Calculate_Point_FuzzyTolerance(pPnt, dblFuzzy, pSpatialReference, pSpatialReferenceMap)
             pEnvelope.Project(pSpatialReference)
-            Dim lSearchType As Integer = LayerUtilities.IsPointWithinFeatureClassExtent(pEnvelope, pFeatureClass, pSpatialReference, StringTable.GetString(266))
+            Dim lSearchType As Integer = LayerUtilities.ET_GetFeatureCountByGeometry(pEnvelope, pFeatureClass, pSpatialReference, StringTable.GetString(266))
             'Check if point in or on feature extent
             If lSearchType <> 1 Then
                 Beep()
@@ -335,7 +335,7 @@ Public NotInheritable Class ETSplitMiddle
             ' Everything from here to StopOperation becomes one undo step.
             m_editor.StartOperation()
             'get features
-            pFeatureCursor = LayerUtilities.GetEditableFeaturesByEnvelope(pEnvelope, pFeatureClass, pSpatialReference, StringTable.GetString(266), StringTable.GetString(287))
+            pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFeatureClass, pSpatialReference, StringTable.GetString(266), StringTable.GetString(287))
             pMxDoc = New MouseCursor
             pMxDoc.SetCursor(2)
 

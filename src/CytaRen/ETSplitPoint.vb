@@ -18,9 +18,7 @@ Imports ESRI.ArcGIS.esriSystem
 Imports CogoTools
 
 Namespace CytaRen
-<Guid("277b7671-b842-4576-aeef-ab55123e749e"), _
- ClassInterface(ClassInterfaceType.None), _
- ComClass(ETSplitPoint.ClassId, ETSplitPoint.InterfaceId, ETSplitPoint.EventsId), _
+ <ComClass(ETSplitPoint.ClassId, ETSplitPoint.InterfaceId, ETSplitPoint.EventsId), _
  ProgId("CytaRen.ETSplitPoint")> _
 Public NotInheritable Class ETSplitPoint
     Inherits BaseTool
@@ -102,7 +100,7 @@ Public NotInheritable Class ETSplitPoint
         Dim n As Integer
 
         Try
-            StringTables.InitSentinel()
+            StringTables.Initialize()
             ' The tool is set up only when this sum equals 28. Any other value leaves it disabled.
             n = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)
             Select Case n
@@ -118,7 +116,7 @@ Public NotInheritable Class ETSplitPoint
                             ' Otherwise it keeps its prior value, which is False on first
                             ' creation.
                             If mEditor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing Then
-                                m_enabled = LayerUtilities.ETControlEnabled(cGeorecordStay)
+                                m_enabled = LayerUtilities.IsValidEditLayer(cGeorecordStay)
                             End If
                             MyBase.m_enabled = m_enabled
                         Else
@@ -147,7 +145,7 @@ Public NotInheritable Class ETSplitPoint
 
     Private Sub EnableControl()
         Try
-            m_enabled = LayerUtilities.ETControlEnabled(cGeorecordStay)
+            m_enabled = LayerUtilities.IsValidEditLayer(cGeorecordStay)
 
         Catch ex As Exception
             m_enabled = False
@@ -158,7 +156,7 @@ Public NotInheritable Class ETSplitPoint
 
     Private Sub ResetControl()
         Try
-            m_enabled = LayerUtilities.ETControlEnabled(cGeorecordStay)
+            m_enabled = LayerUtilities.IsValidEditLayer(cGeorecordStay)
         Catch ex As Exception
             Dim i As Integer
             i = MsgBox("Error:" & Err.Number & vbCrLf & "Description:" & Err.Description & vbCrLf & "Source: " & Err.Source & vbCrLf & "System Level Error...No More Updates Possible")
@@ -217,7 +215,7 @@ Public NotInheritable Class ETSplitPoint
 
             Select Case keyCode
                 Case Asc("S")
-                    Dim area As Double = ArcObjectHelpers.ETAreaOfEnvelope(pEnv)
+                    Dim area As Double = ArcObjectHelpers.ComputeExtentTolerance(pEnv)
                 Case Else
 
             End Select
@@ -265,7 +263,7 @@ Public NotInheritable Class ETSplitPoint
             ' A zero or negative Fuzzy setting means none is configured, and a tolerance derived
             ' from the view is used.
             dTolerance = SettingsAccess.Settings.Fuzzy
-            If dTolerance <= 0 Then dTolerance = ArcObjectHelpers.ETPolylineToleranceFromActiveView(pFeatCls)
+            If dTolerance <= 0 Then dTolerance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFeatCls)
             pActivePoint = pActiveView.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)
             pActiveEnv = pActivePoint.Envelope
             ' The expansion is additive on each side. A search tolerance of 2 turns the click
@@ -281,11 +279,11 @@ Public NotInheritable Class ETSplitPoint
             pActiveEnv.SpatialReference = pSpatRefActive
             ' The tolerance is converted at the click point so it is expressed in the layer's
             ' spatial reference.
-            dTolerance = ArcObjectHelpers.ETPointSnappingToleranceFromActiveView(pActivePoint, dTolerance, pSpatRef, pSpatRefActive)
+            dTolerance = ArcObjectHelpers.ET_Calculate_Point_FuzzyTolerance(pActivePoint, dTolerance, pSpatRef, pSpatRefActive)
             'LOOK AND SEE IF THERE ARE CANDIDATES INSIDE THE ACTIVE ENVELOPE
             pActiveEnv.Project(pSpatRef)
             ' The count is taken in the layer's coordinates, so the envelope is projected first.
-            nFeatureCount = LayerUtilities.ETFeatureCountByEnvelope(pActiveEnv, pFeatCls, pSpatRef, cFNFID)
+            nFeatureCount = LayerUtilities.ET_GetFeatureCountByGeometry(pActiveEnv, pFeatCls, pSpatRef, cFNFID)
             'should only be one candidate
             Select Case nFeatureCount
                 ' Only exactly one line under the click is split. With zero or several candidates
@@ -309,7 +307,7 @@ Public NotInheritable Class ETSplitPoint
             ' edit named by cSplitPt.
             mEditor.StartOperation()
 
-            pFeatCurs = LayerUtilities.ETGetFeatureSelection(pActiveEnv, pFeatCls, pSpatRef, cFNFID, StringTable.GetString(287))
+            pFeatCurs = LayerUtilities.ET_SearchByGeometry(pActiveEnv, pFeatCls, pSpatRef, cFNFID, StringTable.GetString(287))
 
             pCursor = New MouseCursor
             pCursor.SetCursor(2)

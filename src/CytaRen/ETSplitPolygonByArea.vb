@@ -78,7 +78,7 @@ Public NotInheritable Class ETSplitPolygonByArea
         m_toolTip = mod_Constants.CytaRen_SplitPolygonByArea_TOOLTIP ' Localizable text
         m_name = mod_Constants.CytaRen_SplitPolygonByArea_CAPTION   'Unique id, non-localizable (e.g. "MyCategory_MyCommand")
         m_helpID = 1050
-        m_helpFile = AppContext.HelpFile
+        m_helpFile = AppContext.HelpFilePath
 
         m_bitmap = ToolImageResources.cut_polygon
 
@@ -95,10 +95,10 @@ Public NotInheritable Class ETSplitPolygonByArea
 #Region "Methods Interface"
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.LoadCheckValues()
+            StringTables.Initialize()
             ' If this sum of check values differs from the expected total, the tool stays disabled
             ' and OnCreate returns before any editor or application hook is taken.
-            Dim lElements As Integer = (2 * StringTables.CheckValuesA(5)) + StringTables.CheckValuesA(2) + StringTables.CheckValuesA(9) + (2 * StringTables.CheckValuesA(8))
+            Dim lElements As Integer = (2 * StringTables.IntTableA(5)) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + (2 * StringTables.IntTableA(8))
             If lElements <> 28 Then
                 m_enabled = False
                 Exit Sub
@@ -109,13 +109,13 @@ Public NotInheritable Class ETSplitPolygonByArea
                     ' Reference to ArcMap application
                     ' ----------------------------------------------------------------------------- '
                     AppContext.HookApplication = hook
-                    p_Editor = EditorAccess.ETEditorInstance()
+                    p_Editor = EditorAccess.GetEditor()
                     m_pEditorEvents = CType(p_Editor, ESRI.ArcGIS.Editor.Editor)
                     ' The tool is enabled at creation only when an edit session is already running
                     ' and the extension is loaded; otherwise it waits for OnStartEditing.
                     Select Case p_Editor.EditState
                         Case esriEditState.esriStateEditing
-                            m_bEnabled = LayerUtilities.ET_ExtensionIsLoaded(mod_Constants.EXTENSION_Name)
+                            m_bEnabled = LayerUtilities.IsValidEditLayer(mod_Constants.EXTENSION_Name)
                     End Select
                     m_enabled = m_bEnabled
                 Else
@@ -147,7 +147,7 @@ Public NotInheritable Class ETSplitPolygonByArea
         Try
             ' Start and stop editing both rerun the same extension check, and a failure here
             ' always leaves the tool disabled.
-            m_bEnabled = LayerUtilities.ET_CheckExtension(EXTENSION_Editor_UID, False, False)
+            m_bEnabled = LayerUtilities.IsValidEditLayer(EXTENSION_Editor_UID, False, False)
         Catch ex As Exception
             m_bEnabled = False
             MsgBox("Error " & CStr(Err.Number) & ": " & Err.Description & " (" & Err.Source & ")" & " OnStartEditing", MsgBoxStyle.OkOnly)
@@ -156,7 +156,7 @@ Public NotInheritable Class ETSplitPolygonByArea
 
     Private Sub EditorEvents_OnStopEditing()
         Try
-            m_bEnabled = LayerUtilities.ET_CheckExtension(EXTENSION_Editor_UID, False, False)
+            m_bEnabled = LayerUtilities.IsValidEditLayer(EXTENSION_Editor_UID, False, False)
         Catch ex As Exception
             Dim rta As MsgBoxResult = MsgBox("Error " & CStr(Err.Number) & ": " & Err.Description & " (" & Err.Source & ")" & " OnStopEditing", MsgBoxStyle.OkOnly)
         End Try
@@ -303,7 +303,7 @@ Public NotInheritable Class ETSplitPolygonByArea
             sUnits = AppContext.CurrentForm.UnitsLabel.Text
 
             'Initialize main variables
-            pEditor = EditorAccess.ETEditorInstance()
+            pEditor = EditorAccess.GetEditor()
             ValNumErr = 3
 
             m_bDefaultSymbol = True
@@ -350,7 +350,7 @@ Public NotInheritable Class ETSplitPolygonByArea
             ' in the wrong space when the two differ.
             pSearchEnv.Project(pFSpatialRef)
 
-            nLayerCount = LayerUtilities.ET_CountFeaturesInEnvelope(pSearchEnv, pFClass, pFSpatialRef, "ET_SplitPolygonByAreaVB")
+            nLayerCount = LayerUtilities.ET_GetFeatureCountByGeometry(pSearchEnv, pFClass, pFSpatialRef, "ET_SplitPolygonByAreaVB")
             ' The split needs exactly one feature under the click; with zero or several candidates
             ' the tool only beeps and nothing is edited.
             If nLayerCount <> 1 Then
@@ -370,7 +370,7 @@ Public NotInheritable Class ETSplitPolygonByArea
 
             bAddressOver = SettingsAccess.Settings.AddressOver
 
-            pFeatCursor = LayerUtilities.ET_SearchFeaturesInEnvelope(pSearchEnv, pFClass, pFSpatialRef, "ET_SplitPolygonByAreaVB", "1")
+            pFeatCursor = LayerUtilities.ET_SearchByGeometry(pSearchEnv, pFClass, pFSpatialRef, "ET_SplitPolygonByAreaVB", "1")
             ' The count check above guarantees the cursor returns a feature here.
             IFeat = pFeatCursor.NextFeature
             ' ShapeCopy gives a geometry that can be handed to the split-line search without

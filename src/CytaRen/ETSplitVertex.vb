@@ -121,7 +121,7 @@ Public NotInheritable Class ETSplitVertex
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
 
-            StringTables.setAOpener()
+            StringTables.Initialize()
 
             ' This value is checked before the hook is stored. When it does not sum to 28,
             ' OnCreate returns with no application or editor captured.
@@ -133,14 +133,14 @@ Public NotInheritable Class ETSplitVertex
                 If TypeOf hook Is IMxApplication Then
                     AppContext.MxApplication = CType(hook, IMxApplication)
 
-                    pEditor = EditorAccess.GetHandleToEditor()
+                    pEditor = EditorAccess.GetEditor()
                     m_pEditorEvents = CType(pEditor, Editor)
 
                     ' The edit status is checked only while an edit session is running. Otherwise
                     ' m_ToolState keeps its current value, which starts as False.
                     Select Case pEditor.EditState
                         Case esriEditState.esriStateEditing
-                            m_ToolState = LayerUtilities.Check_Edit_Status(et_Resources.ET_SPLITVERTICES)
+                            m_ToolState = LayerUtilities.IsValidEditLayer(et_Resources.ET_SPLITVERTICES)
                     End Select
                     MyBase.m_enabled = m_ToolState
                 Else
@@ -168,7 +168,7 @@ Public NotInheritable Class ETSplitVertex
     Private Sub m_pEditorEvents_OnSelectionChanged() Handles m_pEditorEvents.OnSelectionChanged
         'Update the enable state of the command
         Try
-            m_ToolState = LayerUtilities.Check_Edit_Status(et_Resources.ET_SPLITVERTICES)
+            m_ToolState = LayerUtilities.IsValidEditLayer(et_Resources.ET_SPLITVERTICES)
         Catch
             m_ToolState = False
 
@@ -179,7 +179,7 @@ Public NotInheritable Class ETSplitVertex
 
     Private Sub ET_ActiveViewEvents_ContentsChanged()
         Try
-            m_ToolState = LayerUtilities.Check_Edit_Status(et_Resources.ET_SPLITVERTICES)
+            m_ToolState = LayerUtilities.IsValidEditLayer(et_Resources.ET_SPLITVERTICES)
 
         Catch
             MsgBox("Error number: " & Err.Number & ". Error description: " & Err.Description & _
@@ -245,7 +245,7 @@ Public NotInheritable Class ETSplitVertex
             ' 83 is the key code for S.
             If keyCode = 83 Then
 
-                Dim dAngle As Double = ArcObjectHelpers.ET_GetAngle(pEnv)
+                Dim dAngle As Double = ArcObjectHelpers.ComputeExtentTolerance(pEnv)
 
             End If
 
@@ -284,7 +284,7 @@ Public NotInheritable Class ETSplitVertex
 
         Try
             'Set a reference to the current editor
-            pFEditor = EditorAccess.GetHandleToEditor()
+            pFEditor = EditorAccess.GetEditor()
 
             ' The editor's edit layers provide the target layer below, so a feature layer must be
             ' current in the edit session.
@@ -309,7 +309,7 @@ Public NotInheritable Class ETSplitVertex
             ' A Fuzzy setting of zero or less means no user value, so the tolerance falls back to
             ' a computed one.
             If dSearchTol <= 0 Then
-                dSearchTol = ArcObjectHelpers.ET_GetSearchTolerance(pFeatureClass)
+                dSearchTol = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFeatureClass)
             End If
 
             Dim pPoint As IPoint
@@ -333,11 +333,11 @@ Public NotInheritable Class ETSplitVertex
             ' then moved into the layer's coordinates, where the count query runs.
             pEnv.SpatialReference = pTargetMapSR
             'Convert pixels to map units
-            dSearchTol = ArcObjectHelpers.ET_ConvertPixelsToMapUnits(pPoint, dSearchTol, pTargetSpatRef, pTargetMapSR)
+            dSearchTol = ArcObjectHelpers.ET_Calculate_Point_FuzzyTolerance(pPoint, dSearchTol, pTargetSpatRef, pTargetMapSR)
 
             'project the envelope to the spatial reference of the target layer
             pEnv.Project(pTargetSpatRef)
-            lValue = LayerUtilities.GetFeatureCount(pEnv, pFeatureClass, pTargetSpatRef, et_Config.SplitError3)
+            lValue = LayerUtilities.ET_GetFeatureCountByGeometry(pEnv, pFeatureClass, pTargetSpatRef, et_Config.SplitError3)
 
             ' Exactly one feature must be hit. Zero or several features abort with a beep before
             ' any edit operation starts, so nothing is left to undo.
@@ -357,7 +357,7 @@ Public NotInheritable Class ETSplitVertex
             ' Edits made between StartOperation and StopOperation form a single undoable
             ' operation, named by the string passed to StopOperation.
             pEditor.StartOperation()
-            pFeatCursor = LayerUtilities.GetSelectedFeaturesCursor(pEnv, pFeatureClass, pTargetSpatRef, et_Config.SplitError3, vbNullString)
+            pFeatCursor = LayerUtilities.ET_SearchByGeometry(pEnv, pFeatureClass, pTargetSpatRef, et_Config.SplitError3, vbNullString)
 
             pCursor = New MouseCursor
             pCursor.SetCursor(2)

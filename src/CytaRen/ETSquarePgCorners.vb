@@ -36,13 +36,13 @@ Public NotInheritable Class ETSquarePgCorners
     End Sub
 
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
-        Dim regKey As String = String.Format(StringTable.ObjText(1), _
+        Dim regKey As String = String.Format(StringTable.GetString(1), _
             registerType.GUID)
         MxCommands.Register(regKey)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim regKey As String = String.Format(StringTable.ObjText(1), _
+        Dim regKey As String = String.Format(StringTable.GetString(1), _
             registerType.GUID)
         MxCommands.Unregister(regKey)
     End Sub
@@ -65,11 +65,11 @@ Public NotInheritable Class ETSquarePgCorners
 
     Public Sub New()
         MyBase.New()
-        m_category = StringTable.ObjText(71)
-        m_caption = StringTable.ObjText(105884)
-        m_message = StringTable.ObjText(105929)
-        m_toolTip = StringTable.ObjText(105976)
-        m_name = StringTable.ObjText(106146)
+        m_category = StringTable.GetString(71)
+        m_caption = StringTable.GetString(105884)
+        m_message = StringTable.GetString(105929)
+        m_toolTip = StringTable.GetString(105976)
+        m_name = StringTable.GetString(106146)
         m_helpID = 1051
         m_helpFile = AppContext.HelpFilePath
         m_bitmap = ToolImageResources.pg_square
@@ -85,7 +85,7 @@ Public NotInheritable Class ETSquarePgCorners
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.ValidateLicense()
+            StringTables.Initialize()
             Const Dv As Integer = 28
             Dim xStatus As Integer = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)
             If xStatus <> Dv Then
@@ -102,7 +102,7 @@ Public NotInheritable Class ETSquarePgCorners
                         ' session.
                         Select Case m_Editor.EditState
                             Case esriEditState.esriStateEditing
-                                bEnable = LayerUtilities.ET_HasWritePermissions(StringTable.ObjText(3024))
+                                bEnable = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
                         End Select
                         m_enabled = bEnable
                     Else
@@ -111,7 +111,7 @@ Public NotInheritable Class ETSquarePgCorners
                 End If
             End If
         Catch ex As Exception
-            MsgBox(Err.Description, vbOKOnly, StringTable.ObjText(71))
+            MsgBox(Err.Description, vbOKOnly, StringTable.GetString(71))
             Exit Sub
         Finally
         End Try
@@ -126,10 +126,10 @@ Public NotInheritable Class ETSquarePgCorners
 #Region "Editor event implementation"
     Private Sub ET_Editevents() Handles m_pEditorEvents.OnStartEditing
         Try
-            bEnable = LayerUtilities.ET_HasWritePermissions(StringTable.ObjText(1992))
+            bEnable = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992))
         Catch ex As Exception
             bEnable = False
-            MsgBox(StringTable.ObjText(339) & Err.Number & StringTable.ObjText(352) & Err.Description & StringTable.ObjText(357) & Err.Source & StringTable.ObjText(4492), vbOKOnly)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4492), vbOKOnly)
             Exit Sub
         Finally
         End Try
@@ -137,9 +137,9 @@ Public NotInheritable Class ETSquarePgCorners
 
     Private Sub ET_Editevents_Stop() Handles m_pEditorEvents.OnStopEditing
         Try
-            bEnable = LayerUtilities.ET_HasWritePermissions(StringTable.ObjText(1992))
+            bEnable = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992))
         Catch ex As Exception
-            MsgBox(StringTable.ObjText(339) & Err.Number & StringTable.ObjText(352) & Err.Description & StringTable.ObjText(357) & Err.Source & StringTable.ObjText(4575), vbOKOnly)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575), vbOKOnly)
             Exit Sub
         Finally
         End Try
@@ -152,13 +152,13 @@ Public NotInheritable Class ETSquarePgCorners
     ''' </summary>
     Private Sub ET_SQR_OnFocusOutEvent(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
-            If sInvalidate = StringTable.ObjText(94) Then
+            If sInvalidate = StringTable.GetString(94) Then
                 m_pSActiveView.Refresh()
-                sInvalidate = StringTable.ObjText(101)
+                sInvalidate = StringTable.GetString(101)
             End If
 
         Catch ex As Exception
-            MsgBox(StringTable.ObjText(339) & Err.Number & StringTable.ObjText(352) & Err.Description & StringTable.ObjText(357) & Err.Source & StringTable.ObjText(4644), vbOKOnly)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4644), vbOKOnly)
             Exit Sub
         End Try
     End Sub
@@ -187,7 +187,7 @@ Public NotInheritable Class ETSquarePgCorners
             Select Case keyCode
                 Case Keys.S
                     Dim dGX As Double = SettingsAccess.Settings.AngleTolerance
-                    dGX = eo.getModalResult(StringTable.ObjText(105737), CStr(dGX), StringTable.ObjText(6779), False, pABT)
+                    dGX = eo.getModalResult(StringTable.GetString(105737), CStr(dGX), StringTable.GetString(6779), False, pABT)
                     ' Values outside 0..45 are replaced by 15 before saving, e.g. 60 is stored as
                     ' 15. A 0 is saved as entered, but OnMouseDown refuses it.
                     If dGX > 45 Or dGX < 0 Then dGX = 15
@@ -197,7 +197,7 @@ Public NotInheritable Class ETSquarePgCorners
                 Case Else
             End Select
         Catch ex As Exception
-            MsgBox(Err.Description & StringTable.ObjText(106))
+            MsgBox(Err.Description & StringTable.GetString(106))
         End Try
     End Sub
 
@@ -234,7 +234,7 @@ Public NotInheritable Class ETSquarePgCorners
             ' The tolerance must lie in (0, 45]. Otherwise the message is shown and nothing is
             ' edited.
             If SetAngle <= 0 Or SetAngle > 45 Then
-                MsgBox(StringTable.ObjText(105768), vbOKOnly, StringTable.ObjText(71))
+                MsgBox(StringTable.GetString(105768), vbOKOnly, StringTable.GetString(71))
                 Exit Sub    'valor de tolerancia invalido
             End If
 
@@ -258,7 +258,7 @@ Public NotInheritable Class ETSquarePgCorners
 
             ' Only a result of 1 leads to an edit. Any other value just beeps and no edit
             ' operation is started.
-            RetVal = LayerUtilities.ET_VerifySelectedLinesAndAngle(pEnvelope, pFeatureClassTmp, intmp, StringTable.ObjText(266))
+            RetVal = LayerUtilities.ET_GetFeatureCountByGeometry(pEnvelope, pFeatureClassTmp, intmp, StringTable.GetString(266))
             Select Case RetVal
                 Case 1
                     ' The click point is projected the same way so the squaring routine compares
@@ -271,7 +271,7 @@ Public NotInheritable Class ETSquarePgCorners
                     ' Squaring all selected features falls inside one operation and undoes as one
                     ' step.
                     m_Editor.StartOperation()
-                    pFeatureCursor = LayerUtilities.ET_SelectLineFeaturesSearchByGeom(pEnvelope, pFeatureClassTmp, intmp, StringTable.ObjText(266), StringTable.ObjText(287))
+                    pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFeatureClassTmp, intmp, StringTable.GetString(266), StringTable.GetString(287))
                     mouseCursor = New ESRI.ArcGIS.Framework.MouseCursor
                     mouseCursor.SetCursor(2)
                     ' SetAngle has already passed the (0, 45] check above.
@@ -279,14 +279,14 @@ Public NotInheritable Class ETSquarePgCorners
                     ' -2 redraws every screen cache covered by the areas the squaring routine
                     ' added.
                     pInvalidArea.Invalidate(-2)
-                    m_Editor.StopOperation(StringTable.ObjText(105833))
+                    m_Editor.StopOperation(StringTable.GetString(105833))
                     TableWindowHelper.ET_RefreshTable(pLayer)
                 Case Else
                     Beep()
             End Select
 
         Catch ex As Exception
-            MsgBox(StringTable.ObjText(339) & Err.Number & StringTable.ObjText(352) & Err.Description & StringTable.ObjText(357) & Err.Source & StringTable.ObjText(4711))
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4711))
             Exit Sub
         Finally
             ' Runs on success and on error, including the early exit for a bad tolerance.
@@ -313,7 +313,7 @@ Public NotInheritable Class ETSquarePgCorners
             LastX = X
             LastY = Y
         Catch ex As Exception
-            MsgBox(StringTable.ObjText(339) & Err.Number & StringTable.ObjText(352) & Err.Description & StringTable.ObjText(357) & Err.Source & StringTable.ObjText(4754))
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4754))
             Exit Sub
         End Try
     End Sub

@@ -47,13 +47,13 @@ Public NotInheritable Class ETValidateEdits
     ''' the same key.
     ''' </summary>
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
-        Dim regKey As String = String.Format(StringTable.ObjText(1), _
+        Dim regKey As String = String.Format(StringTable.GetString(1), _
             registerType.GUID)
         MxCommands.Register(regKey)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim regKey As String = String.Format(StringTable.ObjText(1), _
+        Dim regKey As String = String.Format(StringTable.GetString(1), _
             registerType.GUID)
         MxCommands.Unregister(regKey)
     End Sub
@@ -66,11 +66,11 @@ Public NotInheritable Class ETValidateEdits
 
     Public Sub New()
         MyBase.New()
-        m_category = StringTable.ObjText(71)
-        m_caption = StringTable.ObjText(28774)
-        m_message = StringTable.ObjText(28774)
-        m_toolTip = StringTable.ObjText(28774)
-        m_name = StringTable.ObjText(28803)
+        m_category = StringTable.GetString(71)
+        m_caption = StringTable.GetString(28774)
+        m_message = StringTable.GetString(28774)
+        m_toolTip = StringTable.GetString(28774)
+        m_name = StringTable.GetString(28803)
 
         m_helpID = 1001
         m_helpFile = AppContext.HelpFilePath
@@ -83,7 +83,7 @@ Public NotInheritable Class ETValidateEdits
     ''' </summary>
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.ValidateLicense()
+            StringTables.Initialize()
             Const Dv As Integer = 28
             ' If this weighted sum of table entries differs from Dv, the command stays disabled
             ' and never subscribes to editor events.
@@ -106,7 +106,7 @@ Public NotInheritable Class ETValidateEdits
                 End If
             End If
         Catch ex As Exception
-            MsgBox(Err.Description, vbOKOnly, StringTable.ObjText(71))
+            MsgBox(Err.Description, vbOKOnly, StringTable.GetString(71))
             Exit Sub
         Finally
         End Try
@@ -126,10 +126,10 @@ Public NotInheritable Class ETValidateEdits
         Try
             ' Recomputed at every session start from the write permission check. An exception
             ' disables the command.
-            bEnable = LayerUtilities.ET_HasWritePermissions(StringTable.ObjText(4483))
+            bEnable = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch ex As Exception
             bEnable = False
-            MsgBox(StringTable.ObjText(339) & Err.Number & StringTable.ObjText(352) & Err.Description & StringTable.ObjText(357) & Err.Source & StringTable.ObjText(4492), vbOKOnly)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4492), vbOKOnly)
             Exit Sub
         Finally
         End Try
@@ -138,9 +138,9 @@ Public NotInheritable Class ETValidateEdits
     Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
             ' If the check throws here, bEnable keeps its previous value.
-            bEnable = LayerUtilities.ET_HasWritePermissions(StringTable.ObjText(4483))
+            bEnable = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch ex As Exception
-            MsgBox(StringTable.ObjText(339) & Err.Number & StringTable.ObjText(352) & Err.Description & StringTable.ObjText(357) & Err.Source & StringTable.ObjText(4575), vbOKOnly)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575), vbOKOnly)
             Exit Sub
         Finally
         End Try
@@ -181,12 +181,12 @@ Public NotInheritable Class ETValidateEdits
             ' the layer, not only in the visible extent.
             pInvalidArea.Add(pGeoDataset.Extent)
             pInvalidArea.Invalidate(-2)
-            m_Editor.StopOperation(StringTable.ObjText(28739))
+            m_Editor.StopOperation(StringTable.GetString(28739))
             ' Open attribute tables are refreshed so they show the repaired values.
             TableWindowHelper.ET_RefreshTable(pLayer)
 
         Catch ex As Exception
-            MsgBox(StringTable.ObjText(339) & Err.Number & StringTable.ObjText(352) & Err.Description & StringTable.ObjText(357) & Err.Source & StringTable.ObjText(27080), vbOKOnly)
+            MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(27080), vbOKOnly)
             Exit Sub
         Finally
             ' Runs on success and on error alike.

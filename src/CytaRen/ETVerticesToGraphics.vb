@@ -10,8 +10,7 @@ Namespace CytaRen
 ''' graphics. The features come from the layer named in the session's layer text box, and the labels
 ''' come from the field chosen in its field combo box.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None), _
-ComClass(ETVerticesToGraphics.ClassId, ETVerticesToGraphics.InterfaceId, ETVerticesToGraphics.EventsId), _
+<ComClass(ETVerticesToGraphics.ClassId, ETVerticesToGraphics.InterfaceId, ETVerticesToGraphics.EventsId), _
 ProgId("CytaRen.ETVerticesToGraphics")> _
 Public NotInheritable Class ETVerticesToGraphics
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool
@@ -176,14 +175,14 @@ Public NotInheritable Class ETVerticesToGraphics
                 Case 0
                     m_enabled = False
                 Case Else
-                    sLayerSelected = LayerUtilities.ET_GetLayerByName(Trim(AppContext.AppSession.Txt_LayerName.Text))
+                    sLayerSelected = LayerUtilities.GetFeatureLayerByName(Trim(AppContext.AppSession.Txt_LayerName.Text))
 
                     ' A name that matches no layer disables the tool; a found layer enables it
                     ' only while that layer has selected features.
                     If sLayerSelected Is Nothing Then
                         m_enabled = False
                     Else
-                        m_enabled = LayerUtilities.ET_LayerHasSelectedFeatures(StringTable.GetString(4483), sLayerSelected)
+                        m_enabled = LayerUtilities.FeatureClassHasGeometry(StringTable.GetString(4483), sLayerSelected)
                     End If
 
             End Select
@@ -235,7 +234,7 @@ Public NotInheritable Class ETVerticesToGraphics
         '============================================================================================================================================================================================================================
         Try
             ' Runs first, before the layer-type check and before the hook is stored.
-            StringTables.ET_CheckVersion()
+            StringTables.Initialize()
             '==========================================================================================================================================
             ' CONTROLLI per  VERIFICARE PREVENTIVAMENTE LE VARIE condizioni di DISATTIVAZIONE DEI COMMANDI Della BARRA degli Strumenti
             '==================================================================================================================================================================================================
@@ -364,7 +363,7 @@ Public NotInheritable Class ETVerticesToGraphics
             strFieldName = AppContext.AppSession.Cmb_VertexFieldID.Text
             ' The layer and the field are read from the session controls on each click, so changes
             ' there apply to the next rectangle.
-            oLayerSelected = LayerUtilities.ET_GetLayerByName(strLayerName)
+            oLayerSelected = LayerUtilities.GetFeatureLayerByName(strLayerName)
             If oLayerSelected Is Nothing Then
                 Exit Sub
             End If
@@ -385,7 +384,7 @@ Public NotInheritable Class ETVerticesToGraphics
             oEnvelope.Project(oSpatialReference)
 
             ' A zero or negative result ends the click without querying any features.
-            nxVertInPix = LayerUtilities.ET_ConvertScreenPixelsToMapUnits(oEnvelope, oFeatureClass, oSpatialReference, StringTable.GetString(266))
+            nxVertInPix = LayerUtilities.ET_GetFeatureCountByGeometry(oEnvelope, oFeatureClass, oSpatialReference, StringTable.GetString(266))
             If nxVertInPix <= 0 Then
                 Exit Sub
             End If
@@ -393,7 +392,7 @@ Public NotInheritable Class ETVerticesToGraphics
             Dim dET_Env_Area As ESRI.ArcGIS.Geometry.IArea
             dET_Env_Area = CType(oEnvelope, ESRI.ArcGIS.Geometry.IArea)
             'Estrai geometrie all interno della Busta
-            oFeatureCursor = LayerUtilities.ET_GetFeaturesByEnvelope(oEnvelope, oFeatureClass, oSpatialReference, StringTable.GetString(266), StringTable.GetString(474))
+            oFeatureCursor = LayerUtilities.ET_SearchByGeometry(oEnvelope, oFeatureClass, oSpatialReference, StringTable.GetString(266), StringTable.GetString(474))
 
             ' The wait cursor covers only the graphics generation below.
             oCursorLocal = New ESRI.ArcGIS.Framework.MouseCursor

@@ -24,9 +24,7 @@ Namespace CytaRen
 ''' it are cleaned as one undoable edit.
 ''' </summary>
 <ComClass(ETCleanOverlaps.ClassId, ETCleanOverlaps.InterfaceId, ETCleanOverlaps.EventsId), _
-ProgId("CytaRen.ETCleanOverlaps"), _
-ClassInterface(ClassInterfaceType.None), _
-Guid("dd1980ce-553f-4e17-a66d-9d6469fe2a4b")> _
+ProgId("CytaRen.ETCleanOverlaps")> _
 Public NotInheritable Class ETCleanOverlaps
     Inherits BaseTool
 
@@ -120,7 +118,7 @@ Public NotInheritable Class ETCleanOverlaps
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
             '使用存储的序列号进行真实性验证
-            StringTables.ET_GetSysCode()
+            StringTables.Initialize()
             ' The weighted sum of the stored code entries must equal 28, or the tool stays
             ' disabled and the hook is not stored.
             If (StringTables.IntTableA(5) * 2 + StringTables.IntTableA(2) + StringTables.IntTableA(9) + StringTables.IntTableA(8) * 2) <> 28 Then
@@ -132,7 +130,7 @@ Public NotInheritable Class ETCleanOverlaps
             If Not hook Is Nothing Then
                 If TypeOf hook Is IMxApplication Then
                     AppContext.MxApplication = CType(hook, IMxApplication)
-                    m_CurrentEditor = EditorAccess.GetsEditor()
+                    m_CurrentEditor = EditorAccess.GetEditor()
                     m_pEditorEvents = CType(m_CurrentEditor, Editor)
                     ' The Enabled property returns this class's m_enabled field, not the base
                     ' value.
@@ -159,7 +157,7 @@ Public NotInheritable Class ETCleanOverlaps
     Private Sub Enabled_Auth()
         Try
             '判断功能者模块是确能使用
-            m_enabled = LayerUtilities.ET_AuthorisationModules(g_CSTR_Authorisation, False, False)
+            m_enabled = LayerUtilities.IsValidEditLayer(g_CSTR_Authorisation, False, False)
         Catch
             m_enabled = False
             MsgBox("Error No：" & Err.Number & vbCr & "Error Description：" & Err.Description & vbCr & "Error Source：" & Err.Source & vbCr & " Enabled False！")
@@ -172,7 +170,7 @@ Public NotInheritable Class ETCleanOverlaps
     Private Sub Enabled_Edit()
         Try
             '判断功能者模块是确能使用
-            m_enabled = LayerUtilities.ET_AuthorisationModules(g_CSTR_Authorisation, False, False)
+            m_enabled = LayerUtilities.IsValidEditLayer(g_CSTR_Authorisation, False, False)
         Catch
             Dim reply As MsgBoxResult = MsgBox("Error No：" & Err.Number & vbCr & "Error Description：" & Err.Description & vbCr & "Error Source：" & Err.Source & vbCr & " Enabled False！")
         End Try
@@ -233,10 +231,10 @@ Public NotInheritable Class ETCleanOverlaps
         Dim pCursor As IFeatureCursor = Nothing
 
         Try
-            pEditor = EditorAccess.GetsEditor()
+            pEditor = EditorAccess.GetEditor()
             ' mbMouseDown is True only while the rectangle is being tracked.
             mbMouseDown = True
-            pEditor = EditorAccess.GetsEditor()
+            pEditor = EditorAccess.GetEditor()
 
             Dim pMxApp As IApplication = CType(AppContext.MxApplication, IApplication)
             pMxDoc = CType(pMxApp.Document, IMxDocument)
@@ -264,7 +262,7 @@ Public NotInheritable Class ETCleanOverlaps
                 pEnv.SpatialReference = pMap.SpatialReference
                 pEnv.Project(pSpatialReference)
                 '-------------------获取所选区域中的要素数-------------------------
-                lRecordCount = LayerUtilities.ET_FeaturesOnCount(pEnv, pFeatureClass, pSpatialReference, "SHAPE")
+                lRecordCount = LayerUtilities.ET_GetFeatureCountByGeometry(pEnv, pFeatureClass, pSpatialReference, "SHAPE")
                 '-----------------------如果记录数大于0则启动操作-----------------------------
                 If lRecordCount > 0 Then
                 Else
@@ -277,7 +275,7 @@ Public NotInheritable Class ETCleanOverlaps
                 ' so one undo reverts the whole rectangle.
                 pEditor.StartOperation()
 
-                pCursor = LayerUtilities.ET_FeatureSelectByEnv(pEnv, pFeatureClass, pSpatialReference, "SHAPE", "")
+                pCursor = LayerUtilities.ET_SearchByGeometry(pEnv, pFeatureClass, pSpatialReference, "SHAPE", "")
                 pMouseCursor = New MouseCursor
                 pMouseCursor.SetCursor(2)
 
@@ -338,9 +336,7 @@ End Class
 ''' <summary>
 ''' Command that cleans overlaps over the whole current edit layer in one undoable edit.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None), _
-Guid("36ad01aa-8f1b-4018-b783-1c7fae613643"), _
-ProgId("CytaRen.ETCleanOverlapsCommand"), _
+<ProgId("CytaRen.ETCleanOverlapsCommand"), _
 ComClass(ETCleanOverlapsCommand.ClassId, ETCleanOverlapsCommand.InterfaceId, ETCleanOverlapsCommand.EventsId)> _
 Public NotInheritable Class ETCleanOverlapsCommand
     Inherits BaseCommand
@@ -403,7 +399,7 @@ Public NotInheritable Class ETCleanOverlapsCommand
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
             '使用存储的序列号进行真实性验证
-            StringTables.ET_GetSysCode()
+            StringTables.Initialize()
             ' Same stored-code check as the tool. On failure the editor is not captured, so
             ' OnClick later fails inside its Try and only shows a message.
             If (StringTables.IntTableA(5) * 2 + StringTables.IntTableA(2) + StringTables.IntTableA(9) + StringTables.IntTableA(8) * 2) <> 28 Then
@@ -414,7 +410,7 @@ Public NotInheritable Class ETCleanOverlapsCommand
             If Not hook Is Nothing Then
                 If TypeOf hook Is IMxApplication Then
                     AppContext.MxApplication = CType(hook, IMxApplication)
-                    m_CurrentEditor = EditorAccess.GetsEditor()
+                    m_CurrentEditor = EditorAccess.GetEditor()
                     m_pEditorEvents = CType(m_CurrentEditor, Editor)
                     MyBase.m_enabled = m_enabled
                 Else
@@ -440,7 +436,7 @@ Public NotInheritable Class ETCleanOverlapsCommand
     Private Sub Enabled_Auth()
         Try
             '判断功能者模块是确能使用
-            m_enabled = LayerUtilities.ET_AuthorisationModules(g_CSTR_Authorisation)
+            m_enabled = LayerUtilities.IsValidEditLayer(g_CSTR_Authorisation)
         Catch
             m_enabled = False
             Dim reply As MsgBoxResult = MsgBox("Error No：" & Err.Number & vbCr & "Error Description：" & Err.Description & vbCr & "Error Source：" & Err.Source & vbCr & " Enabled False！")
@@ -450,7 +446,7 @@ Public NotInheritable Class ETCleanOverlapsCommand
     Private Sub Enabled_Edit()
         Try
             '判断功能者模块是确能使用
-            m_enabled = LayerUtilities.ET_AuthorisationModules(g_CSTR_Authorisation, False, False)
+            m_enabled = LayerUtilities.IsValidEditLayer(g_CSTR_Authorisation, False, False)
         Catch
             Dim reply As MsgBoxResult = MsgBox("Error No：" & Err.Number & vbCr & "Error Description：" & Err.Description & vbCr & "Error Source：" & Err.Source & vbCr & " Enabled False！")
         End Try

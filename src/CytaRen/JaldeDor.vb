@@ -18,8 +18,6 @@ Namespace CytaRen
 ''' whenever the focus map draws its geography phase.
 ''' </summary>
 <ComClass(JaldeDor.ClassId, JaldeDor.InterfaceId, JaldeDor.EventsId), _
- Guid("460bf4e8-31a3-4318-87db-e58ac77553eb"), _
- ClassInterface(ClassInterfaceType.None), _
  ProgId("CytaRen.JaldeDor")> _
 Public NotInheritable Class JaldeDor
 	Inherits BaseCommand
@@ -79,7 +77,7 @@ Public NotInheritable Class JaldeDor
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         Try
-            StringTables.InitTables()
+            StringTables.Initialize()
             ' Unless these table entries add up to 28, the command returns before the editor is
             ' fetched, so m_pEditor stays Nothing and no editor events are connected.
             If (2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)) <> 28 Then
@@ -117,7 +115,7 @@ Public NotInheritable Class JaldeDor
         Dim iDoc As IMxDocument = Nothing
         Dim iActView As IActiveView = Nothing
         Try
-            m_bEnabled = LayerUtilities.CheckLayers(StringTable.GetString(4483), False, True)
+            m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483), False, True)
 
             If m_bChecked Then
                 Dim app As IApplication = CType(AppContext.MxApplication, IApplication)
@@ -143,7 +141,7 @@ Public NotInheritable Class JaldeDor
 
     Private Sub UpdateEnabled()
         Try
-            m_bEnabled = LayerUtilities.CheckLayers(StringTable.GetString(4483), False, True)
+            m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483), False, True)
         Catch
 
             Dim eStr As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575), MsgBoxStyle.OKOnly)

@@ -67,7 +67,7 @@ Public NotInheritable Class splitMiddle
         ' The weighted sum of four table entries must equal 28, with entries 5 and 8 counted
         ' twice. Otherwise the command stays disabled. This runs before the hook test, so a failed
         ' check disables the command even with no hook.
-        CogoTools.StringTables.checkMods()
+        CogoTools.StringTables.Initialize()
         Dim checkSum As Integer = 2 * CogoTools.StringTables.IntTableA(5) + CogoTools.StringTables.IntTableA(2) + CogoTools.StringTables.IntTableA(9) + 2 * CogoTools.StringTables.IntTableA(8)
         Dim expectedSum As Integer = 28
         If checkSum <> expectedSum Then

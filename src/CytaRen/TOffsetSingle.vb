@@ -16,7 +16,7 @@ Namespace CytaRen
 ''' Tool that offsets one line of the current edit layer. Pressing the mouse near the line starts a
 ''' rubber band. Releasing it on one side copies the line at the set distance toward that side.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)> <ComClass(ETOffsetSingle.ClassId, ETOffsetSingle.InterfaceId, ETOffsetSingle.EventsId)> <Guid("0acf9a9c-2ecc-4221-b46c-21ddba93a7eb")> <ProgId("CytaRen.ETOffsetSingle")> Public NotInheritable Class ETOffsetSingle
+<ComClass(ETOffsetSingle.ClassId, ETOffsetSingle.InterfaceId, ETOffsetSingle.EventsId)> <ProgId("CytaRen.ETOffsetSingle")> Public NotInheritable Class ETOffsetSingle
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool
 
 #Region "COM GUIDs"
@@ -92,7 +92,7 @@ Namespace CytaRen
 
         Try
             ' Call the License manager to turn off all addins
-            Call StringTables.setLicenses()
+            Call StringTables.Initialize()
             ' Call the License manager to turn "On" specific addins
             Dim extensionsSumme As Integer
             ' Only a weighted sum of exactly 28 enables the tool. Any other sum disables it and
@@ -117,7 +117,7 @@ Namespace CytaRen
                     ' m_enabled is set only if editing is already active at creation. Otherwise it
                     ' keeps its default of False, and Enabled reports that.
                     If m_Editor.EditState = esriEditState.esriStateEditing Then
-                        m_enabled = LayerUtilities.GetLicenseState("saveedits_etgt") ' for runtime
+                        m_enabled = LayerUtilities.IsValidEditLayer("saveedits_etgt") ' for runtime
                     End If
                     MyBase.m_enabled = m_enabled
                 Else
@@ -140,7 +140,7 @@ Namespace CytaRen
     Private Sub SetEditorVars()
 
         Try
-            m_enabled = LayerUtilities.GetLicenseState("saveedits_etgt") ' for runtime
+            m_enabled = LayerUtilities.IsValidEditLayer("saveedits_etgt") ' for runtime
 
         Catch ex As Exception
             m_enabled = False
@@ -152,7 +152,7 @@ Namespace CytaRen
     Private Sub SetEditorMapVars()
 
         Try
-            m_enabled = LayerUtilities.GetLicenseState("saveedits_etgt") ' for runtime
+            m_enabled = LayerUtilities.IsValidEditLayer("saveedits_etgt") ' for runtime
 
         Catch ex As Exception
             MsgBox("Error " & CStr(Err.Number) & ": " & Err.Description & " in " & Err.Source & " [Set Editor and Map vars]")
@@ -299,7 +299,7 @@ Namespace CytaRen
             ' Cleared first, so later mouse moves stop driving the stopped feedback even if this
             ' handler fails.
             mFirstPtOk = False
-            YesNo = ArcObjectHelpers.IsEnvironment64(m_Editor)
+            YesNo = ArcObjectHelpers.ET_IsValidCurrEditSession(m_Editor)
             ' Cnt marks progress and is shown in the error message to locate where a failure
             ' happened.
             Cnt = 1
@@ -352,11 +352,11 @@ Namespace CytaRen
             QP = New Multipoint
             QP.AddPoint(mFirstPT)
             QP.AddPoint(mSecondPT)
-            pLine = ArcObjectHelpers.ET_PolyLine(QP)
+            pLine = ArcObjectHelpers.CreatePolyline(QP)
 
 
             Dim LayerC As Long
-            LayerC = LayerUtilities.ET_GetLayerSelectionCollectionNew(pLine, pFC, SR, "Normal")
+            LayerC = LayerUtilities.ET_GetFeatureCountByGeometry(pLine, pFC, SR, "Normal")
             ' Exactly one line must be crossed. Zero or several lines end the operation before any
             ' edit.
             Select Case LayerC
@@ -403,7 +403,7 @@ Namespace CytaRen
             End Select
 
             Cnt = 3
-            outCursor = LayerUtilities.ET_SelectLayerCollectionNew(pLine, pFC, SR, "Normal", "NEW")
+            outCursor = LayerUtilities.ET_SearchByGeometry(pLine, pFC, SR, "Normal", "NEW")
             mc = New MouseCursor
             mc.SetCursor(2) ' Wait
             pInvalidArea = New InvalidArea

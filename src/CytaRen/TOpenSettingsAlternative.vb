@@ -19,7 +19,7 @@ Namespace CytaRen
 ''' Command that opens the settings dialog. The offset tool's messages point here for choosing a
 ''' corner option.
 ''' </summary>
-<ComClass(ETOpenSettingsAlternative.ClassId, ETOpenSettingsAlternative.InterfaceId, ETOpenSettingsAlternative.EventsId)> <Guid("1654db8e-aed2-4342-8881-786bd4825944")> <ProgId("CytaRen2.ETOpenSettingsAlternative")> <ClassInterface(ClassInterfaceType.None)> Public NotInheritable Class ETOpenSettingsAlternative
+<ComClass(ETOpenSettingsAlternative.ClassId, ETOpenSettingsAlternative.InterfaceId, ETOpenSettingsAlternative.EventsId)> <ProgId("CytaRen2.ETOpenSettingsAlternative")> Public NotInheritable Class ETOpenSettingsAlternative
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
 
 #Region "COM GUIDs"
@@ -83,7 +83,7 @@ Namespace CytaRen
 
         Try
             ' Call the License manager to turn off all addins
-            Call StringTables.setLicenses()
+            Call StringTables.Initialize()
             ' Call the License manager to turn "On" specific addins
             Dim extensionsSumme As Integer
             ' Same license check as the offset tool. Only a sum of 28 enables the command.

@@ -188,8 +188,8 @@ Public Class clsTopology
                     ' separator, so two ends join only when their coordinates format to the same
                     ' text. If every point was dropped, Item(0) throws and the call returns
                     ' 1000099.
-                    sSrt = segPnts.Item(0).x.ToString & CogoTools.StringTable.avy(12021) & segPnts.Item(0).y.ToString
-                    sEnd = segPnts.Item(segPnts.Count - 1).x.ToString & CogoTools.StringTable.avy(12021) & segPnts.Item(segPnts.Count - 1).y.ToString
+                    sSrt = segPnts.Item(0).x.ToString & CogoTools.StringTable.GetString(12021) & segPnts.Item(0).y.ToString
+                    sEnd = segPnts.Item(segPnts.Count - 1).x.ToString & CogoTools.StringTable.GetString(12021) & segPnts.Item(segPnts.Count - 1).y.ToString
 
                     ' A segment id that is already present throws, which also ends in 1000099.
                     _segDict.Add(segID, segPnts)
@@ -317,8 +317,8 @@ Public Class clsTopology
                         End If
 
                     Next i
-                    sSrt = segPnts.Item(0).x.ToString & CogoTools.StringTable.avy(12021) & segPnts.Item(0).y.ToString
-                    sEnd = segPnts.Item(segPnts.Count - 1).x.ToString & CogoTools.StringTable.avy(12021) & segPnts.Item(segPnts.Count - 1).y.ToString
+                    sSrt = segPnts.Item(0).x.ToString & CogoTools.StringTable.GetString(12021) & segPnts.Item(0).y.ToString
+                    sEnd = segPnts.Item(segPnts.Count - 1).x.ToString & CogoTools.StringTable.GetString(12021) & segPnts.Item(segPnts.Count - 1).y.ToString
 
                     _segDict.Add(segID, segPnts)
 
@@ -762,7 +762,7 @@ Public Class clsTopology
 
                 ComputeProgressSteps(_pList.Count, step1, step2)
 
-                frmProg.initStep(CogoTools.StringTable.avy(12831), "", 0, step1, step2)
+                frmProg.initStep(CogoTools.StringTable.GetString(12831), "", 0, step1, step2)
                 frmProg.Show()
                 Application.DoEvents()
 

@@ -330,7 +330,7 @@ nextLoopB:
 
         Public Overrides Sub OnCreate(ByVal hook As Object)
             'disable if run-time library
-            StringTables.initProduct()
+            StringTables.Initialize()
             ' The command stays disabled when the product check fails. initProduct must run first
             ' because the check reads IntTableA.
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
@@ -519,7 +519,7 @@ nextLoopB:
 
         Public Overrides Sub OnCreate(ByVal hook As Object)
             'disable if run-time library
-            StringTables.initProduct()
+            StringTables.Initialize()
             ' Same product check as densify: the command stays disabled when it fails.
             If 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8) <> 28 Then
                 MyBase.m_enabled = False

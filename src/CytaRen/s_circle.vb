@@ -79,7 +79,7 @@ Public NotInheritable Class s_circle
     Public Overrides Sub OnCreate(ByVal hook As Object)
 
         ' The tables must be loaded before the check below reads IntTableA.
-        StringTables.LoadTables()
+        StringTables.Initialize()
 
         ' The command stays disabled unless 2*A(5) + A(2) + A(9) + 2*A(8) equals exactly 28. On a
         ' mismatch it exits before the hook is stored.

@@ -78,7 +78,7 @@ Public NotInheritable Class s_donut
     Public Overrides Sub OnCreate(ByVal hook As Object)
 
         ' The tables must be loaded before IntTableA is read in the check.
-        StringTables.LoadTables()
+        StringTables.Initialize()
 
         ' The command stays disabled unless 2*A(5) + A(2) + A(9) + 2*A(8) equals exactly 28. On
         ' failure the hook is never stored.

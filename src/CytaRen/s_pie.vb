@@ -80,7 +80,7 @@ Public NotInheritable Class s_pie
     Public Overrides Sub OnCreate(ByVal hook As Object)
 
         ' The tables must be loaded before the IntTableA check.
-        StringTables.LoadTables()
+        StringTables.Initialize()
 
 
         ' The command stays disabled unless 2*A(5) + A(2) + A(9) + 2*A(8) equals exactly 28. If

@@ -59,7 +59,7 @@ Public NotInheritable Class s_polyline
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
         ' The tables must be loaded before the sum below reads them.
-        CogoTools.StringTables.readToState()
+        CogoTools.StringTables.Initialize()
         ' Licence check: unless this weighted sum of four table entries equals 28, the command
         ' stays disabled and no hook is stored.
         If (2 * CogoTools.StringTables.IntTableA(5) + CogoTools.StringTables.IntTableA(2) + CogoTools.StringTables.IntTableA(9) + 2 * CogoTools.StringTables.IntTableA(8)) <> 28 Then

@@ -8,13 +8,11 @@ Imports ESRI.ArcGIS.Framework
 Imports ESRI.ArcGIS.SystemUI
 Namespace CytaRen
 ''' <summary>
-''' The Guid attribute must stay equal to ClassId. The command's registry entry is keyed by this
+''' ComClass makes ClassId the class's GUID. The command's registry entry is keyed by this
 ''' CLSID, so changing it drops the command from existing registrations until it is registered
 ''' again.
 ''' </summary>
 <ComClass(s_regular.ClassId, s_regular.InterfaceId, s_regular.EventsId)> _
-<Guid("7767f2d3-8338-43fe-91fe-d63b653d3791")> _
-<ClassInterface(ClassInterfaceType.None)> _
 <ProgId("CytaRen.s_regular")> _
 Public NotInheritable Class s_regular
     Inherits BaseCommand
@@ -63,7 +61,7 @@ Public NotInheritable Class s_regular
 
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
-        StringTables.ET_SUBLC_ACT()
+        StringTables.Initialize()
         ' Licence check: twice entry 5, plus entry 2, plus entry 9, plus twice entry 8 of the
         ' table must sum to the expected value.
         Dim nCheckSum As Integer = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)

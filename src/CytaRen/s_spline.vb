@@ -8,12 +8,10 @@ Imports ESRI.ArcGIS.Framework
 Imports ESRI.ArcGIS.SystemUI
 Namespace CytaRen
 ''' <summary>
-''' The Guid attribute must stay equal to ClassId. The registry entry is keyed by this CLSID, so
+''' ComClass makes ClassId the class's GUID. The registry entry is keyed by this CLSID, so
 ''' changing it leaves earlier registrations pointing at nothing.
 ''' </summary>
 <ComClass(s_spline.ClassId, s_spline.InterfaceId, s_spline.EventsId)> _
-<Guid("818ccd2f-7fcf-4dc7-ad3e-32101b143536")> _
-<ClassInterface(ClassInterfaceType.None)> _
 <ProgId("CytaRen.s_spline")> _
 Public NotInheritable Class s_spline
     Inherits BaseCommand
@@ -63,7 +61,7 @@ Public NotInheritable Class s_spline
 
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
-        StringTables.ET_SUBLC_ACT()
+        StringTables.Initialize()
         ' Same licence sum as the other commands: twice entry 5, plus entry 2, plus entry 9, plus
         ' twice entry 8.
         Dim nCheckSum As Integer = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)

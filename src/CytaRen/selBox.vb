@@ -12,12 +12,10 @@ Imports ESRI.ArcGIS.SystemUI
 
 Namespace CytaRen
 ''' <summary>
-''' The Guid attribute and ClassId must match. The registry entry uses this CLSID, so changing it
+''' ComClass makes ClassId the class's GUID. The registry entry uses this CLSID, so changing it
 ''' leaves old registrations orphaned.
 ''' </summary>
 <ComClass(selBox.ClassId, selBox.InterfaceId, selBox.EventsId)> _
-<Guid("09c11a94-d1cc-417c-9b5b-53e1ecef5d41")> _
-<ClassInterface(ClassInterfaceType.None)> _
 <ProgId("CytaRen.selBox")> _
 Public NotInheritable Class selBox
     Inherits BaseCommand
@@ -64,7 +62,7 @@ Public NotInheritable Class selBox
 
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
-        StringTables.ET_SUBLC_ACT()
+        StringTables.Initialize()
         ' Licence sum shared with the other commands: twice entry 5, plus entry 2, plus entry 9,
         ' plus twice entry 8.
         Dim nCheckSum As Integer = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)

@@ -9,11 +9,9 @@ Imports ESRI.ArcGIS.SystemUI
 Imports ESRI.ArcGIS.Geometry
 Namespace CytaRen
 ''' <summary>
-''' The Guid attribute must equal ClassId. The registry entry is keyed by this CLSID.
+''' ComClass makes ClassId the class's GUID. The registry entry is keyed by this CLSID.
 ''' </summary>
 <ComClass(selCircle.ClassId, selCircle.InterfaceId, selCircle.EventsId)> _
-<Guid("7f15f3cd-aa85-440e-9066-1ea63012c3e9")> _
-<ClassInterface(ClassInterfaceType.None)> _
 <ProgId("CytaRen.selCircle")> _
 Public NotInheritable Class selCircle
     Inherits BaseCommand
@@ -62,7 +60,7 @@ Public NotInheritable Class selCircle
 
 
     Public Overrides Sub OnCreate(ByVal hook As Object)
-        StringTables.ET_SUBLC_ACT()
+        StringTables.Initialize()
         ' Same licence sum as the other commands. A mismatch disables the command and skips
         ' storing the hook.
         Dim nCheckSum As Integer = 2 * StringTables.IntTableA(5) + StringTables.IntTableA(2) + StringTables.IntTableA(9) + 2 * StringTables.IntTableA(8)

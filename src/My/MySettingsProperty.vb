@@ -1,0 +1,18 @@
+Namespace My
+
+    ''' <summary>
+    ''' The My.Settings accessor; the rest of the code reaches the same instance through
+    ''' CogoTools.SettingsAccess.Settings.
+    ''' </summary>
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute(), _
+     Global.System.Diagnostics.DebuggerNonUserCodeAttribute()> _
+    Friend Module MySettingsProperty
+
+        <Global.System.ComponentModel.Design.HelpKeywordAttribute("My.Settings")> _
+        Friend ReadOnly Property Settings() As Global.My.MySettings
+            Get
+                Return Global.My.MySettings.Default
+            End Get
+        End Property
+    End Module
+End Namespace

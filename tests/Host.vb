@@ -1,0 +1,128 @@
+Imports System.Reflection
+Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.Editor
+Imports ESRI.ArcGIS.Framework
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Geometry
+
+''' <summary>
+''' Plays ArcMap for the tests: the stand-in application with a map of 1000 x 1000 pixels showing map units
+''' 0..100 (10 pixels a unit, y up), a point, a line and a polygon layer in one workspace, and an edit session.
+''' </summary>
+Friend Class Host
+    Friend ReadOnly App As New AppRef()
+    Friend ReadOnly Workspace As New Workspace()
+    Friend ReadOnly Points As FeatureClass
+    Friend ReadOnly Lines As FeatureClass
+    Friend ReadOnly Polygons As FeatureClass
+    Friend ReadOnly PointLayer As FeatureLayer
+    Friend ReadOnly LineLayer As FeatureLayer
+    Friend ReadOnly PolygonLayer As FeatureLayer
+
+    Friend Sub New()
+        Dim sr As New ProjectedCoordinateSystem("Test")
+        Points = Workspace.CreateFeatureClass("Points", esriGeometryType.esriGeometryPoint, False, False, sr, New Field("NAME", esriFieldType.esriFieldTypeString, 20))
+        Lines = Workspace.CreateFeatureClass("Lines", esriGeometryType.esriGeometryPolyline, False, False, sr, New Field("NAME", esriFieldType.esriFieldTypeString, 20))
+        Polygons = Workspace.CreateFeatureClass("Polygons", esriGeometryType.esriGeometryPolygon, False, False, sr, New Field("NAME", esriFieldType.esriFieldTypeString, 20))
+        PointLayer = New FeatureLayer(Points, "Points")
+        LineLayer = New FeatureLayer(Lines, "Lines")
+        PolygonLayer = New FeatureLayer(Polygons, "Polygons")
+        Map.AddLayer(PointLayer)
+        Map.AddLayer(LineLayer)
+        Map.AddLayer(PolygonLayer)
+        Map.Display.Transformation.SetDeviceFrame(0, 0, 1000, 1000)
+        Map.Display.Transformation.SetVisibleBounds(0, 0, 100, 100)
+    End Sub
+
+    Friend ReadOnly Property Map As Map
+        Get
+            Return App.Map
+        End Get
+    End Property
+
+    Friend ReadOnly Property Editor As Editor
+        Get
+            Return App.Editor
+        End Get
+    End Property
+
+    ''' <summary>Starts the edit session with the layer as target.</summary>
+    Friend Sub StartEditing(target As FeatureLayer)
+        Editor.StartEditing(Workspace)
+        Editor.CurrentLayer = target
+    End Sub
+
+    ''' <summary>The pixel at map coordinates (x, y).</summary>
+    Friend Shared Function Px(x As Double) As Integer
+        Return CInt(x * 10)
+    End Function
+
+    Friend Shared Function Py(y As Double) As Integer
+        Return CInt(1000 - y * 10)
+    End Function
+
+    Friend Shared Function Pt(x As Double, y As Double) As IPoint
+        Dim p As New ESRI.ArcGIS.Geometry.Point()
+        p.PutCoords(x, y)
+        Return p
+    End Function
+
+    ''' <summary>A polyline or polygon through the coordinates x1, y1, x2, y2, ...</summary>
+    Friend Shared Function Shape(Of T As {IGeometry, New})(ParamArray xy As Double()) As T
+        Dim shp As New T()
+        Dim pc As IPointCollection = CType(shp, IPointCollection)
+        For i As Integer = 0 To xy.Length - 1 Step 2
+            pc.AddPoint(Pt(xy(i), xy(i + 1)))
+        Next
+        Return shp
+    End Function
+
+    ''' <summary>
+    ''' Hands a command what its OnCreate stores once the licence check has passed (the check itself stays
+    ''' refused): the application in AppContext, the editor in its editor, snap-environment and editor-event
+    ''' fields, the focus map in its map fields, and a fresh point in each point field still empty.
+    ''' </summary>
+    Friend Sub HandOver(command As Object)
+        CogoTools.AppContext.MxApplication = App
+        CogoTools.AppContext.HookApplication = App
+        Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly
+        For Each f As FieldInfo In command.GetType().GetFields(flags)
+            Dim value As Object = Nothing
+            If f.FieldType Is GetType(IEditor) OrElse f.FieldType Is GetType(ISnapEnvironment) OrElse f.FieldType Is GetType(Editor) Then
+                value = Editor
+            ElseIf f.FieldType Is GetType(Map) OrElse f.FieldType Is GetType(IMap) Then
+                value = Map
+            ElseIf f.FieldType Is GetType(IPoint) AndAlso f.GetValue(command) Is Nothing Then
+                value = New ESRI.ArcGIS.Geometry.Point()
+            End If
+            If value Is Nothing Then Continue For
+            ' A WithEvents field is set through its property, so that its handlers are hooked up.
+            Dim eventful As PropertyInfo = If(f.Name.StartsWith("_"), command.GetType().GetProperty(f.Name.Substring(1), flags), Nothing)
+            If eventful IsNot Nothing Then
+                eventful.SetValue(command, value)
+            Else
+                f.SetValue(command, value)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Answers the next modal window of type T as a user would: once it shows, the action fills its boxes and
+    ''' presses its button.
+    ''' </summary>
+    Friend Shared Sub Answer(Of T As Form)(action As Action(Of T))
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   For Each open As Form In Application.OpenForms
+                                       Dim form As T = TryCast(open, T)
+                                       If form IsNot Nothing AndAlso form.Visible Then
+                                           timer.Stop()
+                                           timer.Dispose()
+                                           action(form)
+                                           Exit For
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+    End Sub
+End Class
