@@ -1,4 +1,3 @@
-Imports System
 Imports System.Runtime.InteropServices
 Imports System.IO
 Imports ESRI.ArcGIS

@@ -1,6 +1,5 @@
 Option Explicit On
 
-Imports System
 Imports System.Runtime.InteropServices
 
 

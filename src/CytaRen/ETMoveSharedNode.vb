@@ -13,7 +13,6 @@ Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 Imports ESRI.ArcGIS.SystemUI
 Imports ESRI.ArcGIS.Editor
-Imports System
 Imports System.Runtime.InteropServices
 Imports System.Drawing
 Imports CogoTools

@@ -13,7 +13,6 @@ Imports ESRI.ArcGIS.Editor
 Imports ESRI.ArcGIS.EditorExt
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Display
-Imports System
 Imports System.Drawing
 Imports System.Windows.Forms
 Imports CogoTools
