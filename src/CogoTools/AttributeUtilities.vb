@@ -239,8 +239,8 @@ Partial Friend Module AttributeUtilities
 
         Try
             pFC = pFLayer.FeatureClass
-            bIsZ = ET_Ids_IsZ(pFC)
-            bIsM = ET_Ids_IsM(pFC)
+            bIsZ = LayerUtilities.ET_HasZ(pFC)
+            bIsM = LayerUtilities.ET_HasM(pFC)
             pGeoDataset = pFC
             pSR = pGeoDataset.SpatialReference
 
@@ -268,7 +268,7 @@ Partial Friend Module AttributeUtilities
             pTopo.IsKnownSimple = False
             pTopo.Simplify()
 
-            dBuff = ET_GetBuff(pFC)
+            dBuff = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFC)
 
 
             If bAdd = True Then
@@ -295,7 +295,7 @@ Partial Friend Module AttributeUtilities
                     Return True
                 Else
                     If fCount > 0 Then
-                        pFCursor = ET_Ids_GetFeatureCursorIntersect(pPolyline, pFC, pSR)
+                        pFCursor = LayerUtilities.ET_SearchByGeometry(pPolyline, pFC, pSR, "", "")
                         Call ET_SelectAndIntersect2(pFLayer, pFCursor, fCount, pRefresh, dBuff, bOver)
                     Else
                         pRefresh.Add(pPolyline)
@@ -303,7 +303,7 @@ Partial Friend Module AttributeUtilities
                 End If
             Else
                 If fCount > 0 Then
-                    pFCursor = ET_Ids_GetFeatureCursorIntersect(pPolyline, pFC, pSR)
+                    pFCursor = LayerUtilities.ET_SearchByGeometry(pPolyline, pFC, pSR, "", "")
                     Call ET_SplitWithPolyline2(pFLayer, pFCursor, pPolyline, fCount, pRefresh, dBuff, bOver)
                 Else
                     pRefresh.Add(pPolyline)
@@ -313,7 +313,7 @@ Partial Friend Module AttributeUtilities
 
             ' Clip pass: every line the polygon intersects is tested by its midpoint.
             If sAction = sCOPYCLIP Then
-                pFCursor = ET_Ids_GetFeatureCursorIntersect(pPolygon, pFC, pSR)
+                pFCursor = LayerUtilities.ET_SearchByGeometry(pPolygon, pFC, pSR, "", "")
                 pRA = pPolygon
                 ' pRA2 keeps the new boundary even after pPolyline is reused for each loaded
                 ' feature.
@@ -385,8 +385,8 @@ Partial Friend Module AttributeUtilities
 
         Try
             pFC = pFLayer.FeatureClass
-            bIsZ = ET_Ids_IsZ(pFC)
-            bIsM = ET_Ids_IsM(pFC)
+            bIsZ = LayerUtilities.ET_HasZ(pFC)
+            bIsM = LayerUtilities.ET_HasM(pFC)
             pGeoDataset = pFC
             pSR = pGeoDataset.SpatialReference
 
@@ -409,7 +409,7 @@ Partial Friend Module AttributeUtilities
             pTopo.IsKnownSimple = False
             pTopo.Simplify()
 
-            dBuff = ET_GetBuff(pFC)
+            dBuff = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFC)
 
 
             If bAdd = True Then
@@ -436,7 +436,7 @@ Partial Friend Module AttributeUtilities
                     ' an add.
                     If fCount = 0 Then fCount = 1
                     If fCount > 0 Then
-                        pFCursor = ET_Ids_GetFeatureCursorIntersect(pPolyline, pFC, pSR)
+                        pFCursor = LayerUtilities.ET_SearchByGeometry(pPolyline, pFC, pSR, "", "")
                         Call ET_SelectAndIntersect2(pFLayer, pFCursor, fCount, pRefresh, dBuff, bOver)
                     Else
                         pRefresh.Add(pPolyline)
@@ -445,7 +445,7 @@ Partial Friend Module AttributeUtilities
             Else
 
                 If fCount > 0 Then
-                    pFCursor = ET_Ids_GetFeatureCursorIntersect(pPolyline, pFC, pSR)
+                    pFCursor = LayerUtilities.ET_SearchByGeometry(pPolyline, pFC, pSR, "", "")
                     Call ET_SplitWithPolyline2(pFLayer, pFCursor, pPolyline, fCount, pRefresh, dBuff, bOver)
                 Else
                     pRefresh.Add(pPolyline)
@@ -540,11 +540,11 @@ Partial Friend Module AttributeUtilities
         Dim valField As String
 
         Try
-            bGetID = ET_Id_GetID_IDInStr(pTargetFClass, ID)
+            bGetID = ET_HasField(pTargetFClass, ID)
             If bGetID = True Then
                 dcm_FieldID = New Dictionary(Of Integer, String)
 
-                bGetIDField = ET_Id_GetIDFieldInDoubleType(pTargetFClass, dcm_FieldID, val)
+                bGetIDField = ET_FieldBelong(pTargetFClass, dcm_FieldID, val)
                 If bGetIDField = True Then
                     iIDFieldID = pTargetFClass.FindField(val)
                 End If
@@ -596,7 +596,7 @@ Partial Friend Module AttributeUtilities
 
                     ' The domain check result is also the provisional return value. It is
                     ' overwritten with True once the save succeeds.
-                    ET_UpdateAttributes = ET_Id_IsInTheFieldDomain(pTargetFClass, item, pObj)
+                    ET_UpdateAttributes = ET_CheckValueIfOK(pTargetFClass, item, pObj)
 
                     If ET_UpdateAttributes = True Then
 
@@ -633,7 +633,7 @@ Partial Friend Module AttributeUtilities
             Dim strType As String = ""
             i = 2 '//Getting workspace
 
-            pSpatialReference = ET_Ids_GetWorkspace(pTargetFClass, strType)
+            pSpatialReference = LayerUtilities.ET_GetEditWorkspace(pTargetFClass, strType)
 
             i = 21 '//Get editor which is inherited from editabe
 
@@ -670,6 +670,219 @@ Partial Friend Module AttributeUtilities
             Return False
         End Try
 
+    End Function
+
+    ' ---- Rule values -----------------------------------------------------------------------------
+
+    ' How a merge carries a field (the union part of a rule), as ET_MergeUpdateAttributes reads it:
+    ' north takes the other feature's value, south keeps the saved feature's own value, before and
+    ' later compare the two values, average and sum combine them.
+    Friend Const north As String = "north"
+    Friend Const south As String = "south"
+    Friend Const before As String = "before"
+    Friend Const later As String = "later"
+    Friend Const average As String = "average"
+    Friend Const sum As String = "sum"
+
+    ''' <summary>
+    ''' The pair of a field that is paired with no other field: ET_GetAttDic always keeps such a
+    ''' field. It is upper case because ET_GetAttDic compares it with the upper-cased pair.
+    ''' </summary>
+    Friend Const unionS As String = "UNION"
+
+    ''' <summary>
+    ''' The copy actions ET_PolygonAsPolylineCopyAttributes and ET_AddPolylineCopyAttributes take
+    ''' from PolygonEditor.ET_CopySelectedFromLayer, which picks them from the table strings 2122,
+    ''' 3029 and 8948: 2122 is the action that only adds the copied line (its fallback for an
+    ''' unknown choice), and 8948, offered for polygon sources only, is the one whose clip pass
+    ''' removes the lines inside the polygon.
+    ''' </summary>
+    Friend ReadOnly sCOPYOVER As String = StringTable.GetString(2122)
+    Friend ReadOnly sCOPYCLIP As String = StringTable.GetString(8948)
+
+    ' ---- Rule sets -------------------------------------------------------------------------------
+
+    ''' <summary>
+    ''' The rule set of a layer's fields, keyed by field name: one entry for every field of the
+    ''' layer's class that holds an attribute value (not the shape, the OID, GUID, GlobalID, raster
+    ''' or blob fields, nor a field that cannot be edited). This build keeps no rule table for a
+    ''' layer (no setting, file or table holds one), so each field carries the plain rule: paired
+    ''' with no field (unionS), copied whole to every piece of a split (a split rule that is none of
+    ''' the null, duplicate or proportional modes and names no pair field ends in a copy), and the
+    ''' surviving feature's value kept on a merge (the rule PolylineOperations reads as
+    ''' My.Resources.str23823). An unknown layer gives an empty set.
+    ''' </summary>
+    Public Function ET_GetIntersectUpdateFieldsDic(ByVal sLayerName As String) As Dictionary(Of String, AppContext.attRulesX)
+        Dim pDic As New Dictionary(Of String, AppContext.attRulesX)
+        Dim pFLayer As ESRI.ArcGIS.Carto.IFeatureLayer = LayerUtilities.GetFeatureLayerByName(sLayerName)
+        If pFLayer Is Nothing Then Return pDic
+        Dim pFC As IFeatureClass = pFLayer.FeatureClass
+        If pFC Is Nothing Then Return pDic
+
+        Dim pFields As IFields = pFC.Fields
+        Dim pField As IField
+        Dim pRule As AppContext.attRulesX
+        For i As Integer = 0 To pFields.FieldCount - 1
+            pField = pFields.Field(i)
+            Select Case pField.Type
+                Case esriFieldType.esriFieldTypeGeometry, esriFieldType.esriFieldTypeOID, esriFieldType.esriFieldTypeGUID, _
+                     esriFieldType.esriFieldTypeGlobalID, esriFieldType.esriFieldTypeRaster, esriFieldType.esriFieldTypeBlob
+                    Continue For
+            End Select
+            If pField.Editable = False Then Continue For
+            If pDic.ContainsKey(pField.Name) Then Continue For
+
+            pRule = New AppContext.attRulesX
+            pRule.pair = unionS
+            pRule.split = unionS
+            pRule.union = My.Resources.str23823
+            pDic.Add(pField.Name, pRule)
+        Next
+        Return pDic
+    End Function
+
+    ''' <summary>
+    ''' The rule set the splitting routines use on a large layer without an advanced licence: the
+    ''' fields of ET_GetAttDic, each with the plain rule of ET_GetIntersectUpdateFieldsDic, so no
+    ''' range, proportional or null rule applies and every value is copied as it is. Nothing when
+    ''' ET_GetAttDic fails.
+    ''' </summary>
+    Public Function ET_GetAttDicLimited(ByVal sLayerName As String) As Dictionary(Of String, AppContext.attRulesX)
+        Dim pFullDic As Dictionary(Of String, AppContext.attRulesX) = ET_GetAttDic(sLayerName)
+        If pFullDic Is Nothing Then Return Nothing
+
+        Dim pDic As New Dictionary(Of String, AppContext.attRulesX)
+        Dim pRule As AppContext.attRulesX
+        For Each sField As String In pFullDic.Keys
+            pRule = New AppContext.attRulesX
+            pRule.pair = unionS
+            pRule.split = unionS
+            pRule.union = My.Resources.str23823
+            pDic.Add(sField, pRule)
+        Next
+        Return pDic
+    End Function
+
+    ' ---- Copying and checking attribute values ---------------------------------------------------
+
+    ''' <summary>
+    ''' Adds pPolygon to pFLayer with pNewFeature's attributes (those ET_GetValidFieldValues lets
+    ''' through) and settles overlaps with the existing polygons by iMode, the modes of
+    ''' PolygonEditor.ET_AddPolygon (-2 adds as it is, -1 cuts the new polygon out of the existing
+    ''' ones, 0 fills only the uncovered part, 1 cuts holes, ...). The polygon takes the class's Z
+    ''' and M awareness first, as the line copies do. The caller's edit operation covers the store.
+    ''' Returns ET_AddPolygonA's result, or False after a message on an error.
+    ''' </summary>
+    Public Function ET_CopyPolygonAttributes(ByVal pFLayer As ESRI.ArcGIS.Carto.IFeatureLayer, ByVal pPolygon As IPolygon, _
+                                             ByVal pNewFeature As IFeature, ByVal iMode As Integer, _
+                                             ByVal pRefresh As IInvalidArea) As Boolean
+        Try
+            Dim pFC As IFeatureClass = pFLayer.FeatureClass
+
+            Dim pZAware As IZAware = pPolygon
+            If LayerUtilities.ET_HasZ(pFC) Then
+                If pZAware.ZAware = False Then
+                    pZAware.ZAware = True
+                    CType(pPolygon, IZ).SetConstantZ(0)
+                End If
+            Else
+                pZAware.ZAware = False
+            End If
+            CType(pPolygon, IMAware).MAware = LayerUtilities.ET_HasM(pFC)
+
+            Dim pTopo As ITopologicalOperator2 = pPolygon
+            pTopo.IsKnownSimple = False
+            pTopo.Simplify()
+
+            ' ET_GetValidFieldValues keys the values by field index; ET_AddPolygonA takes them by
+            ' field name.
+            Dim fieldDic As New Dictionary(Of String, String)
+            Dim pValues As Dictionary(Of Int32, String) = ET_GetValidFieldValues(pFC, pNewFeature)
+            If pValues IsNot Nothing Then
+                For Each iField As Int32 In pValues.Keys
+                    fieldDic(pFC.Fields.Field(iField).Name) = pValues(iField)
+                Next
+            End If
+
+            Return PolygonEditor.ET_AddPolygonA(pFLayer, pPolygon, iMode, pRefresh, fieldDic, True, AppContext.MxApplication)
+
+        Catch ex As Exception
+            MsgBox(Err.Description)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The name of the class's ID field: a numeric field whose values number the features, so a
+    ''' stored feature can be given the next free number.
+    ''' </summary>
+    Private Const sIDFIELD As String = "ID"
+
+    ''' <summary>
+    ''' True when the class has a numeric ID field (sIDFIELD); lID then receives the next free ID:
+    ''' one more than the largest value the field holds, or 1 when it holds none.
+    ''' </summary>
+    Public Function ET_HasField(ByVal pFC As IFeatureClass, ByRef lID As Integer) As Boolean
+        Dim pCursor As IFeatureCursor = Nothing
+        Try
+            Dim iField As Integer = pFC.FindField(sIDFIELD)
+            If iField < 0 Then Return False
+            If pFC.Fields.Field(iField).Type > esriFieldType.esriFieldTypeDouble Then Return False
+
+            Dim dMax As Double = 0
+            Dim pFeature As IFeature
+            pCursor = pFC.Search(Nothing, False)
+            pFeature = pCursor.NextFeature
+            Do Until pFeature Is Nothing
+                If IsNumeric(pFeature.Value(iField)) Then
+                    If CDbl(pFeature.Value(iField)) > dMax Then dMax = CDbl(pFeature.Value(iField))
+                End If
+                pFeature = pCursor.NextFeature
+            Loop
+            lID = CInt(Math.Floor(dMax)) + 1
+            Return True
+        Catch ex As Exception
+            Return False
+        Finally
+            ET_ReleaseObject(pCursor)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Lists the class's Double fields in dicFields (field index to name) and tells whether the ID
+    ''' field is one of them: True, with sFieldName set to its name, when the class keeps its IDs in
+    ''' a Double field.
+    ''' </summary>
+    Public Function ET_FieldBelong(ByVal pFC As IFeatureClass, ByVal dicFields As Dictionary(Of Integer, String), ByRef sFieldName As String) As Boolean
+        Try
+            Dim pFields As IFields = pFC.Fields
+            For i As Integer = 0 To pFields.FieldCount - 1
+                If pFields.Field(i).Type = esriFieldType.esriFieldTypeDouble Then
+                    dicFields(i) = pFields.Field(i).Name
+                End If
+            Next
+
+            Dim iField As Integer = pFC.FindField(sIDFIELD)
+            If iField < 0 OrElse Not dicFields.ContainsKey(iField) Then Return False
+            sFieldName = dicFields(iField)
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' True when the class has the field sFieldName and the field accepts oValue: it converts to
+    ''' the field's type, fits its length and lies in its domain (IField.CheckValue).
+    ''' </summary>
+    Public Function ET_CheckValueIfOK(ByVal pFC As IFeatureClass, ByVal sFieldName As String, ByVal oValue As Object) As Boolean
+        Try
+            Dim iField As Integer = pFC.FindField(sFieldName)
+            If iField < 0 Then Return False
+            Return pFC.Fields.Field(iField).CheckValue(oValue)
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
 
 End Module

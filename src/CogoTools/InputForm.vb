@@ -102,5 +102,50 @@ Friend Class InputForm
 
         Me.Close()
     End Function
+
+    ''' <summary>Escape closes the prompt; getModalResult reads the boxes however it was closed.</summary>
+    Private Sub InputForm_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+        If e.KeyCode = System.Windows.Forms.Keys.Escape Then Me.Close()
+    End Sub
+
+    ''' <summary>Records whether the prompt was closed with OK.</summary>
+    Private Sub InputForm_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
+        mbFlag = (Me.DialogResult = System.Windows.Forms.DialogResult.OK)
+    End Sub
+
+    ''' <summary>Enter in the first box presses OK.</summary>
+    Private Sub FirstInput_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+        If e.KeyCode = System.Windows.Forms.Keys.Enter Then
+            e.SuppressKeyPress = True
+            OkButton.PerformClick()
+        End If
+    End Sub
+
+    Private Sub FirstInput_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+        e.Handled = Not IsKeyAllowed(e.KeyChar, msType, mbMinus)
+    End Sub
+
+    Private Sub SecondInput_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+        e.Handled = Not IsKeyAllowed(e.KeyChar, msType2, mbMinus2)
+    End Sub
+
+    Private Sub ThirdInput_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+        e.Handled = Not IsKeyAllowed(e.KeyChar, msType3, mbMinus3)
+    End Sub
+
+    Private Sub OkButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Me.DialogResult = System.Windows.Forms.DialogResult.OK
+    End Sub
+
+    ''' <summary>
+    ''' The key filter of a box: a box of the text type (string 10551, the type ModalInputForm
+    ''' returns as typed) takes any key; any other type takes digits and the decimal separator, and
+    ''' the minus sign only where its flag allows it. Control keys (Backspace, Ctrl+C/V) always pass.
+    ''' </summary>
+    Private Function IsKeyAllowed(ByVal c As Char, ByVal sType As String, ByVal bMinus As Boolean) As Boolean
+        If Char.IsControl(c) OrElse sType = StringTable.GetString(10551) Then Return True
+        If c = "-"c Then Return bMinus
+        Return Char.IsDigit(c) OrElse CStr(c) = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
+    End Function
 End Class
 End Namespace

@@ -96,7 +96,7 @@ Partial Module PolylineSplitter
                     vPoints(0).X = pNearestPoint.X
                     vPoints(0).Y = pNearestPoint.Y
                     '   determine some important characteristics of the polyline
-                    vPoints(0).Pos = ET_GetPositionAtPoint(pOrigPolyline, pNearestPoint, esriSegmentExtension.esriNoExtension, True, StringTable.GetString(17533))
+                    vPoints(0).Pos = GeometryBuilder.ET_GetFraction(pOrigPolyline, pNearestPoint, esriSegmentExtension.esriNoExtension, True, StringTable.GetString(17533))
                 Case StringTable.GetString(24316)
                     vPoints(0) = New etVertex(0, 0, 0, 0, -1, -1)
                     pPointTemp = New MultipointClass
@@ -113,7 +113,7 @@ Partial Module PolylineSplitter
                     vPoints(0).X = pNearestPoint.X
                     vPoints(0).Y = pNearestPoint.Y
                     '   determine some important characteristics of the polyline
-                    vPoints(0).Pos = ET_GetPositionAtPoint(pOrigPolyline, pNearestPoint, esriSegmentExtension.esriNoExtension, True, StringTable.GetString(17533))
+                    vPoints(0).Pos = GeometryBuilder.ET_GetFraction(pOrigPolyline, pNearestPoint, esriSegmentExtension.esriNoExtension, True, StringTable.GetString(17533))
                 Case StringTable.GetString(24329)
                     vPoints(0) = New etVertex(0, 0, 0, 0, -1, -1)
                     pNearestPoint = New PointClass
@@ -156,7 +156,7 @@ Partial Module PolylineSplitter
                     vPoints(0).X = pNearestPoint.X
                     vPoints(0).Y = pNearestPoint.Y
                     '   determine some important characteristics of the polyline
-                    vPoints(0).Pos = ET_GetPositionAtPoint(pOrigPolyline, pNearestPoint, esriSegmentExtension.esriNoExtension, True, StringTable.GetString(17533))
+                    vPoints(0).Pos = GeometryBuilder.ET_GetFraction(pOrigPolyline, pNearestPoint, esriSegmentExtension.esriNoExtension, True, StringTable.GetString(17533))
             End Select
 
             ' Table to hold the polyline pieces.
@@ -827,7 +827,7 @@ ErrHandler:
                         newPArray(iStep) = New etVertex(0, 0, 0, 0, -1, -1)
                         newPArray(iStep).X = pIntPoint.X
                         newPArray(iStep).Y = pIntPoint.Y
-                        newPArray(iStep).Pos = ET_GetPositionAtPoint(pFeatureGeometry, pIntPoint, esriSegmentExtension.esriNoExtension, True, StringTable.GetString(17533))
+                        newPArray(iStep).Pos = GeometryBuilder.ET_GetFraction(pFeatureGeometry, pIntPoint, esriSegmentExtension.esriNoExtension, True, StringTable.GetString(17533))
                         newPArray(iStep).FID = inum2
                         iStep += 1
                     Next pjpp
@@ -846,7 +846,7 @@ ErrHandler:
                             newPArray(iStep) = New etVertex(0, 0, 0, 0, -1, -1)
                             newPArray(iStep).X = pIntPoint.X
                             newPArray(iStep).Y = pIntPoint.Y
-                            newPArray(iStep).Pos = ET_GetPositionAtPoint(pFeatureGeometry, pIntPoint, esriSegmentExtension.esriNoExtension, True, StringTable.GetString(17533))
+                            newPArray(iStep).Pos = GeometryBuilder.ET_GetFraction(pFeatureGeometry, pIntPoint, esriSegmentExtension.esriNoExtension, True, StringTable.GetString(17533))
                             newPArray(iStep).FID = inum2
                             iStep += 1
                             pIntPoint = New PointClass
@@ -854,7 +854,7 @@ ErrHandler:
                             newPArray(iStep) = New etVertex(0, 0, 0, 0, -1, -1)
                             newPArray(iStep).X = pIntPoint.X
                             newPArray(iStep).Y = pIntPoint.Y
-                            newPArray(iStep).Pos = ET_GetPositionAtPoint(pFeatureGeometry, pIntPoint, esriSegmentExtension.esriNoExtension, True, StringTable.GetString(17533))
+                            newPArray(iStep).Pos = GeometryBuilder.ET_GetFraction(pFeatureGeometry, pIntPoint, esriSegmentExtension.esriNoExtension, True, StringTable.GetString(17533))
                             newPArray(iStep).FID = inum2
                             iStep += 1
                         Next pjpp
@@ -879,6 +879,97 @@ ErrHandler:
             newPArray = Nothing
             ET_GetFeaturesToSplit2 = newPArray
         End Try
+    End Function
+
+#End Region
+
+#Region "Split Helpers"
+
+    ''' <summary>
+    ''' The vertices of the polyline as split points, in order from its start: each with its X, Y,
+    ''' Z and M and its Pos, the ratio of the length up to it (measured along the segments, arcs
+    ''' included) to the whole length. The first and last vertex of the line are included only
+    ''' with bWithEnds; their Pos of 0 and 1 would not cut anyway. FID is left at -1.
+    ''' </summary>
+    Public Function ET_GetSidePoints(ByVal pPolyline As IPolyline, ByVal bWithEnds As Boolean) As etVertex()
+        Dim vPoints As New List(Of etVertex)
+        Dim pParts As IGeometryCollection = pPolyline
+        Dim bZAware As Boolean = CType(pPolyline, IZAware).ZAware
+        Dim bMAware As Boolean = CType(pPolyline, IMAware).MAware
+        Dim dTotal As Double = pPolyline.Length
+        Dim dAlong As Double = 0
+        Dim iLast As Integer = pParts.GeometryCount - 1
+
+        For iPart As Integer = 0 To iLast
+            Dim pSegs As ISegmentCollection = pParts.Geometry(iPart)
+            Dim pPts As IPointCollection = pParts.Geometry(iPart)
+            For iPt As Integer = 0 To pPts.PointCount - 1
+                ' Point i of a part ends segment i - 1 of that part.
+                If iPt > 0 Then dAlong = dAlong + pSegs.Segment(iPt - 1).Length
+                Dim bEnd As Boolean = (iPart = 0 And iPt = 0) Or (iPart = iLast And iPt = pPts.PointCount - 1)
+                If bEnd And Not bWithEnds Then Continue For
+
+                Dim pPt As IPoint = pPts.Point(iPt)
+                Dim vPoint As New etVertex(pPt.X, pPt.Y, 0, 0, -1, -1)
+                If bZAware Then vPoint.Z = pPt.Z
+                If bMAware Then vPoint.M = pPt.M
+                If dTotal > 0 Then vPoint.Pos = dAlong / dTotal Else vPoint.Pos = 0
+                vPoints.Add(vPoint)
+            Next
+        Next
+
+        Return vPoints.ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Copies the value of field iSource of the original feature into field iTarget of the insert
+    ''' buffer, so the piece carries the original's value unchanged.
+    ''' </summary>
+    Public Sub ET_DuplicateAttTemplate(ByVal pInsertFeatureBuffer As IFeatureBuffer, ByVal pOrigFeature As IFeature, _
+                                       ByVal iSource As Integer, ByVal iTarget As Integer)
+        pInsertFeatureBuffer.Value(iTarget) = pOrigFeature.Value(iSource)
+    End Sub
+
+    ''' <summary>
+    ''' Compares the spatial reference the split point is given in with the line's. True when they
+    ''' are the same: the same object, or equal in kind, name, tolerance, resolution and domains; a
+    ''' missing one counts as the same, as there is nothing to compare. bWithinTolerance tells
+    ''' whether the point can be used on the line as it is: True when the two are the same, or
+    ''' describe the same coordinate system (same kind and name) and differ only in tolerance,
+    ''' resolution or domains; False for two different coordinate systems.
+    ''' </summary>
+    Public Function ET_SrRefIsEqual(ByVal pSRef1 As ISpatialReference, ByVal pSRef2 As ISpatialReference, ByRef bWithinTolerance As Boolean) As Boolean
+        bWithinTolerance = True
+        If pSRef1 Is Nothing OrElse pSRef2 Is Nothing OrElse pSRef1 Is pSRef2 Then Return True
+
+        Dim pClone1 As ESRI.ArcGIS.esriSystem.IClone = TryCast(pSRef1, ESRI.ArcGIS.esriSystem.IClone)
+        Dim pClone2 As ESRI.ArcGIS.esriSystem.IClone = TryCast(pSRef2, ESRI.ArcGIS.esriSystem.IClone)
+        If pClone1 IsNot Nothing AndAlso pClone2 IsNot Nothing AndAlso pClone1.IsEqual(pClone2) Then Return True
+
+        bWithinTolerance = (pSRef1.GetType() Is pSRef2.GetType()) AndAlso (pSRef1.Name = pSRef2.Name)
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' The area of the class's extent, the region the split may reach; 0 when the class has no
+    ''' extent.
+    ''' </summary>
+    Public Function ET_AreaOfInterest(ByVal pFeatureClass As IFeatureClass) As Double
+        Dim pEnv As IEnvelope = CType(pFeatureClass, IGeoDataset).Extent
+        If pEnv Is Nothing OrElse pEnv.IsEmpty Then Return 0
+        Return pEnv.Width * pEnv.Height
+    End Function
+
+    ''' <summary>
+    ''' The number of decimals a coordinate still carries in an area of dArea square units: a
+    ''' Double holds 15 significant digits, less those the side of the area takes before the
+    ''' decimal point. For example, 1,000,000 (a side of 1,000, 4 digits) gives 11; an area under
+    ''' 1 gives 15.
+    ''' </summary>
+    Public Function ET_SetMaxCount(ByVal dArea As Double) As Integer
+        If Double.IsNaN(dArea) OrElse dArea < 1 Then Return 15
+        Dim iDigits As Integer = CInt(Math.Floor(Math.Log10(Math.Sqrt(dArea)))) + 1
+        Return Math.Max(0, 15 - iDigits)
     End Function
 
 #End Region

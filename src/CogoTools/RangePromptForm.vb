@@ -8,8 +8,8 @@ Partial Friend Class RangePromptForm
     Public Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As Long) As Long
 
     ''' <summary>
-    ''' Returns both combo texts joined by a semicolon: "10" and "20" give "10;20". A semicolon
-    ''' typed into either box makes the result ambiguous to split.
+    ''' Returns both combo texts joined by "|": "10" and "20" give "10|20". A "|" typed into
+    ''' either box makes the result ambiguous to split.
     ''' </summary>
     Public Function getModalResult(ByVal sTitle As String, ByVal sDefault As String, ByVal sDefault2 As String, ByVal sPar As String, ByVal sPar2 As String, ByVal lStart As Long, ByVal lEnd As Long, ByVal lStart2 As Long, ByVal lEnd2 As Long, ByVal pEnv As ESRI.ArcGIS.Geometry.IEnvelope) As String
         Dim bCentered As Boolean
@@ -47,7 +47,7 @@ Partial Friend Class RangePromptForm
         Dim lRet As Long = AppContext.SetWindowLong(Me.Handle.ToInt32(), -8, lHwnd)
 
         ShowDialog()
-        getModalResult = FirstCombo.Text + ";" + SecondCombo.Text
+        getModalResult = FirstCombo.Text + "|" + SecondCombo.Text
         Me.Close()
     End Function
 

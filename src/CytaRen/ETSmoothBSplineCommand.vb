@@ -151,13 +151,13 @@ Public NotInheritable Class ETSmoothBSplineCommand
             SmoothNess = SettingsAccess.Settings.BSmoothness
             Freedom = SettingsAccess.Settings.BFreedom
             Dim ET_PopUpForm As New RangePromptForm
-            ' The dialog returns "smoothness,freedom" as one comma-separated string, with allowed
+            ' The dialog returns "smoothness|freedom" as one "|"-separated string, with allowed
             ' ranges 2 to 20 and 3 to 10.
             InputVals = ET_PopUpForm.getModalResult("Set Tension", SmoothNess, Freedom, "Smoothness", "Freedom", 2, 20, 3, 10, pEnv)
-            ' If the string has no comma, reading element 1 below throws, and the Catch reports
+            ' If the string has no "|", reading element 1 below throws, and the Catch reports
             ' the error.
-            If IsNumeric(Split(InputVals, ",")(0)) Then
-                SmoothNess = CType(Split(InputVals, ",")(0), Short)
+            If IsNumeric(Split(InputVals, "|")(0)) Then
+                SmoothNess = CType(Split(InputVals, "|")(0), Short)
             Else
                 Dim msgResult As MsgBoxResult = MsgBox("Incorrect Entry.  Setting to Default Values")
                 Exit Sub
@@ -165,8 +165,8 @@ Public NotInheritable Class ETSmoothBSplineCommand
             ' Out-of-range values fall back to 5 rather than being clamped, so 25 becomes 5, not
             ' 20.
             If SmoothNess < 2 Or SmoothNess > 20 Then SmoothNess = 5
-            If IsNumeric(Split(InputVals, ",")(1)) Then
-                Freedom = CType(Split(InputVals, ",")(1), Short)
+            If IsNumeric(Split(InputVals, "|")(1)) Then
+                Freedom = CType(Split(InputVals, "|")(1), Short)
             Else
                 Dim msgResult As MsgBoxResult = MsgBox("Incorrect Entry.  Setting to Default Values")
                 Exit Sub
