@@ -85,5 +85,71 @@ Namespace CogoTools
             Return sResult
 
         End Function
+
+        ''' <summary>
+        ''' Escape closes the prompt without accepting it (see CogoInputForm_FormClosed).
+        ''' </summary>
+        Private Sub CogoInputForm_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+            If e.KeyCode = Keys.Escape Then
+                e.Handled = True
+                Me.Close()
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' A prompt closed any other way than by OK (Escape, the window's close box) empties its
+        ''' three boxes, so getModalResult hands back only the two separators and the caller's
+        ''' IsNumeric checks reject it: nothing the caller holds is changed.
+        ''' </summary>
+        Private Sub CogoInputForm_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs)
+            If Not bAccepted Then
+                Value1TextBox.Text = ""
+                Value2TextBox.Text = ""
+                Value3TextBox.Text = ""
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Enter in the first box accepts the prompt as OK does.
+        ''' </summary>
+        Private Sub Value1TextBox_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+            If e.KeyCode = Keys.Enter Then
+                e.Handled = True
+                e.SuppressKeyPress = True
+                OkButton_Click(OkButton, EventArgs.Empty)
+            End If
+        End Sub
+
+        Private Sub Value1TextBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+            e.Handled = Not isKeyAllowed(e.KeyChar, sType1, bIsMinus1)
+        End Sub
+
+        Private Sub Value2TextBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+            e.Handled = Not isKeyAllowed(e.KeyChar, sType2, bIsMinus2)
+        End Sub
+
+        Private Sub Value3TextBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+            e.Handled = Not isKeyAllowed(e.KeyChar, sType3, bIsMinus3)
+        End Sub
+
+        ''' <summary>
+        ''' Accepts the three values as typed and ends the modal prompt.
+        ''' </summary>
+        Private Sub OkButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+            bAccepted = True
+            Me.DialogResult = System.Windows.Forms.DialogResult.OK
+        End Sub
+
+        ''' <summary>
+        ''' The key filter of a box, as in the other prompts: a box of the text type (string 10551, the
+        ''' type ModalInputForm returns as typed) takes any key; any other type takes digits and the
+        ''' decimal separator, and the minus sign only where its flag allows it. Control keys (Backspace,
+        ''' Ctrl+C/V) always pass.
+        ''' </summary>
+        Private Function isKeyAllowed(ByVal cKey As Char, ByVal sType As String, ByVal bMinus As Boolean) As Boolean
+            If Char.IsControl(cKey) OrElse sType = StringTable.GetString(10551) Then Return True
+            If cKey = "-"c Then Return bMinus
+            Return Char.IsDigit(cKey) OrElse CStr(cKey) = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
+        End Function
     End Class
 End Namespace

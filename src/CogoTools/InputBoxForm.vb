@@ -172,5 +172,187 @@ Friend Class InputBoxForm
         Me.Close()
         getModalResult = result
     End Function
+
+    ''' <summary>
+    ''' The course the dialog was filled for, as the COGO grid keeps it (see CogoForm.CmdAdd_Click):
+    ''' sMethod (the kind), then each label and its value joined by the 15268 separator, and for
+    ''' the curve kinds the side (16946 for left, 16955 for right) last. A straight line gives two
+    ''' label/value pairs, a curve three (the third is its direction), a tangent curve two. A dialog
+    ''' closed without OK, or a kind this dialog does not know, gives "".
+    ''' </summary>
+    Private Function _getModalResult(ByVal sMethod As String) As String
+
+        Dim sSep As String = StringTable.GetString(15268)
+        Dim sSide As String
+        Dim sResult As String
+
+        If Me.DialogResult <> System.Windows.Forms.DialogResult.OK Then Return ""
+
+        If LeftOptionButton.Checked Then
+            sSide = StringTable.GetString(16946)
+        Else
+            sSide = StringTable.GetString(16955)
+        End If
+
+        sResult = sMethod & sSep & FirstLabel.Text & sSep & FirstInputBox.Text & sSep & SecondLabel.Text & sSep & SecondInputBox.Text
+
+        Select Case sMethod
+            Case CStr(StringTable.GetString(5623))
+                Return sResult
+            Case CStr(StringTable.GetString(15439))
+                Return sResult & sSep & ThirdLabel.Text & sSep & ThirdInputBox.Text & sSep & sSide
+            Case CStr(StringTable.GetString(112185))
+                Return sResult & sSep & sSide
+        End Select
+        Return ""
+
+    End Function
+
+    ''' <summary>
+    ''' The boxes hold what the picked method needs, so their labels follow it: the labels the COGO
+    ''' window shows for the same method (CogoForm.methodLabels). Four entries are the straight-line
+    ''' methods; six are the curve methods, which the curve and the tangent curve share. As in
+    ''' getModalResult, the sub-status label shows for the line method whose first label is the
+    ''' 113012 one.
+    ''' </summary>
+    Private Sub MethodCombo_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Dim iKind As Integer
+        Dim sLabels() As String
+
+        If MethodCombo.SelectedIndex < 0 Then Exit Sub
+        If AppContext.ExtensionHost Is Nothing Then Exit Sub
+
+        If MethodCombo.Items.Count = 4 Then
+            iKind = 0
+        Else
+            iKind = 1
+        End If
+        sLabels = AppContext.ExtensionHost.methodLabels(iKind, MethodCombo.SelectedIndex)
+        FirstLabel.Text = sLabels(0)
+        SecondLabel.Text = sLabels(1)
+        If iKind = 0 Then
+            SubStatusLabel.Visible = (FirstLabel.Text = CStr(StringTable.GetString(113012)))
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' _flag1 marks the first box as changed since it got the focus, so LostFocus only rewrites a
+    ''' direction the user typed.
+    ''' </summary>
+    Private Sub FirstInputBox_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        _flag1 = True
+        checkValues()
+    End Sub
+
+    Private Sub FirstInputBox_GotFocus(ByVal sender As Object, ByVal e As EventArgs)
+        FirstInputBox.SelectAll()
+        _flag1 = False
+    End Sub
+
+    ''' <summary>
+    ''' The first box holds a direction only for the first straight-line method; a changed direction
+    ''' is written back in the standard form of the COGO window's direction type, unit and angle
+    ''' precision.
+    ''' </summary>
+    Private Sub FirstInputBox_LostFocus(ByVal sender As Object, ByVal e As EventArgs)
+        If _flag1 AndAlso MethodCombo.Items.Count = 4 AndAlso MethodCombo.SelectedIndex = 0 Then
+            FirstInputBox.Text = standardDirection(FirstInputBox.Text)
+        End If
+        _flag1 = False
+    End Sub
+
+    Private Sub FirstInputBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        e.Handled = Not isKeyAllowed(e.KeyChar, _type1, _allowMinus1)
+    End Sub
+
+    Private Sub SecondInputBox_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        checkValues()
+    End Sub
+
+    Private Sub SecondInputBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        e.Handled = Not isKeyAllowed(e.KeyChar, _type2, _allowMinus2)
+    End Sub
+
+    ''' <summary>
+    ''' _flag2 does for the third box (the curve's direction) what _flag1 does for the first.
+    ''' </summary>
+    Private Sub ThirdInputBox_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        _flag2 = True
+        checkValues()
+    End Sub
+
+    Private Sub ThirdInputBox_GotFocus(ByVal sender As Object, ByVal e As EventArgs)
+        ThirdInputBox.SelectAll()
+        _flag2 = False
+    End Sub
+
+    ''' <summary>
+    ''' The third box shows only for a curve, where it holds the curve's direction.
+    ''' </summary>
+    Private Sub ThirdInputBox_LostFocus(ByVal sender As Object, ByVal e As EventArgs)
+        If _flag2 Then
+            ThirdInputBox.Text = standardDirection(ThirdInputBox.Text)
+        End If
+        _flag2 = False
+    End Sub
+
+    Private Sub ThirdInputBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        e.Handled = Not isKeyAllowed(e.KeyChar, _type3, _allowMinus3)
+    End Sub
+
+    ''' <summary>
+    ''' Accepts the entries and ends the modal dialog; _getModalResult then reads them.
+    ''' </summary>
+    Private Sub OkButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Me.DialogResult = System.Windows.Forms.DialogResult.OK
+    End Sub
+
+    ''' <summary>
+    ''' OK is enabled while each box the method shows holds what its type takes: any text that is not
+    ''' empty for the text type (10551), a number for any other. Before getModalResult has stored the
+    ''' types, and for the third box while it is hidden, every entry passes.
+    ''' </summary>
+    Private Sub checkValues()
+        OkButton.Enabled = isValueOk(FirstInputBox.Text, _type1) _
+            AndAlso isValueOk(SecondInputBox.Text, _type2) _
+            AndAlso (Not ThirdInputBox.Visible OrElse isValueOk(ThirdInputBox.Text, _type3))
+    End Sub
+
+    Private Function isValueOk(ByVal sText As String, ByVal sType As String) As Boolean
+        If sType Is Nothing Then Return True
+        If sType = StringTable.GetString(10551) Then Return Len(Trim(sText)) > 0
+        Return IsNumeric(sText)
+    End Function
+
+    ''' <summary>
+    ''' The key filter of a box, as in the other prompts: a box of the text type (string 10551, the
+    ''' type ModalInputForm returns as typed) takes any key; any other type takes digits and the
+    ''' decimal separator, and the minus sign only where its flag allows it. Control keys (Backspace,
+    ''' Ctrl+C/V) always pass.
+    ''' </summary>
+    Private Function isKeyAllowed(ByVal cKey As Char, ByVal sType As String, ByVal bMinus As Boolean) As Boolean
+        If Char.IsControl(cKey) OrElse sType = StringTable.GetString(10551) Then Return True
+        If cKey = "-"c Then Return bMinus
+        Return Char.IsDigit(cKey) OrElse CStr(cKey) = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
+    End Function
+
+    ''' <summary>
+    ''' A direction in the standard text of the COGO window's direction type and unit at its angle
+    ''' precision (2 when the precision box holds no number); the text as it was when the window is
+    ''' gone or the direction cannot be read.
+    ''' </summary>
+    Private Function standardDirection(ByVal sDir As String) As String
+        Dim pHost As CogoForm = AppContext.ExtensionHost
+        Dim lAngPrec As Integer = 2
+        Dim sStanDir As String = ""
+
+        If pHost Is Nothing Then Return sDir
+        Try
+            If IsNumeric(pHost.TxtAPrec.Text) Then lAngPrec = CInt(pHost.TxtAPrec.Text)
+            If pHost.standardizeDir(sDir, pHost.CmbDirType.Text, pHost.CmbAngType.Text, lAngPrec, sStanDir) Then Return sStanDir
+        Catch ex As Exception
+        End Try
+        Return sDir
+    End Function
 End Class
 End Namespace

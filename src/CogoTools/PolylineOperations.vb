@@ -735,6 +735,95 @@ HaveNextFeature:
             Exit Function
         End Try
     End Function
+
+    ''' <summary>
+    ''' Smooths one part of a shape, pCrv, into pSmCrv: a Path for a polyline part (bCrv True), a
+    ''' closed Ring for a polygon part. iPar0 is the smoothness: the curve gets iPar0 points for
+    ''' every stretch between two vertices of the part. The kind of curve follows what the callers
+    ''' pass. The Bezier tools give no second parameter (iPar1 0) and get one Bezier curve with the
+    ''' part's vertices as control points. Otherwise sCurType decides: the B-spline type (table
+    ''' string 23329, or the empty type the B-spline command passes) gives a B-spline of order
+    ''' iPar1 (at most the number of vertices), any other type a tension spline through the
+    ''' vertices with tension iPar1. The curve keeps the part's first and last points, so a ring
+    ''' stays closed. The sums run on coordinates taken from the lower-left corner of pEnv, the
+    ''' envelope of the whole shape, so large map coordinates keep their precision. False, with
+    ''' pSmCrv left as it was, for a part of fewer than two distinct vertices (a ring needs three)
+    ''' or when the curve cannot be computed.
+    ''' </summary>
+    Function ET_GetSmoothGeom_2(ByVal sCurType As String, ByVal iPar0 As Integer, ByVal iPar1 As Integer, ByVal pCrv As IPointCollection, _
+                                ByRef pSmCrv As IGeometry, ByVal pEnv As IEnvelope, ByVal bCrv As Boolean) As Boolean
+        Try
+            If pCrv Is Nothing Then Return False
+
+            Dim dX0 As Double = 0
+            Dim dY0 As Double = 0
+            If Not pEnv Is Nothing Then
+                If Not pEnv.IsEmpty Then
+                    dX0 = pEnv.XMin
+                    dY0 = pEnv.YMin
+                End If
+            End If
+
+            ' The vertices, each repeated one taken once.
+            Dim pVertices As New List(Of ETPoint)
+            Dim pPt As IPoint
+            Dim pLast As ETPoint
+            For i As Integer = 0 To pCrv.PointCount - 1
+                pPt = pCrv.Point(i)
+                If pVertices.Count > 0 Then
+                    pLast = pVertices(pVertices.Count - 1)
+                    If pLast.X = pPt.X - dX0 And pLast.Y = pPt.Y - dY0 Then Continue For
+                End If
+                pVertices.Add(New ETPoint(pPt.X - dX0, pPt.Y - dY0))
+            Next
+            If pVertices.Count < 2 Then Return False
+            If Not bCrv Then
+                ' A ring runs back to its first point.
+                If pVertices(0).X <> pVertices(pVertices.Count - 1).X Or pVertices(0).Y <> pVertices(pVertices.Count - 1).Y Then
+                    pVertices.Add(New ETPoint(pVertices(0).X, pVertices(0).Y))
+                End If
+                If pVertices.Count < 4 Then Return False
+            End If
+
+            Dim pIn() As ETPoint = pVertices.ToArray()
+            Dim iSmooth As Integer = Math.Max(iPar0, 1)
+            Dim pOutPts((pIn.Length - 1) * iSmooth) As ETPoint
+
+            If iPar1 = 0 Then
+                GeometryTools.ET_Bezier(pIn, pOutPts)
+            Else
+                Select Case sCurType
+                    Case StringTable.GetString(23329), ""
+                        GeometryTools.ET_B_Spline(pIn, Math.Max(2, Math.Min(iPar1, pIn.Length)), pOutPts)
+                    Case Else
+                        GeometryTools.ET_T_Spline(pIn, iPar1, pOutPts)
+                End Select
+            End If
+
+            Dim pOut As IPointCollection
+            If bCrv Then
+                pOut = New ESRI.ArcGIS.Geometry.Path
+            Else
+                pOut = New ESRI.ArcGIS.Geometry.Ring
+            End If
+            ' The spline routines leave points unset, or not finite, when they fail part way.
+            For k As Integer = 0 To UBound(pOutPts)
+                If pOutPts(k) Is Nothing Then Return False
+                If Double.IsNaN(pOutPts(k).X) Or Double.IsInfinity(pOutPts(k).X) Or Double.IsNaN(pOutPts(k).Y) Or Double.IsInfinity(pOutPts(k).Y) Then Return False
+                pPt = New ESRI.ArcGIS.Geometry.Point
+                pPt.PutCoords(pOutPts(k).X + dX0, pOutPts(k).Y + dY0)
+                pOut.AddPoint(pPt)
+            Next
+            If Not bCrv Then CType(pOut, IRing).Close()
+            If TypeOf pCrv Is IGeometry Then CType(pOut, IGeometry).SpatialReference = CType(pCrv, IGeometry).SpatialReference
+
+            pSmCrv = pOut
+            Return True
+
+        Catch
+            Return False
+        End Try
+    End Function
 #End Region
 
 #End Region

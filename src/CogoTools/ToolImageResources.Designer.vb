@@ -771,6 +771,16 @@ Namespace CogoTools
         End Property
 
         '''<summary>
+        '''  Looks up a localized string: the layer kinds the flip tools accept. Like the hidden
+        '''  strings it is shipped empty, which lets every kind pass.
+        '''</summary>
+        Friend ReadOnly Property index_Cad() As String
+            Get
+                Return ResourceManager.GetString("index_Cad", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
         Friend ReadOnly Property insert_Vertex2() As System.Drawing.Bitmap

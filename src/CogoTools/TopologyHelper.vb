@@ -645,9 +645,8 @@ HARD_ERROR:
                     pPt = ET_GetPgCentroid(pPolygonGeom, False)
 
                     'should the polygon centroid lie outside of the envelope? - for some wild reason a poly is really far off at {0,0} coordinate
-                    iPts = ET_LocatePt(pPt, pFeatureClass, pInSpRef, "pPolygonCentroid")
-                    ' Drops a candidate whose centroid ET_LocatePt does not place within the
-                    ' feature class.
+                    iPts = LayerUtilities.ET_GetFeatureCountByGeometry(pPt, pFeatureClass, pInSpRef, "pPolygonCentroid")
+                    ' Drops a candidate whose centroid meets no feature of the feature class.
                     If iPts <= 0 Then
                         GoTo HARD_ERROR
                     End If
@@ -800,6 +799,154 @@ HARD_ERROR:
             bCont = ET_KillProgDlg(pProgDlg, pStepPro, pTrackCancel)
         End Try
 
+    End Function
+
+    ''' <summary>
+    ''' Joins the edges of one polygon (the polylines in pEdges, as ET_GetPolygonEdges collects them)
+    ''' end to end into closed rings, and returns the rings as polygons in a geometry bag. Without
+    ''' bNestHoles every ring is a polygon of its own, so a polygon with a hole gives two: its
+    ''' outer ring filled, and the hole. With bNestHoles the rings form one polygon in which the
+    ''' inner rings are holes. From each unused edge the ring is continued by the first unused edge
+    ''' that starts or ends where it ends (within the XY tolerance of the edges' spatial reference),
+    ''' reversed when needed, until it is back at its start; a chain that does not close gives no
+    ''' polygon. pApp, the application the caller works in, is not needed here.
+    ''' </summary>
+    Public Function ET_GetPgSegsX(ByVal pEdges As IGeometryCollection, ByVal pApp As IApplication, ByVal bNestHoles As Boolean) As IGeometryCollection
+        Dim pResult As IGeometryCollection = New GeometryBagClass
+        If pEdges Is Nothing Then Return pResult
+
+        ' Each part of each edge, as a path of its own.
+        Dim pParts As New List(Of IPath)
+        Dim pSRef As ISpatialReference = Nothing
+        For i As Integer = 0 To pEdges.GeometryCount - 1
+            Dim pEdge As IGeometryCollection = TryCast(pEdges.Geometry(i), IGeometryCollection)
+            If pEdge Is Nothing Then Continue For
+            If pSRef Is Nothing Then pSRef = CType(pEdge, IGeometry).SpatialReference
+            For j As Integer = 0 To pEdge.GeometryCount - 1
+                Dim pPart As IPath = TryCast(pEdge.Geometry(j), IPath)
+                If pPart Is Nothing OrElse pPart.IsEmpty Then Continue For
+                pParts.Add(pPart)
+            Next
+        Next
+
+        Dim dTol As Double = 0
+        Dim pTolerance As ISpatialReferenceTolerance = TryCast(pSRef, ISpatialReferenceTolerance)
+        If pTolerance IsNot Nothing Then dTol = pTolerance.XYTolerance
+        Dim SamePlace = Function(p1 As IPoint, p2 As IPoint) Math.Abs(p1.X - p2.X) <= dTol And Math.Abs(p1.Y - p2.Y) <= dTol
+
+        Dim bUsed(pParts.Count - 1) As Boolean
+        Dim pRings As New List(Of IRing)
+        For iStart As Integer = 0 To pParts.Count - 1
+            If bUsed(iStart) Then Continue For
+            bUsed(iStart) = True
+
+            Dim pRing As ISegmentCollection = New Ring
+            pRing.AddSegmentCollection(CType(pParts(iStart), ISegmentCollection))
+            Dim pFirst As IPoint = pParts(iStart).FromPoint
+            Dim pEnd As IPoint = pParts(iStart).ToPoint
+            Dim bClosed As Boolean = SamePlace(pFirst, pEnd)
+
+            Do Until bClosed
+                Dim iNext As Integer = -1
+                Dim bReverse As Boolean = False
+                For k As Integer = 0 To pParts.Count - 1
+                    If bUsed(k) Then Continue For
+                    If SamePlace(pParts(k).FromPoint, pEnd) Then
+                        iNext = k
+                        Exit For
+                    End If
+                    If SamePlace(pParts(k).ToPoint, pEnd) Then
+                        iNext = k
+                        bReverse = True
+                        Exit For
+                    End If
+                Next
+                If iNext < 0 Then Exit Do
+
+                bUsed(iNext) = True
+                Dim pNext As IPath = pParts(iNext)
+                If bReverse Then
+                    pNext = CType(CType(pNext, IClone).Clone, IPath)
+                    pNext.ReverseOrientation()
+                End If
+                pRing.AddSegmentCollection(CType(pNext, ISegmentCollection))
+                pEnd = pNext.ToPoint
+                bClosed = SamePlace(pFirst, pEnd)
+            Loop
+
+            If bClosed Then
+                CType(pRing, IRing).Close()
+                pRings.Add(CType(pRing, IRing))
+            End If
+        Next
+
+        Dim pPolygon As IGeometryCollection
+        Dim pTopo As ITopologicalOperator
+        If bNestHoles Then
+            If pRings.Count = 0 Then Return pResult
+            pPolygon = New Polygon
+            For Each pRing As IRing In pRings
+                pPolygon.AddGeometry(pRing)
+            Next
+            CType(pPolygon, IGeometry).SpatialReference = pSRef
+            pTopo = pPolygon
+            pTopo.IsKnownSimple = False
+            pTopo.Simplify()
+            If Not CType(pPolygon, IGeometry).IsEmpty Then pResult.AddGeometry(CType(pPolygon, IGeometry))
+        Else
+            For Each pRing As IRing In pRings
+                pPolygon = New Polygon
+                pPolygon.AddGeometry(pRing)
+                CType(pPolygon, IGeometry).SpatialReference = pSRef
+                pTopo = pPolygon
+                pTopo.IsKnownSimple = False
+                pTopo.Simplify()
+                If Not CType(pPolygon, IGeometry).IsEmpty Then pResult.AddGeometry(CType(pPolygon, IGeometry))
+            Next
+        End If
+
+        Return pResult
+    End Function
+
+    ''' <summary>
+    ''' The centroid (centre of area) of the polygon. With bInside, a centroid that falls outside
+    ''' the polygon, in a hole or in the bay of a bent shape, is replaced by a point inside it: the
+    ''' middle of the longest stretch that the horizontal line through the centroid has inside the
+    ''' polygon. Nothing for an empty polygon.
+    ''' </summary>
+    Public Function ET_GetPgCentroid(ByVal pPolygon As IPolygon, ByVal bInside As Boolean) As IPoint
+        If pPolygon Is Nothing OrElse pPolygon.IsEmpty Then Return Nothing
+
+        Dim pCentroid As IPoint = CType(pPolygon, IArea).Centroid
+        If pCentroid IsNot Nothing AndAlso pCentroid.SpatialReference Is Nothing Then pCentroid.SpatialReference = pPolygon.SpatialReference
+        If Not bInside Then Return pCentroid
+        If CType(pPolygon, IRelationalOperator).Contains(pCentroid) Then Return pCentroid
+
+        Dim pEnv As IEnvelope = pPolygon.Envelope
+        Dim pLine As IPointCollection = New Polyline
+        Dim pEndPt As IPoint = New ESRI.ArcGIS.Geometry.Point
+        pEndPt.PutCoords(pEnv.XMin - pEnv.Width, pCentroid.Y)
+        pLine.AddPoint(pEndPt)
+        pEndPt = New ESRI.ArcGIS.Geometry.Point
+        pEndPt.PutCoords(pEnv.XMax + pEnv.Width, pCentroid.Y)
+        pLine.AddPoint(pEndPt)
+        CType(pLine, IGeometry).SpatialReference = pPolygon.SpatialReference
+
+        Dim pInside As IGeometryCollection = TryCast(CType(pPolygon, ITopologicalOperator).Intersect(CType(pLine, IGeometry), esriGeometryDimension.esriGeometry1Dimension), IGeometryCollection)
+        If pInside Is Nothing OrElse pInside.GeometryCount = 0 Then Return pCentroid
+
+        Dim pLongest As ICurve = Nothing
+        For i As Integer = 0 To pInside.GeometryCount - 1
+            Dim pStretch As ICurve = TryCast(pInside.Geometry(i), ICurve)
+            If pStretch Is Nothing Then Continue For
+            If pLongest Is Nothing OrElse pStretch.Length > pLongest.Length Then pLongest = pStretch
+        Next
+        If pLongest Is Nothing Then Return pCentroid
+
+        Dim pMid As IPoint = New ESRI.ArcGIS.Geometry.Point
+        pLongest.QueryPoint(esriSegmentExtension.esriNoExtension, 0.5, True, pMid)
+        pMid.SpatialReference = pPolygon.SpatialReference
+        Return pMid
     End Function
 
 End Module

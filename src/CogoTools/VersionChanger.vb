@@ -231,5 +231,24 @@ Partial Module VersionChanger
 
     End Sub
 #End Region
+
+    ''' <summary>
+    ''' True when the workspace's data cannot be written: the file or folder it is stored in is
+    ''' marked read-only. A workspace with no path on disk, as one held in memory or behind a
+    ''' database connection that gives none, counts as writable.
+    ''' </summary>
+    Private Function IsReadOnly(ByVal pWorkspace As IFeatureWorkspace) As Boolean
+        Try
+            Dim pWorksp As IWorkspace = TryCast(pWorkspace, IWorkspace)
+            If pWorksp Is Nothing Then Return False
+            Dim sPath As String = pWorksp.PathName
+            If String.IsNullOrEmpty(sPath) Then Return False
+            If IO.File.Exists(sPath) Then Return (IO.File.GetAttributes(sPath) And IO.FileAttributes.ReadOnly) = IO.FileAttributes.ReadOnly
+            If IO.Directory.Exists(sPath) Then Return (New IO.DirectoryInfo(sPath).Attributes And IO.FileAttributes.ReadOnly) = IO.FileAttributes.ReadOnly
+            Return False
+        Catch
+            Return False
+        End Try
+    End Function
 End Module
 End Namespace

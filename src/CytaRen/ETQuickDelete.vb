@@ -134,7 +134,7 @@ Public NotInheritable Class ETQuickDelete
                     AppContext.MxApplication = hook
 
                     'Editor Instanz
-                    m_editor = pGT2ArcMapLib.ArcMapEditor
+                    m_editor = EditorAccess.GetEditor()
                     m_pEditorEvents = m_editor
 
                     MyBase.m_enabled = pEn
