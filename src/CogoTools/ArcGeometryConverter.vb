@@ -392,5 +392,61 @@ skipPart:
             End Try
         End Function
 
+        ''' <summary>
+        ''' Builds the polygons that a bag of lines encloses. The lines (single-part polylines,
+        ''' noded: they meet only at their ends) go into clsTopology, which drops the loose ends,
+        ''' traces every closed face and sets holes into the faces round them; each outer face comes
+        ''' back as a polygon (true arcs kept) in the lines' spatial reference. Lines must not have
+        ''' a vertex with an X or Y of 0 (clsTopology drops such points). bShowProgress shows the
+        ''' topology's progress window while it works. An empty bag gives an empty bag; Nothing on
+        ''' cancel or failure (after a message).
+        ''' </summary>
+        Public Function ET_ConvertGeometries(ByVal pGeomCollection As ESRI.ArcGIS.Geometry.IGeometryCollection, _
+                                             ByVal pApp As ESRI.ArcGIS.Framework.IApplication, _
+                                             ByVal bShowProgress As Boolean) As ESRI.ArcGIS.Geometry.IGeometryCollection
+
+            Dim frmProg As CytaRen.frmRun = Nothing
+            Dim iCancel As Integer = 0
+
+            Try
+                If pGeomCollection.GeometryCount = 0 Then Return New ESRI.ArcGIS.Geometry.GeometryBag
+
+                Dim pSRef As ISpatialReference = pGeomCollection.Geometry(0).SpatialReference
+
+                Dim plineList As List(Of CytaRen.clsET_Pline) = ETE_CreateMemPlines(pGeomCollection, "", iCancel)
+                If plineList Is Nothing Or iCancel = -1 Then Return Nothing
+                If plineList.Count = 0 Then Return New ESRI.ArcGIS.Geometry.GeometryBag
+
+                If bShowProgress Then frmProg = New CytaRen.frmRun
+
+                ' Each step returns a positive code when it is cancelled or fails.
+                Dim pTopology As New CytaRen.clsTopology
+                If pTopology.createTopologyM(plineList, frmProg) > 0 Then Return Nothing
+                If pTopology.removeDangles(frmProg) > 0 Then Return Nothing
+                If pTopology.constructPolygons(frmProg) > 0 Then Return Nothing
+                Dim polygonList As List(Of CytaRen.clsET_Polygon) = pTopology.createPolygonsM(frmProg)
+                If polygonList Is Nothing Then Return Nothing
+                If polygonList.Count = 0 Then Return New ESRI.ArcGIS.Geometry.GeometryBag
+
+                Dim pPolygons As ESRI.ArcGIS.Geometry.IGeometryCollection = ETE_CreateArcPolygons(polygonList, iCancel)
+                If pPolygons Is Nothing Or iCancel = -1 Then Return Nothing
+
+                For i As Integer = 0 To pPolygons.GeometryCount - 1
+                    pPolygons.Geometry(i).SpatialReference = pSRef
+                Next
+                Return pPolygons
+
+            Catch ex As Exception
+                MsgBox(Err.Description & StringTable.GetString(13424), MsgBoxStyle.OkOnly)
+                Return Nothing
+            Finally
+                If Not frmProg Is Nothing Then
+                    frmProg.Close()
+                    frmProg.Dispose()
+                End If
+            End Try
+
+        End Function
+
     End Module
 End Namespace

@@ -64,5 +64,49 @@ Partial Friend Class AttributeEditorForm2
             pDefaultPoint = value
         End Set
     End Property
+
+    ''' <summary>
+    ''' Lists the fields of the editor's current layer, unticked and without values, and opens at
+    ''' the saved size, beside the anchor point when one was given.
+    ''' </summary>
+    Private Sub AttributeEditorForm2_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+        Me.Width = SettingsAccess.Settings.formSATTWidth
+        Me.Height = SettingsAccess.Settings.formSATTHeight
+        If pDefaultPoint IsNot Nothing Then
+            Dim iLeft As Integer, iTop As Integer
+            Dim pPlacer As New CytaRen.SelsaLioAtClick
+            If pPlacer.TryGetScreenPosition(pDefaultPoint, iLeft, iTop, Me.Width, Me.Height) Then
+                Me.Left = iLeft
+                Me.Top = iTop
+            End If
+        End If
+        AttributeGrid.Rows.Clear()
+        Dim pEditLayers As ESRI.ArcGIS.Editor.IEditLayers = TryCast(EditorAccess.GetEditor(), ESRI.ArcGIS.Editor.IEditLayers)
+        If pEditLayers Is Nothing OrElse pEditLayers.CurrentLayer Is Nothing Then Exit Sub
+        Dim pFields As ESRI.ArcGIS.Geodatabase.IFields = pEditLayers.CurrentLayer.FeatureClass.Fields
+        For i As Integer = 0 To pFields.FieldCount - 1
+            Dim pField As ESRI.ArcGIS.Geodatabase.IField = pFields.Field(i)
+            If pField.Type = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeGeometry Then Continue For
+            If pField.Type = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeOID Then Continue For
+            If Not pField.Editable Then Continue For
+            AttributeGrid.Rows.Add(pField.Name, False, Nothing)
+        Next
+    End Sub
+
+    ''' <summary>Keeps the window's size for the next time it opens.</summary>
+    Private Sub AttributeEditorForm2_Resize(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Me.WindowState <> FormWindowState.Normal Then Exit Sub
+        SettingsAccess.Settings.formSATTWidth = Me.Width
+        SettingsAccess.Settings.formSATTHeight = Me.Height
+    End Sub
+
+    ''' <summary>
+    ''' Saves the window's size. A window the user closes is no longer the shared one, so the tools
+    ''' open a new one next time.
+    ''' </summary>
+    Private Sub AttributeEditorForm2_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
+        SettingsAccess.Settings.Save()
+        If AppContext.ToolHost Is Me Then AppContext.ToolHost = Nothing
+    End Sub
 End Class
 End Namespace

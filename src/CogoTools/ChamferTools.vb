@@ -297,7 +297,7 @@ Module ChamferTools
                     pMPk = pProx.ReturnNearestPoint(pP, esriSegmentExtension.esriNoExtension)
                     pPLk = New Polyline
                     pPLk.AddPointCollection(pPC)
-                    dDelta = GeometryBuilder.ETGeodesicFixPolyline(pPLk, pMPk, esriSegmentExtension.esriNoExtension, True, "ET_ChamferPg - a")
+                    dDelta = GeometryBuilder.ET_GetFraction(pPLk, pMPk, esriSegmentExtension.esriNoExtension, True, "ET_ChamferPg - a")
                     ' A result of 0 or 1 takes the wrap-around branch. There, the outgoing leg
                     ' (loc1) comes before the incoming leg (loc0) in segment order.
                     If (dDelta = 0 Or dDelta = 1) Then
@@ -402,7 +402,7 @@ Module ChamferTools
             'Get the vertex of the polyline closest to the point that was clicked
             Dim m0 As IProximityOperator = pPts01
             Dim pMpk0 As IPoint = m0.ReturnNearestPoint(pP, esriSegmentExtension.esriNoExtension)
-            dDelta = GeometryBuilder.ETGeodesicFixPolyline(pPl, pMpk0, esriSegmentExtension.esriNoExtension, True, "ET_ChamferPg - a")
+            dDelta = GeometryBuilder.ET_GetFraction(pPl, pMpk0, esriSegmentExtension.esriNoExtension, True, "ET_ChamferPg - a")
             ' At an end vertex only a closed polyline has a corner to cut. An open one returns
             ' Nothing with bFinish set to False.
             If (dDelta = 0 Or dDelta = 1) Then
@@ -1481,11 +1481,11 @@ nextba:
                     ang = patt(ipiC).Angle
                 End If
                 el_p1 = 68
-                pLineSeg2 = CogoFunctions.ET_BearingAngleLengthPolyline(pLineSeg1, 360 - ang, patt(ipiC).dist)
+                pLineSeg2 = CogoFunctions.CreateLineFromSegment(pLineSeg1, 360 - ang, patt(ipiC).dist)
                 ' If the leg built from the snapped angle points more than 80 degrees away from
                 ' the original leg, it is rebuilt on the original bearing.
                 If Math.Abs(dirs - ArcObjectHelpers.GetLineDirection(pLineSeg2)) > 80 Then
-                    pLineSeg2 = CogoFunctions.ET_BearingDistancePolyline(pLineSeg1.ToPoint.X, pLineSeg1.ToPoint.Y, dirs, patt(ipiC).dist)
+                    pLineSeg2 = CogoFunctions.CreateLineByDirection(pLineSeg1.ToPoint.X, pLineSeg1.ToPoint.Y, dirs, patt(ipiC).dist)
                 End If
                 el_p1 = 69
                 pPLi.AddSegment(pLineSeg2)
@@ -1752,12 +1752,12 @@ nextba:
                 Else
                     ang = patt(ipiC).Angle
                 End If
-                pLineSeg2 = CogoFunctions.ET_BearingAngleLengthPolyline(pLineSeg1, 360 - ang, patt(ipiC).dist)
+                pLineSeg2 = CogoFunctions.CreateLineFromSegment(pLineSeg1, 360 - ang, patt(ipiC).dist)
                 ' If the leg built from the snapped angle turns more than dAngTol away from the
                 ' original leg's direction, the original bearing is used instead, so a bad snap
                 ' cannot swing a leg around.
                 If Math.Abs(dirs - ArcObjectHelpers.GetLineDirection(pLineSeg2)) > dAngTol Then
-                    pLineSeg2 = CogoFunctions.ET_BearingDistancePolyline(pLineSeg1.ToPoint.X, pLineSeg1.ToPoint.Y, dirs, patt(ipiC).dist)
+                    pLineSeg2 = CogoFunctions.CreateLineByDirection(pLineSeg1.ToPoint.X, pLineSeg1.ToPoint.Y, dirs, patt(ipiC).dist)
                 End If
                 pPLi.AddSegment(pLineSeg2)
                 pLineSeg1 = pLineSeg2 : dAccumC = dAccumC + ang

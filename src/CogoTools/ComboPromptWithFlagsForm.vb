@@ -9,7 +9,7 @@ Partial Friend Class ComboPromptWithFlagsForm
     ''' The flags are only stored on the form. The return value is the combo text at close,
     ''' whichever button closed the dialog.
     ''' </summary>
-    Public Function getModalResult(ByVal sTitle As String, ByVal sPar As String, ByVal sDefault As String, ByVal pEnv As ESRI.ArcGIS.Geometry.IEnvelope, ByVal sTyp As String, ByVal bUseCurrent As Boolean, ByVal bRemoveCurrent As Boolean) As String
+    Public Function getModalResult(ByVal sTitle As String, ByVal sPar As String, ByVal sDefault As String, ByVal pEnv As ESRI.ArcGIS.Geometry.IEnvelope, Optional ByVal sTyp As String = "", Optional ByVal bUseCurrent As Boolean = False, Optional ByVal bRemoveCurrent As Boolean = False) As String
         Dim bCentered As Boolean
         Dim lleft As Integer, lTop As Integer
         Dim lWidth As Integer, lHeight As Integer

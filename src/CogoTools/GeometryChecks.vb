@@ -13,6 +13,25 @@ Imports ESRI.ArcGIS.SystemUI
 Namespace CogoTools
     Module GeometryChecks
 
+        ''' <summary>Separators of the coordinate keys built below.</summary>
+        Private Const conDELIM_COMMA As String = ","
+        Private Const conDELIM_SEMICOLON As String = ";"
+
+        ''' <summary>The parts of the error message: number, description, source, place.</summary>
+        Private Const conERROR_TXT_Description As String = "Error Number: "
+        Private Const conERROR_TXT_Description1 As String = vbCrLf & "Error Description: "
+        Private Const conERROR_TXT_Source As String = vbCrLf & "Error Source: "
+        Private Const conERROR_TXT_Description2 As String = vbCrLf & "Error in GeometryChecks "
+
+        ''' <summary>The message when the licence refuses a class of 100 or more features.</summary>
+        Private Const conSELECT_SEARCH_METHOD_WARN As String = "Regular licence is limited to 100 features." & vbCrLf & "To edit any number of features, upgrade to an Advanced licence."
+
+        ''' <summary>
+        ''' The search option "current extent only" (the hidden string 17033 the tools pass); any other
+        ''' value searches the whole feature class.
+        ''' </summary>
+        Private ReadOnly conST_TXT_Each_Extent As String = StringTable.GetString(17033)
+
 #Region "Geometric Network"
 
 

@@ -192,7 +192,7 @@ Partial Module GeometryTools
 
                         Dim dRatio As Double
                         ' The ratio is taken against the whole pPoly, not the single path.
-                        dRatio = GeometryBuilder.ET_RatioFromPoint(pPoly, pPoint, 0, True)
+                        dRatio = GeometryBuilder.ET_GetFraction(pPoly, pPoint, 0, True)
                         Dim dM As Double
                         ' M is interpolated linearly between the path's start M and end M by the
                         ' point's ratio. Example: start M 10, end M 30 and ratio 0.25 give 15.
@@ -1095,6 +1095,605 @@ Ber:
 
     End Function
 
+    ''' <summary>
+    ''' A regular polygon of iSides sides around pPoint, its first vertex dAngle degrees
+    ''' counter-clockwise from east of the centre. dSize is the distance from the centre to a vertex
+    ''' (the size type named by 17764, and any type this build does not know, the stored default
+    ''' among them), the distance from the centre to the middle of a side (17773) or the length of a
+    ''' side (17792). Example: 4 sides of size 10 at angle 45 give a square with corners (+-7.07,
+    ''' +-7.07) around the centre, 14.14 wide. Nothing for fewer than 3 sides, a size not above 0 or
+    ''' an empty point.
+    ''' </summary>
+    Public Function cv(pPoint As IPoint, iSides As Integer, dSize As Double, sSizeType As String, dAngle As Double) As IPolygon
+
+        Try
+
+            If pPoint Is Nothing Then Return Nothing
+            If pPoint.IsEmpty Or iSides < 3 Or dSize <= 0 Then Return Nothing
+
+            Dim dRadius As Double
+            ' The default size type is tested first, so an empty (hidden) name takes it.
+            Select Case LCase(sSizeType)
+                Case StringTable.GetString(17764)
+                    dRadius = dSize
+                Case StringTable.GetString(17773)
+                    dRadius = dSize / Cos(PI / iSides)
+                Case StringTable.GetString(17792)
+                    dRadius = dSize / (2 * Sin(PI / iSides))
+                Case Else
+                    dRadius = dSize
+            End Select
+
+            Dim pPC As IPointCollection = New ESRI.ArcGIS.Geometry.Ring
+            Dim dA0 As Double = dAngle * PI / 180
+            ' The vertices run clockwise, as an outer ring does.
+            For i As Integer = 0 To iSides - 1
+                Dim dA As Double = dA0 - i * 2 * PI / iSides
+                Dim pVertex As IPoint = New ESRI.ArcGIS.Geometry.Point
+                pVertex.PutCoords(pPoint.X + dRadius * Cos(dA), pPoint.Y + dRadius * Sin(dA))
+                pPC.AddPoint(pVertex)
+            Next
+
+            Dim pRing As IRing = pPC
+            pRing.Close()
+
+            Dim pGC As IGeometryCollection = New Polygon
+            pGC.AddGeometry(pRing)
+            Dim pPolygon As IPolygon = pGC
+            pPolygon.SpatialReference = pPoint.SpatialReference
+            Return pPolygon
+
+        Catch
+            Return Nothing
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' A dWidth by dHeight rectangle placed at pPoint by the insertion point sInsertion and turned by
+    ''' dAngle degrees counter-clockwise about pPoint. pPoint is the centre (83945, and any insertion
+    ''' this build does not know, the stored default among them), the lower left corner (17914), the
+    ''' upper left corner (17919), the lower right corner (17924) or the upper right corner (17909)
+    ''' of the unturned rectangle. Example: 10 by 4 centred on (0, 0) at angle 0 gives (-5,-2) to
+    ''' (5, 2). Nothing for a width not above 0, a negative height or an empty point.
+    ''' </summary>
+    Public Function dd(pPoint As IPoint, dWidth As Double, dHeight As Double, sInsertion As String, dAngle As Double) As IPolygon
+
+        Try
+
+            If pPoint Is Nothing Then Return Nothing
+            If pPoint.IsEmpty Or dWidth <= 0 Or dHeight < 0 Then Return Nothing
+
+            ' The lower left corner relative to pPoint before the turn. The default insertion is
+            ' tested first, so an empty (hidden) name takes it.
+            Dim dX0 As Double
+            Dim dY0 As Double
+            Select Case UCase(sInsertion)
+                Case StringTable.GetString(83945)
+                    dX0 = -dWidth / 2 : dY0 = -dHeight / 2
+                Case StringTable.GetString(17914)
+                    dX0 = 0 : dY0 = 0
+                Case StringTable.GetString(17919)
+                    dX0 = 0 : dY0 = -dHeight
+                Case StringTable.GetString(17924)
+                    dX0 = -dWidth : dY0 = 0
+                Case StringTable.GetString(17909)
+                    dX0 = -dWidth : dY0 = -dHeight
+                Case Else
+                    dX0 = -dWidth / 2 : dY0 = -dHeight / 2
+            End Select
+
+            Dim dA As Double = dAngle * PI / 180
+            Dim dCos As Double = Cos(dA)
+            Dim dSin As Double = Sin(dA)
+            ' Corners clockwise from the lower left: lower left, upper left, upper right, lower
+            ' right.
+            Dim dXs() As Double = {dX0, dX0, dX0 + dWidth, dX0 + dWidth}
+            Dim dYs() As Double = {dY0, dY0 + dHeight, dY0 + dHeight, dY0}
+
+            Dim pPC As IPointCollection = New ESRI.ArcGIS.Geometry.Ring
+            For i As Integer = 0 To 3
+                Dim pCorner As IPoint = New ESRI.ArcGIS.Geometry.Point
+                pCorner.PutCoords(pPoint.X + dXs(i) * dCos - dYs(i) * dSin, pPoint.Y + dXs(i) * dSin + dYs(i) * dCos)
+                pPC.AddPoint(pCorner)
+            Next
+
+            Dim pRing As IRing = pPC
+            pRing.Close()
+
+            Dim pGC As IGeometryCollection = New Polygon
+            pGC.AddGeometry(pRing)
+            Dim pPolygon As IPolygon = pGC
+            pPolygon.SpatialReference = pPoint.SpatialReference
+            Return pPolygon
+
+        Catch
+            Return Nothing
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' The centre of the envelope, in its spatial reference: the point a preview shape is built
+    ''' around before it is moved to the cursor. Nothing for a missing or empty envelope.
+    ''' </summary>
+    Public Function getCenterPoint(pEnvelope As IEnvelope) As IPoint
+
+        Try
+
+            If pEnvelope Is Nothing Then Return Nothing
+            If pEnvelope.IsEmpty Then Return Nothing
+
+            Dim pPoint As IPoint = New ESRI.ArcGIS.Geometry.Point
+            pPoint.PutCoords((pEnvelope.XMin + pEnvelope.XMax) / 2, (pEnvelope.YMin + pEnvelope.YMax) / 2)
+            pPoint.SpatialReference = pEnvelope.SpatialReference
+            Return pPoint
+
+        Catch
+            Return Nothing
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' The upper left corner of the envelope (XMin, YMax), in its spatial reference. Nothing for a
+    ''' missing or empty envelope.
+    ''' </summary>
+    Public Function ETGetLeftUpperCornerFromEnvelop(pEnvelope As IEnvelope) As IPoint
+
+        Try
+
+            If pEnvelope Is Nothing Then Return Nothing
+            If pEnvelope.IsEmpty Then Return Nothing
+
+            Dim pPoint As IPoint = New ESRI.ArcGIS.Geometry.Point
+            pPoint.PutCoords(pEnvelope.XMin, pEnvelope.YMax)
+            pPoint.SpatialReference = pEnvelope.SpatialReference
+            Return pPoint
+
+        Catch
+            Return Nothing
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' True when any segment of the polyline is a circular arc.
+    ''' </summary>
+    Public Function de(pPolyline As IPolyline4) As Boolean
+
+        Try
+
+            Dim pSC As ISegmentCollection = pPolyline
+            For i As Integer = 0 To pSC.SegmentCount - 1
+                If TypeOf pSC.Segment(i) Is ICircularArc Then Return True
+            Next
+            Return False
+
+        Catch
+            Return False
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' The curve with each closed part restarted at the middle of its longest segment, so that a
+    ''' smoothing run does not start and end on a corner (ET_ReorderSegInsertVertex does the same for
+    ''' the rings of a polygon). Open parts are kept as they are. Example: the closed part
+    ''' (0,0)-(10,0)-(10,2)-(0,2)-(0,0) becomes (5,0)-(10,0)-(10,2)-(0,2)-(0,0)-(5,0). The spatial
+    ''' reference and the Z and M awareness are kept. Any error returns the input unchanged.
+    ''' </summary>
+    Public Function ET_CloseOutCrv3(pCurve As IPolycurve2) As IPolycurve2
+
+        Try
+
+            Dim pGCOld As IGeometryCollection = pCurve
+            Dim pOut As IGeometryCollection = New Polyline
+            CType(pOut, IZAware).ZAware = CType(pCurve, IZAware).ZAware
+            CType(pOut, IMAware).MAware = CType(pCurve, IMAware).MAware
+
+            For i As Integer = 0 To pGCOld.GeometryCount - 1
+
+                Dim pPath As IPath = pGCOld.Geometry(i)
+                Dim pSC As ISegmentCollection = pPath
+                Dim pPart As ISegmentCollection = New ESRI.ArcGIS.Geometry.Path
+
+                If pPath.IsClosed And pSC.SegmentCount > 1 Then
+
+                    Dim t As Integer = 0
+                    Dim dLM As Double = 0
+                    For j As Integer = 0 To pSC.SegmentCount - 1
+                        ' Strict > keeps the first of equally long segments.
+                        If pSC.Segment(j).Length > dLM Then
+                            dLM = pSC.Segment(j).Length
+                            t = j
+                        End If
+                    Next
+
+                    ' The longest segment is split at its middle: its second half starts the part,
+                    ' the segments after it and those before it follow, and its first half ends it.
+                    Dim pFirstHalf As ICurve = Nothing
+                    Dim pSecondHalf As ICurve = Nothing
+                    pSC.Segment(t).GetSubcurve(0, 0.5, True, pFirstHalf)
+                    pSC.Segment(t).GetSubcurve(0.5, 1, True, pSecondHalf)
+
+                    pPart.AddSegment(CType(pSecondHalf, ISegment))
+                    For j As Integer = t + 1 To pSC.SegmentCount - 1
+                        pPart.AddSegment(pSC.Segment(j))
+                    Next
+                    For j As Integer = 0 To t - 1
+                        pPart.AddSegment(pSC.Segment(j))
+                    Next
+                    pPart.AddSegment(CType(pFirstHalf, ISegment))
+
+                Else
+                    pPart.AddSegmentCollection(pSC)
+                End If
+
+                pOut.AddGeometry(CType(pPart, IGeometry))
+
+            Next
+
+            Dim pResult As IPolycurve2 = pOut
+            pResult.SpatialReference = pCurve.SpatialReference
+            Return pResult
+
+        Catch
+            Return pCurve
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' A polygon with one ring per part of the polyline, each closed back to its start, simplified
+    ''' (rings oriented, self-crossings repaired), in the polyline's spatial reference. Nothing when
+    ''' nothing with an area is left.
+    ''' </summary>
+    Public Function ET_MakeValidPolygon(pPolyline As IPolyline) As IGeometry
+
+        Try
+
+            If pPolyline Is Nothing Then Return Nothing
+            If pPolyline.IsEmpty Then Return Nothing
+
+            Dim pGCIn As IGeometryCollection = pPolyline
+            Dim pGC As IGeometryCollection = New Polygon
+            CType(pGC, IZAware).ZAware = CType(pPolyline, IZAware).ZAware
+            CType(pGC, IMAware).MAware = CType(pPolyline, IMAware).MAware
+
+            For i As Integer = 0 To pGCIn.GeometryCount - 1
+                Dim pRing As ISegmentCollection = New ESRI.ArcGIS.Geometry.Ring
+                pRing.AddSegmentCollection(CType(pGCIn.Geometry(i), ISegmentCollection))
+                CType(pRing, IRing).Close()
+                pGC.AddGeometry(CType(pRing, IGeometry))
+            Next
+
+            Dim pPolygon As IPolygon = pGC
+            pPolygon.SpatialReference = pPolyline.SpatialReference
+            Dim pTopo As ITopologicalOperator = pPolygon
+            pTopo.IsKnownSimple = False
+            pTopo.Simplify()
+
+            If pPolygon.IsEmpty Then Return Nothing
+            Return pPolygon
+
+        Catch
+            Return Nothing
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' True when an end of one polyline lies on an end of the other, within the XY tolerance of the
+    ''' first one's spatial reference (exactly when it has none).
+    ''' </summary>
+    Public Function ET_MergeCandidate(pPolyline1 As IPolyline, pPolyline2 As IPolyline) As Boolean
+
+        Try
+
+            If pPolyline1 Is Nothing Or pPolyline2 Is Nothing Then Return False
+            If pPolyline1.IsEmpty Or pPolyline2.IsEmpty Then Return False
+
+            Dim dTol As Double = ET_XYTolerance(pPolyline1)
+            Return ET_SamePoint(pPolyline1.ToPoint, pPolyline2.FromPoint, dTol) Or _
+                   ET_SamePoint(pPolyline1.ToPoint, pPolyline2.ToPoint, dTol) Or _
+                   ET_SamePoint(pPolyline1.FromPoint, pPolyline2.FromPoint, dTol) Or _
+                   ET_SamePoint(pPolyline1.FromPoint, pPolyline2.ToPoint, dTol)
+
+        Catch
+            Return False
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' The two polylines joined into one at the end they share, in the direction of the first one:
+    ''' the second one follows the first one's end or precedes its start, turned round where needed.
+    ''' Polylines that share no end come back as one polyline holding the parts of both. The first
+    ''' one's spatial reference and Z and M awareness are kept. Example: (0,0)-(5,0) and
+    ''' (8,0)-(5,0) give (0,0)-(5,0)-(8,0). Nothing on error.
+    ''' </summary>
+    Public Function ET_MergeLinesExtra(pPolyline1 As IPolyline, pPolyline2 As IPolyline) As IPolyline
+
+        Try
+
+            Dim pFirst As IPolyline = CType(CType(pPolyline1, ESRI.ArcGIS.esriSystem.IClone).Clone, IPolyline)
+            Dim pSecond As IPolyline = CType(CType(pPolyline2, ESRI.ArcGIS.esriSystem.IClone).Clone, IPolyline)
+            Dim dTol As Double = ET_XYTolerance(pPolyline1)
+            Dim pResult As ISegmentCollection
+
+            If ET_SamePoint(pFirst.ToPoint, pSecond.FromPoint, dTol) Then
+                pResult = pFirst
+                pResult.AddSegmentCollection(CType(pSecond, ISegmentCollection))
+            ElseIf ET_SamePoint(pFirst.ToPoint, pSecond.ToPoint, dTol) Then
+                pSecond.ReverseOrientation()
+                pResult = pFirst
+                pResult.AddSegmentCollection(CType(pSecond, ISegmentCollection))
+            ElseIf ET_SamePoint(pFirst.FromPoint, pSecond.ToPoint, dTol) Then
+                pResult = ET_EmptyLike(pFirst)
+                pResult.AddSegmentCollection(CType(pSecond, ISegmentCollection))
+                pResult.AddSegmentCollection(CType(pFirst, ISegmentCollection))
+            ElseIf ET_SamePoint(pFirst.FromPoint, pSecond.FromPoint, dTol) Then
+                pSecond.ReverseOrientation()
+                pResult = ET_EmptyLike(pFirst)
+                pResult.AddSegmentCollection(CType(pSecond, ISegmentCollection))
+                pResult.AddSegmentCollection(CType(pFirst, ISegmentCollection))
+            Else
+                Dim pGC As IGeometryCollection = pFirst
+                pGC.AddGeometryCollection(CType(pSecond, IGeometryCollection))
+                Return pFirst
+            End If
+
+            Return CType(pResult, IPolyline)
+
+        Catch
+            Return Nothing
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' True when the point has X and Y, and with bZ a Z, otherwise an M, that are numbers (not NaN).
+    ''' False for Nothing.
+    ''' </summary>
+    Public Function ET_PointXYZOK(pPoint As IPoint, bZ As Boolean) As Boolean
+
+        If pPoint Is Nothing Then Return False
+        If Double.IsNaN(pPoint.X) Or Double.IsNaN(pPoint.Y) Then Return False
+        If bZ Then
+            Return Not Double.IsNaN(pPoint.Z)
+        Else
+            Return Not Double.IsNaN(pPoint.M)
+        End If
+
+    End Function
+
+    ''' <summary>
+    ''' True when whether the point's Z is NaN equals bNaN: with bNaN False, True for a point that has
+    ''' a Z value and False for one whose Z is NaN (so ET_GetNaNs keeps the NaN ones).
+    ''' </summary>
+    Public Function ETisNaNZ(pPoint As IPoint, bNaN As Boolean) As Boolean
+
+        Return Double.IsNaN(pPoint.Z) = bNaN
+
+    End Function
+
+    ''' <summary>
+    ''' The closed polyline restarted at pPoint (taken to the nearest place on it): it runs from there
+    ''' to its end, on from its start and back to pPoint. Example: the ring (0,0)-(10,0)-(10,10)-
+    ''' (0,10)-(0,0) restarted at (10,5) begins (10,5)-(10,10). Nothing when the polyline is not
+    ''' closed or on error.
+    ''' </summary>
+    Public Function ET_Shrink(pPolyline As IPolyline, pPoint As IPoint) As IPolyline
+
+        Try
+
+            If pPolyline Is Nothing Or pPoint Is Nothing Then Return Nothing
+            If Not pPolyline.IsClosed Then Return Nothing
+
+            Dim pOut As IPoint = New ESRI.ArcGIS.Geometry.Point
+            Dim dAlong As Double
+            Dim dFrom As Double
+            Dim bRight As Boolean
+            pPolyline.QueryPointAndDistance(esriSegmentExtension.esriNoExtension, pPoint, False, pOut, dAlong, dFrom, bRight)
+
+            Dim dLength As Double = pPolyline.Length
+            ' A point at the start (or end) already starts the ring there.
+            If dAlong <= 0 Or dAlong >= dLength Then
+                Return CType(CType(pPolyline, ESRI.ArcGIS.esriSystem.IClone).Clone, IPolyline)
+            End If
+
+            Dim pTail As ICurve = Nothing
+            Dim pHead As ICurve = Nothing
+            pPolyline.GetSubcurve(dAlong, dLength, False, pTail)
+            pPolyline.GetSubcurve(0, dAlong, False, pHead)
+
+            Dim pResult As ISegmentCollection = pTail
+            pResult.AddSegmentCollection(CType(pHead, ISegmentCollection))
+            Return CType(pResult, IPolyline)
+
+        Catch
+            Return Nothing
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Where a closed polyline (the new shape of feature lOID of the class) should start: the first
+    ''' of its vertices, after its start, that another feature of the class touches. Nothing when its
+    ''' start is already touched by another feature or no vertex is, so the ring is kept as it is.
+    ''' </summary>
+    Public Function ET_ShrinkClosedPolyline(pPolyline As IPolyline, pFeatureClass As IFeatureClass, lOID As Integer) As IPoint
+
+        Try
+
+            If pPolyline Is Nothing Or pFeatureClass Is Nothing Then Return Nothing
+
+            Dim pGeoDataset As IGeoDataset = pFeatureClass
+            Dim pSRef As ISpatialReference = pGeoDataset.SpatialReference
+            Dim pPC As IPointCollection = pPolyline
+
+            ' The last vertex is the start again, so it is not visited.
+            For i As Integer = 0 To pPC.PointCount - 2
+                Dim pVertex As IPoint = pPC.Point(i)
+                Dim bTouched As Boolean = False
+                Dim pCursor As IFeatureCursor = LayerUtilities.ET_SearchByGeometry(pVertex, pFeatureClass, pSRef, pFeatureClass.ShapeFieldName, "")
+                If Not pCursor Is Nothing Then
+                    Dim pFeature As IFeature = pCursor.NextFeature
+                    Do Until pFeature Is Nothing
+                        If pFeature.OID <> lOID Then
+                            bTouched = True
+                            Exit Do
+                        End If
+                        pFeature = pCursor.NextFeature
+                    Loop
+                    ArcObjectHelpers.ET_ReleaseObject(pCursor)
+                End If
+                If bTouched Then
+                    If i = 0 Then Return Nothing
+                    Return pVertex
+                End If
+            Next
+
+            Return Nothing
+
+        Catch
+            Return Nothing
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' True for a point that is Nothing, empty, or whose X or Y is not a number.
+    ''' </summary>
+    Public Function WKSPointZ_IsEmpty(pPoint As IPoint) As Boolean
+
+        If pPoint Is Nothing Then Return True
+        If pPoint.IsEmpty Then Return True
+        Return Double.IsNaN(pPoint.X) Or Double.IsNaN(pPoint.Y)
+
+    End Function
+
+    ''' <summary>
+    ''' The second derivatives, in X and Y, of the natural spline under tension fz through the first
+    ''' iCount points of Pi, taken at evenly spaced parameters 1/(iCount - 1) apart, as ET_T_Spline
+    ''' uses them (0 at both ends). With h the spacing and s = sinh(fz h), each inner point i gives
+    ''' (1/h - fz/s) z(i-1) + 2 (fz cosh(fz h)/s - 1/h) z(i) + (1/h - fz/s) z(i+1) =
+    ''' fz^2 (P(i+1) - 2 P(i) + P(i-1))/h, solved by ET_TriDiag. Example: (0,0), (1,1), (2,0) give 0
+    ''' in X and a negative Y at the middle point.
+    ''' </summary>
+    Public Function ET_DiffPt(ByVal Pi() As ETPoint, ByVal iCount As Integer, ByVal fz As Double) As ETPoint()
+
+        Dim n As Integer = iCount - 1
+        Dim difp(n) As ETPoint
+        For i As Integer = 0 To n
+            difp(i) = New ETPoint(0, 0)
+        Next
+
+        If n < 2 Then Return difp
+
+        Dim h As Double = 1 / n
+        Dim dSinh As Double = Sinh(fz * h)
+        Dim dOff As Double = 1 / h - fz / dSinh
+        Dim dDiag As Double = 2 * (fz * Cosh(fz * h) / dSinh - 1 / h)
+        Dim m As Integer = n - 1
+
+        ' ET_TriDiag works on 1-based arrays; unknown i is the value at point i.
+        Dim a(m) As Double
+        Dim b(m) As Double
+        Dim c(m) As Double
+        Dim ff(m) As ETPoint
+        Dim s(m) As ETPoint
+        For i As Integer = 1 To m
+            a(i) = dOff
+            b(i) = dDiag
+            c(i) = dOff
+            ff(i) = New ETPoint(fz * fz * (Pi(i + 1).X - 2 * Pi(i).X + Pi(i - 1).X) / h, _
+                                fz * fz * (Pi(i + 1).Y - 2 * Pi(i).Y + Pi(i - 1).Y) / h)
+            s(i) = New ETPoint(0, 0)
+        Next
+
+        ET_TriDiag(a, b, c, ff, s, m)
+
+        For i As Integer = 1 To m
+            difp(i) = New ETPoint(s(i).X, s(i).Y)
+        Next
+
+        Return difp
+
+    End Function
+
+    ''' <summary>
+    ''' The B-spline basis functions of order k (degree k - 1) for the control points 0 to n at
+    ''' parameter u, on the open uniform knots 0 (k times), 1, 2, ..., n - k + 1, n - k + 2 (k times),
+    ''' so u runs from 0 to n - k + 2 (the range ET_B_Spline samples). Element j is the weight of
+    ''' point j; inside the range the weights sum to 1. Example: n 2, k 2 at u 0.5 gives 0.5, 0.5, 0.
+    ''' </summary>
+    Public Function ET_FuncBs(ByVal n As Integer, ByVal u As Double, ByVal k As Integer) As Double()
+
+        Dim iKnots As Integer = n + k
+        Dim t(iKnots) As Double
+        For j As Integer = 0 To iKnots
+            If j < k Then
+                t(j) = 0
+            ElseIf j <= n Then
+                t(j) = j - k + 1
+            Else
+                t(j) = n - k + 2
+            End If
+        Next
+
+        ' Order 1: the step functions of the knot spans.
+        Dim N1(iKnots - 1) As Double
+        For j As Integer = 0 To iKnots - 1
+            If t(j) <= u And u < t(j + 1) Then
+                N1(j) = 1
+            Else
+                N1(j) = 0
+            End If
+        Next
+
+        ' Cox-de Boor: each order from the one below, with 0/0 taken as 0.
+        For m As Integer = 2 To k
+            Dim Nm(iKnots - m) As Double
+            For j As Integer = 0 To iKnots - m
+                Dim dLeft As Double = 0
+                Dim dRight As Double = 0
+                If t(j + m - 1) - t(j) <> 0 Then dLeft = (u - t(j)) / (t(j + m - 1) - t(j)) * N1(j)
+                If t(j + m) - t(j + 1) <> 0 Then dRight = (t(j + m) - u) / (t(j + m) - t(j + 1)) * N1(j + 1)
+                Nm(j) = dLeft + dRight
+            Next
+            N1 = Nm
+        Next
+
+        Dim f(n) As Double
+        For j As Integer = 0 To n
+            f(j) = N1(j)
+        Next
+        Return f
+
+    End Function
+
+    ''' <summary>The XY tolerance of the geometry's spatial reference; 0 when it has none.</summary>
+    Private Function ET_XYTolerance(pGeometry As IGeometry) As Double
+        Dim pTol As ISpatialReferenceTolerance = TryCast(pGeometry.SpatialReference, ISpatialReferenceTolerance)
+        If pTol Is Nothing Then Return 0
+        Return pTol.XYTolerance
+    End Function
+
+    ''' <summary>True when the two points lie no more than dTol apart.</summary>
+    Private Function ET_SamePoint(p1 As IPoint, p2 As IPoint, dTol As Double) As Boolean
+        Return ET_Dist1(p1.X, p1.Y, p2.X, p2.Y) <= dTol
+    End Function
+
+    ''' <summary>An empty polyline with the spatial reference and Z and M awareness of pTemplate.</summary>
+    Private Function ET_EmptyLike(pTemplate As IPolyline) As ISegmentCollection
+        Dim pNew As IPolyline = New Polyline
+        CType(pNew, IZAware).ZAware = CType(pTemplate, IZAware).ZAware
+        CType(pNew, IMAware).MAware = CType(pTemplate, IMAware).MAware
+        pNew.SpatialReference = pTemplate.SpatialReference
+        Return CType(pNew, ISegmentCollection)
+    End Function
 
 End Module
 End Namespace

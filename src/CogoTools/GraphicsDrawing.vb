@@ -469,5 +469,169 @@ Namespace CogoTools
             Catch ex As Exception
             End Try
         End Sub
+        ''' <summary>
+        ''' Gives every selected graphic element of the focus map the name sName (the name the
+        ''' graphics tools search and delete by). True when an element was renamed.
+        ''' </summary>
+        Public Function ChangeGraphicName(ByVal sName As String) As Boolean
+            Dim pMxDoc As IMxDocument = Nothing
+            Try
+                Dim pApp As IApplication = CType(AppContext.MxApplication, IApplication)
+                pMxDoc = CType(pApp.Document, IMxDocument)
+                Dim pSelect As IGraphicsContainerSelect = CType(pMxDoc.FocusMap, IGraphicsContainerSelect)
+                Dim bRenamed As Boolean = False
+                For i As Integer = 0 To pSelect.ElementSelectionCount - 1
+                    Dim pElementProperties As IElementProperties = CType(pSelect.SelectedElement(i), IElementProperties)
+                    pElementProperties.Name = sName
+                    bRenamed = True
+                Next
+                Return bRenamed
+            Catch ex As Exception
+                MsgBox(Err.Description & StringTable.GetString(10560), MsgBoxStyle.OkOnly)
+                Return False
+            Finally
+                ArcObjectHelpers.ET_ReleaseObject(CObj(pMxDoc))
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Deletes the selected graphic elements of the focus map and redraws the area they covered.
+        ''' True when an element was deleted.
+        ''' </summary>
+        Public Function DeleteGraphicElement() As Boolean
+            Dim pMxDoc As IMxDocument = Nothing
+            Try
+                Dim pApp As IApplication = CType(AppContext.MxApplication, IApplication)
+                pMxDoc = CType(pApp.Document, IMxDocument)
+                Dim pContainer As IGraphicsContainer = CType(pMxDoc.FocusMap, IGraphicsContainer)
+                Dim pSelect As IGraphicsContainerSelect = CType(pMxDoc.FocusMap, IGraphicsContainerSelect)
+                Dim pElements As New List(Of IElement)
+                For i As Integer = 0 To pSelect.ElementSelectionCount - 1
+                    pElements.Add(pSelect.SelectedElement(i))
+                Next
+                If pElements.Count = 0 Then Return False
+
+                Dim pEnvelope As IEnvelope = New EnvelopeClass
+                For Each pElement As IElement In pElements
+                    If Not pElement.Geometry Is Nothing Then pEnvelope.Union(pElement.Geometry.Envelope)
+                    pSelect.UnselectElement(pElement)
+                    pContainer.DeleteElement(pElement)
+                Next
+                CType(pMxDoc.FocusMap, IActiveView).PartialRefresh(esriViewDrawPhase.esriViewGraphics, Nothing, pEnvelope)
+                Return True
+            Catch ex As Exception
+                MsgBox(Err.Description & StringTable.GetString(68699), MsgBoxStyle.OkOnly)
+                Return False
+            Finally
+                ArcObjectHelpers.ET_ReleaseObject(CObj(pMxDoc))
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Opens the graphic-elements dialog (ElementGroupingForm) filled from the focus map's
+        ''' graphics: each element name once, each kind of element geometry once, and the number of
+        ''' elements selected.
+        ''' </summary>
+        Public Sub ET_PopulateGraphicsDialog()
+            Dim pMxDoc As IMxDocument = Nothing
+            Try
+                Dim pApp As IApplication = CType(AppContext.MxApplication, IApplication)
+                pMxDoc = CType(pApp.Document, IMxDocument)
+                Dim pContainer As IGraphicsContainer = CType(pMxDoc.FocusMap, IGraphicsContainer)
+                Dim pSelect As IGraphicsContainerSelect = CType(pMxDoc.FocusMap, IGraphicsContainerSelect)
+
+                Dim pForm As New ElementGroupingForm
+                pContainer.Reset()
+                Dim pElement As IElement = pContainer.Next()
+                Do While pElement IsNot Nothing
+                    Dim sName As String = CType(pElement, IElementProperties).Name
+                    If sName Is Nothing Then sName = ""
+                    If Not pForm.NamesComboBox.Items.Contains(sName) Then pForm.NamesComboBox.Items.Add(sName)
+                    If Not pElement.Geometry Is Nothing Then
+                        Dim sType As String = pElement.Geometry.GeometryType.ToString()
+                        If Not pForm.TypesComboBox.Items.Contains(sType) Then pForm.TypesComboBox.Items.Add(sType)
+                    End If
+                    pElement = pContainer.Next()
+                Loop
+                If pForm.NamesComboBox.Items.Count > 0 Then pForm.NamesComboBox.SelectedIndex = 0
+                If pForm.TypesComboBox.Items.Count > 0 Then pForm.TypesComboBox.SelectedIndex = 0
+                pForm.SelectedLabel.Text = CStr(pSelect.ElementSelectionCount)
+
+                AppContext.SetWindowLong(pForm.Handle.ToInt32, -8, pApp.hWnd)
+                pForm.Show()
+            Catch ex As Exception
+                MsgBox(Err.Description & StringTable.GetString(4275), MsgBoxStyle.OkOnly)
+            Finally
+                ArcObjectHelpers.ET_ReleaseObject(CObj(pMxDoc))
+            End Try
+        End Sub
+
+        ''' <summary>
+        ''' The symbol the graphics of the named kind are drawn with: a hollow fill with a red
+        ''' outline for polygons (9092), a red line for lines (9107) and a red circle marker for
+        ''' points (9124). The names are hidden strings; the first kind is also taken for a name this
+        ''' build does not know.
+        ''' </summary>
+        Private Function ko(ByVal sKind As String) As ISymbol
+            Dim pRed As IRgbColor = New RgbColorClass
+            pRed.Red = 255
+            pRed.Green = 0
+            pRed.Blue = 0
+            Select Case sKind
+                Case StringTable.GetString(9092)
+                    Return FillSymbolOf(pRed)
+                Case StringTable.GetString(9107)
+                    Dim pLine As ISimpleLineSymbol = New SimpleLineSymbolClass
+                    pLine.Color = pRed
+                    pLine.Width = 2
+                    Return CType(pLine, ISymbol)
+                Case StringTable.GetString(9124)
+                    Dim pMarker As ISimpleMarkerSymbol = New SimpleMarkerSymbolClass
+                    pMarker.Color = pRed
+                    pMarker.Style = esriSimpleMarkerStyle.esriSMSCircle
+                    pMarker.Size = 8
+                    Return CType(pMarker, ISymbol)
+                Case Else
+                    Return FillSymbolOf(pRed)
+            End Select
+        End Function
+
+        ''' <summary>A hollow fill whose outline is 2 points wide in the colour.</summary>
+        Private Function FillSymbolOf(ByVal pColor As IRgbColor) As ISymbol
+            Dim pOutline As ISimpleLineSymbol = New SimpleLineSymbolClass
+            pOutline.Color = pColor
+            pOutline.Width = 2
+            Dim pFill As ISimpleFillSymbol = New SimpleFillSymbolClass
+            pFill.Style = esriSimpleFillStyle.esriSFSHollow
+            pFill.Outline = pOutline
+            Return CType(pFill, ISymbol)
+        End Function
+
+        ''' <summary>A solid line of the colour (red, green, blue) and the width in points.</summary>
+        Private Function ku(ByVal iRed As Integer, ByVal iGreen As Integer, ByVal iBlue As Integer, ByVal iWidth As Integer) As ISymbol
+            Dim pColor As IRgbColor = New RgbColorClass
+            pColor.Red = iRed
+            pColor.Green = iGreen
+            pColor.Blue = iBlue
+            Dim pLine As ISimpleLineSymbol = New SimpleLineSymbolClass
+            pLine.Color = pColor
+            pLine.Width = iWidth
+            pLine.Style = esriSimpleLineStyle.esriSLSSolid
+            Return CType(pLine, ISymbol)
+        End Function
+
+        ''' <summary>A circle marker of the colour (red, green, blue) and the size in points.</summary>
+        Private Function kv(ByVal iRed As Integer, ByVal iGreen As Integer, ByVal iBlue As Integer, ByVal iSize As Integer) As ISymbol
+            Dim pColor As IRgbColor = New RgbColorClass
+            pColor.Red = iRed
+            pColor.Green = iGreen
+            pColor.Blue = iBlue
+            Dim pMarker As ISimpleMarkerSymbol = New SimpleMarkerSymbolClass
+            pMarker.Color = pColor
+            pMarker.Style = esriSimpleMarkerStyle.esriSMSCircle
+            pMarker.Size = iSize
+            Return CType(pMarker, ISymbol)
+        End Function
+
     End Module
 End Namespace

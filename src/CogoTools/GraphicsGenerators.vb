@@ -1756,7 +1756,7 @@ Other:
                                     pPolycurve3 = CType(pTopoOp.Buffer(dBuff), ESRI.ArcGIS.Geometry.IPolycurve2)
                                     bCal = PolygonEditor.ET_AddPolygon(pFLayer, pPolycurve3, iPriority, pRefresh)
                                 Else
-                                    bCal = PolygonBuilder.ET_PolylineToPolygon(pFLayer, pPolyline, pRefresh)
+                                    bCal = PolygonBuilder.ET_BuildPolygonFromPolyline(pFLayer, pPolyline, pRefresh)
                                 End If
 
                             Else
@@ -1819,7 +1819,7 @@ Other:
                                     pPolycurve3 = CType(pTopoOp.Buffer(dBuff), ESRI.ArcGIS.Geometry.IPolycurve2)
                                     bCal = PolygonEditor.ET_AddPolygon(pFLayer, pPolycurve3, iPriority, pRefresh)
                                 Else
-                                    bCal = PolygonBuilder.ET_PolylineToPolygon(pFLayer, pPolyline, pRefresh)
+                                    bCal = PolygonBuilder.ET_BuildPolygonFromPolyline(pFLayer, pPolyline, pRefresh)
                                 End If
                             Else
                                 bCal = PolygonEditor.ET_AddPolyline(pFLayer, pPolyline, pRefresh, lCount, bUnionRight, sUnionType, bOver, pApp)

@@ -493,7 +493,7 @@ Namespace CytaRen
                     If m_bFirstMove = False Then
                         Dim lenv As IEnvelope = m_pActiveView.Extent
 
-                        Dim refpolypoint As IPoint = GeometryTools.GetReferencePoint(lenv)
+                        Dim refpolypoint As IPoint = GeometryTools.getCenterPoint(lenv)
 
                         If refpolypoint Is Nothing Then
                             refpolypoint = pNewPnt

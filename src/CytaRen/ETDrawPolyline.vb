@@ -571,7 +571,7 @@ Public NotInheritable Class ETDrawPolyline
                     If lidx >= 1 Then ' si val=0,=-2 ,-3, definiran comportamiento
 
                         pedi.StartOperation()
-                        bRes = CogoTools.PolygonBuilder.AddPolygonFromLine(pFLoc, CType(pPolyline2, IPolyline), invalA)
+                        bRes = CogoTools.PolygonBuilder.ET_BuildPolygonFromPolyline(pFLoc, CType(pPolyline2, IPolyline), invalA)
                         pedi.StopOperation(CogoTools.StringTable.GetString(3063))
                     End If
                 End If

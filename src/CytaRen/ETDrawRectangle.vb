@@ -526,7 +526,7 @@ Public NotInheritable Class ETDrawRectangle
             If m_redraw = False Then
 
                 Dim envActive As ESRI.ArcGIS.Geometry.IEnvelope = m_pActiveView.Extent
-                Dim pInPoint As ESRI.ArcGIS.Geometry.IPoint = CogoTools.GeometryTools.db(envActive)
+                Dim pInPoint As ESRI.ArcGIS.Geometry.IPoint = CogoTools.GeometryTools.getCenterPoint(envActive)
                 ' Falls back to the snapped point when db returns no point for the current extent.
                 If pInPoint Is Nothing Then pInPoint = m_snapPoint
 

@@ -546,7 +546,7 @@ Public NotInheritable Class ETDrawRegularPolygon
 
                 Dim mapExtent As IEnvelope
                 mapExtent = m_pActiveView.Extent
-                Dim refPt As IPoint = CogoTools.GeometryTools.db(mapExtent)
+                Dim refPt As IPoint = CogoTools.GeometryTools.getCenterPoint(mapExtent)
                 ' If no reference point comes back from the map extent, the polygon is built
                 ' around the cursor instead.
                 If Not refPt Is Nothing Then

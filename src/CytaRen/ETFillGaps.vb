@@ -334,7 +334,7 @@ Public NotInheritable Class ETFillGaps
             pMexCrs = New ESRI.ArcGIS.Framework.MouseCursor
             pMexCrs.SetCursor(2)
             ' Fills gaps using the method last saved from the A key prompt.
-            varopp = PolygonBuilder.dj(pFeatureLayer, pEnv, pRubberEnvelope, Nothing, True, pid, CogoTools.AppContext.MxApplication)
+            varopp = PolygonBuilder.ETGridHighlightSelected(pFeatureLayer, pEnv, pRubberEnvelope, Nothing, True, pid, CogoTools.AppContext.MxApplication)
 
             ' Redraws the touched area in every screen cache before the operation is closed.
             pRubberEnvelope.Invalidate(ESRI.ArcGIS.Display.esriScreenCache.esriAllScreenCaches)

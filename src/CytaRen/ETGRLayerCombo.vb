@@ -231,6 +231,47 @@ Namespace CytaRen
         End Sub
 
         ''' <summary>
+        ''' Keeps the application's document and focus map and fills the session's layer combo, cob,
+        ''' with the focus map's layers.
+        ''' </summary>
+        Private Sub getLayerName()
+            Dim pApp As ESRI.ArcGIS.Framework.IApplication = CType(AppContext.MxApplication, ESRI.ArcGIS.Framework.IApplication)
+            m_pMxDoc = CType(pApp.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument)
+            m_pMap = m_pMxDoc.FocusMap
+            LayerUtilities.ET_GetContent(AppContext.AppSession)
+        End Sub
+
+        ''' <summary>
+        ''' Hooks the document's new and open events and the focus map's layer events, so the combo
+        ''' follows the map. The hooks on an earlier document or map are taken off first, so each
+        ''' event refreshes the list once.
+        ''' </summary>
+        Private Sub setHooks()
+            If m_pDocEvents IsNot Nothing Then
+                RemoveHandler m_pDocEvents.NewDocument, AddressOf OnNewDocument
+                RemoveHandler m_pDocEvents.OpenDocument, AddressOf OnOpenDocument
+            End If
+            If m_pActiveViewEvents IsNot Nothing Then
+                RemoveHandler m_pActiveViewEvents.ContentsChanged, AddressOf OnContentsChanged
+                RemoveHandler m_pActiveViewEvents.ItemAdded, AddressOf OnItemAdded
+                RemoveHandler m_pActiveViewEvents.ItemDeleted, AddressOf OnItemDeleted
+            End If
+
+            Dim pApp As ESRI.ArcGIS.Framework.IApplication = CType(AppContext.MxApplication, ESRI.ArcGIS.Framework.IApplication)
+            m_pMxDoc = CType(pApp.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument)
+            m_pMap = m_pMxDoc.FocusMap
+
+            m_pDocEvents = CType(m_pMxDoc, ESRI.ArcGIS.ArcMapUI.IDocumentEvents_Event)
+            AddHandler m_pDocEvents.NewDocument, AddressOf OnNewDocument
+            AddHandler m_pDocEvents.OpenDocument, AddressOf OnOpenDocument
+
+            m_pActiveViewEvents = CType(m_pMap, ESRI.ArcGIS.Carto.IActiveViewEvents_Event)
+            AddHandler m_pActiveViewEvents.ContentsChanged, AddressOf OnContentsChanged
+            AddHandler m_pActiveViewEvents.ItemAdded, AddressOf OnItemAdded
+            AddHandler m_pActiveViewEvents.ItemDeleted, AddressOf OnItemDeleted
+        End Sub
+
+        ''' <summary>
         ''' Clicking does nothing. Choosing a layer is handled by the combo box window itself.
         ''' </summary>
         Public Overrides Sub OnClick()

@@ -28,6 +28,8 @@ Partial Class frmETGTCommand
         Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
         Me.RunButton = New System.Windows.Forms.Button
         Me.RunPanel = New System.Windows.Forms.Panel
+        Me.ToolPanel = New System.Windows.Forms.Panel
+        Me.ToolPanel.SuspendLayout()
         Me.SuspendLayout()
         '
         'RunButton
@@ -58,6 +60,15 @@ Partial Class frmETGTCommand
         Me.RunPanel.Name = StringTable.GetString(127240)
         Me.RunPanel.Size = New System.Drawing.Size(42, 21)
         Me.RunPanel.TabIndex = 3
+        Me.RunPanel.Dock = System.Windows.Forms.DockStyle.Fill
+        '
+        'ToolPanel: the panel ETOpenSettingsDialog hands to ArcMap for its toolbar; it holds RunPanel
+        '
+        Me.ToolPanel.Controls.Add(Me.RunPanel)
+        Me.ToolPanel.Location = New System.Drawing.Point(219, 21)
+        Me.ToolPanel.Name = "ToolPanel"
+        Me.ToolPanel.Size = New System.Drawing.Size(42, 21)
+        Me.ToolPanel.TabIndex = 4
         '
         'frmETGTCommand
         '
@@ -65,7 +76,7 @@ Partial Class frmETGTCommand
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.BackColor = System.Drawing.SystemColors.Control
         Me.ClientSize = New System.Drawing.Size(320, 92)
-        Me.Controls.Add(Me.RunPanel)
+        Me.Controls.Add(Me.ToolPanel)
         Me.Controls.Add(Me.RunButton)
         Me.Cursor = System.Windows.Forms.Cursors.Default
         Me.Font = New System.Drawing.Font(StringTable.GetString(106712), 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -76,6 +87,7 @@ Partial Class frmETGTCommand
         Me.RightToLeft = System.Windows.Forms.RightToLeft.No
         Me.Text = StringTable.GetString(127282)
         Me.ToolTip1.SetToolTip(Me, StringTable.GetString(127299))
+        Me.ToolPanel.ResumeLayout(False)
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
@@ -83,5 +95,6 @@ Partial Class frmETGTCommand
     Public ToolTip1 As System.Windows.Forms.ToolTip
     Friend WithEvents RunButton As System.Windows.Forms.Button
     Friend WithEvents RunPanel As System.Windows.Forms.Panel
+    Friend WithEvents ToolPanel As System.Windows.Forms.Panel
 End Class
 End Namespace
