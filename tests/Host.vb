@@ -126,3 +126,27 @@ Friend Class Host
         timer.Start()
     End Sub
 End Class
+
+''' <summary>Message boxes the code shows, answered with their default button.</summary>
+Friend Module MessageBoxes
+    ''' <summary>Closes each message box as it shows, until Stop; returns how many were shown.</summary>
+    Friend Function Watch() As Func(Of Integer)
+        Dim shown As Integer = 0
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   For Each open As Form In Application.OpenForms
+                                       If open.Visible AndAlso open.GetType().Name = "MessageBoxForm" Then
+                                           shown += 1
+                                           open.Close()
+                                           Exit For
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+        Return Function()
+                   timer.Stop()
+                   timer.Dispose()
+                   Return shown
+               End Function
+    End Function
+End Module

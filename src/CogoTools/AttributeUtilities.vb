@@ -703,14 +703,38 @@ Partial Friend Module AttributeUtilities
     ' ---- Rule sets -------------------------------------------------------------------------------
 
     ''' <summary>
+    ''' The file the Attributes page of the settings (SettingsForm, CmdSaveAtt) saves the rules in:
+    ''' table Rule with one row per layer and field, columns Layer, Field, Split, Pair and Union.
+    ''' </summary>
+    Private ReadOnly AttRulesFile As String = IO.Path.Combine(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "CytaRen"), "AttributeRules.xml")
+
+    ''' <summary>
+    ''' The split rule of a field the rule table gives no split mode: it names none of the modes
+    ''' (null, duplicate, proportional, ranges), so a split copies the value whole, or, when the
+    ''' field has a pair field, shares out the range the two hold.
+    ''' </summary>
+    Private Const sNORULE As String = "NONE"
+
+    ''' <summary>
+    ''' The rule a field has when the rule table sets none: no pair field, no split mode (sNORULE)
+    ''' and, on a merge, the surviving feature's value kept (the rule PolylineOperations reads as
+    ''' My.Resources.str23823).
+    ''' </summary>
+    Private Function ET_PlainRule() As AppContext.attRulesX
+        Dim pRule As New AppContext.attRulesX
+        pRule.pair = String.Empty
+        pRule.split = sNORULE
+        pRule.union = My.Resources.str23823
+        Return pRule
+    End Function
+
+    ''' <summary>
     ''' The rule set of a layer's fields, keyed by field name: one entry for every field of the
     ''' layer's class that holds an attribute value (not the shape, the OID, GUID, GlobalID, raster
-    ''' or blob fields, nor a field that cannot be edited). This build keeps no rule table for a
-    ''' layer (no setting, file or table holds one), so each field carries the plain rule: paired
-    ''' with no field (unionS), copied whole to every piece of a split (a split rule that is none of
-    ''' the null, duplicate or proportional modes and names no pair field ends in a copy), and the
-    ''' surviving feature's value kept on a merge (the rule PolylineOperations reads as
-    ''' My.Resources.str23823). An unknown layer gives an empty set.
+    ''' or blob fields, nor a field that cannot be edited). Each field has the plain rule
+    ''' (ET_PlainRule), in which the layer's rules saved on the Attributes page of the settings
+    ''' (AttRulesFile) replace each part they set; an empty cell there sets nothing. With no saved
+    ''' rules every field keeps the plain rule. An unknown layer gives an empty set.
     ''' </summary>
     Public Function ET_GetIntersectUpdateFieldsDic(ByVal sLayerName As String) As Dictionary(Of String, AppContext.attRulesX)
         Dim pDic As New Dictionary(Of String, AppContext.attRulesX)
@@ -721,7 +745,6 @@ Partial Friend Module AttributeUtilities
 
         Dim pFields As IFields = pFC.Fields
         Dim pField As IField
-        Dim pRule As AppContext.attRulesX
         For i As Integer = 0 To pFields.FieldCount - 1
             pField = pFields.Field(i)
             Select Case pField.Type
@@ -731,34 +754,43 @@ Partial Friend Module AttributeUtilities
             End Select
             If pField.Editable = False Then Continue For
             If pDic.ContainsKey(pField.Name) Then Continue For
-
-            pRule = New AppContext.attRulesX
-            pRule.pair = unionS
-            pRule.split = unionS
-            pRule.union = My.Resources.str23823
-            pDic.Add(pField.Name, pRule)
+            pDic.Add(pField.Name, ET_PlainRule())
         Next
+
+        If IO.File.Exists(AttRulesFile) Then
+            Dim pSet As New DataSet
+            pSet.ReadXml(AttRulesFile, XmlReadMode.ReadSchema)
+            If pSet.Tables.Contains("Rule") Then
+                Dim pRule As AppContext.attRulesX
+                Dim sField As String
+                For Each pRow As DataRow In pSet.Tables("Rule").Rows
+                    If pRow("Layer").ToString() <> sLayerName Then Continue For
+                    sField = pRow("Field").ToString()
+                    If pDic.ContainsKey(sField) = False Then Continue For
+                    pRule = pDic(sField)
+                    If pRow("Split").ToString().Length > 0 Then pRule.split = pRow("Split").ToString()
+                    If pRow("Pair").ToString().Length > 0 Then pRule.pair = pRow("Pair").ToString()
+                    If pRow("Union").ToString().Length > 0 Then pRule.union = pRow("Union").ToString()
+                    pDic(sField) = pRule
+                Next
+            End If
+        End If
+
         Return pDic
     End Function
 
     ''' <summary>
     ''' The rule set the splitting routines use on a large layer without an advanced licence: the
-    ''' fields of ET_GetAttDic, each with the plain rule of ET_GetIntersectUpdateFieldsDic, so no
-    ''' range, proportional or null rule applies and every value is copied as it is. Nothing when
-    ''' ET_GetAttDic fails.
+    ''' fields of ET_GetAttDic, each with the plain rule (ET_PlainRule), so no saved rule applies
+    ''' and every value is copied as it is. Nothing when ET_GetAttDic fails.
     ''' </summary>
     Public Function ET_GetAttDicLimited(ByVal sLayerName As String) As Dictionary(Of String, AppContext.attRulesX)
         Dim pFullDic As Dictionary(Of String, AppContext.attRulesX) = ET_GetAttDic(sLayerName)
         If pFullDic Is Nothing Then Return Nothing
 
         Dim pDic As New Dictionary(Of String, AppContext.attRulesX)
-        Dim pRule As AppContext.attRulesX
         For Each sField As String In pFullDic.Keys
-            pRule = New AppContext.attRulesX
-            pRule.pair = unionS
-            pRule.split = unionS
-            pRule.union = My.Resources.str23823
-            pDic.Add(sField, pRule)
+            pDic.Add(sField, ET_PlainRule())
         Next
         Return pDic
     End Function

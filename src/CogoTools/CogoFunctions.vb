@@ -49,7 +49,7 @@ Namespace CogoTools
                 Dim lTableCountX As Integer = pFClass.FeatureCount(Nothing)
 
                 If Not KeyData.CheckLicence(KeyData.GetLicenceLevel()) Then
-                    If lTableCountX < 100 Then
+                    If lTableCountX >= 100 Then
                         Dim Result As MsgBoxResult = MsgBox(StringTable.GetString(13737))
                         ' Return Nothing in a Boolean function yields False.
                         Return Nothing
@@ -265,7 +265,7 @@ Namespace CogoTools
                 If Not KeyData.CheckLicence(KeyData.GetLicenceLevel()) Then
 
 
-                    If lTableCountX < 100 Then
+                    If lTableCountX >= 100 Then
                         Dim Result As MsgBoxResult = MsgBox(StringTable.GetString(13737))
                         Return False
                     End If
@@ -1018,18 +1018,29 @@ Namespace CogoTools
                     Dim dSeconds As Double = Math.Round(dDegrees * 3600, Math.Min(iPrecision, 10))
                     Dim iDeg As Integer = CInt(Floor(dSeconds / 3600))
                     dSeconds -= iDeg * 3600
+                    ' A direction that rounds up to a whole turn is written as 0.
+                    If iDeg >= 360 Then iDeg -= 360
                     Dim iMin As Integer = CInt(Floor(dSeconds / 60))
                     dSeconds -= iMin * 60
                     Dim sSeconds As String = Math.Round(dSeconds, Math.Min(iPrecision, 10)).ToString("F" & iPrecision)
                     If dSeconds < 10 Then sSeconds = "0" & sSeconds
                     Return iDeg & "-" & iMin.ToString("00") & "-" & sSeconds
                 Case 2
-                    Return ValueText(dDegrees * PI / 180, iPrecision)
+                    Return ValueText(WholeTurnToZero(dDegrees * PI / 180, 2 * PI, iPrecision), iPrecision)
                 Case 3
-                    Return ValueText(dDegrees / 0.9, iPrecision)
+                    Return ValueText(WholeTurnToZero(dDegrees / 0.9, 400, iPrecision), iPrecision)
                 Case Else
-                    Return ValueText(dDegrees, iPrecision)
+                    Return ValueText(WholeTurnToZero(dDegrees, 360, iPrecision), iPrecision)
             End Select
+        End Function
+
+        ''' <summary>
+        ''' The value, or the value less a whole turn dTurn when at iPrecision decimals it would be
+        ''' written as that turn (359.999 at 2 decimals is written 0.00, not 360.00).
+        ''' </summary>
+        Private Function WholeTurnToZero(ByVal dValue As Double, ByVal dTurn As Double, ByVal iPrecision As Integer) As Double
+            If Math.Round(dValue, Math.Min(iPrecision, 15)) >= Math.Round(dTurn, Math.Min(iPrecision, 15)) Then Return dValue - dTurn
+            Return dValue
         End Function
 
         Private Function LineXY(ByVal dX1 As Double, ByVal dY1 As Double, ByVal dX2 As Double, ByVal dY2 As Double) As ILine

@@ -592,7 +592,7 @@ Partial Module GeometryTools
                 mu = k / lastpc
                 ' t is the 1-based interval of the evenly spaced input parameter that holds mu,
                 ' capped at lastpi. d and muk are the distances from mu to that interval's ends.
-                t = CInt(mu * lastpi) + 1
+                t = Int(mu * lastpi) + 1
                 If t > lastpi Then
                     t = lastpi
                 End If

@@ -159,7 +159,8 @@ Namespace CogoTools
         End Function
 
         ''' <summary>
-        ''' A non-recycling cursor over the features of the class that intersect pGeometry, with the
+        ''' A non-recycling update cursor (the callers update and delete through it) over the
+        ''' features of the class that intersect pGeometry, with the
         ''' same filter as ET_GetFeatureCountByGeometry. sSubFields limits the fields read (the shape
         ''' field is always read); an empty list, or one naming a field the class lacks, reads all
         ''' fields. Nothing when the search cannot be made.
@@ -172,7 +173,7 @@ Namespace CogoTools
                 Dim pFilter As ISpatialFilter = IntersectFilter(pGeometry, pFeatureClass, pSRef, sShapeField)
                 Dim sFields As String = CheckedSubFields(pFeatureClass, sSubFields, pFilter.GeometryField)
                 If sFields.Length > 0 Then pFilter.SubFields = sFields
-                Return pFeatureClass.Search(pFilter, False)
+                Return pFeatureClass.Update(pFilter, False)
             Catch
                 Return Nothing
             End Try

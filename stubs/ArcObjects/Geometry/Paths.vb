@@ -177,11 +177,11 @@ Namespace ESRI.ArcGIS.Geometry
         End Function
 
         Friend Overrides Sub SetFirstVertex(p As IPoint)
-            If VertexCount = 0 Then AppendVertex(CopyPoint(p)) Else SetVertex(0, CopyPoint(p))
+            If VertexCount = 1 Then InsertVertex(0, CopyPoint(p)) Else If VertexCount = 0 Then AppendVertex(CopyPoint(p)) Else SetVertex(0, CopyPoint(p))
         End Sub
 
         Friend Overrides Sub SetLastVertex(p As IPoint)
-            If VertexCount = 0 Then AppendVertex(CopyPoint(p)) Else SetVertex(VertexCount - 1, CopyPoint(p))
+            If VertexCount <= 1 Then AppendVertex(CopyPoint(p)) Else SetVertex(VertexCount - 1, CopyPoint(p))
         End Sub
 
         Public Overrides Sub ReverseOrientation()

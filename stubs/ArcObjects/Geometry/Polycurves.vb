@@ -184,9 +184,14 @@ Namespace ESRI.ArcGIS.Geometry
             Return Nothing
         End Function
 
+        ' On a part that holds a single point, setting the other end adds it, so that FromPoint and
+        ' ToPoint set on a new polyline make a two-point line.
         Friend Overrides Sub SetFirstVertex(p As IPoint)
             For Each part In m_parts
-                If part.VertexCount > 0 Then
+                If part.VertexCount = 1 Then
+                    part.InsertVertex(0, CopyPoint(p))
+                    Return
+                ElseIf part.VertexCount > 0 Then
                     part.SetVertex(0, CopyPoint(p))
                     Return
                 End If
@@ -196,7 +201,10 @@ Namespace ESRI.ArcGIS.Geometry
 
         Friend Overrides Sub SetLastVertex(p As IPoint)
             For i = m_parts.Count - 1 To 0 Step -1
-                If m_parts(i).VertexCount > 0 Then
+                If m_parts(i).VertexCount = 1 Then
+                    m_parts(i).AppendVertex(CopyPoint(p))
+                    Return
+                ElseIf m_parts(i).VertexCount > 0 Then
                     m_parts(i).SetVertex(m_parts(i).VertexCount - 1, CopyPoint(p))
                     Return
                 End If

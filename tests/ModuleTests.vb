@@ -1,0 +1,64 @@
+Imports CogoTools
+Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Geometry
+
+''' <summary>Rules of the modules that the tools rest on, through the modules' own functions.</summary>
+Public Class ModuleTests
+    Private ReadOnly host As New Host()
+
+    Public Sub New()
+        AppContext.MxApplication = host.App
+    End Sub
+
+    ''' <summary>Chamfers the corner at (10, 10) by 2, on the cursor the chamfer tools search there.</summary>
+    Private Function Chamfer() As Boolean
+        Dim box As IEnvelope = Host.Pt(10, 10).Envelope
+        box.Expand(0.5, 0.5, False)
+        Dim cursor As IFeatureCursor = LayerUtilities.ET_SearchByGeometry(box, host.Lines, host.Map.SpatialReference, "", "")
+        Return ChamferTools.ET_ChamferSingleRun(cursor, host.Lines, cursor.NextFeature(), Host.Pt(10, 10), New InvalidArea(), 2, False, host.App)
+    End Function
+
+    <Fact>
+    Public Sub ChamferCutsARightAngleCornerAtTheSetSize()
+        Dim oid As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 20, 10, 10, 20, 10))
+        Assert.True(Chamfer())
+        Dim corner As IPointCollection = CType(host.Lines.GetFeature(oid).Shape, IPointCollection)
+        Assert.Equal(4, corner.PointCount)
+        Assert.Equal(12, corner.Point(1).Y, 6)
+        Assert.Equal(12, corner.Point(2).X, 6)
+        Assert.Equal(16 + 2 * Math.Sqrt(2), CType(corner, IPolyline).Length, 6)
+    End Sub
+
+    <Fact>
+    Public Sub RegularLicenceRefusesToEditAClassOf100Features()
+        For i As Integer = 1 To 99
+            host.Lines.AddFeature(Host.Shape(Of Polyline)(50, i, 60, i))
+        Next
+        Dim oid As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 20, 10, 10, 20, 10))
+        Dim shown = MessageBoxes.Watch()
+        Assert.False(Chamfer())
+        Assert.Equal(1, shown())
+        Assert.Equal(3, CType(host.Lines.GetFeature(oid).Shape, IPointCollection).PointCount)
+    End Sub
+
+    <Fact>
+    Public Sub SplittingALineInTwoKeepsItsLengthAndAttributes()
+        host.Lines.AddFeature(Host.Shape(Of Polyline)(0, 0, 10, 0), "NAME", "road")
+        Dim cursor As IFeatureCursor = host.Lines.Search(Nothing, False)
+        Dim sr As ISpatialReference = host.Map.SpatialReference
+        Assert.True(PolylineSplitter.ET_SplitInPoint2(host.LineLayer, cursor, Host.Pt(4, 0), New InvalidArea(), StringTable.GetString(15527), 0.001, sr, sr, Nothing, host.App, False, 4))
+        Dim lengths As New List(Of Double)
+        Dim all As IFeatureCursor = host.Lines.Search(Nothing, False)
+        Dim piece As IFeature = all.NextFeature()
+        While piece IsNot Nothing
+            lengths.Add(CType(piece.Shape, IPolyline).Length)
+            Assert.Equal("road", piece.Value(piece.Fields.FindField("NAME")))
+            piece = all.NextFeature()
+        End While
+        lengths.Sort()
+        Assert.Equal(2, lengths.Count)
+        Assert.Equal(4, lengths(0), 6)
+        Assert.Equal(6, lengths(1), 6)
+    End Sub
+End Class
