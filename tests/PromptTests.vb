@@ -68,6 +68,20 @@ Public Class PromptTests
     End Sub
 
     <Fact>
+    Public Sub CogoPromptGivesItsThreeValuesOrEmptyBoxesWhenClosed()
+        Dim sep As String = StringTable.GetString(12021)
+        Host.Answer(Of CogoInputForm)(Sub(f)
+                                          f.Value1TextBox.Text = "25"
+                                          f.Value2TextBox.Text = "90"
+                                          f.Value3TextBox.Text = "180"
+                                          f.OkButton.PerformClick()
+                                      End Sub)
+        Assert.Equal("25" & sep & "90" & sep & "180", New CogoInputForm().getModalResult("Pie", "10", "45", "0", "", "", "", "", "", "", False, False, False, Nothing))
+        Host.Answer(Of CogoInputForm)(Sub(f) f.Close())
+        Assert.Equal(sep & sep, New CogoInputForm().getModalResult("Pie", "10", "45", "0", "", "", "", "", "", "", False, False, False, Nothing))
+    End Sub
+
+    <Fact>
     Public Sub ComboPromptGivesTheChosenTextOrTheDefaultWhenClosed()
         Host.Answer(Of ComboPromptForm)(Sub(f)
                                             f.ChoiceCombo.Text = "NAME"

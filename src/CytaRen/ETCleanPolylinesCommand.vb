@@ -26,7 +26,7 @@ Namespace CytaRen
 
 #Region "COM GUIDs"
         ''' <summary>
-        ''' Keep these in step with the Guid attribute above. Changing any of them makes this a
+        ''' ComClass above makes ClassId the class's GUID. Changing any of them makes this a
         ''' different COM class from anything already registered.
         ''' </summary>
         Public Const ClassId As String = "8612b055-9010-4391-adc5-b57f204d1984"

@@ -27,7 +27,7 @@ Public NotInheritable Class ETFlipCommand
 
 #Region "COM GUIDs"
     ''' <summary>
-    ''' Must stay identical to the Guid attribute, because the registry key is built from
+    ''' ComClass makes this the class's GUID, and the registry key is built from
     ''' registerType.GUID.
     ''' </summary>
     Public Const ClassId As String = "46a8644b-f16e-4516-b90d-2b273c388016"

@@ -69,8 +69,8 @@ Public NotInheritable Class ETSmoothTSpline
 
 #Region "Class definition"
     ''' <summary>
-    ''' This must match the Guid attribute on the class, or COM registration and the ComClass
-    ''' interface disagree.
+    ''' ComClass makes this the class's GUID, so COM registration and the ComClass
+    ''' interface agree.
     ''' </summary>
     Public Const ClassId As String = "679f2a46-e7eb-45c7-af2b-2c6a39aef3a1"
     Public Const InterfaceId As String = "0c1654bc-e5cf-4731-8d31-71a68e24fd88"

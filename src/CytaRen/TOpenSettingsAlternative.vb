@@ -24,7 +24,7 @@ Namespace CytaRen
 
 #Region "COM GUIDs"
     ''' <summary>
-    ''' COM clients find the command by this ID. It must stay equal to the Guid attribute above.
+    ''' COM clients find the command by this ID, which ComClass above makes the class's GUID.
     ''' </summary>
     Public Const ClassId As String = "1654db8e-aed2-4342-8881-786bd4825944"
     Public Const InterfaceId As String = "9b15beec-7100-44b2-a8ec-fcf8217f7387"
