@@ -20,8 +20,8 @@ Namespace Example
         <STAThread()>
         Sub Main()
             Application.EnableVisualStyles()
-            Dim window As New Form With {.Text = "ArcMap (example host)", .Size = New Size(1000, 700)}
-            Dim bars As New FlowLayoutPanel With {.Dock = DockStyle.Top, .AutoSize = True, .FlowDirection = FlowDirection.TopDown}
+            Dim window As New Form With {.Text = "ArcMap (example host)", .Size = New Size(1000, 900)}
+            Dim bars As New FlowLayoutPanel With {.Dock = DockStyle.Top, .Height = 450, .AutoScroll = True, .FlowDirection = FlowDirection.TopDown, .WrapContents = False}
             mapPanel = New Panel With {.Dock = DockStyle.Fill, .BackColor = Color.White}
             window.Controls.Add(mapPanel)
             window.Controls.Add(bars)
@@ -33,6 +33,7 @@ Namespace Example
             For Each t As Type In plugin.GetTypes()
                 If t.IsSubclassOf(GetType(BaseBar)) AndAlso Not t.IsAbstract Then bars.Controls.Add(ShowBar(CType(Activator.CreateInstance(t), BaseBar)))
             Next
+            bars.Controls.Add(ShowCustomize(plugin))
 
             AddHandler mapPanel.MouseDown, AddressOf MapMouseDown
             AddHandler mapPanel.MouseMove, AddressOf MapMouseMove
@@ -98,7 +99,7 @@ Namespace Example
         Private Function ShowBar(bar As BaseBar) As Control
             Dim commandBar As CommandBar = app.MxDocument.Bars.AddBar(bar)
             Console.WriteLine("{0} {1} ""{2}"": {3} item(s)", If(TypeOf bar Is BaseMenu, "Menu", "Toolbar"), bar.GetType().FullName, bar.Caption, bar.Items.Count)
-            Dim row As New FlowLayoutPanel With {.AutoSize = True, .WrapContents = False}
+            Dim row As New FlowLayoutPanel With {.AutoSize = True, .MaximumSize = New Size(980, 0)}
             row.Controls.Add(New Label With {.Text = commandBar.Name, .AutoSize = True})
             Dim created As Integer = 0
             For Each entry As BarItem In bar.Items
@@ -119,6 +120,29 @@ Namespace Example
             Next
             Return row
         End Function
+
+        ''' <summary>
+        ''' Offers the plug-in's commands that no bar holds on one more bar, as ArcMap's Customize dialog offers
+        ''' them for dragging onto a bar.
+        ''' </summary>
+        Private Function ShowCustomize(plugin As Reflection.Assembly) As Control
+            Dim commands As New Customize()
+            For Each t As Type In plugin.GetTypes()
+                If t.IsSubclassOf(GetType(BaseCommand)) AndAlso Not t.IsAbstract AndAlso t.IsPublic AndAlso app.MxDocument.Bars.Find(CommandBars.ProgIdOf(t)) Is Nothing Then commands.AddItem(CommandBars.ProgIdOf(t))
+            Next
+            Return ShowBar(commands)
+        End Function
+
+        ''' <summary>The bar that holds the registered commands no other bar holds.</summary>
+        Private Class Customize
+            Inherits BaseToolbar
+
+            Public Overrides ReadOnly Property Name As String
+                Get
+                    Return "Customize"
+                End Get
+            End Property
+        End Class
 
         ''' <summary>A hosted control (IToolControl) on the bar, otherwise a button for the command.</summary>
         Private Function ItemControl(item As CommandItem, command As BaseCommand, enabled As Boolean) As Control
