@@ -19,7 +19,20 @@ Friend Class Host
     Friend ReadOnly LineLayer As FeatureLayer
     Friend ReadOnly PolygonLayer As FeatureLayer
 
+    ''' <summary>The answers and message-box watches still waiting (Answer, MessageBoxes.Watch).</summary>
+    Friend Shared ReadOnly Waiting As New List(Of Timer)
+
     Friend Sub New()
+        ' A new host is a new test: an answer or watch an earlier test left waiting is stopped, and a dialog it
+        ' left open (its code threw while the dialog showed) is closed, so that neither meets this test.
+        For Each timer As Timer In Waiting.ToArray()
+            timer.Stop()
+            timer.Dispose()
+        Next
+        Waiting.Clear()
+        For Each open As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+            If open.Modal Then open.Close()
+        Next
         Dim sr As New ProjectedCoordinateSystem("Test")
         Points = Workspace.CreateFeatureClass("Points", esriGeometryType.esriGeometryPoint, False, False, sr, New Field("NAME", esriFieldType.esriFieldTypeString, 20))
         Lines = Workspace.CreateFeatureClass("Lines", esriGeometryType.esriGeometryPolyline, False, False, sr, New Field("NAME", esriFieldType.esriFieldTypeString, 20))
@@ -112,10 +125,12 @@ Friend Class Host
     ''' </summary>
     Friend Shared Sub Answer(Of T As Form)(action As Action(Of T))
         Dim timer As New Timer With {.Interval = 50}
+        Waiting.Add(timer)
         AddHandler timer.Tick, Sub()
                                    For Each open As Form In Application.OpenForms
                                        Dim form As T = TryCast(open, T)
                                        If form IsNot Nothing AndAlso form.Visible Then
+                                           Waiting.Remove(timer)
                                            timer.Stop()
                                            timer.Dispose()
                                            action(form)
@@ -133,6 +148,7 @@ Friend Module MessageBoxes
     Friend Function Watch() As Func(Of Integer)
         Dim shown As Integer = 0
         Dim timer As New Timer With {.Interval = 50}
+        Host.Waiting.Add(timer)
         AddHandler timer.Tick, Sub()
                                    For Each open As Form In Application.OpenForms
                                        If open.Visible AndAlso open.GetType().Name = "MessageBoxForm" Then
@@ -144,6 +160,7 @@ Friend Module MessageBoxes
                                End Sub
         timer.Start()
         Return Function()
+                   Host.Waiting.Remove(timer)
                    timer.Stop()
                    timer.Dispose()
                    Return shown

@@ -351,5 +351,14 @@ Namespace CogoTools
             End Try
         End Function
 
+        ''' <summary>
+        ''' The shape type of the class as a shapefile names it: "POINT", "POLYLINE", "POLYGON",
+        ''' "MULTIPOINT" ...; empty for Nothing.
+        ''' </summary>
+        Friend Function ET_GetShapeTypeFromFC(ByVal pFeatureClass As IFeatureClass) As String
+            If pFeatureClass Is Nothing Then Return String.Empty
+            Return pFeatureClass.ShapeType.ToString().Replace("esriGeometry", "").ToUpperInvariant()
+        End Function
+
     End Module
 End Namespace

@@ -569,10 +569,11 @@ Namespace CogoTools
         ''' <summary>
         ''' The symbol the graphics of the named kind are drawn with: a hollow fill with a red
         ''' outline for polygons (9092), a red line for lines (9107) and a red circle marker for
-        ''' points (9124). The names are hidden strings; the first kind is also taken for a name this
-        ''' build does not know.
+        ''' points (9124). The names are hidden strings: a name this build cannot read (empty) or does
+        ''' not know names no symbol, and the element keeps its own.
         ''' </summary>
         Private Function ko(ByVal sKind As String) As ISymbol
+            If String.IsNullOrEmpty(sKind) Then Return Nothing
             Dim pRed As IRgbColor = New RgbColorClass
             pRed.Red = 255
             pRed.Green = 0
@@ -592,7 +593,7 @@ Namespace CogoTools
                     pMarker.Size = 8
                     Return CType(pMarker, ISymbol)
                 Case Else
-                    Return FillSymbolOf(pRed)
+                    Return Nothing
             End Select
         End Function
 

@@ -220,9 +220,9 @@ Namespace CogoTools
         End Function
 
         ''' <summary>
-        ''' A non-recycling cursor over the selected features of the layer; lCount receives the
-        ''' number selected. Nothing, with lCount 0, when nothing is selected. sSubFields limits the
-        ''' fields read as in ET_SearchByGeometry.
+        ''' A non-recycling update cursor (the callers update and delete through it) over the
+        ''' selected features of the layer; lCount receives the number selected. Nothing, with lCount
+        ''' 0, when nothing is selected. sSubFields limits the fields read as in ET_SearchByGeometry.
         ''' </summary>
         Friend Function ET_GetFeatureCursorFromLayer(ByRef lCount As Integer, ByVal pLayer As IFeatureLayer, _
                                                      Optional ByVal sSubFields As String = "") As IFeatureCursor
@@ -243,7 +243,7 @@ Namespace CogoTools
                     End If
                 End If
                 Dim pCursor As ICursor = Nothing
-                pSelectionSet.Search(pFilter, False, pCursor)
+                CType(pSelectionSet, ISelectionSet2).Update(pFilter, False, pCursor)
                 Return CType(pCursor, IFeatureCursor)
             Catch
                 Return Nothing

@@ -312,8 +312,8 @@ Public Const EventsId As String = "fed392ef-3794-4b5d-86e0-2306a2f9d8e9"
             'check spatial reference is not nothing
 
             nRet = LayerUtilities.ET_GetFeatureCountByGeometry(pEnv, pFClass, pSpatialRef, StringTable.GetString(266))
-            ' A return of 1 ends the click with a beep before any search is made.
-            If nRet = 1 Then
+            ' A click that hits nothing ends with a beep before any search is made.
+            If nRet < 1 Then
                 Beep()
                 Exit Sub
             End If

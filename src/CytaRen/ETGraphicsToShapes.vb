@@ -309,7 +309,7 @@ Namespace CytaRen
             Dim pSpatialReference As ESRI.ArcGIS.Geometry.ISpatialReference
             pSpatialReference = pGeoDataset.SpatialReference
 
-            Dim strType As String = LayerUtilities.GetGeometryTypeName(pFeatureClass)
+            Dim strType As String = ArcObjectHelpers.ET_GetShapeTypeFromFC(pFeatureClass)
 
             ' Long counts and names are written to the labels through implicit conversion to
             ' String.

@@ -463,8 +463,9 @@ Public NotInheritable Class ETSplitPolygonByArea
         ' Add any code to clean up when the command deactivated
         If Not AppContext.CurrentForm Is Nothing Then
             ' Deactivating the tool closes the options form so it does not stay open without the
-            ' tool.
+            ' tool, and forgets it, so the next click opens a new one.
             AppContext.CurrentForm.Close()
+            AppContext.CurrentForm = Nothing
         End If
 
         Deactivate = True

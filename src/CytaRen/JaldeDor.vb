@@ -173,7 +173,7 @@ Public NotInheritable Class JaldeDor
 
     ' es folgt die Behandlung aller Ereignisse, auf die reagiert werden soll.
 
-    Private Sub DrawNaNPoints(ByVal pDisplay As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub DrawNaNPoints(ByVal pDisplay As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Dim lngErrPos As Long
         Dim iDoc As IMxDocument = Nothing
         Dim iMap As IMap = Nothing

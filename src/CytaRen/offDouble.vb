@@ -135,13 +135,13 @@ Public NotInheritable Class offDouble
 
             ' Remove any of the three offset tools already present, including this one. This keeps
             ' only one beside the menu, and repeated clicks never duplicate it.
-            pCommandItem = pSDocument.Find(pPCUID, False)
+            pCommandItem = pSDocument.Find(pPCUID, True)
             If Not pCommandItem Is Nothing Then pCommandItem.Delete()
 
-            pCommandItem = pSDocument.Find(pTCUID, False)
+            pCommandItem = pSDocument.Find(pTCUID, True)
             If Not pCommandItem Is Nothing Then pCommandItem.Delete()
 
-            pCommandItem = pSDocument.Find(pPSUID, False)
+            pCommandItem = pSDocument.Find(pPSUID, True)
             If Not pCommandItem Is Nothing Then pCommandItem.Delete()
 
             ' The deletions come before the menu's index is read below, so that index counts only

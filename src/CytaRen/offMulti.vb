@@ -139,13 +139,13 @@ Public NotInheritable Class offMulti
 
             ' Remove all three offset tools, this one included, so that only the tool added below
             ' stays beside the menu even after repeated clicks.
-            pCommandItem = pSDocument.Find(pPCUID, False)
+            pCommandItem = pSDocument.Find(pPCUID, True)
             If Not pCommandItem Is Nothing Then pCommandItem.Delete()
 
-            pCommandItem = pSDocument.Find(pTCUID, False)
+            pCommandItem = pSDocument.Find(pTCUID, True)
             If Not pCommandItem Is Nothing Then pCommandItem.Delete()
 
-            pCommandItem = pSDocument.Find(pPSUID, False)
+            pCommandItem = pSDocument.Find(pPSUID, True)
             If Not pCommandItem Is Nothing Then pCommandItem.Delete()
 
             ' The removals happen before the menu's index is read, so the index reflects the

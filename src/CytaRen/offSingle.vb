@@ -137,13 +137,13 @@ Public NotInheritable Class offSingle
 
             ' Delete every offset tool already present, this one too, so the toolbar ends with
             ' exactly the tool added below, however often the command is clicked.
-            pCommandItem = pSDocument.Find(pPCUID, False)
+            pCommandItem = pSDocument.Find(pPCUID, True)
             If Not pCommandItem Is Nothing Then pCommandItem.Delete()
 
-            pCommandItem = pSDocument.Find(pTCUID, False)
+            pCommandItem = pSDocument.Find(pTCUID, True)
             If Not pCommandItem Is Nothing Then pCommandItem.Delete()
 
-            pCommandItem = pSDocument.Find(pPSUID, False)
+            pCommandItem = pSDocument.Find(pPSUID, True)
             If Not pCommandItem Is Nothing Then pCommandItem.Delete()
 
             ' The deletions must come before the menu's index is read, so that the index counts

@@ -533,8 +533,9 @@ Namespace ESRI.ArcGIS.Geometry
 
         ''' <summary>
         ''' Makes this geometry the offset of inCurve: positive offsets lie to the right of the curve's
-        ''' direction. offsetHow: 1 mitred corners, 2 bevelled, anything else rounded; bevelRatio is the
-        ''' mitre limit.
+        ''' direction. offsetHow is a set of flags, as the offset tools pass it (their mitre, bevel and round
+        ''' options are 2, 4 and 8, with 1 added): 2 mitred corners, 4 bevelled, anything else rounded;
+        ''' bevelRatio is the mitre limit.
         ''' </summary>
         Public Sub ConstructOffset(inCurve As IPolycurve, offset As Double, Optional ByRef offsetHow As Object = Nothing, Optional ByRef bevelRatio As Object = Nothing) Implements IConstructCurve.ConstructOffset
             Dim src = TryCast(inCurve, GeometryBase)
@@ -544,8 +545,11 @@ Namespace ESRI.ArcGIS.Geometry
             Else
                 Dim how = OptionalIndex(offsetHow)
                 Dim join = NetTopologySuite.Operation.Buffer.JoinStyle.Round
-                If how = 1 Then join = NetTopologySuite.Operation.Buffer.JoinStyle.Mitre
-                If how = 2 Then join = NetTopologySuite.Operation.Buffer.JoinStyle.Bevel
+                If (how And 2) <> 0 Then
+                    join = NetTopologySuite.Operation.Buffer.JoinStyle.Mitre
+                ElseIf (how And 4) <> 0 Then
+                    join = NetTopologySuite.Operation.Buffer.JoinStyle.Bevel
+                End If
                 Dim limit = 10.0
                 If bevelRatio IsNot Nothing AndAlso IsNumeric(bevelRatio) AndAlso CDbl(bevelRatio) > 0 Then limit = CDbl(bevelRatio)
                 Dim g = NtsConvert.ToNts(inCurve)
@@ -593,9 +597,21 @@ Namespace ESRI.ArcGIS.Geometry
             Next
         End Sub
 
-        ''' <summary>Drops zero-length segments and empty parts.</summary>
+        ''' <summary>
+        ''' Drops zero-length segments and empty parts, then splits the parts where they cross or touch
+        ''' themselves or each other (a polyline's simplify is planar); parts that meet nothing keep their
+        ''' segments.
+        ''' </summary>
         Friend Overrides Sub SimplifyCore()
             DropDegenerate()
+            If m_parts.Count = 0 Then Return
+            Dim lines = m_parts.Select(Function(p) NtsConvert.NtsFactory.CreateLineString(NtsConvert.PartCoordinates(p, True))).ToArray()
+            Dim all As Nts.Geometry = NtsConvert.NtsFactory.CreateMultiLineString(lines)
+            If all.IsSimple Then Return
+            Dim noded = NetTopologySuite.Operation.OverlayNG.OverlayNGRobust.Union(all)
+            Dim pieces = CType(NtsConvert.FromNts(noded, 1), Polyline)
+            m_parts.Clear()
+            m_parts.AddRange(pieces.m_parts)
         End Sub
 
         ''' <summary>
