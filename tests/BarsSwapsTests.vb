@@ -29,14 +29,6 @@ Public Class BarsSwapsTests
         Return created
     End Function
 
-    ''' <summary>Clicks the command as ArcMap does once OnCreate has stored the application; returns the message boxes shown.</summary>
-    Private Function Click(command As ESRI.ArcGIS.ADF.BaseClasses.BaseCommand) As Integer
-        host.HandOver(command)
-        Dim shown = MessageBoxes.Watch()
-        command.OnClick()
-        Return shown()
-    End Function
-
     ''' <summary>The item at index: it starts a group and is the current tool.</summary>
     Private Sub AssertPlacedAndCurrent(onBar As CommandBar, index As Integer)
         Assert.True(onBar.Items(index).Group)
@@ -46,7 +38,7 @@ Public Class BarsSwapsTests
     <Fact>
     Public Sub ASwapCommandWhoseBarIsNamedByAHiddenStringChangesNothing()
         Dim sketch = Bar("Sketch", "CytaRen.ETDrawPolygon", "CytaRen.ETDrawCircle")
-        Assert.Equal(0, Click(New CytaRen.s_circle()))
+        Assert.Equal(0, host.Click(New CytaRen.s_circle()))
         Assert.Equal({"CytaRen.ETDrawPolygon", "CytaRen.ETDrawCircle"}, sketch.Items.Select(Function(i) i.Name))
         Assert.Null(host.App.CurrentTool)
     End Sub
@@ -54,7 +46,7 @@ Public Class BarsSwapsTests
     <Fact>
     Public Sub ZendevanDrawCommandReplacesTheOtherDrawToolsBeforeTheMarkerMenu()
         Dim edit = Bar("Zendevan.Menu.Edit", "Zendevan_Open", "Zendevan_s_polyline", "Zendevan_HagmarkerMenu", "Zendevan_DatadexPanels")
-        Assert.Equal(0, Click(New CytaRen.s_polygon()))
+        Assert.Equal(0, host.Click(New CytaRen.s_polygon()))
         Assert.Equal({"Zendevan_Open", "Zendevan_s_polygon", "Zendevan_HagmarkerMenu"}, edit.Items.Select(Function(i) i.Name))
         AssertPlacedAndCurrent(edit, 1)
     End Sub
@@ -62,7 +54,7 @@ Public Class BarsSwapsTests
     <Fact>
     Public Sub SplitCommandPlacesItsEditorToolBeforeTheSplitVertexTool()
         Dim editor = Bar("ETEditorToolBar", "ETEditorTools_CreateBuild.ET_ExtendLineX", "ETEditorTools_CreateBuild.splitVertex", "ETEditorTools_CreateBuild.ET_SplitArrow")
-        Assert.Equal(0, Click(New CytaRen.splitMiddle()))
+        Assert.Equal(0, host.Click(New CytaRen.splitMiddle()))
         Assert.Equal({"ETEditorTools_CreateBuild.ET_StraightSegSpline", "ETEditorTools_CreateBuild.splitVertex"}, editor.Items.Select(Function(i) i.Name))
         AssertPlacedAndCurrent(editor, 0)
     End Sub
@@ -70,7 +62,7 @@ Public Class BarsSwapsTests
     <Fact>
     Public Sub CustomMenuCommandPlacesItsToolBeforeTheSelectionFeedback()
         Dim custom = Bar("ETEditorTools_CreateBuild.CustomMenu", "ETEditorTools_CreateBuild.SelectCircle", "ETEditorTools_CreateBuild.HorizonalSelectionFeedback")
-        Assert.Equal(0, Click(New CytaRen.selBox()))
+        Assert.Equal(0, host.Click(New CytaRen.selBox()))
         Assert.Equal({"ETEditorTools_CreateBuild.SelectBox", "ETEditorTools_CreateBuild.HorizonalSelectionFeedback"}, custom.Items.Select(Function(i) i.Name))
         AssertPlacedAndCurrent(custom, 0)
     End Sub
@@ -80,7 +72,7 @@ Public Class BarsSwapsTests
         Dim cross = host.App.MxDocument.Bars.Create("中山市横断面")
         cross.Add("CytaRen.offDouble")
         cross.Add("CytaRen.OffMenu")
-        Assert.Equal(0, Click(New CytaRen.offSingle()))
+        Assert.Equal(0, host.Click(New CytaRen.offSingle()))
         Assert.Equal({"CytaRen.OffSingle", "CytaRen.OffMenu"}, cross.Items.Select(Function(i) i.Name))
         Assert.IsType(Of CytaRen.offSingle)(cross.Items(0).Command)
         AssertPlacedAndCurrent(cross, 0)
@@ -91,7 +83,7 @@ Public Class BarsSwapsTests
     <Fact>
     Public Sub ASwapWhoseAnchorIsGoneReportsItAndPlacesNothing()
         Dim editor = Bar("ETEditorToolBar", "ETEditorTools_CreateBuild.ET_ExtendLineX", "ETEditorTools_CreateBuild.ET_Other")
-        Assert.Equal(1, Click(New CytaRen.splitMiddle()))
+        Assert.Equal(1, host.Click(New CytaRen.splitMiddle()))
         Assert.Equal({"ETEditorTools_CreateBuild.ET_Other"}, editor.Items.Select(Function(i) i.Name))
         Assert.Null(host.App.CurrentTool)
     End Sub

@@ -21,14 +21,6 @@ Public Class CleaningTests
         Return shown()
     End Function
 
-    ''' <summary>Clicks the command as ArcMap does once OnCreate has passed; returns the message boxes shown.</summary>
-    Private Function Click(command As ESRI.ArcGIS.ADF.BaseClasses.BaseCommand) As Integer
-        host.HandOver(command)
-        Dim shown = MessageBoxes.Watch()
-        command.OnClick()
-        Return shown()
-    End Function
-
     ''' <summary>
     ''' Hands the toggle command over, starts editing the layer, clicks it on and lets the map draw; returns
     ''' the places ("x y") of what the overlay drew on the screen display.
@@ -54,38 +46,10 @@ Public Class CleaningTests
         Return places.ToArray()
     End Function
 
-    ''' <summary>The lengths of the features of the class, shortest first.</summary>
-    Private Shared Function Lengths(fc As IFeatureClass) As Double()
-        Dim all As New List(Of Double)
-        Dim cursor As IFeatureCursor = fc.Search(Nothing, False)
-        Dim f As IFeature = cursor.NextFeature()
-        While f IsNot Nothing
-            all.Add(Math.Round(CType(f.Shape, ICurve).Length, 6))
-            f = cursor.NextFeature()
-        End While
-        all.Sort()
-        Return all.ToArray()
-    End Function
-
-    ''' <summary>The NAME values of the features of the class, sorted.</summary>
-    Private Shared Function Names(fc As IFeatureClass) As String()
-        Dim all As New List(Of String)
-        Dim cursor As IFeatureCursor = fc.Search(Nothing, False)
-        Dim f As IFeature = cursor.NextFeature()
-        While f IsNot Nothing
-            all.Add(CStr(f.Value(f.Fields.FindField("NAME"))))
-            f = cursor.NextFeature()
-        End While
-        all.Sort(StringComparer.Ordinal)
-        Return all.ToArray()
-    End Function
-
     ''' <summary>The shapes of the features of the class, as "x y, x y, ..." each, sorted.</summary>
     Private Shared Function Shapes(fc As IFeatureClass) As String()
         Dim all As New List(Of String)
-        Dim cursor As IFeatureCursor = fc.Search(Nothing, False)
-        Dim f As IFeature = cursor.NextFeature()
-        While f IsNot Nothing
+        For Each f As IFeature In Host.Features(fc)
             Dim pc As IPointCollection = TryCast(f.Shape, IPointCollection)
             If pc Is Nothing Then
                 Dim p As IPoint = CType(f.Shape, IPoint)
@@ -93,23 +57,14 @@ Public Class CleaningTests
             Else
                 all.Add(String.Join(", ", Enumerable.Range(0, pc.PointCount).Select(Function(i) Math.Round(pc.Point(i).X, 4) & " " & Math.Round(pc.Point(i).Y, 4))))
             End If
-            f = cursor.NextFeature()
-        End While
+        Next
         all.Sort(StringComparer.Ordinal)
         Return all.ToArray()
     End Function
 
     ''' <summary>The areas of the features of the class, smallest first.</summary>
     Private Shared Function Areas(fc As IFeatureClass) As Double()
-        Dim all As New List(Of Double)
-        Dim cursor As IFeatureCursor = fc.Search(Nothing, False)
-        Dim f As IFeature = cursor.NextFeature()
-        While f IsNot Nothing
-            all.Add(Math.Round(CType(f.Shape, IArea).Area, 6))
-            f = cursor.NextFeature()
-        End While
-        all.Sort()
-        Return all.ToArray()
+        Return Host.Features(fc).Select(Function(f) Math.Round(CType(f.Shape, IArea).Area, 6)).OrderBy(Function(a) a).ToArray()
     End Function
 
     ''' <summary>The areas of the polygon graphics in the focus map, smallest first.</summary>
@@ -144,8 +99,8 @@ Public Class CleaningTests
         host.Lines.AddFeature(Host.Shape(Of Polyline)(30, 40, 30, 70), "NAME", "v")
         host.StartEditing(host.LineLayer)
         Assert.Equal(0, Drag(New CytaRen.ETSelectAndIntersect(), 5, 95, 95, 5))
-        Assert.Equal({10.0, 20.0, 20.0, 60.0}, Lengths(host.Lines))
-        Assert.Equal({"h", "h", "v", "v"}, Names(host.Lines))
+        Assert.Equal({10.0, 20.0, 20.0, 60.0}, host.Lengths(host.Lines))
+        Assert.Equal({"h", "h", "v", "v"}, host.Names(host.Lines))
     End Sub
 
     <Fact>
@@ -153,7 +108,7 @@ Public Class CleaningTests
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 50, 10, 30, 30, 30, 0))
         host.StartEditing(host.LineLayer)
         Assert.Equal(0, Drag(New CytaRen.ETSelectAndIntersect(), 5, 95, 95, 5))
-        Assert.Equal({10.0, 20.0, Math.Round(40 + Math.Sqrt(800), 6)}, Lengths(host.Lines))
+        Assert.Equal({10.0, 20.0, Math.Round(40 + Math.Sqrt(800), 6)}, host.Lengths(host.Lines))
     End Sub
 
     <Fact>
@@ -165,7 +120,7 @@ Public Class CleaningTests
             host.Lines.AddFeature(Host.Shape(Of Polyline)(30, 48, 30, 53))
             host.StartEditing(host.LineLayer)
             Assert.Equal(0, Drag(New CytaRen.ETCleanDangles(), 5, 95, 95, 5))
-            Assert.Equal({20.0, 60.0}, Lengths(host.Lines))
+            Assert.Equal({20.0, 60.0}, host.Lengths(host.Lines))
         Finally
             SettingsAccess.Settings.DangleTol = before
             SettingsAccess.Settings.Save()
@@ -198,7 +153,7 @@ Public Class CleaningTests
             host.Lines.AddFeature(Host.Shape(Of Polyline)(50, 50, 10, 50, 10, 10))
             host.StartEditing(host.LineLayer)
             Assert.Equal(0, Drag(New CytaRen.ETCleanPseudo(), 5, 95, 95, 5))
-            Assert.Equal({160.0}, Lengths(host.Lines))
+            Assert.Equal({160.0}, host.Lengths(host.Lines))
             Assert.True(CType(host.Lines.GetFeature(1).Shape, IPolyline).IsClosed)
         Finally
             SettingsAccess.Settings.PseudoField = before
@@ -227,10 +182,7 @@ Public Class CleaningTests
             host.HandOver(dangles)
             dangles.OnClick()
             dangles.OnMouseMove(0, 0, Host.Px(50), Host.Py(50))
-            Host.Answer(Of NumericPromptForm)(Sub(f)
-                                                  f.InputTextBox.Text = "-3"
-                                                  f.OkButton.PerformClick()
-                                              End Sub)
+            Host.AnswerNumber("-3")
             dangles.OnKeyUp(Asc("A"), 0)
             Assert.Equal(0.0, SettingsAccess.Settings.DangleTol)
 
@@ -291,7 +243,7 @@ Public Class CleaningTests
         host.StartEditing(host.LineLayer)
         CType(host.LineLayer, IFeatureSelection).SelectionSet.Add(1)
         CType(host.LineLayer, IFeatureSelection).SelectionSet.Add(2)
-        Assert.Equal(0, Click(New CytaRen.ETRemoveSelectedDupPolylines()))
+        Assert.Equal(0, host.Click(New CytaRen.ETRemoveSelectedDupPolylines()))
         Assert.Equal({"10 10, 50 10", "10 10, 50 10"}, Shapes(host.Lines))
     End Sub
 
@@ -303,8 +255,8 @@ Public Class CleaningTests
         host.StartEditing(host.LineLayer)
         CType(host.LineLayer, IFeatureSelection).SelectionSet.Add(1)
         CType(host.LineLayer, IFeatureSelection).SelectionSet.Add(2)
-        Assert.Equal(0, Click(New CytaRen.ETIntersectSelectedCommand()))
-        Assert.Equal({10.0, 20.0, 20.0, 30.0, 60.0}, Lengths(host.Lines))
+        Assert.Equal(0, host.Click(New CytaRen.ETIntersectSelectedCommand()))
+        Assert.Equal({10.0, 20.0, 20.0, 30.0, 60.0}, host.Lengths(host.Lines))
     End Sub
 
     <Fact>
@@ -312,15 +264,15 @@ Public Class CleaningTests
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 90, 50), "NAME", "h")
         host.Lines.AddFeature(Host.Shape(Of Polyline)(30, 40, 30, 70), "NAME", "v")
         host.StartEditing(host.LineLayer)
-        Assert.Equal(0, Click(New CytaRen.ETCleanPolylinesCommand()))
-        Assert.Equal({10.0, 20.0, 20.0, 60.0}, Lengths(host.Lines))
-        Assert.Equal({"h", "h", "v", "v"}, Names(host.Lines))
+        Assert.Equal(0, host.Click(New CytaRen.ETCleanPolylinesCommand()))
+        Assert.Equal({10.0, 20.0, 20.0, 60.0}, host.Lengths(host.Lines))
+        Assert.Equal({"h", "h", "v", "v"}, host.Names(host.Lines))
     End Sub
 
     <Fact>
     Public Sub CleanPolygonsCommandGivesOverlappingPolygonsVerticesWhereTheirBoundariesCross()
         TwoOverlappingSquares()
-        Assert.Equal(0, Click(New CytaRen.ETCleanPolygonsCommand()))
+        Assert.Equal(0, host.Click(New CytaRen.ETCleanPolygonsCommand()))
         Assert.Equal({400.0, 400.0}, Areas(host.Polygons))
         For Each shape As String In Shapes(host.Polygons)
             Assert.Equal(7, Split(shape, ", ").Length)
@@ -339,7 +291,7 @@ Public Class CleaningTests
     <Fact>
     Public Sub CleanOverlapsCommandCutsTheSharedAreaFromTheLaterPolygonInTheLayer()
         TwoOverlappingSquares()
-        Assert.Equal(0, Click(New CytaRen.ETCleanOverlapsCommand()))
+        Assert.Equal(0, host.Click(New CytaRen.ETCleanOverlapsCommand()))
         Assert.Equal({300.0, 400.0}, Areas(host.Polygons))
     End Sub
 
@@ -379,7 +331,7 @@ Public Class CleaningTests
                                                      f.ChoiceCombo.Text = "Lines"
                                                      f.OkButton.PerformClick()
                                                  End Sub)
-        Assert.Equal(0, Click(New CytaRen.ETBuildPolygons()))
+        Assert.Equal(0, host.Click(New CytaRen.ETBuildPolygons()))
         Assert.Equal({400.0}, Areas(host.Polygons))
     End Sub
 
@@ -390,7 +342,7 @@ Public Class CleaningTests
         line.SpatialReference = CType(host.Lines, IGeoDataset).SpatialReference
         host.Lines.AddFeature(line)
         host.StartEditing(host.LineLayer)
-        Assert.Equal(0, Click(New CytaRen.ETValidateEdits()))
+        Assert.Equal(0, host.Click(New CytaRen.ETValidateEdits()))
         Dim snapped As IPointCollection = CType(host.Lines.GetFeature(1).Shape, IPointCollection)
         Assert.Equal(10.0, snapped.Point(0).X, 9)
         Assert.Equal(20.0001, snapped.Point(1).X, 9)

@@ -65,25 +65,12 @@ Public Class CogoVertexTests
         Return line
     End Function
 
-    ''' <summary>Sketches with the tool through the map points x1, y1, x2, y2, ... and double-clicks.</summary>
-    Private Shared Sub Sketch(tool As ESRI.ArcGIS.ADF.BaseClasses.BaseTool, ParamArray xy As Double())
-        For i As Integer = 0 To xy.Length - 1 Step 2
-            tool.OnMouseMove(0, 0, Host.Px(xy(i)), Host.Py(xy(i + 1)))
-            tool.OnMouseDown(1, 0, Host.Px(xy(i)), Host.Py(xy(i + 1)))
-            tool.OnMouseUp(1, 0, Host.Px(xy(i)), Host.Py(xy(i + 1)))
-        Next
-        tool.OnDblClick()
-    End Sub
-
     ''' <summary>The lines of the class, sorted: their vertices, "(multipart)" for a line of several parts, and NAME.</summary>
     Private Function AllLines() As String()
         Dim lines As New List(Of String)
-        Dim all As IFeatureCursor = host.Lines.Search(Nothing, False)
-        Dim line As IFeature = all.NextFeature()
-        While line IsNot Nothing
+        For Each line As IFeature In Host.Features(host.Lines)
             lines.Add(String.Join(", ", Vertices(line.Shape)) & If(CType(line.Shape, IGeometryCollection).GeometryCount > 1, " (multipart)", "") & " " & line.Value(line.Fields.FindField("NAME")).ToString())
-            line = all.NextFeature()
-        End While
+        Next
         lines.Sort()
         Return lines.ToArray()
     End Function
@@ -197,10 +184,7 @@ Public Class CogoVertexTests
     Public Sub InsertVertexPutsAVertexOnBothPolygonsSharingTheClickedEdge()
         Dim a As Integer = host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 30, 30, 30, 30, 10, 10, 10))
         Dim b As Integer = host.Polygons.AddFeature(Host.Shape(Of Polygon)(30, 10, 30, 30, 50, 30, 50, 10, 30, 10))
-        host.StartEditing(host.PolygonLayer)
-        Dim tool As New CytaRen.ETInsertVertex()
-        host.HandOver(tool)
-        tool.OnClick()
+        Dim tool = host.Ready(New CytaRen.ETInsertVertex(), host.PolygonLayer)
         ClickAt(tool, 30, 20)
         Assert.Contains("30 20", Vertices(host.Polygons.GetFeature(a).Shape))
         Assert.Contains("30 20", Vertices(host.Polygons.GetFeature(b).Shape))
@@ -211,10 +195,7 @@ Public Class CogoVertexTests
     <Fact>
     Public Sub InsertVertexPutsAVertexOnTheClickedLine()
         Dim oid As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 50, 50))
-        host.StartEditing(host.LineLayer)
-        Dim tool As New CytaRen.ETInsertVertex()
-        host.HandOver(tool)
-        tool.OnClick()
+        Dim tool = host.Ready(New CytaRen.ETInsertVertex(), host.LineLayer)
         ClickAt(tool, 30, 50.1)
         Assert.Equal({"10 50", "30 50", "50 50"}, Vertices(host.Lines.GetFeature(oid).Shape))
     End Sub
@@ -245,10 +226,7 @@ Public Class CogoVertexTests
     Public Sub MoveSharedNodeDragsTheNodeButItsHiddenEndTagsMatchNoEnd()
         Dim a As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 50, 50))
         Dim b As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(50, 50, 50, 90))
-        host.StartEditing(host.LineLayer)
-        Dim tool As New CytaRen.ETMoveSharedNode()
-        host.HandOver(tool)
-        tool.OnClick()
+        Dim tool = host.Ready(New CytaRen.ETMoveSharedNode(), host.LineLayer)
         Dim shown = MessageBoxes.Watch()
         ClickAt(tool, 50, 50)
         tool.OnMouseMove(0, 0, Host.Px(50), Host.Py(50))
@@ -265,10 +243,7 @@ Public Class CogoVertexTests
     Public Sub ExtendPolylineCarriesTheDraggedEndToTheLineItMeets()
         Dim oid As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 30, 50))
         Dim wall As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(60, 20, 60, 80))
-        host.StartEditing(host.LineLayer)
-        Dim tool As New CytaRen.ETExtendPolyline()
-        host.HandOver(tool)
-        tool.OnClick()
+        Dim tool = host.Ready(New CytaRen.ETExtendPolyline(), host.LineLayer)
         tool.OnMouseDown(1, 0, Host.Px(30), Host.Py(50))
         tool.OnMouseMove(1, 0, Host.Px(50), Host.Py(50))
         tool.OnMouseUp(1, 0, Host.Px(70), Host.Py(50))
@@ -283,10 +258,7 @@ Public Class CogoVertexTests
             SettingsAccess.Settings.Extend_Action = StringTable.GetString(86724)
             host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 30, 50))
             host.Lines.AddFeature(Host.Shape(Of Polyline)(60, 20, 60, 80))
-            host.StartEditing(host.LineLayer)
-            Dim tool As New CytaRen.ETExtendPolyline()
-            host.HandOver(tool)
-            tool.OnClick()
+            Dim tool = host.Ready(New CytaRen.ETExtendPolyline(), host.LineLayer)
             tool.OnMouseDown(1, 0, Host.Px(30), Host.Py(50))
             tool.OnMouseUp(1, 0, Host.Px(70), Host.Py(50))
             Assert.Equal({"10 50, 60 50 ", "60 20, 60 50 ", "60 50, 60 80 "}, AllLines())
@@ -299,11 +271,8 @@ Public Class CogoVertexTests
     <Fact>
     Public Sub ReshapePolygonGrowsThePolygonByTheSketch()
         Dim oid As Integer = host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 30, 30, 30, 30, 10, 10, 10))
-        host.StartEditing(host.PolygonLayer)
-        Dim tool As New CytaRen.ETReshapePolygon()
-        host.HandOver(tool)
-        tool.OnClick()
-        Sketch(tool, 20, 20, 40, 20, 40, 25, 20, 25)
+        Dim tool = host.Ready(New CytaRen.ETReshapePolygon(), host.PolygonLayer)
+        host.Sketch(tool, 20, 20, 40, 20, 40, 25, 20, 25)
         Assert.Equal(450, CType(host.Polygons.GetFeature(oid).Shape, IArea).Area, 6)
     End Sub
 
@@ -313,15 +282,12 @@ Public Class CogoVertexTests
         Try
             Dim a As Integer = host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 30, 30, 30, 30, 10, 10, 10))
             Dim b As Integer = host.Polygons.AddFeature(Host.Shape(Of Polygon)(30, 10, 30, 30, 50, 30, 50, 10, 30, 10))
-            host.StartEditing(host.PolygonLayer)
-            Dim tool As New CytaRen.ETReshapePolygon()
-            host.HandOver(tool)
-            tool.OnClick()
+            Dim tool = host.Ready(New CytaRen.ETReshapePolygon(), host.PolygonLayer)
             SettingsAccess.Settings.Reshape_Priority = 0
-            Sketch(tool, 20, 20, 40, 20, 40, 25, 20, 25)
+            host.Sketch(tool, 20, 20, 40, 20, 40, 25, 20, 25)
             Assert.Equal({400.0, 400.0}, {CType(host.Polygons.GetFeature(a).Shape, IArea).Area, CType(host.Polygons.GetFeature(b).Shape, IArea).Area})
             SettingsAccess.Settings.Reshape_Priority = 1
-            Sketch(tool, 20, 20, 40, 20, 40, 25, 20, 25)
+            host.Sketch(tool, 20, 20, 40, 20, 40, 25, 20, 25)
             Assert.Equal({450.0, 350.0}, {CType(host.Polygons.GetFeature(a).Shape, IArea).Area, CType(host.Polygons.GetFeature(b).Shape, IArea).Area})
         Finally
             SettingsAccess.Settings.Reshape_Priority = saved
@@ -332,11 +298,8 @@ Public Class CogoVertexTests
     <Fact>
     Public Sub ReshapePolylineReplacesThePartBetweenTheSketchEnds()
         Dim oid As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 90, 50))
-        host.StartEditing(host.LineLayer)
-        Dim tool As New CytaRen.ETReshapePolyline()
-        host.HandOver(tool)
-        tool.OnClick()
-        Sketch(tool, 30, 50, 40, 60, 60, 60, 70, 50)
+        Dim tool = host.Ready(New CytaRen.ETReshapePolyline(), host.LineLayer)
+        host.Sketch(tool, 30, 50, 40, 60, 60, 60, 70, 50)
         Assert.Equal({"10 50", "30 50", "40 60", "60 60", "70 50", "90 50"}, Vertices(host.Lines.GetFeature(oid).Shape))
     End Sub
 
@@ -344,10 +307,7 @@ Public Class CogoVertexTests
     Public Sub MergePolygonsJoinsTheTwoPolygonsTheDraggedLineCrosses()
         Dim a As Integer = host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 30, 30, 30, 30, 10, 10, 10), "NAME", "a")
         host.Polygons.AddFeature(Host.Shape(Of Polygon)(30, 10, 30, 30, 50, 30, 50, 10, 30, 10), "NAME", "b")
-        host.StartEditing(host.PolygonLayer)
-        Dim tool As New CytaRen.ETMergePolygons()
-        host.HandOver(tool)
-        tool.OnClick()
+        Dim tool = host.Ready(New CytaRen.ETMergePolygons(), host.PolygonLayer)
         tool.OnMouseDown(1, 0, Host.Px(20), Host.Py(20))
         tool.OnMouseMove(1, 0, Host.Px(30), Host.Py(20))
         tool.OnMouseUp(1, 0, Host.Px(40), Host.Py(20))
@@ -361,10 +321,7 @@ Public Class CogoVertexTests
     Public Sub MergePolygonsRefusesALineThatDoesNotCrossTwoPolygons()
         host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 30, 30, 30, 30, 10, 10, 10))
         host.Polygons.AddFeature(Host.Shape(Of Polygon)(30, 10, 30, 30, 50, 30, 50, 10, 30, 10))
-        host.StartEditing(host.PolygonLayer)
-        Dim tool As New CytaRen.ETMergePolygons()
-        host.HandOver(tool)
-        tool.OnClick()
+        Dim tool = host.Ready(New CytaRen.ETMergePolygons(), host.PolygonLayer)
         Dim shown = MessageBoxes.Watch()
         tool.OnMouseDown(1, 0, Host.Px(15), Host.Py(20))
         tool.OnMouseUp(1, 0, Host.Px(25), Host.Py(20))
@@ -400,10 +357,7 @@ Public Class CogoVertexTests
     Public Sub FlipReversesTheLinesInTheBox()
         Dim oid As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 20, 10, 30, 20))
         Dim other As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(60, 10, 70, 10))
-        host.StartEditing(host.LineLayer)
-        Dim tool As New CytaRen.ETFlip()
-        host.HandOver(tool)
-        tool.OnClick()
+        Dim tool = host.Ready(New CytaRen.ETFlip(), host.LineLayer)
         BoxWith(tool, 5, 25, 25, 5)
         Assert.Equal({"30 20", "20 10", "10 10"}, Vertices(host.Lines.GetFeature(oid).Shape))
         Assert.Equal({"60 10", "70 10"}, Vertices(host.Lines.GetFeature(other).Shape))
@@ -430,10 +384,7 @@ Public Class CogoVertexTests
     Public Sub QuickDeleteDeletesTheFeaturesTheBoxMeets()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 40, 10))
         Dim kept As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 40, 50))
-        host.StartEditing(host.LineLayer)
-        Dim tool As New CytaRen.ETQuickDelete()
-        host.HandOver(tool)
-        tool.OnClick()
+        Dim tool = host.Ready(New CytaRen.ETQuickDelete(), host.LineLayer)
         BoxWith(tool, 5, 15, 20, 5)
         Assert.Equal(1, host.Lines.FeatureCount(Nothing))
         Assert.NotNull(host.Lines.GetFeature(kept))

@@ -11,21 +11,6 @@ Imports ESRI.ArcGIS.Geometry
 Public Class DrawingTests
     Private ReadOnly host As New Host()
 
-    ''' <summary>A click as ArcMap passes it: the move that brings the cursor there, press and release.</summary>
-    Private Shared Sub Click(tool As BaseTool, x As Double, y As Double, Optional button As Integer = 1)
-        tool.OnMouseMove(0, 0, Host.Px(x), Host.Py(y))
-        tool.OnMouseDown(button, 0, Host.Px(x), Host.Py(y))
-        tool.OnMouseUp(button, 0, Host.Px(x), Host.Py(y))
-    End Sub
-
-    ''' <summary>Clicks each point, the last one as the first half of a double-click.</summary>
-    Private Shared Sub Sketch(tool As BaseTool, ParamArray xy As Double())
-        For i As Integer = 0 To xy.Length - 1 Step 2
-            Click(tool, xy(i), xy(i + 1))
-        Next
-        tool.OnDblClick()
-    End Sub
-
     ''' <summary>Runs the body and then puts the named settings back as they were.</summary>
     Private Shared Sub Restoring(names As String(), body As Action)
         Dim saved As Object() = names.Select(Function(n) SettingsAccess.Settings(n)).ToArray()
@@ -70,24 +55,11 @@ Public Class DrawingTests
             host.HandOver(tool)
             tool.OnClick()
             SetAttribute("NAME", "")
-            Click(tool, x, y, 2)
+            host.Click(tool, x, y, 2)
             Return AppContext.ToolHost.AttributeGrid.Rows(0).Cells(2).Value
         Finally
             CloseAttributeWindow()
         End Try
-    End Function
-
-    ''' <summary>The lengths of the class's lines, rounded to 3 places, shortest first.</summary>
-    Private Shared Function Lengths(fc As FeatureClass) As Double()
-        Dim found As New List(Of Double)
-        Dim cursor As IFeatureCursor = fc.Search(Nothing, False)
-        Dim f As IFeature = cursor.NextFeature()
-        Do Until f Is Nothing
-            found.Add(Math.Round(CType(f.Shape, IPolyline).Length, 3))
-            f = cursor.NextFeature()
-        Loop
-        found.Sort()
-        Return found.ToArray()
     End Function
 
     Private Shared Function Area(fc As FeatureClass, oid As Integer) As Double
@@ -96,10 +68,7 @@ Public Class DrawingTests
 
     <Fact>
     Public Sub CircleDraggedFromTheCentreBecomesAPolygon()
-        host.StartEditing(host.PolygonLayer)
-        Dim tool As New CytaRen.ETDrawCircle()
-        host.HandOver(tool)
-        tool.OnClick()
+        Dim tool = host.Ready(New CytaRen.ETDrawCircle(), host.PolygonLayer)
         tool.OnMouseMove(0, 0, Host.Px(50), Host.Py(50))
         tool.OnMouseDown(1, 0, Host.Px(50), Host.Py(50))
         tool.OnMouseMove(1, 0, Host.Px(60), Host.Py(50))
@@ -110,17 +79,11 @@ Public Class DrawingTests
 
     <Fact>
     Public Sub CircleOfTheRadiusTypedAfterRIsDrawnOnAClick()
-        host.StartEditing(host.PolygonLayer)
-        Dim tool As New CytaRen.ETDrawCircle()
-        host.HandOver(tool)
-        tool.OnClick()
+        Dim tool = host.Ready(New CytaRen.ETDrawCircle(), host.PolygonLayer)
         tool.OnMouseMove(0, 0, Host.Px(50), Host.Py(50))
-        Host.Answer(Of NumericPromptForm)(Sub(f)
-                                              f.InputTextBox.Text = "5"
-                                              f.OkButton.PerformClick()
-                                          End Sub)
+        Host.AnswerNumber("5")
         tool.OnKeyUp(Asc("R"), 0)
-        Click(tool, 30, 30)
+        host.Click(tool, 30, 30)
         Assert.Equal(1, host.Polygons.FeatureCount(Nothing))
         Dim circle As IPolygon = CType(host.Polygons.GetFeature(1).Shape, IPolygon)
         Assert.Equal(Math.PI * 25, CType(circle, IArea).Area, 0)
@@ -132,27 +95,18 @@ Public Class DrawingTests
         ' The stored polygon action ("Add") is none of the hidden names the tool compares it with:
         ' the circle is not stored, the lines it crosses are split and the pieces inside deleted.
         host.Lines.AddFeature(Host.Shape(Of Polyline)(30, 50, 70, 50))
-        host.StartEditing(host.LineLayer)
-        Dim tool As New CytaRen.ETDrawCircle()
-        host.HandOver(tool)
-        tool.OnClick()
+        Dim tool = host.Ready(New CytaRen.ETDrawCircle(), host.LineLayer)
         tool.OnMouseMove(0, 0, Host.Px(50), Host.Py(50))
         tool.OnMouseDown(1, 0, Host.Px(50), Host.Py(50))
         tool.OnMouseMove(1, 0, Host.Px(60), Host.Py(50))
         tool.OnMouseUp(1, 0, Host.Px(60), Host.Py(50))
-        Assert.Equal({10.0, 10.0}, Lengths(host.Lines))
+        Assert.Equal({10.0, 10.0}, host.Lengths(host.Lines))
     End Sub
 
     <Fact>
     Public Sub DonutIsARingOfTheWidthSetWithW()
-        host.StartEditing(host.PolygonLayer)
-        Dim tool As New CytaRen.ETDrawCircleDonut()
-        host.HandOver(tool)
-        tool.OnClick()
-        Host.Answer(Of NumericPromptForm)(Sub(f)
-                                              f.InputTextBox.Text = "3"
-                                              f.OkButton.PerformClick()
-                                          End Sub)
+        Dim tool = host.Ready(New CytaRen.ETDrawCircleDonut(), host.PolygonLayer)
+        Host.AnswerNumber("3")
         tool.OnKeyUp(Asc("W"), 0)
         tool.OnMouseMove(0, 0, Host.Px(50), Host.Py(50))
         tool.OnMouseDown(1, 0, Host.Px(50), Host.Py(50))
@@ -168,15 +122,8 @@ Public Class DrawingTests
     Public Sub DonutSKeySavesTheDensifyTolerances()
         Restoring({"DenTol1", "DenTol2"},
                   Sub()
-                      host.StartEditing(host.PolygonLayer)
-                      Dim tool As New CytaRen.ETDrawCircleDonut()
-                      host.HandOver(tool)
-                      tool.OnClick()
-                      Host.Answer(Of InputDialog2)(Sub(f)
-                                                       f.FirstInput.Text = "3"
-                                                       f.SecondInput.Text = "0.5"
-                                                       f.OkButton.PerformClick()
-                                                   End Sub)
+                      Dim tool = host.Ready(New CytaRen.ETDrawCircleDonut(), host.PolygonLayer)
+                      Host.AnswerTwo("3", "0.5")
                       tool.OnKeyUp(Asc("S"), 0)
                       Assert.Equal(3.0, SettingsAccess.Settings.DenTol1)
                       Assert.Equal(0.5, SettingsAccess.Settings.DenTol2)
@@ -185,27 +132,14 @@ Public Class DrawingTests
 
     <Fact>
     Public Sub DonutAtATypedCentreIsDrawnOnceTheRadiusIsTyped()
-        host.StartEditing(host.PolygonLayer)
-        Dim tool As New CytaRen.ETDrawCircleDonut()
-        host.HandOver(tool)
-        tool.OnClick()
-        Host.Answer(Of NumericPromptForm)(Sub(f)
-                                              f.InputTextBox.Text = "3"
-                                              f.OkButton.PerformClick()
-                                          End Sub)
+        Dim tool = host.Ready(New CytaRen.ETDrawCircleDonut(), host.PolygonLayer)
+        Host.AnswerNumber("3")
         tool.OnKeyUp(Asc("W"), 0)
         tool.OnMouseMove(0, 0, Host.Px(50), Host.Py(50))
-        Host.Answer(Of InputDialog2)(Sub(f)
-                                         f.FirstInput.Text = "20"
-                                         f.SecondInput.Text = "30"
-                                         f.OkButton.PerformClick()
-                                     End Sub)
+        Host.AnswerTwo("20", "30")
         tool.OnKeyUp(Asc("C"), 0)
         Assert.Equal(0, host.Polygons.FeatureCount(Nothing))
-        Host.Answer(Of NumericPromptForm)(Sub(f)
-                                              f.InputTextBox.Text = "10"
-                                              f.OkButton.PerformClick()
-                                          End Sub)
+        Host.AnswerNumber("10")
         tool.OnKeyUp(Asc("R"), 0)
         Assert.Equal(1, host.Polygons.FeatureCount(Nothing))
         Dim ring As IGeometry = host.Polygons.GetFeature(1).Shape
@@ -220,11 +154,8 @@ Public Class DrawingTests
                       SettingsAccess.Settings.PieRadius = 10
                       SettingsAccess.Settings.PieAngle = 90
                       SettingsAccess.Settings.PieDir = 45
-                      host.StartEditing(host.PolygonLayer)
-                      Dim tool As New CytaRen.ETDrawPieSegment()
-                      host.HandOver(tool)
-                      tool.OnClick()
-                      Click(tool, 50, 50)
+                      Dim tool = host.Ready(New CytaRen.ETDrawPieSegment(), host.PolygonLayer)
+                      host.Click(tool, 50, 50)
                       Assert.Equal(1, host.Polygons.FeatureCount(Nothing))
                       Dim pie As IPolygon = CType(host.Polygons.GetFeature(1).Shape, IPolygon)
                       Assert.Equal(Math.PI * 25, CType(pie, IArea).Area, 0)
@@ -235,11 +166,8 @@ Public Class DrawingTests
 
     <Fact>
     Public Sub PolygonThroughTheClickedPointsIsAddedOnDoubleClick()
-        host.StartEditing(host.PolygonLayer)
-        Dim tool As New CytaRen.ETDrawPolygon()
-        host.HandOver(tool)
-        tool.OnClick()
-        Sketch(tool, 10, 10, 10, 30, 30, 30, 30, 10)
+        Dim tool = host.Ready(New CytaRen.ETDrawPolygon(), host.PolygonLayer)
+        host.Sketch(tool, 10, 10, 10, 30, 30, 30, 30, 10)
         Assert.Equal(1, host.Polygons.FeatureCount(Nothing))
         Assert.Equal(400, Area(host.Polygons, 1), 6)
     End Sub
@@ -248,10 +176,7 @@ Public Class DrawingTests
     Public Sub PolygonAKeySavesThePriority()
         Restoring({"Priority"},
                   Sub()
-                      host.StartEditing(host.PolygonLayer)
-                      Dim tool As New CytaRen.ETDrawPolygon()
-                      host.HandOver(tool)
-                      tool.OnClick()
+                      Dim tool = host.Ready(New CytaRen.ETDrawPolygon(), host.PolygonLayer)
                       Host.Answer(Of ComboPromptOptionsForm)(Sub(f)
                                                                  f.ChoiceCombo.Text = "1"
                                                                  f.OkButton.PerformClick()
@@ -264,12 +189,9 @@ Public Class DrawingTests
     <Fact>
     Public Sub PolygonWithAttributesTakesTheValuesOfTheAttributeWindow()
         Try
-            host.StartEditing(host.PolygonLayer)
-            Dim tool As New CytaRen.ETDrawPolygonA()
-            host.HandOver(tool)
-            tool.OnClick()
+            Dim tool = host.Ready(New CytaRen.ETDrawPolygonA(), host.PolygonLayer)
             SetAttribute("NAME", "lot 7")
-            Sketch(tool, 10, 10, 10, 30, 30, 30, 30, 10)
+            host.Sketch(tool, 10, 10, 10, 30, 30, 30, 30, 10)
             Assert.Equal(1, host.Polygons.FeatureCount(Nothing))
             Dim f As IFeature = host.Polygons.GetFeature(1)
             Assert.Equal(400, CType(f.Shape, IArea).Area, 6)
@@ -285,11 +207,8 @@ Public Class DrawingTests
                   Sub()
                       ' The add action, by the name the tool compares the setting with.
                       SettingsAccess.Settings.Pl_PolylineAction = StringTable.GetString(2122)
-                      host.StartEditing(host.LineLayer)
-                      Dim tool As New CytaRen.ETDrawPolyline()
-                      host.HandOver(tool)
-                      tool.OnClick()
-                      Sketch(tool, 10, 10, 10, 30, 30, 30)
+                      Dim tool = host.Ready(New CytaRen.ETDrawPolyline(), host.LineLayer)
+                      host.Sketch(tool, 10, 10, 10, 30, 30, 30)
                       Assert.Equal(1, host.Lines.FeatureCount(Nothing))
                       Assert.Equal(40, CType(host.Lines.GetFeature(1).Shape, IPolyline).Length, 6)
                   End Sub)
@@ -300,22 +219,16 @@ Public Class DrawingTests
         ' The stored action ("Add") is none of the hidden names the tool compares it with, so the
         ' line is not stored; it splits the lines it crosses.
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 20, 50, 20))
-        host.StartEditing(host.LineLayer)
-        Dim tool As New CytaRen.ETDrawPolyline()
-        host.HandOver(tool)
-        tool.OnClick()
-        Sketch(tool, 30, 10, 30, 30)
-        Assert.Equal({20.0, 20.0}, Lengths(host.Lines))
+        Dim tool = host.Ready(New CytaRen.ETDrawPolyline(), host.LineLayer)
+        host.Sketch(tool, 30, 10, 30, 30)
+        Assert.Equal({20.0, 20.0}, host.Lengths(host.Lines))
     End Sub
 
     <Fact>
     Public Sub PolylineOnAPolygonLayerClosesTheAreaAgainstThePolygonsItMeets()
         host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 30, 30, 30, 30, 10, 10, 10))
-        host.StartEditing(host.PolygonLayer)
-        Dim tool As New CytaRen.ETDrawPolyline()
-        host.HandOver(tool)
-        tool.OnClick()
-        Sketch(tool, 30, 15, 40, 15, 40, 25, 30, 25)
+        Dim tool = host.Ready(New CytaRen.ETDrawPolyline(), host.PolygonLayer)
+        host.Sketch(tool, 30, 15, 40, 15, 40, 25, 30, 25)
         Assert.Equal(2, host.Polygons.FeatureCount(Nothing))
         Assert.Equal(100, Area(host.Polygons, 2), 6)
     End Sub
@@ -326,15 +239,9 @@ Public Class DrawingTests
                   Sub()
                       ' The buffer action, by the name the tool compares the setting with.
                       SettingsAccess.Settings.Polyline_To_Polygon = StringTable.GetString(9038)
-                      host.StartEditing(host.PolygonLayer)
-                      Dim tool As New CytaRen.ETDrawPolyline()
-                      host.HandOver(tool)
-                      tool.OnClick()
-                      Host.Answer(Of NumericPromptForm)(Sub(f)
-                                                            f.InputTextBox.Text = "2"
-                                                            f.OkButton.PerformClick()
-                                                        End Sub)
-                      Sketch(tool, 10, 50, 30, 50)
+                      Dim tool = host.Ready(New CytaRen.ETDrawPolyline(), host.PolygonLayer)
+                      Host.AnswerNumber("2")
+                      host.Sketch(tool, 10, 50, 30, 50)
                       Assert.Equal(2.0, SettingsAccess.Settings.Buffer_Distance)
                       Assert.Equal(1, host.Polygons.FeatureCount(Nothing))
                       Assert.Equal(20 * 4 + Math.PI * 4, Area(host.Polygons, 1), 0)
@@ -347,12 +254,9 @@ Public Class DrawingTests
                   Sub()
                       Try
                           SettingsAccess.Settings.Pl_PolylineAction = StringTable.GetString(2122)
-                          host.StartEditing(host.LineLayer)
-                          Dim tool As New CytaRen.ETDrawPolylineA()
-                          host.HandOver(tool)
-                          tool.OnClick()
+                          Dim tool = host.Ready(New CytaRen.ETDrawPolylineA(), host.LineLayer)
                           SetAttribute("NAME", "road 2")
-                          Sketch(tool, 10, 10, 10, 30, 30, 30)
+                          host.Sketch(tool, 10, 10, 10, 30, 30, 30)
                           Assert.Equal(1, host.Lines.FeatureCount(Nothing))
                           Dim f As IFeature = host.Lines.GetFeature(1)
                           Assert.Equal(40, CType(f.Shape, IPolyline).Length, 6)
@@ -366,12 +270,9 @@ Public Class DrawingTests
     <Fact>
     Public Sub PointWithAttributesIsAddedAtTheClick()
         Try
-            host.StartEditing(host.PointLayer)
-            Dim tool As New CytaRen.ETDrawPointA()
-            host.HandOver(tool)
-            tool.OnClick()
+            Dim tool = host.Ready(New CytaRen.ETDrawPointA(), host.PointLayer)
             SetAttribute("NAME", "well")
-            Click(tool, 20, 40)
+            host.Click(tool, 20, 40)
             Assert.Equal(1, host.Points.FeatureCount(Nothing))
             Dim f As IFeature = host.Points.GetFeature(1)
             Assert.Equal(20, CType(f.Shape, IPoint).X, 6)
@@ -403,11 +304,8 @@ Public Class DrawingTests
                       SettingsAccess.Settings.rectWidth = 20
                       SettingsAccess.Settings.rectHeight = 10
                       SettingsAccess.Settings.rectAngle = 0
-                      host.StartEditing(host.PolygonLayer)
-                      Dim tool As New CytaRen.ETDrawRectangle()
-                      host.HandOver(tool)
-                      tool.OnClick()
-                      Click(tool, 50, 50)
+                      Dim tool = host.Ready(New CytaRen.ETDrawRectangle(), host.PolygonLayer)
+                      host.Click(tool, 50, 50)
                       Assert.Equal(1, host.Polygons.FeatureCount(Nothing))
                       Dim box As IEnvelope = host.Polygons.GetFeature(1).Shape.Envelope
                       Assert.Equal({40.0, 45.0, 60.0, 55.0}, {box.XMin, box.YMin, box.XMax, box.YMax})
@@ -421,11 +319,8 @@ Public Class DrawingTests
                       SettingsAccess.Settings.regPgSides = 4
                       SettingsAccess.Settings.regPgSize = 10
                       SettingsAccess.Settings.regPgAngle = 45
-                      host.StartEditing(host.PolygonLayer)
-                      Dim tool As New CytaRen.ETDrawRegularPolygon()
-                      host.HandOver(tool)
-                      tool.OnClick()
-                      Click(tool, 50, 50)
+                      Dim tool = host.Ready(New CytaRen.ETDrawRegularPolygon(), host.PolygonLayer)
+                      host.Click(tool, 50, 50)
                       Assert.Equal(1, host.Polygons.FeatureCount(Nothing))
                       Dim shape As IGeometry = host.Polygons.GetFeature(1).Shape
                       Assert.Equal(5, CType(shape, IPointCollection).PointCount)
@@ -436,11 +331,8 @@ Public Class DrawingTests
 
     <Fact>
     Public Sub SplineThroughTheClickedPointsIsAddedOnDoubleClick()
-        host.StartEditing(host.LineLayer)
-        Dim tool As New CytaRen.ETDrawSpline()
-        host.HandOver(tool)
-        tool.OnClick()
-        Sketch(tool, 10, 10, 20, 30, 30, 10, 40, 30)
+        Dim tool = host.Ready(New CytaRen.ETDrawSpline(), host.LineLayer)
+        host.Sketch(tool, 10, 10, 20, 30, 30, 10, 40, 30)
         Assert.Equal(1, host.Lines.FeatureCount(Nothing))
         Dim curve As IPolyline = CType(host.Lines.GetFeature(1).Shape, IPolyline)
         Assert.Equal(10, curve.FromPoint.X, 6)
@@ -453,11 +345,8 @@ Public Class DrawingTests
 
     <Fact>
     Public Sub SplineOnAPolygonLayerIsClosedIntoAPolygon()
-        host.StartEditing(host.PolygonLayer)
-        Dim tool As New CytaRen.ETDrawSpline()
-        host.HandOver(tool)
-        tool.OnClick()
-        Sketch(tool, 10, 10, 20, 30, 30, 10)
+        Dim tool = host.Ready(New CytaRen.ETDrawSpline(), host.PolygonLayer)
+        host.Sketch(tool, 10, 10, 20, 30, 30, 10)
         Assert.Equal(1, host.Polygons.FeatureCount(Nothing))
         Dim shape As IGeometry = host.Polygons.GetFeature(1).Shape
         Assert.Equal(0, CType(shape, IProximityOperator).ReturnDistance(Host.Pt(20, 30)), 3)

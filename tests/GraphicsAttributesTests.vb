@@ -77,10 +77,7 @@ Public Class GraphicsAttributesTests
         AppContext.AppSession.cmb_without.Text = ""
         Dim tool As New CytaRen.ETBufferGraphics()
         host.HandOver(tool)
-        Host.Answer(Of NumericPromptForm)(Sub(f)
-                                              f.InputTextBox.Text = "2"
-                                              f.OkButton.PerformClick()
-                                          End Sub)
+        Host.AnswerNumber("2")
         tool.OnClick()
         Drag(tool, 1, 5, 15, 25, 5)
         Assert.Equal(1, Graphics().Count)
@@ -204,10 +201,7 @@ Public Class GraphicsAttributesTests
         AppContext.AppSession.ET_ListeTypeField.Text = ""
         Dim tool As New CytaRen.ETRandomPntInPgGraphic()
         host.HandOver(tool)
-        Host.Answer(Of NumericPromptForm)(Sub(f)
-                                              f.InputTextBox.Text = "5"
-                                              f.OkButton.PerformClick()
-                                          End Sub)
+        Host.AnswerNumber("5")
         tool.OnClick()
         Drag(tool, 1, 5, 35, 35, 5)
         Assert.Equal(5, Graphics().Count)
@@ -224,10 +218,7 @@ Public Class GraphicsAttributesTests
         AppContext.AppSession.txtDiscriminator.Text = ""
         Dim tool As New CytaRen.ETRandomPntOnPlGraphics()
         host.HandOver(tool)
-        Host.Answer(Of NumericPromptForm)(Sub(f)
-                                              f.InputTextBox.Text = "4"
-                                              f.OkButton.PerformClick()
-                                          End Sub)
+        Host.AnswerNumber("4")
         tool.OnClick()
         Drag(tool, 1, 5, 35, 35, 5)
         Assert.Equal(4, Graphics().Count)
@@ -315,26 +306,11 @@ Public Class GraphicsAttributesTests
         SettingsAccess.Settings.Save()
     End Sub
 
-    Private Shared Function Names(features As FeatureClass) As String()
-        Dim found As New List(Of String)
-        Dim cursor As IFeatureCursor = features.Search(Nothing, False)
-        Dim feature As IFeature = cursor.NextFeature()
-        While feature IsNot Nothing
-            found.Add(CStr(feature.Value(feature.Fields.FindField("NAME"))))
-            feature = cursor.NextFeature()
-        End While
-        found.Sort()
-        Return found.ToArray()
-    End Function
-
     <Fact>
     Public Sub CopyAttributesLoadsTheClickedSourceValuesAndPastesThemOnTheClickedTarget()
         host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 20, 20, 20, 20, 10, 10, 10), "NAME", "park")
         Dim target As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(30, 10, 50, 10), "NAME", "road")
-        host.StartEditing(host.LineLayer)
-        Dim tool As New CytaRen.ETCopyAttributes()
-        host.HandOver(tool)
-        tool.OnClick()
+        Dim tool = host.Ready(New CytaRen.ETCopyAttributes(), host.LineLayer)
         Dim form As AttributeEditorForm = AppContext.ModuleHost
         Try
             form._cmbSource.Text = "Polygons"
@@ -370,7 +346,7 @@ Public Class GraphicsAttributesTests
         Finally
             RestoreSourceLayer(before)
         End Try
-        Assert.Equal({"park"}, Names(host.Lines))
+        Assert.Equal({"park"}, host.Names(host.Lines))
         Assert.Equal(40, CType(host.Lines.GetFeature(1).Shape, IPolyline).Length, 6)
     End Sub
 
@@ -394,7 +370,7 @@ Public Class GraphicsAttributesTests
         Finally
             RestoreSourceLayer(before)
         End Try
-        Assert.Equal({"park"}, Names(host.Lines))
+        Assert.Equal({"park"}, host.Names(host.Lines))
         Assert.Equal(40, CType(host.Lines.GetFeature(1).Shape, IPolyline).Length, 6)
     End Sub
 
@@ -411,12 +387,9 @@ Public Class GraphicsAttributesTests
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 20, 10), "NAME", "road")
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 30, 20, 30), "NAME", "lane")
         CType(host.LineLayer, IFeatureSelection).SelectionSet.Add(1)
-        host.StartEditing(host.LineLayer)
-        Dim tool As New CytaRen.ETCopyShapes()
-        host.HandOver(tool)
-        tool.OnClick()
+        Dim tool = host.Ready(New CytaRen.ETCopyShapes(), host.LineLayer)
         MouseDrag(tool, 15, 10, 25, 15)
-        Assert.Equal({"lane", "road", "road"}, Names(host.Lines))
+        Assert.Equal({"lane", "road", "road"}, host.Names(host.Lines))
         Assert.Equal(10, CType(host.Lines.GetFeature(1).Shape, IPolyline).FromPoint.X, 6)
         Dim copy As IPolyline = CType(host.Lines.GetFeature(3).Shape, IPolyline)
         Assert.Equal(20, copy.FromPoint.X, 6)
@@ -428,10 +401,7 @@ Public Class GraphicsAttributesTests
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 20, 10), "NAME", "road")
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 30, 20, 30), "NAME", "lane")
         CType(host.LineLayer, IFeatureSelection).SelectionSet.Add(1)
-        host.StartEditing(host.LineLayer)
-        Dim tool As New CytaRen.ETMoveShapes()
-        host.HandOver(tool)
-        tool.OnClick()
+        Dim tool = host.Ready(New CytaRen.ETMoveShapes(), host.LineLayer)
         MouseDrag(tool, 15, 10, 25, 15)
         Assert.Equal(2, host.Lines.FeatureCount(Nothing))
         Dim moved As IPolyline = CType(host.Lines.GetFeature(1).Shape, IPolyline)
@@ -465,7 +435,7 @@ Public Class GraphicsAttributesTests
         Next
         corners.Sort()
         Assert.Equal({"10,10", "10,15", "20,10", "20,15", "30,10", "30,15"}, corners.ToArray())
-        Assert.All(Names(host.Polygons), Sub(n) Assert.Equal("lot", n))
+        Assert.All(host.Names(host.Polygons), Sub(n) Assert.Equal("lot", n))
     End Sub
 
     <Fact>

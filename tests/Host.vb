@@ -119,6 +119,59 @@ Friend Class Host
         Next
     End Sub
 
+    ''' <summary>The features of the class, in the order its cursor gives them.</summary>
+    Friend Shared Function Features(fc As IFeatureClass) As List(Of IFeature)
+        Dim all As New List(Of IFeature)
+        Dim cursor As IFeatureCursor = fc.Search(Nothing, False)
+        Dim f As IFeature = cursor.NextFeature()
+        While f IsNot Nothing
+            all.Add(f)
+            f = cursor.NextFeature()
+        End While
+        Return all
+    End Function
+
+    ''' <summary>The lengths of the features of the class, rounded to 6 places, shortest first.</summary>
+    Friend Shared Function Lengths(fc As IFeatureClass) As Double()
+        Return Features(fc).Select(Function(f) Math.Round(CType(f.Shape, ICurve).Length, 6)).OrderBy(Function(l) l).ToArray()
+    End Function
+
+    ''' <summary>The NAME values of the features of the class, sorted.</summary>
+    Friend Shared Function Names(fc As IFeatureClass) As String()
+        Return Features(fc).Select(Function(f) CStr(f.Value(f.Fields.FindField("NAME")))).OrderBy(Function(n) n, StringComparer.Ordinal).ToArray()
+    End Function
+
+    ''' <summary>Makes the layer the edit target, hands the tool over and clicks it on the bar, as a user does first.</summary>
+    Friend Function Ready(Of T As ESRI.ArcGIS.ADF.BaseClasses.BaseTool)(tool As T, layer As FeatureLayer) As T
+        If Editor.EditState = esriEditState.esriStateEditing Then Editor.CurrentLayer = layer Else StartEditing(layer)
+        HandOver(tool)
+        tool.OnClick()
+        Return tool
+    End Function
+
+    ''' <summary>A click as ArcMap passes it: the move that brings the cursor there, press and release.</summary>
+    Friend Shared Sub Click(tool As ESRI.ArcGIS.ADF.BaseClasses.BaseTool, x As Double, y As Double, Optional button As Integer = 1)
+        tool.OnMouseMove(0, 0, Px(x), Py(y))
+        tool.OnMouseDown(button, 0, Px(x), Py(y))
+        tool.OnMouseUp(button, 0, Px(x), Py(y))
+    End Sub
+
+    ''' <summary>Clicks each point, the last one as the first half of a double-click.</summary>
+    Friend Shared Sub Sketch(tool As ESRI.ArcGIS.ADF.BaseClasses.BaseTool, ParamArray xy As Double())
+        For i As Integer = 0 To xy.Length - 1 Step 2
+            Click(tool, xy(i), xy(i + 1))
+        Next
+        tool.OnDblClick()
+    End Sub
+
+    ''' <summary>Clicks the command as ArcMap does once OnCreate has passed; returns the message boxes shown.</summary>
+    Friend Function Click(command As ESRI.ArcGIS.ADF.BaseClasses.BaseCommand) As Integer
+        HandOver(command)
+        Dim shown = MessageBoxes.Watch()
+        command.OnClick()
+        Return shown()
+    End Function
+
     ''' <summary>
     ''' Answers the next modal window of type T as a user would: once it shows, the action fills its boxes and
     ''' presses its button.
@@ -139,6 +192,23 @@ Friend Class Host
                                    Next
                                End Sub
         timer.Start()
+    End Sub
+
+    ''' <summary>Answers the next numeric prompt with the value, as a user types it and presses OK.</summary>
+    Friend Shared Sub AnswerNumber(value As String)
+        Answer(Of CogoTools.NumericPromptForm)(Sub(f)
+                                                   f.InputTextBox.Text = value
+                                                   f.OkButton.PerformClick()
+                                               End Sub)
+    End Sub
+
+    ''' <summary>Answers the next two-value prompt with the two values, as a user types them and presses OK.</summary>
+    Friend Shared Sub AnswerTwo(first As String, second As String)
+        Answer(Of CogoTools.InputDialog2)(Sub(f)
+                                              f.FirstInput.Text = first
+                                              f.SecondInput.Text = second
+                                              f.OkButton.PerformClick()
+                                          End Sub)
     End Sub
 End Class
 

@@ -13,10 +13,7 @@ Public Class PromptTests
 
     <Fact>
     Public Sub NumericPromptGivesTheTypedNumberOrTheDefaultWhenClosed()
-        Host.Answer(Of NumericPromptForm)(Sub(f)
-                                              f.InputTextBox.Text = "12.5"
-                                              f.OkButton.PerformClick()
-                                          End Sub)
+        Host.AnswerNumber("12.5")
         Assert.Equal(12.5, New NumericPromptForm().getModalResult("Distance", "3", "", False, Nothing))
         Host.Answer(Of NumericPromptForm)(Sub(f) f.Close())
         Assert.Equal(3.0, New NumericPromptForm().getModalResult("Distance", "3", "", False, Nothing))
@@ -44,11 +41,7 @@ Public Class PromptTests
 
     <Fact>
     Public Sub TwoValueDialogGivesBothValuesOrNothingWhenCancelled()
-        Host.Answer(Of InputDialog2)(Sub(f)
-                                         f.FirstInput.Text = "3"
-                                         f.SecondInput.Text = "2.5"
-                                         f.OkButton.PerformClick()
-                                     End Sub)
+        Host.AnswerTwo("3", "2.5")
         Assert.Equal({"3", "2.5"}, Split(New InputDialog2().getModalResult("Densify", "1", "1", "", ""), "/"))
         Host.Answer(Of InputDialog2)(Sub(f) f.CancelInputButton.PerformClick())
         Assert.Equal("", New InputDialog2().getModalResult("Densify", "1", "1", "", ""))

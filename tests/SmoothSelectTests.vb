@@ -291,11 +291,7 @@ Public Class SmoothSelectTests
             host.StartEditing(host.LineLayer)
             Dim tool As New CytaRen.ETDensify()
             host.HandOver(tool)
-            Host.Answer(Of InputDialog2)(Sub(f)
-                                             f.FirstInput.Text = "2"
-                                             f.SecondInput.Text = "0.1"
-                                             f.OkButton.PerformClick()
-                                         End Sub)
+            Host.AnswerTwo("2", "0.1")
             Assert.Equal(0, PressS(tool))
             Assert.Equal(2.0, SettingsAccess.Settings.DenTol1)
             Assert.Equal(0.1, SettingsAccess.Settings.DenTol2)
@@ -323,22 +319,14 @@ Public Class SmoothSelectTests
             host.StartEditing(host.PolygonLayer)
             Dim tool As New CytaRen.ETDensify()
             host.HandOver(tool)
-            Host.Answer(Of InputDialog2)(Sub(f)
-                                             f.FirstInput.Text = "5"
-                                             f.SecondInput.Text = "0"
-                                             f.OkButton.PerformClick()
-                                         End Sub)
+            Host.AnswerTwo("5", "0")
             Assert.Equal(0, DragBox(tool, 5, 25, 25, 5))
             ' Each 10-unit side in two: 8 vertices and the closing one.
             Assert.Equal(9, Vertices(oid, host.Polygons).Count)
             Assert.Equal(5.0, SettingsAccess.Settings.DenTol1)
             Assert.Equal(0.0, SettingsAccess.Settings.DenTol2)
             ' A first tolerance of 0 is refused with a message, and the shape stays.
-            Host.Answer(Of InputDialog2)(Sub(f)
-                                             f.FirstInput.Text = "0"
-                                             f.SecondInput.Text = "1"
-                                             f.OkButton.PerformClick()
-                                         End Sub)
+            Host.AnswerTwo("0", "1")
             Assert.Equal(1, DragBox(tool, 5, 25, 25, 5))
             Assert.Equal(9, Vertices(oid, host.Polygons).Count)
             Assert.Equal(5.0, SettingsAccess.Settings.DenTol1)
@@ -359,11 +347,7 @@ Public Class SmoothSelectTests
             host.StartEditing(host.LineLayer)
             Dim tool As New CytaRen.ETDensifyByAngle()
             host.HandOver(tool)
-            Host.Answer(Of InputDialog2)(Sub(f)
-                                             f.FirstInput.Text = "2.5"
-                                             f.SecondInput.Text = "0.5"
-                                             f.OkButton.PerformClick()
-                                         End Sub)
+            Host.AnswerTwo("2.5", "0.5")
             Assert.Equal(0, PressS(tool))
             Assert.Equal(2.5, SettingsAccess.Settings.DenATol1)
             Assert.Equal(0.5, SettingsAccess.Settings.DenATol2)
@@ -388,11 +372,7 @@ Public Class SmoothSelectTests
             host.StartEditing(host.LineLayer)
             Dim command As New CytaRen.ETDensifyCommand()
             host.HandOver(command)
-            Host.Answer(Of InputDialog2)(Sub(f)
-                                             f.FirstInput.Text = "2"
-                                             f.SecondInput.Text = "0.5"
-                                             f.OkButton.PerformClick()
-                                         End Sub)
+            Host.AnswerTwo("2", "0.5")
             Assert.Equal(0, Messages(AddressOf command.OnClick))
             Assert.Equal(6, Vertices(oid).Count)
             Assert.Equal(2, Vertices(other).Count)
@@ -412,10 +392,7 @@ Public Class SmoothSelectTests
             host.StartEditing(host.LineLayer)
             Dim tool As New CytaRen.ETGeneralize()
             host.HandOver(tool)
-            Host.Answer(Of NumericPromptForm)(Sub(f)
-                                                  f.InputTextBox.Text = "1"
-                                                  f.OkButton.PerformClick()
-                                              End Sub)
+            Host.AnswerNumber("1")
             Assert.Equal(0, PressS(tool))
             Assert.Equal(1.0, SettingsAccess.Settings.GenTol)
             Assert.Equal(0, DragBox(tool, 5, 20, 35, 5))
@@ -438,10 +415,7 @@ Public Class SmoothSelectTests
             host.StartEditing(host.LineLayer)
             Dim command As New CytaRen.ETGeneralizeCommand()
             host.HandOver(command)
-            Host.Answer(Of NumericPromptForm)(Sub(f)
-                                                  f.InputTextBox.Text = "6"
-                                                  f.OkButton.PerformClick()
-                                              End Sub)
+            Host.AnswerNumber("6")
             Assert.Equal(0, Messages(AddressOf command.OnClick))
             Assert.Equal(2, Vertices(oid).Count)
             Assert.Equal(6.0, SettingsAccess.Settings.GenTol)

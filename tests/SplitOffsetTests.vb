@@ -32,20 +32,6 @@ Public Class SplitOffsetTests
         End Try
     End Sub
 
-    Private Function Ready(Of T As BaseTool)(tool As T, layer As FeatureLayer) As T
-        If host.Editor.EditState = esriEditState.esriStateEditing Then host.Editor.CurrentLayer = layer Else host.StartEditing(layer)
-        host.HandOver(tool)
-        tool.OnClick()
-        Return tool
-    End Function
-
-    ''' <summary>Clicks the map at (x, y) with the tool.</summary>
-    Private Shared Sub Click(tool As BaseTool, x As Double, y As Double)
-        tool.OnMouseMove(0, 0, Host.Px(x), Host.Py(y))
-        tool.OnMouseDown(1, 0, Host.Px(x), Host.Py(y))
-        tool.OnMouseUp(1, 0, Host.Px(x), Host.Py(y))
-    End Sub
-
     ''' <summary>Presses the button at (x1, y1), moves to (x2, y2) and releases it there.</summary>
     Private Shared Sub Drag(tool As BaseTool, x1 As Double, y1 As Double, x2 As Double, y2 As Double, Optional shift As Integer = 0)
         tool.OnMouseDown(1, shift, Host.Px(x1), Host.Py(y1))
@@ -53,28 +39,9 @@ Public Class SplitOffsetTests
         tool.OnMouseUp(1, shift, Host.Px(x2), Host.Py(y2))
     End Sub
 
-    ''' <summary>Answers the next numeric prompt with the value.</summary>
-    Private Shared Sub Type(value As String)
-        Host.Answer(Of NumericPromptForm)(Sub(f)
-                                              f.InputTextBox.Text = value
-                                              f.OkButton.PerformClick()
-                                          End Sub)
-    End Sub
-
     ''' <summary>The shapes of the class, smallest (by area, else by length) first.</summary>
     Private Shared Function Shapes(fc As IFeatureClass) As List(Of IGeometry)
-        Dim all As New List(Of IGeometry)
-        Dim cursor As IFeatureCursor = fc.Search(Nothing, False)
-        Dim f As IFeature = cursor.NextFeature()
-        While f IsNot Nothing
-            all.Add(f.ShapeCopy)
-            f = cursor.NextFeature()
-        End While
-        Return all.OrderBy(Function(g) If(TypeOf g Is IArea, CType(g, IArea).Area, CType(g, IPolyline).Length)).ToList()
-    End Function
-
-    Private Shared Function Lengths(fc As IFeatureClass) As Double()
-        Return Shapes(fc).Select(Function(g) Math.Round(CType(g, IPolyline).Length, 6)).ToArray()
+        Return Host.Features(fc).Select(Function(f) f.ShapeCopy).OrderBy(Function(g) If(TypeOf g Is IArea, CType(g, IArea).Area, CType(g, IPolyline).Length)).ToList()
     End Function
 
     ''' <summary>The y where each line of the class starts, lowest first.</summary>
@@ -99,52 +66,52 @@ Public Class SplitOffsetTests
     <Fact>
     Public Sub SplitMiddleCutsTheClickedLineInTwo()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 50, 50), "NAME", "road")
-        Click(Ready(New CytaRen.ETSplitMiddle(), host.LineLayer), 20, 50)
-        Assert.Equal({10.0, 30.0}, Lengths(host.Lines))
+        host.Click(host.Ready(New CytaRen.ETSplitMiddle(), host.LineLayer), 20, 50)
+        Assert.Equal({10.0, 30.0}, host.Lengths(host.Lines))
     End Sub
 
     <Fact>
     Public Sub SplitPointRewritesTheClickedLineWhole()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 50, 50), "NAME", "road")
-        Click(Ready(New CytaRen.ETSplitPoint(), host.LineLayer), 20, 50)
-        Assert.Equal({40.0}, Lengths(host.Lines))
+        host.Click(host.Ready(New CytaRen.ETSplitPoint(), host.LineLayer), 20, 50)
+        Assert.Equal({40.0}, host.Lengths(host.Lines))
     End Sub
 
     <Fact>
     Public Sub SplitVertexCutsTheClickedLineInTwo()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 30, 50, 30, 70), "NAME", "road")
-        Click(Ready(New CytaRen.ETSplitVertex(), host.LineLayer), 20, 50)
-        Assert.Equal({10.0, 30.0}, Lengths(host.Lines))
+        host.Click(host.Ready(New CytaRen.ETSplitVertex(), host.LineLayer), 20, 50)
+        Assert.Equal({10.0, 30.0}, host.Lengths(host.Lines))
     End Sub
 
     <Fact>
     Public Sub SplitAllVerticesCutsTheOneLineUnderTheClick()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 30, 50, 30, 70), "NAME", "road")
-        Click(Ready(New CytaRen.ETSplitAllVertices(), host.LineLayer), 30, 60)
-        Assert.Equal({10.0, 30.0}, Lengths(host.Lines))
+        host.Click(host.Ready(New CytaRen.ETSplitAllVertices(), host.LineLayer), 30, 60)
+        Assert.Equal({10.0, 30.0}, host.Lengths(host.Lines))
     End Sub
 
     <Fact>
     Public Sub SplitDistanceCutsAfterADistanceIsTypedAndRefusesNone()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 50, 50), "NAME", "road")
-        Dim tool = Ready(New CytaRen.ETSplitDistance(), host.LineLayer)
+        Dim tool = host.Ready(New CytaRen.ETSplitDistance(), host.LineLayer)
         For Each typed As String In {"0", "5"}
             Host.Answer(Of InputDialog)(Sub(f)
                                             f.InputTextBox.Text = typed
                                             f.OkButton.PerformClick()
                                         End Sub)
             Dim shown = MessageBoxes.Watch()
-            Click(tool, 40, 50)
+            host.Click(tool, 40, 50)
             Assert.Equal(If(typed = "0", 1, 0), shown())
         Next
-        Assert.Equal({10.0, 30.0}, Lengths(host.Lines))
+        Assert.Equal({10.0, 30.0}, host.Lengths(host.Lines))
     End Sub
 
     <Fact>
     Public Sub SplitPolygonByAreaCutsOffTheAskedAreaAgainAfterTheToolWasLeft()
         host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 30, 30, 30, 30, 10, 10, 10), "NAME", "lot")
         Dim neighbour As Integer = host.Polygons.AddFeature(Host.Shape(Of Polygon)(30, 10, 30, 30, 50, 30, 50, 10, 30, 10), "NAME", "next")
-        Dim tool = Ready(New CytaRen.ETSplitPolygonByArea(), host.PolygonLayer)
+        Dim tool = host.Ready(New CytaRen.ETSplitPolygonByArea(), host.PolygonLayer)
         Dim shown = MessageBoxes.Watch()
         Try
             ' 100 cut off the bottom of the lot, then (a new form, started from the left) 60 off the rest.
@@ -152,7 +119,7 @@ Public Class SplitOffsetTests
             For Each wanted As String In {"100", "60"}
                 AppContext.CurrentForm.RequiredTextBox.Text = wanted
                 AppContext.CurrentForm.PrecisionTextBox.Text = "0.5"
-                Click(tool, 20, 25)
+                host.Click(tool, 20, 25)
                 Assert.True(tool.Deactivate())
                 tool.OnClick()
             Next
@@ -176,7 +143,7 @@ Public Class SplitOffsetTests
     <Fact>
     Public Sub OffsetSingleCopiesTheLineToTheDraggedSideOrMovesItWithShift()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 50, 50), "NAME", "road")
-        Dim tool = Ready(New CytaRen.ETOffsetSingle(), host.LineLayer)
+        Dim tool = host.Ready(New CytaRen.ETOffsetSingle(), host.LineLayer)
         KeepingSettings(Sub()
                             SettingsAccess.Settings.OffDist = 5
                             Drag(tool, 30, 50, 30, 40)
@@ -184,17 +151,17 @@ Public Class SplitOffsetTests
                             Drag(tool, 30, 45, 30, 42, shift:=1)
                         End Sub)
         Assert.Equal({40.0, 50.0}, Heights(host.Lines))
-        Assert.Equal({40.0, 40.0}, Lengths(host.Lines))
+        Assert.Equal({40.0, 40.0}, host.Lengths(host.Lines))
     End Sub
 
     <Fact>
     Public Sub OffsetDoubleReplacesEachBoxedLineByACopyOnEachSideAtTheAskedDistance()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 50, 50), "NAME", "road")
-        Dim tool = Ready(New CytaRen.ETOffsetDouble(), host.LineLayer)
+        Dim tool = host.Ready(New CytaRen.ETOffsetDouble(), host.LineLayer)
         KeepingSettings(Sub()
                             SettingsAccess.Settings.OffDist = 1
                             SettingsAccess.Settings.OffParEach = True
-                            Type("5")
+                            Host.AnswerNumber("5")
                             host.Map.Display.RecordDrag(Host.Px(20), Host.Py(60), Host.Px(40), Host.Py(40))
                             tool.OnMouseDown(1, 0, Host.Px(20), Host.Py(60))
                             Assert.Equal(5.0, SettingsAccess.Settings.OffDist)
@@ -205,11 +172,11 @@ Public Class SplitOffsetTests
     <Fact>
     Public Sub OffsetMultiAddsTheAskedNumberOfCopiesToTheDraggedSide()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 50, 50), "NAME", "road")
-        Dim tool = Ready(New CytaRen.ETOffsetMulti(), host.LineLayer)
+        Dim tool = host.Ready(New CytaRen.ETOffsetMulti(), host.LineLayer)
         KeepingSettings(Sub()
                             SettingsAccess.Settings.OffDist = 5
                             SettingsAccess.Settings.OffCopies = 0
-                            Type("3")
+                            Host.AnswerNumber("3")
                             Drag(tool, 30, 50, 30, 60)
                             Assert.Equal(3S, SettingsAccess.Settings.OffCopies)
                         End Sub)
@@ -221,10 +188,10 @@ Public Class SplitOffsetTests
     <Fact>
     Public Sub ChamferAllCutsEveryCornerOfTheClickedLine()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 30, 10, 10, 30, 10, 30, 30))
-        Dim tool = Ready(New CytaRen.ETChamferAll(), host.LineLayer)
+        Dim tool = host.Ready(New CytaRen.ETChamferAll(), host.LineLayer)
         KeepingSettings(Sub()
                             SettingsAccess.Settings.Chamfer = 2
-                            Click(tool, 20, 10)
+                            host.Click(tool, 20, 10)
                         End Sub)
         Assert.Equal({"10 30", "10 12", "12 10", "28 10", "30 12", "30 30"}, Vertices(host.Lines))
     End Sub
@@ -232,10 +199,10 @@ Public Class SplitOffsetTests
     <Fact>
     Public Sub ChamferSingleCutsTheCornerNearestTheClick()
         host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 30, 30, 30, 30, 10, 10, 10))
-        Dim tool = Ready(New CytaRen.ETChamferSingle(), host.PolygonLayer)
+        Dim tool = host.Ready(New CytaRen.ETChamferSingle(), host.PolygonLayer)
         KeepingSettings(Sub()
                             SettingsAccess.Settings.Chamfer = 2
-                            Click(tool, 29.9, 29.9)
+                            host.Click(tool, 29.9, 29.9)
                         End Sub)
         Assert.Equal({"10 10", "10 30", "28 30", "30 28", "30 10", "10 10"}, Vertices(host.Polygons))
     End Sub
@@ -243,10 +210,10 @@ Public Class SplitOffsetTests
     <Fact>
     Public Sub FilletAllRoundsEveryCornerOfTheClickedPolygon()
         host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 30, 30, 30, 30, 10, 10, 10))
-        Dim tool = Ready(New CytaRen.ETFilletAll(), host.PolygonLayer)
+        Dim tool = host.Ready(New CytaRen.ETFilletAll(), host.PolygonLayer)
         KeepingSettings(Sub()
                             SettingsAccess.Settings.Fillet = 2
-                            Click(tool, 20, 10)
+                            host.Click(tool, 20, 10)
                         End Sub)
         Assert.Equal(4, Arcs(host.Polygons).Count)
         Assert.Equal(400 - 4 * (4 - Math.PI), CType(Shapes(host.Polygons).Single(), IArea).Area, 6)
@@ -255,10 +222,10 @@ Public Class SplitOffsetTests
     <Fact>
     Public Sub FilletSingleRoundsTheCornerNearestTheClickTangentToBothLegs()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 30, 10, 10, 30, 10, 30, 30))
-        Dim tool = Ready(New CytaRen.ETFilletSingle(), host.LineLayer)
+        Dim tool = host.Ready(New CytaRen.ETFilletSingle(), host.LineLayer)
         KeepingSettings(Sub()
                             SettingsAccess.Settings.Fillet = 2
-                            Click(tool, 10.1, 10.1)
+                            host.Click(tool, 10.1, 10.1)
                         End Sub)
         Dim arc As ICircularArc = Arcs(host.Lines).Single()
         Assert.Equal("12 12", arc.CenterPoint.X & " " & arc.CenterPoint.Y)
@@ -268,7 +235,7 @@ Public Class SplitOffsetTests
     <Fact>
     Public Sub SquareCornersSquaresTheNearRightAnglesOfTheClickedPolygon()
         host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 30, 31, 30, 30, 10, 10, 10))
-        Click(Ready(New CytaRen.ETSquarePgCorners(), host.PolygonLayer), 20, 10)
+        host.Click(host.Ready(New CytaRen.ETSquarePgCorners(), host.PolygonLayer), 20, 10)
         Dim ring As ISegmentCollection = CType(Shapes(host.Polygons).Single(), ISegmentCollection)
         For i As Integer = 0 To ring.SegmentCount - 1
             Dim a As ILine = CType(ring.Segment(i), ILine)
@@ -296,15 +263,15 @@ Public Class SplitOffsetTests
                 keys.Add(Tuple.Create(Of BaseTool, Integer, String, Func(Of Double))(New CytaRen.ETFilletSingle(), Asc("S"), "2.75", Function() s.Fillet))
                 keys.Add(Tuple.Create(Of BaseTool, Integer, String, Func(Of Double))(New CytaRen.ETSquarePgCorners(), Asc("S"), "30", Function() s.AngleTolerance))
                 For Each k In keys
-                    Dim tool = Ready(k.Item1, host.LineLayer)
-                    Type(k.Item3)
+                    Dim tool = host.Ready(k.Item1, host.LineLayer)
+                    Host.AnswerNumber(k.Item3)
                     tool.OnKeyUp(k.Item2, 0)
                     tool.Deactivate()
                     Assert.Equal(CDbl(k.Item3), k.Item4.Invoke())
                 Next
                 ' An angle tolerance past 45 is stored as 15.
-                Type("60")
-                Ready(New CytaRen.ETSquarePgCorners(), host.LineLayer).OnKeyUp(Asc("S"), 0)
+                Host.AnswerNumber("60")
+                host.Ready(New CytaRen.ETSquarePgCorners(), host.LineLayer).OnKeyUp(Asc("S"), 0)
                 Assert.Equal(15.0, s.AngleTolerance)
             End Sub)
     End Sub
@@ -320,16 +287,16 @@ Public Class SplitOffsetTests
                 s.Chamfer = 0 : s.Fillet = 0 : s.AngleTolerance = 0
                 s.OffDist = 5 : s.OffCopies = 2 : s.OffParEach = False
                 s.OffMit = False : s.OffBev = False : s.OffRound = False
-                Click(Ready(New CytaRen.ETChamferAll(), host.LineLayer), 20, 10)
-                Click(Ready(New CytaRen.ETChamferSingle(), host.LineLayer), 10, 10)
-                Click(Ready(New CytaRen.ETFilletAll(), host.LineLayer), 20, 10)
-                Click(Ready(New CytaRen.ETFilletSingle(), host.LineLayer), 10, 10)
-                Drag(Ready(New CytaRen.ETOffsetSingle(), host.LineLayer), 20, 10, 20, 5)
-                Drag(Ready(New CytaRen.ETOffsetMulti(), host.LineLayer), 20, 10, 20, 5)
-                Dim tool = Ready(New CytaRen.ETOffsetDouble(), host.LineLayer)
+                host.Click(host.Ready(New CytaRen.ETChamferAll(), host.LineLayer), 20, 10)
+                host.Click(host.Ready(New CytaRen.ETChamferSingle(), host.LineLayer), 10, 10)
+                host.Click(host.Ready(New CytaRen.ETFilletAll(), host.LineLayer), 20, 10)
+                host.Click(host.Ready(New CytaRen.ETFilletSingle(), host.LineLayer), 10, 10)
+                Drag(host.Ready(New CytaRen.ETOffsetSingle(), host.LineLayer), 20, 10, 20, 5)
+                Drag(host.Ready(New CytaRen.ETOffsetMulti(), host.LineLayer), 20, 10, 20, 5)
+                Dim tool = host.Ready(New CytaRen.ETOffsetDouble(), host.LineLayer)
                 host.Map.Display.RecordDrag(Host.Px(5), Host.Py(35), Host.Px(35), Host.Py(5))
                 tool.OnMouseDown(1, 0, Host.Px(5), Host.Py(35))
-                Click(Ready(New CytaRen.ETSquarePgCorners(), host.PolygonLayer), 20, 10)
+                host.Click(host.Ready(New CytaRen.ETSquarePgCorners(), host.PolygonLayer), 20, 10)
             End Sub)
         Assert.Equal(8, shown())
         Assert.Equal({"10 30", "10 10", "30 10", "30 30"}, Vertices(host.Lines))
