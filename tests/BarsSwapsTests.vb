@@ -98,20 +98,17 @@ Public Class BarsSwapsTests
     <Fact>
     Public Sub SettingsPanelOpensTheSettingsOnTheSavedTabAndIsNotHostedWhileTheCheckRefuses()
         Assert.Equal(0, New CytaRen.ETOpenSettingsDialog().hWnd)
-        Dim before As Integer = SettingsAccess.Settings.CurTab
         Dim shownTab As Integer = -1
-        Try
-            SettingsAccess.Settings.CurTab = 2
-            Host.Answer(Of SettingsForm)(Sub(f)
-                                             shownTab = f.TabSettings.SelectedIndex
-                                             f.CmdCancel.PerformClick()
-                                         End Sub)
-            Dim runPanel As Control = AppContext.CommandForm.ToolPanel.Controls(0)
-            GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(runPanel, {EventArgs.Empty})
-            Assert.Equal(2, shownTab)
-        Finally
-            SettingsAccess.Settings.CurTab = before
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"CurTab"},
+                       Sub()
+                           SettingsAccess.Settings.CurTab = 2
+                           Host.Answer(Of SettingsForm)(Sub(f)
+                                                            shownTab = f.TabSettings.SelectedIndex
+                                                            f.CmdCancel.PerformClick()
+                                                        End Sub)
+                           Dim runPanel As Control = AppContext.CommandForm.ToolPanel.Controls(0)
+                           GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(runPanel, {EventArgs.Empty})
+                           Assert.Equal(2, shownTab)
+                       End Sub)
     End Sub
 End Class

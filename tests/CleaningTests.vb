@@ -113,52 +113,43 @@ Public Class CleaningTests
 
     <Fact>
     Public Sub CleanDanglesNodesTheLinesAndDeletesDanglesShorterThanTheTolerance()
-        Dim before As Double = SettingsAccess.Settings.DangleTol
-        Try
-            SettingsAccess.Settings.DangleTol = 5
-            host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 90, 50))
-            host.Lines.AddFeature(Host.Shape(Of Polyline)(30, 48, 30, 53))
-            host.StartEditing(host.LineLayer)
-            Assert.Equal(0, Drag(New CytaRen.ETCleanDangles(), 5, 95, 95, 5))
-            Assert.Equal({20.0, 60.0}, host.Lengths(host.Lines))
-        Finally
-            SettingsAccess.Settings.DangleTol = before
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"DangleTol"},
+                       Sub()
+                           SettingsAccess.Settings.DangleTol = 5
+                           host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 90, 50))
+                           host.Lines.AddFeature(Host.Shape(Of Polyline)(30, 48, 30, 53))
+                           host.StartEditing(host.LineLayer)
+                           Assert.Equal(0, Drag(New CytaRen.ETCleanDangles(), 5, 95, 95, 5))
+                           Assert.Equal({20.0, 60.0}, host.Lengths(host.Lines))
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub CleanPseudoMergesLinesMeetingTwoAtANodeWhenTheirFieldValuesAgree()
-        Dim before As String = SettingsAccess.Settings.PseudoField
-        Try
-            SettingsAccess.Settings.PseudoField = "NAME"
-            host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 30, 50), "NAME", "a")
-            host.Lines.AddFeature(Host.Shape(Of Polyline)(30, 50, 60, 50), "NAME", "a")
-            host.Lines.AddFeature(Host.Shape(Of Polyline)(60, 50, 60, 80), "NAME", "b")
-            host.StartEditing(host.LineLayer)
-            Assert.Equal(0, Drag(New CytaRen.ETCleanPseudo(), 5, 95, 95, 5))
-            Assert.Equal({"10 50, 30 50, 60 50", "60 50, 60 80"}, Shapes(host.Lines))
-        Finally
-            SettingsAccess.Settings.PseudoField = before
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"PseudoField"},
+                       Sub()
+                           SettingsAccess.Settings.PseudoField = "NAME"
+                           host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 30, 50), "NAME", "a")
+                           host.Lines.AddFeature(Host.Shape(Of Polyline)(30, 50, 60, 50), "NAME", "a")
+                           host.Lines.AddFeature(Host.Shape(Of Polyline)(60, 50, 60, 80), "NAME", "b")
+                           host.StartEditing(host.LineLayer)
+                           Assert.Equal(0, Drag(New CytaRen.ETCleanPseudo(), 5, 95, 95, 5))
+                           Assert.Equal({"10 50, 30 50, 60 50", "60 50, 60 80"}, Shapes(host.Lines))
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub CleanPseudoMergesTwoLinesClosingARingIntoOneClosedLine()
-        Dim before As String = SettingsAccess.Settings.PseudoField
-        Try
-            SettingsAccess.Settings.PseudoField = "None"
-            host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 50, 10, 50, 50))
-            host.Lines.AddFeature(Host.Shape(Of Polyline)(50, 50, 10, 50, 10, 10))
-            host.StartEditing(host.LineLayer)
-            Assert.Equal(0, Drag(New CytaRen.ETCleanPseudo(), 5, 95, 95, 5))
-            Assert.Equal({160.0}, host.Lengths(host.Lines))
-            Assert.True(CType(host.Lines.GetFeature(1).Shape, IPolyline).IsClosed)
-        Finally
-            SettingsAccess.Settings.PseudoField = before
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"PseudoField"},
+                       Sub()
+                           SettingsAccess.Settings.PseudoField = "None"
+                           host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 50, 10, 50, 50))
+                           host.Lines.AddFeature(Host.Shape(Of Polyline)(50, 50, 10, 50, 10, 10))
+                           host.StartEditing(host.LineLayer)
+                           Assert.Equal(0, Drag(New CytaRen.ETCleanPseudo(), 5, 95, 95, 5))
+                           Assert.Equal({160.0}, host.Lengths(host.Lines))
+                           Assert.True(CType(host.Lines.GetFeature(1).Shape, IPolyline).IsClosed)
+                       End Sub)
     End Sub
 
     <Fact>
@@ -174,43 +165,36 @@ Public Class CleaningTests
 
     <Fact>
     Public Sub SettingKeysStoreWhatTheUserAnswersANegativeDangleToleranceAsZero()
-        Dim dangle As Double = SettingsAccess.Settings.DangleTol
-        Dim pseudo As String = SettingsAccess.Settings.PseudoField
-        Dim gaps As String = SettingsAccess.Settings.Gaps_Method
-        Try
-            Dim dangles As New CytaRen.ETCleanDangles()
-            host.HandOver(dangles)
-            dangles.OnClick()
-            dangles.OnMouseMove(0, 0, Host.Px(50), Host.Py(50))
-            Host.AnswerNumber("-3")
-            dangles.OnKeyUp(Asc("A"), 0)
-            Assert.Equal(0.0, SettingsAccess.Settings.DangleTol)
+        Host.Restoring({"DangleTol", "PseudoField", "Gaps_Method"},
+                       Sub()
+                           Dim dangles As New CytaRen.ETCleanDangles()
+                           host.HandOver(dangles)
+                           dangles.OnClick()
+                           dangles.OnMouseMove(0, 0, Host.Px(50), Host.Py(50))
+                           Host.AnswerNumber("-3")
+                           dangles.OnKeyUp(Asc("A"), 0)
+                           Assert.Equal(0.0, SettingsAccess.Settings.DangleTol)
 
-            Dim cleanPseudo As New CytaRen.ETCleanPseudo()
-            host.HandOver(cleanPseudo)
-            cleanPseudo.OnClick()
-            Host.Answer(Of ComboPromptForm)(Sub(f)
-                                                f.ChoiceCombo.Text = "NAME"
-                                                f.OkButton.PerformClick()
-                                            End Sub)
-            cleanPseudo.OnKeyUp(Asc("S"), 0)
-            Assert.Equal("NAME", SettingsAccess.Settings.PseudoField)
+                           Dim cleanPseudo As New CytaRen.ETCleanPseudo()
+                           host.HandOver(cleanPseudo)
+                           cleanPseudo.OnClick()
+                           Host.Answer(Of ComboPromptForm)(Sub(f)
+                                                               f.ChoiceCombo.Text = "NAME"
+                                                               f.OkButton.PerformClick()
+                                                           End Sub)
+                           cleanPseudo.OnKeyUp(Asc("S"), 0)
+                           Assert.Equal("NAME", SettingsAccess.Settings.PseudoField)
 
-            Dim fill As New CytaRen.ETFillGaps()
-            host.HandOver(fill)
-            fill.OnClick()
-            Host.Answer(Of ComboPromptOptionsForm)(Sub(f)
-                                                       f.ChoiceCombo.Text = "Merge"
-                                                       f.OkButton.PerformClick()
-                                                   End Sub)
-            fill.OnKeyUp(Asc("A"), 0)
-            Assert.Equal("Merge", SettingsAccess.Settings.Gaps_Method)
-        Finally
-            SettingsAccess.Settings.DangleTol = dangle
-            SettingsAccess.Settings.PseudoField = pseudo
-            SettingsAccess.Settings.Gaps_Method = gaps
-            SettingsAccess.Settings.Save()
-        End Try
+                           Dim fill As New CytaRen.ETFillGaps()
+                           host.HandOver(fill)
+                           fill.OnClick()
+                           Host.Answer(Of ComboPromptOptionsForm)(Sub(f)
+                                                                      f.ChoiceCombo.Text = "Merge"
+                                                                      f.OkButton.PerformClick()
+                                                                  End Sub)
+                           fill.OnKeyUp(Asc("A"), 0)
+                           Assert.Equal("Merge", SettingsAccess.Settings.Gaps_Method)
+                       End Sub)
     End Sub
 
     <Fact>
@@ -389,20 +373,17 @@ Public Class CleaningTests
 
     <Fact>
     Public Sub DrawVerticesAsksForTheLayerAndMarksItsVertices()
-        Dim before As String = SettingsAccess.Settings.VerticesLayer
-        Try
-            SettingsAccess.Settings.VerticesLayer = "No such layer"
-            host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 50, 10, 50, 50))
-            Host.Answer(Of ComboPromptWithFlagsForm)(Sub(f)
-                                                         f.ChoiceCombo.Text = "Lines"
-                                                         f.OkButton.PerformClick()
-                                                     End Sub)
-            Assert.Equal({"10 10", "50 10", "50 50"}, Overlay(New CytaRen.ETDrawVertices(), host.PolygonLayer))
-            Assert.Equal("Lines", SettingsAccess.Settings.VerticesLayer)
-        Finally
-            SettingsAccess.Settings.VerticesLayer = before
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"VerticesLayer"},
+                       Sub()
+                           SettingsAccess.Settings.VerticesLayer = "No such layer"
+                           host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 50, 10, 50, 50))
+                           Host.Answer(Of ComboPromptWithFlagsForm)(Sub(f)
+                                                                        f.ChoiceCombo.Text = "Lines"
+                                                                        f.OkButton.PerformClick()
+                                                                    End Sub)
+                           Assert.Equal({"10 10", "50 10", "50 50"}, Overlay(New CytaRen.ETDrawVertices(), host.PolygonLayer))
+                           Assert.Equal("Lines", SettingsAccess.Settings.VerticesLayer)
+                       End Sub)
     End Sub
 
     <Fact>

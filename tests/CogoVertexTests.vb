@@ -253,19 +253,16 @@ Public Class CogoVertexTests
 
     <Fact>
     Public Sub ExtendWithTheSplitActionAlsoSplitsTheLineReached()
-        Dim saved As String = SettingsAccess.Settings.Extend_Action
-        Try
-            SettingsAccess.Settings.Extend_Action = StringTable.GetString(86724)
-            host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 30, 50))
-            host.Lines.AddFeature(Host.Shape(Of Polyline)(60, 20, 60, 80))
-            Dim tool = host.Ready(New CytaRen.ETExtendPolyline(), host.LineLayer)
-            tool.OnMouseDown(1, 0, Host.Px(30), Host.Py(50))
-            tool.OnMouseUp(1, 0, Host.Px(70), Host.Py(50))
-            Assert.Equal({"10 50, 60 50 ", "60 20, 60 50 ", "60 50, 60 80 "}, AllLines())
-        Finally
-            SettingsAccess.Settings.Extend_Action = saved
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"Extend_Action"},
+                       Sub()
+                           SettingsAccess.Settings.Extend_Action = StringTable.GetString(86724)
+                           host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 30, 50))
+                           host.Lines.AddFeature(Host.Shape(Of Polyline)(60, 20, 60, 80))
+                           Dim tool = host.Ready(New CytaRen.ETExtendPolyline(), host.LineLayer)
+                           tool.OnMouseDown(1, 0, Host.Px(30), Host.Py(50))
+                           tool.OnMouseUp(1, 0, Host.Px(70), Host.Py(50))
+                           Assert.Equal({"10 50, 60 50 ", "60 20, 60 50 ", "60 50, 60 80 "}, AllLines())
+                       End Sub)
     End Sub
 
     <Fact>
@@ -278,21 +275,18 @@ Public Class CogoVertexTests
 
     <Fact>
     Public Sub ReshapePolygonTakesANeighboursAreaOnlyWithPriority()
-        Dim saved As Short = SettingsAccess.Settings.Reshape_Priority
-        Try
-            Dim a As Integer = host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 30, 30, 30, 30, 10, 10, 10))
-            Dim b As Integer = host.Polygons.AddFeature(Host.Shape(Of Polygon)(30, 10, 30, 30, 50, 30, 50, 10, 30, 10))
-            Dim tool = host.Ready(New CytaRen.ETReshapePolygon(), host.PolygonLayer)
-            SettingsAccess.Settings.Reshape_Priority = 0
-            host.Sketch(tool, 20, 20, 40, 20, 40, 25, 20, 25)
-            Assert.Equal({400.0, 400.0}, {CType(host.Polygons.GetFeature(a).Shape, IArea).Area, CType(host.Polygons.GetFeature(b).Shape, IArea).Area})
-            SettingsAccess.Settings.Reshape_Priority = 1
-            host.Sketch(tool, 20, 20, 40, 20, 40, 25, 20, 25)
-            Assert.Equal({450.0, 350.0}, {CType(host.Polygons.GetFeature(a).Shape, IArea).Area, CType(host.Polygons.GetFeature(b).Shape, IArea).Area})
-        Finally
-            SettingsAccess.Settings.Reshape_Priority = saved
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"Reshape_Priority"},
+                       Sub()
+                           Dim a As Integer = host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 30, 30, 30, 30, 10, 10, 10))
+                           Dim b As Integer = host.Polygons.AddFeature(Host.Shape(Of Polygon)(30, 10, 30, 30, 50, 30, 50, 10, 30, 10))
+                           Dim tool = host.Ready(New CytaRen.ETReshapePolygon(), host.PolygonLayer)
+                           SettingsAccess.Settings.Reshape_Priority = 0
+                           host.Sketch(tool, 20, 20, 40, 20, 40, 25, 20, 25)
+                           Assert.Equal({400.0, 400.0}, {CType(host.Polygons.GetFeature(a).Shape, IArea).Area, CType(host.Polygons.GetFeature(b).Shape, IArea).Area})
+                           SettingsAccess.Settings.Reshape_Priority = 1
+                           host.Sketch(tool, 20, 20, 40, 20, 40, 25, 20, 25)
+                           Assert.Equal({450.0, 350.0}, {CType(host.Polygons.GetFeature(a).Shape, IArea).Area, CType(host.Polygons.GetFeature(b).Shape, IArea).Area})
+                       End Sub)
     End Sub
 
     <Fact>

@@ -11,19 +11,6 @@ Imports ESRI.ArcGIS.Geometry
 Public Class DrawingTests
     Private ReadOnly host As New Host()
 
-    ''' <summary>Runs the body and then puts the named settings back as they were.</summary>
-    Private Shared Sub Restoring(names As String(), body As Action)
-        Dim saved As Object() = names.Select(Function(n) SettingsAccess.Settings(n)).ToArray()
-        Try
-            body()
-        Finally
-            For i As Integer = 0 To names.Length - 1
-                SettingsAccess.Settings(names(i)) = saved(i)
-            Next
-            SettingsAccess.Settings.Save()
-        End Try
-    End Sub
-
     ''' <summary>The attribute window the *A tools open, with the field ticked and given the value.</summary>
     Private Shared Sub SetAttribute(field As String, value As String)
         For Each row As DataGridViewRow In AppContext.ToolHost.AttributeGrid.Rows
@@ -120,14 +107,14 @@ Public Class DrawingTests
 
     <Fact>
     Public Sub DonutSKeySavesTheDensifyTolerances()
-        Restoring({"DenTol1", "DenTol2"},
-                  Sub()
-                      Dim tool = host.Ready(New CytaRen.ETDrawCircleDonut(), host.PolygonLayer)
-                      Host.AnswerTwo("3", "0.5")
-                      tool.OnKeyUp(Asc("S"), 0)
-                      Assert.Equal(3.0, SettingsAccess.Settings.DenTol1)
-                      Assert.Equal(0.5, SettingsAccess.Settings.DenTol2)
-                  End Sub)
+        Host.Restoring({"DenTol1", "DenTol2"},
+                       Sub()
+                           Dim tool = host.Ready(New CytaRen.ETDrawCircleDonut(), host.PolygonLayer)
+                           Host.AnswerTwo("3", "0.5")
+                           tool.OnKeyUp(Asc("S"), 0)
+                           Assert.Equal(3.0, SettingsAccess.Settings.DenTol1)
+                           Assert.Equal(0.5, SettingsAccess.Settings.DenTol2)
+                       End Sub)
     End Sub
 
     <Fact>
@@ -149,19 +136,19 @@ Public Class DrawingTests
 
     <Fact>
     Public Sub PieSegmentOfTheSetRadiusAngleAndDirectionIsPlacedAtTheClick()
-        Restoring({"PieRadius", "PieAngle", "PieDir"},
-                  Sub()
-                      SettingsAccess.Settings.PieRadius = 10
-                      SettingsAccess.Settings.PieAngle = 90
-                      SettingsAccess.Settings.PieDir = 45
-                      Dim tool = host.Ready(New CytaRen.ETDrawPieSegment(), host.PolygonLayer)
-                      host.Click(tool, 50, 50)
-                      Assert.Equal(1, host.Polygons.FeatureCount(Nothing))
-                      Dim pie As IPolygon = CType(host.Polygons.GetFeature(1).Shape, IPolygon)
-                      Assert.Equal(Math.PI * 25, CType(pie, IArea).Area, 0)
-                      Assert.True(CType(pie, IRelationalOperator).Contains(Host.Pt(55, 55)))
-                      Assert.False(CType(pie, IRelationalOperator).Contains(Host.Pt(45, 55)))
-                  End Sub)
+        Host.Restoring({"PieRadius", "PieAngle", "PieDir"},
+                       Sub()
+                           SettingsAccess.Settings.PieRadius = 10
+                           SettingsAccess.Settings.PieAngle = 90
+                           SettingsAccess.Settings.PieDir = 45
+                           Dim tool = host.Ready(New CytaRen.ETDrawPieSegment(), host.PolygonLayer)
+                           host.Click(tool, 50, 50)
+                           Assert.Equal(1, host.Polygons.FeatureCount(Nothing))
+                           Dim pie As IPolygon = CType(host.Polygons.GetFeature(1).Shape, IPolygon)
+                           Assert.Equal(Math.PI * 25, CType(pie, IArea).Area, 0)
+                           Assert.True(CType(pie, IRelationalOperator).Contains(Host.Pt(55, 55)))
+                           Assert.False(CType(pie, IRelationalOperator).Contains(Host.Pt(45, 55)))
+                       End Sub)
     End Sub
 
     <Fact>
@@ -174,16 +161,16 @@ Public Class DrawingTests
 
     <Fact>
     Public Sub PolygonAKeySavesThePriority()
-        Restoring({"Priority"},
-                  Sub()
-                      Dim tool = host.Ready(New CytaRen.ETDrawPolygon(), host.PolygonLayer)
-                      Host.Answer(Of ComboPromptOptionsForm)(Sub(f)
-                                                                 f.ChoiceCombo.Text = "1"
-                                                                 f.OkButton.PerformClick()
-                                                             End Sub)
-                      tool.OnKeyUp(Asc("A"), 0)
-                      Assert.Equal(CShort(1), SettingsAccess.Settings.Priority)
-                  End Sub)
+        Host.Restoring({"Priority"},
+                       Sub()
+                           Dim tool = host.Ready(New CytaRen.ETDrawPolygon(), host.PolygonLayer)
+                           Host.Answer(Of ComboPromptOptionsForm)(Sub(f)
+                                                                      f.ChoiceCombo.Text = "1"
+                                                                      f.OkButton.PerformClick()
+                                                                  End Sub)
+                           tool.OnKeyUp(Asc("A"), 0)
+                           Assert.Equal(CShort(1), SettingsAccess.Settings.Priority)
+                       End Sub)
     End Sub
 
     <Fact>
@@ -203,15 +190,15 @@ Public Class DrawingTests
 
     <Fact>
     Public Sub PolylineThroughTheClickedPointsIsAddedOnDoubleClick()
-        Restoring({"Pl_PolylineAction"},
-                  Sub()
-                      ' The add action, by the name the tool compares the setting with.
-                      SettingsAccess.Settings.Pl_PolylineAction = StringTable.GetString(2122)
-                      Dim tool = host.Ready(New CytaRen.ETDrawPolyline(), host.LineLayer)
-                      host.Sketch(tool, 10, 10, 10, 30, 30, 30)
-                      Assert.Equal(1, host.Lines.FeatureCount(Nothing))
-                      Assert.Equal(40, CType(host.Lines.GetFeature(1).Shape, IPolyline).Length, 6)
-                  End Sub)
+        Host.Restoring({"Pl_PolylineAction"},
+                       Sub()
+                           ' The add action, by the name the tool compares the setting with.
+                           SettingsAccess.Settings.Pl_PolylineAction = StringTable.GetString(2122)
+                           Dim tool = host.Ready(New CytaRen.ETDrawPolyline(), host.LineLayer)
+                           host.Sketch(tool, 10, 10, 10, 30, 30, 30)
+                           Assert.Equal(1, host.Lines.FeatureCount(Nothing))
+                           Assert.Equal(40, CType(host.Lines.GetFeature(1).Shape, IPolyline).Length, 6)
+                       End Sub)
     End Sub
 
     <Fact>
@@ -235,36 +222,36 @@ Public Class DrawingTests
 
     <Fact>
     Public Sub PolylineBufferedOnAPolygonLayerSavesTheTypedDistance()
-        Restoring({"Polyline_To_Polygon", "Buffer_Distance"},
-                  Sub()
-                      ' The buffer action, by the name the tool compares the setting with.
-                      SettingsAccess.Settings.Polyline_To_Polygon = StringTable.GetString(9038)
-                      Dim tool = host.Ready(New CytaRen.ETDrawPolyline(), host.PolygonLayer)
-                      Host.AnswerNumber("2")
-                      host.Sketch(tool, 10, 50, 30, 50)
-                      Assert.Equal(2.0, SettingsAccess.Settings.Buffer_Distance)
-                      Assert.Equal(1, host.Polygons.FeatureCount(Nothing))
-                      Assert.Equal(20 * 4 + Math.PI * 4, Area(host.Polygons, 1), 0)
-                  End Sub)
+        Host.Restoring({"Polyline_To_Polygon", "Buffer_Distance"},
+                       Sub()
+                           ' The buffer action, by the name the tool compares the setting with.
+                           SettingsAccess.Settings.Polyline_To_Polygon = StringTable.GetString(9038)
+                           Dim tool = host.Ready(New CytaRen.ETDrawPolyline(), host.PolygonLayer)
+                           Host.AnswerNumber("2")
+                           host.Sketch(tool, 10, 50, 30, 50)
+                           Assert.Equal(2.0, SettingsAccess.Settings.Buffer_Distance)
+                           Assert.Equal(1, host.Polygons.FeatureCount(Nothing))
+                           Assert.Equal(20 * 4 + Math.PI * 4, Area(host.Polygons, 1), 0)
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub PolylineWithAttributesTakesTheValuesOfTheAttributeWindow()
-        Restoring({"Pl_PolylineAction"},
-                  Sub()
-                      Try
-                          SettingsAccess.Settings.Pl_PolylineAction = StringTable.GetString(2122)
-                          Dim tool = host.Ready(New CytaRen.ETDrawPolylineA(), host.LineLayer)
-                          SetAttribute("NAME", "road 2")
-                          host.Sketch(tool, 10, 10, 10, 30, 30, 30)
-                          Assert.Equal(1, host.Lines.FeatureCount(Nothing))
-                          Dim f As IFeature = host.Lines.GetFeature(1)
-                          Assert.Equal(40, CType(f.Shape, IPolyline).Length, 6)
-                          Assert.Equal("road 2", f.Value(f.Fields.FindField("NAME")))
-                      Finally
-                          CloseAttributeWindow()
-                      End Try
-                  End Sub)
+        Host.Restoring({"Pl_PolylineAction"},
+                       Sub()
+                           Try
+                               SettingsAccess.Settings.Pl_PolylineAction = StringTable.GetString(2122)
+                               Dim tool = host.Ready(New CytaRen.ETDrawPolylineA(), host.LineLayer)
+                               SetAttribute("NAME", "road 2")
+                               host.Sketch(tool, 10, 10, 10, 30, 30, 30)
+                               Assert.Equal(1, host.Lines.FeatureCount(Nothing))
+                               Dim f As IFeature = host.Lines.GetFeature(1)
+                               Assert.Equal(40, CType(f.Shape, IPolyline).Length, 6)
+                               Assert.Equal("road 2", f.Value(f.Fields.FindField("NAME")))
+                           Finally
+                               CloseAttributeWindow()
+                           End Try
+                       End Sub)
     End Sub
 
     <Fact>
@@ -299,34 +286,34 @@ Public Class DrawingTests
 
     <Fact>
     Public Sub RectangleOfTheSetSizeIsCentredOnTheClick()
-        Restoring({"rectWidth", "rectHeight", "rectAngle"},
-                  Sub()
-                      SettingsAccess.Settings.rectWidth = 20
-                      SettingsAccess.Settings.rectHeight = 10
-                      SettingsAccess.Settings.rectAngle = 0
-                      Dim tool = host.Ready(New CytaRen.ETDrawRectangle(), host.PolygonLayer)
-                      host.Click(tool, 50, 50)
-                      Assert.Equal(1, host.Polygons.FeatureCount(Nothing))
-                      Dim box As IEnvelope = host.Polygons.GetFeature(1).Shape.Envelope
-                      Assert.Equal({40.0, 45.0, 60.0, 55.0}, {box.XMin, box.YMin, box.XMax, box.YMax})
-                  End Sub)
+        Host.Restoring({"rectWidth", "rectHeight", "rectAngle"},
+                       Sub()
+                           SettingsAccess.Settings.rectWidth = 20
+                           SettingsAccess.Settings.rectHeight = 10
+                           SettingsAccess.Settings.rectAngle = 0
+                           Dim tool = host.Ready(New CytaRen.ETDrawRectangle(), host.PolygonLayer)
+                           host.Click(tool, 50, 50)
+                           Assert.Equal(1, host.Polygons.FeatureCount(Nothing))
+                           Dim box As IEnvelope = host.Polygons.GetFeature(1).Shape.Envelope
+                           Assert.Equal({40.0, 45.0, 60.0, 55.0}, {box.XMin, box.YMin, box.XMax, box.YMax})
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub RegularPolygonOfTheSetSidesAndSizeIsCentredOnTheClick()
-        Restoring({"regPgSides", "regPgSize", "regPgAngle"},
-                  Sub()
-                      SettingsAccess.Settings.regPgSides = 4
-                      SettingsAccess.Settings.regPgSize = 10
-                      SettingsAccess.Settings.regPgAngle = 45
-                      Dim tool = host.Ready(New CytaRen.ETDrawRegularPolygon(), host.PolygonLayer)
-                      host.Click(tool, 50, 50)
-                      Assert.Equal(1, host.Polygons.FeatureCount(Nothing))
-                      Dim shape As IGeometry = host.Polygons.GetFeature(1).Shape
-                      Assert.Equal(5, CType(shape, IPointCollection).PointCount)
-                      Assert.Equal(200, CType(shape, IArea).Area, 6)
-                      Assert.Equal(50 - 10 / Math.Sqrt(2), shape.Envelope.XMin, 6)
-                  End Sub)
+        Host.Restoring({"regPgSides", "regPgSize", "regPgAngle"},
+                       Sub()
+                           SettingsAccess.Settings.regPgSides = 4
+                           SettingsAccess.Settings.regPgSize = 10
+                           SettingsAccess.Settings.regPgAngle = 45
+                           Dim tool = host.Ready(New CytaRen.ETDrawRegularPolygon(), host.PolygonLayer)
+                           host.Click(tool, 50, 50)
+                           Assert.Equal(1, host.Polygons.FeatureCount(Nothing))
+                           Dim shape As IGeometry = host.Polygons.GetFeature(1).Shape
+                           Assert.Equal(5, CType(shape, IPointCollection).PointCount)
+                           Assert.Equal(200, CType(shape, IArea).Area, 6)
+                           Assert.Equal(50 - 10 / Math.Sqrt(2), shape.Envelope.XMin, 6)
+                       End Sub)
     End Sub
 
     <Fact>

@@ -9,17 +9,15 @@ Public Class FormsTests
     <Fact>
     Public Sub SettingsDialogSavesAChangedValue()
         Dim before As Integer = SettingsAccess.Settings.MaxNodes
-        Try
-            Host.Answer(Of SettingsForm)(Sub(f)
-                                             f.TxtMaxNodes.Text = CStr(before + 7)
-                                             f.CmdOK.PerformClick()
-                                         End Sub)
-            Call New CytaRen.ETOpenSettingsAlternative().OnClick()
-            Assert.Equal(before + 7, SettingsAccess.Settings.MaxNodes)
-        Finally
-            SettingsAccess.Settings.MaxNodes = before
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"MaxNodes"},
+                       Sub()
+                           Host.Answer(Of SettingsForm)(Sub(f)
+                                                            f.TxtMaxNodes.Text = CStr(before + 7)
+                                                            f.CmdOK.PerformClick()
+                                                        End Sub)
+                           Call New CytaRen.ETOpenSettingsAlternative().OnClick()
+                           Assert.Equal(before + 7, SettingsAccess.Settings.MaxNodes)
+                       End Sub)
     End Sub
 
     <Fact>

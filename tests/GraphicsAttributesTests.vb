@@ -301,11 +301,6 @@ Public Class GraphicsAttributesTests
         Assert.False(shown.PolygonActionCombo.Enabled)
     End Sub
 
-    Private Shared Sub RestoreSourceLayer(before As String)
-        SettingsAccess.Settings.Source_Layer = before
-        SettingsAccess.Settings.Save()
-    End Sub
-
     <Fact>
     Public Sub CopyAttributesLoadsTheClickedSourceValuesAndPastesThemOnTheClickedTarget()
         host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 20, 20, 20, 20, 10, 10, 10), "NAME", "park")
@@ -335,17 +330,15 @@ Public Class GraphicsAttributesTests
         host.StartEditing(host.LineLayer)
         Dim command As New CytaRen.ETCopyFromLayerCommand()
         host.HandOver(command)
-        Dim before As String = SettingsAccess.Settings.Source_Layer
-        Try
-            Host.Answer(Of ComboPromptWithFlagsForm)(Sub(f)
-                                                         f.ChoiceCombo.Text = "Polygons"
-                                                         f.OkButton.PerformClick()
-                                                     End Sub)
-            command.OnClick()
-            Assert.Equal("Polygons", SettingsAccess.Settings.Source_Layer)
-        Finally
-            RestoreSourceLayer(before)
-        End Try
+        Host.Restoring({"Source_Layer"},
+                       Sub()
+                           Host.Answer(Of ComboPromptWithFlagsForm)(Sub(f)
+                                                                        f.ChoiceCombo.Text = "Polygons"
+                                                                        f.OkButton.PerformClick()
+                                                                    End Sub)
+                           command.OnClick()
+                           Assert.Equal("Polygons", SettingsAccess.Settings.Source_Layer)
+                       End Sub)
         Assert.Equal({"park"}, host.Names(host.Lines))
         Assert.Equal(40, CType(host.Lines.GetFeature(1).Shape, IPolyline).Length, 6)
     End Sub
@@ -357,19 +350,17 @@ Public Class GraphicsAttributesTests
         host.StartEditing(host.LineLayer)
         Dim tool As New CytaRen.ETSelectAndCopy()
         host.HandOver(tool)
-        Dim before As String = SettingsAccess.Settings.Source_Layer
-        Try
-            tool.OnClick()
-            Host.Answer(Of ComboPromptWithFlagsForm)(Sub(f)
-                                                         f.ChoiceCombo.Text = "Polygons"
-                                                         f.OkButton.PerformClick()
-                                                     End Sub)
-            tool.OnKeyUp(Asc("S"), 0)
-            Assert.Equal("Polygons", SettingsAccess.Settings.Source_Layer)
-            Drag(tool, 1, 5, 25, 25, 5)
-        Finally
-            RestoreSourceLayer(before)
-        End Try
+        Host.Restoring({"Source_Layer"},
+                       Sub()
+                           tool.OnClick()
+                           Host.Answer(Of ComboPromptWithFlagsForm)(Sub(f)
+                                                                        f.ChoiceCombo.Text = "Polygons"
+                                                                        f.OkButton.PerformClick()
+                                                                    End Sub)
+                           tool.OnKeyUp(Asc("S"), 0)
+                           Assert.Equal("Polygons", SettingsAccess.Settings.Source_Layer)
+                           Drag(tool, 1, 5, 25, 25, 5)
+                       End Sub)
         Assert.Equal({"park"}, host.Names(host.Lines))
         Assert.Equal(40, CType(host.Lines.GetFeature(1).Shape, IPolyline).Length, 6)
     End Sub
@@ -465,18 +456,16 @@ Public Class GraphicsAttributesTests
         host.StartEditing(host.LineLayer)
         Dim command As New CytaRen.ETCopyFromLayerCommand()
         host.HandOver(command)
-        Dim before As String = SettingsAccess.Settings.Source_Layer
-        Try
-            Host.Answer(Of ComboPromptWithFlagsForm)(Sub(f)
-                                                         f.ChoiceCombo.Text = "Lines"
-                                                         f.OkButton.PerformClick()
-                                                     End Sub)
-            Dim shown = MessageBoxes.Watch()
-            command.OnClick()
-            Assert.Equal(1, shown())
-        Finally
-            RestoreSourceLayer(before)
-        End Try
+        Host.Restoring({"Source_Layer"},
+                       Sub()
+                           Host.Answer(Of ComboPromptWithFlagsForm)(Sub(f)
+                                                                        f.ChoiceCombo.Text = "Lines"
+                                                                        f.OkButton.PerformClick()
+                                                                    End Sub)
+                           Dim shown = MessageBoxes.Watch()
+                           command.OnClick()
+                           Assert.Equal(1, shown())
+                       End Sub)
         Assert.Equal(1, host.Lines.FeatureCount(Nothing))
         Assert.Equal(0, host.Editor.Operations.Count)
     End Sub

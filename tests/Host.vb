@@ -172,6 +172,19 @@ Friend Class Host
         Return shown()
     End Function
 
+    ''' <summary>Runs the body and then puts the named settings back as they were.</summary>
+    Friend Shared Sub Restoring(names As String(), body As Action)
+        Dim saved As Object() = names.Select(Function(n) CogoTools.SettingsAccess.Settings(n)).ToArray()
+        Try
+            body()
+        Finally
+            For i As Integer = 0 To names.Length - 1
+                CogoTools.SettingsAccess.Settings(names(i)) = saved(i)
+            Next
+            CogoTools.SettingsAccess.Settings.Save()
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Answers the next modal window of type T as a user would: once it shows, the action fills its boxes and
     ''' presses its button.

@@ -70,201 +70,173 @@ Public Class SmoothSelectTests
 
     <Fact>
     Public Sub BezierToolTurnsTheLinesInTheBoxIntoBezierCurvesOfTheSmoothnessSetWithS()
-        Dim before As Short = SettingsAccess.Settings.BezierSmoothness
-        Try
-            Dim oid As Integer = WaveLine()
-            Dim away As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(60, 60, 70, 80, 80, 60))
-            host.StartEditing(host.LineLayer)
-            Dim tool As New CytaRen.ETSmoothBezier()
-            host.HandOver(tool)
-            Host.Answer(Of RangePromptForm)(Sub(f)
-                                                f.FirstCombo.Text = "4"
-                                                f.OkButton.PerformClick()
-                                            End Sub)
-            Assert.Equal(0, PressS(tool))
-            Assert.Equal(4, SettingsAccess.Settings.BezierSmoothness)
-            Assert.Equal(0, DragBox(tool, 5, 35, 45, 5))
-            Dim pts As List(Of Double()) = Vertices(oid)
-            ' 4 points for each of the 3 stretches, the ends kept, the vertices as control points.
-            Assert.Equal(13, pts.Count)
-            AssertAt(10, 10, pts(0))
-            AssertAt(25, 25, pts(6))
-            AssertAt(40, 10, pts(12))
-            Assert.Equal(3, Vertices(away).Count)
-        Finally
-            SettingsAccess.Settings.BezierSmoothness = before
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"BezierSmoothness"},
+                       Sub()
+                           Dim oid As Integer = WaveLine()
+                           Dim away As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(60, 60, 70, 80, 80, 60))
+                           host.StartEditing(host.LineLayer)
+                           Dim tool As New CytaRen.ETSmoothBezier()
+                           host.HandOver(tool)
+                           Host.Answer(Of RangePromptForm)(Sub(f)
+                                                               f.FirstCombo.Text = "4"
+                                                               f.OkButton.PerformClick()
+                                                           End Sub)
+                           Assert.Equal(0, PressS(tool))
+                           Assert.Equal(4, SettingsAccess.Settings.BezierSmoothness)
+                           Assert.Equal(0, DragBox(tool, 5, 35, 45, 5))
+                           Dim pts As List(Of Double()) = Vertices(oid)
+                           ' 4 points for each of the 3 stretches, the ends kept, the vertices as control points.
+                           Assert.Equal(13, pts.Count)
+                           AssertAt(10, 10, pts(0))
+                           AssertAt(25, 25, pts(6))
+                           AssertAt(40, 10, pts(12))
+                           Assert.Equal(3, Vertices(away).Count)
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub BezierCommandSmoothsTheSelectedLinesWithTheAnsweredSmoothness()
-        Dim before As Short = SettingsAccess.Settings.BezierSmoothness
-        Try
-            Dim oid As Integer = WaveLine()
-            Dim other As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 20, 70, 30, 50))
-            CType(host.LineLayer, IFeatureSelection).Add(host.Lines.GetFeature(oid))
-            host.StartEditing(host.LineLayer)
-            Dim command As New CytaRen.ETSmoothBezierCommand()
-            host.HandOver(command)
-            Host.Answer(Of RangePromptForm)(Sub(f)
-                                                f.FirstCombo.Text = "2"
-                                                f.OkButton.PerformClick()
-                                            End Sub)
-            Assert.Equal(0, Messages(AddressOf command.OnClick))
-            Dim pts As List(Of Double()) = Vertices(oid)
-            Assert.Equal(7, pts.Count)
-            AssertAt(25, 25, pts(3))
-            Assert.Equal(3, Vertices(other).Count)
-            Assert.Equal(2, SettingsAccess.Settings.BezierSmoothness)
-        Finally
-            SettingsAccess.Settings.BezierSmoothness = before
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"BezierSmoothness"},
+                       Sub()
+                           Dim oid As Integer = WaveLine()
+                           Dim other As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 20, 70, 30, 50))
+                           CType(host.LineLayer, IFeatureSelection).Add(host.Lines.GetFeature(oid))
+                           host.StartEditing(host.LineLayer)
+                           Dim command As New CytaRen.ETSmoothBezierCommand()
+                           host.HandOver(command)
+                           Host.Answer(Of RangePromptForm)(Sub(f)
+                                                               f.FirstCombo.Text = "2"
+                                                               f.OkButton.PerformClick()
+                                                           End Sub)
+                           Assert.Equal(0, Messages(AddressOf command.OnClick))
+                           Dim pts As List(Of Double()) = Vertices(oid)
+                           Assert.Equal(7, pts.Count)
+                           AssertAt(25, 25, pts(3))
+                           Assert.Equal(3, Vertices(other).Count)
+                           Assert.Equal(2, SettingsAccess.Settings.BezierSmoothness)
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub BSplineToolTurnsTheLinesInTheBoxIntoBSplinesOfTheSetOrder()
-        Dim smooth As Short = SettingsAccess.Settings.BSmoothness
-        Dim freedom As Short = SettingsAccess.Settings.BFreedom
-        Try
-            SettingsAccess.Settings.BSmoothness = 4
-            SettingsAccess.Settings.BFreedom = 3
-            Dim oid As Integer = WaveLine()
-            host.StartEditing(host.LineLayer)
-            Dim tool As New CytaRen.ETSmoothBSpline()
-            host.HandOver(tool)
-            ' S splits the reply on a hidden (empty) separator: one field, not a number, so the
-            ' tool shows its message and keeps the set values.
-            Host.Answer(Of RangePromptForm)(Sub(f)
-                                                f.FirstCombo.Text = "6"
-                                                f.SecondCombo.Text = "5"
-                                                f.OkButton.PerformClick()
-                                            End Sub)
-            Assert.Equal(1, PressS(tool))
-            Assert.Equal(4, SettingsAccess.Settings.BSmoothness)
-            Assert.Equal(3, SettingsAccess.Settings.BFreedom)
-            Assert.Equal(0, DragBox(tool, 5, 35, 45, 5))
-            Dim pts As List(Of Double()) = Vertices(oid)
-            ' Order 3: the middle of the curve is the middle of the second stretch.
-            Assert.Equal(13, pts.Count)
-            AssertAt(10, 10, pts(0))
-            AssertAt(25, 30, pts(6))
-            AssertAt(40, 10, pts(12))
-        Finally
-            SettingsAccess.Settings.BSmoothness = smooth
-            SettingsAccess.Settings.BFreedom = freedom
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"BSmoothness", "BFreedom"},
+                       Sub()
+                           SettingsAccess.Settings.BSmoothness = 4
+                           SettingsAccess.Settings.BFreedom = 3
+                           Dim oid As Integer = WaveLine()
+                           host.StartEditing(host.LineLayer)
+                           Dim tool As New CytaRen.ETSmoothBSpline()
+                           host.HandOver(tool)
+                           ' S splits the reply on a hidden (empty) separator: one field, not a number, so the
+                           ' tool shows its message and keeps the set values.
+                           Host.Answer(Of RangePromptForm)(Sub(f)
+                                                               f.FirstCombo.Text = "6"
+                                                               f.SecondCombo.Text = "5"
+                                                               f.OkButton.PerformClick()
+                                                           End Sub)
+                           Assert.Equal(1, PressS(tool))
+                           Assert.Equal(4, SettingsAccess.Settings.BSmoothness)
+                           Assert.Equal(3, SettingsAccess.Settings.BFreedom)
+                           Assert.Equal(0, DragBox(tool, 5, 35, 45, 5))
+                           Dim pts As List(Of Double()) = Vertices(oid)
+                           ' Order 3: the middle of the curve is the middle of the second stretch.
+                           Assert.Equal(13, pts.Count)
+                           AssertAt(10, 10, pts(0))
+                           AssertAt(25, 30, pts(6))
+                           AssertAt(40, 10, pts(12))
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub BSplineCommandSmoothsTheSelectionWithTheAnsweredPairAndSavesIt()
-        Dim smooth As Short = SettingsAccess.Settings.BSmoothness
-        Dim freedom As Short = SettingsAccess.Settings.BFreedom
-        Try
-            Dim oid As Integer = WaveLine()
-            CType(host.LineLayer, IFeatureSelection).Add(host.Lines.GetFeature(oid))
-            host.StartEditing(host.LineLayer)
-            Dim command As New CytaRen.ETSmoothBSplineCommand()
-            host.HandOver(command)
-            Host.Answer(Of RangePromptForm)(Sub(f)
-                                                f.FirstCombo.Text = "2"
-                                                f.SecondCombo.Text = "3"
-                                                f.OkButton.PerformClick()
-                                            End Sub)
-            Assert.Equal(0, Messages(AddressOf command.OnClick))
-            Dim pts As List(Of Double()) = Vertices(oid)
-            Assert.Equal(7, pts.Count)
-            AssertAt(25, 30, pts(3))
-            Assert.Equal(2, SettingsAccess.Settings.BSmoothness)
-            Assert.Equal(3, SettingsAccess.Settings.BFreedom)
-        Finally
-            SettingsAccess.Settings.BSmoothness = smooth
-            SettingsAccess.Settings.BFreedom = freedom
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"BSmoothness", "BFreedom"},
+                       Sub()
+                           Dim oid As Integer = WaveLine()
+                           CType(host.LineLayer, IFeatureSelection).Add(host.Lines.GetFeature(oid))
+                           host.StartEditing(host.LineLayer)
+                           Dim command As New CytaRen.ETSmoothBSplineCommand()
+                           host.HandOver(command)
+                           Host.Answer(Of RangePromptForm)(Sub(f)
+                                                               f.FirstCombo.Text = "2"
+                                                               f.SecondCombo.Text = "3"
+                                                               f.OkButton.PerformClick()
+                                                           End Sub)
+                           Assert.Equal(0, Messages(AddressOf command.OnClick))
+                           Dim pts As List(Of Double()) = Vertices(oid)
+                           Assert.Equal(7, pts.Count)
+                           AssertAt(25, 30, pts(3))
+                           Assert.Equal(2, SettingsAccess.Settings.BSmoothness)
+                           Assert.Equal(3, SettingsAccess.Settings.BFreedom)
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub TSplineToolTakesTheBSplineBranchWithTheTensionSetWithSAsTheOrder()
-        Dim smooth As Short = My.Settings.TSmoothness
-        Dim tension As Short = My.Settings.TTension
-        Try
-            Dim oid As Integer = WaveLine()
-            host.StartEditing(host.LineLayer)
-            Dim tool As New CytaRen.ETSmoothTSpline()
-            host.HandOver(tool)
-            Host.Answer(Of RangePromptForm)(Sub(f)
-                                                f.FirstCombo.Text = "4"
-                                                f.SecondCombo.Text = "3"
-                                                f.OkButton.PerformClick()
-                                            End Sub)
-            Assert.Equal(0, PressS(tool))
-            Assert.Equal(4, My.Settings.TSmoothness)
-            Assert.Equal(3, My.Settings.TTension)
-            Assert.Equal(0, DragBox(tool, 5, 35, 45, 5))
-            ' The curve type is a hidden (empty) string here: the B-spline of order 3.
-            Dim pts As List(Of Double()) = Vertices(oid)
-            Assert.Equal(13, pts.Count)
-            AssertAt(25, 30, pts(6))
-        Finally
-            My.Settings.TSmoothness = smooth
-            My.Settings.TTension = tension
-            My.Settings.Save()
-        End Try
+        Host.Restoring({"TSmoothness", "TTension"},
+                       Sub()
+                           Dim oid As Integer = WaveLine()
+                           host.StartEditing(host.LineLayer)
+                           Dim tool As New CytaRen.ETSmoothTSpline()
+                           host.HandOver(tool)
+                           Host.Answer(Of RangePromptForm)(Sub(f)
+                                                               f.FirstCombo.Text = "4"
+                                                               f.SecondCombo.Text = "3"
+                                                               f.OkButton.PerformClick()
+                                                           End Sub)
+                           Assert.Equal(0, PressS(tool))
+                           Assert.Equal(4, My.Settings.TSmoothness)
+                           Assert.Equal(3, My.Settings.TTension)
+                           Assert.Equal(0, DragBox(tool, 5, 35, 45, 5))
+                           ' The curve type is a hidden (empty) string here: the B-spline of order 3.
+                           Dim pts As List(Of Double()) = Vertices(oid)
+                           Assert.Equal(13, pts.Count)
+                           AssertAt(25, 30, pts(6))
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub TSplineCommandRejectsTheReplyItCannotSplitAndLeavesTheLine()
         Dim smooth As Short = SettingsAccess.Settings.TSmoothness
-        Dim tension As Short = SettingsAccess.Settings.TTension
-        Try
-            Dim oid As Integer = WaveLine()
-            CType(host.LineLayer, IFeatureSelection).Add(host.Lines.GetFeature(oid))
-            host.StartEditing(host.LineLayer)
-            Dim command As New CytaRen.ETSmoothTSplineCommand()
-            host.HandOver(command)
-            Host.Answer(Of RangePromptForm)(Sub(f)
-                                                f.FirstCombo.Text = "4"
-                                                f.SecondCombo.Text = "20"
-                                                f.OkButton.PerformClick()
-                                            End Sub)
-            ' The separator it splits the reply on is a hidden (empty) string: the reply is one
-            ' field, not a number, and the command stops with its message.
-            Assert.Equal(1, Messages(AddressOf command.OnClick))
-            Assert.Equal(4, Vertices(oid).Count)
-            Assert.Equal(smooth, SettingsAccess.Settings.TSmoothness)
-            Assert.Equal(0, host.Editor.Operations.Count)
-        Finally
-            SettingsAccess.Settings.TSmoothness = smooth
-            SettingsAccess.Settings.TTension = tension
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"TSmoothness", "TTension"},
+                       Sub()
+                           Dim oid As Integer = WaveLine()
+                           CType(host.LineLayer, IFeatureSelection).Add(host.Lines.GetFeature(oid))
+                           host.StartEditing(host.LineLayer)
+                           Dim command As New CytaRen.ETSmoothTSplineCommand()
+                           host.HandOver(command)
+                           Host.Answer(Of RangePromptForm)(Sub(f)
+                                                               f.FirstCombo.Text = "4"
+                                                               f.SecondCombo.Text = "20"
+                                                               f.OkButton.PerformClick()
+                                                           End Sub)
+                           ' The separator it splits the reply on is a hidden (empty) string: the reply is one
+                           ' field, not a number, and the command stops with its message.
+                           Assert.Equal(1, Messages(AddressOf command.OnClick))
+                           Assert.Equal(4, Vertices(oid).Count)
+                           Assert.Equal(smooth, SettingsAccess.Settings.TSmoothness)
+                           Assert.Equal(0, host.Editor.Operations.Count)
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub SmoothingARingKeepsThePolygonClosed()
-        Dim before As Short = SettingsAccess.Settings.BezierSmoothness
-        Try
-            SettingsAccess.Settings.BezierSmoothness = 3
-            Dim oid As Integer = host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 30, 30, 30, 30, 10, 10, 10))
-            host.StartEditing(host.PolygonLayer)
-            Dim tool As New CytaRen.ETSmoothBezier()
-            host.HandOver(tool)
-            Assert.Equal(0, DragBox(tool, 5, 35, 35, 5))
-            Dim shape As IPolygon = CType(host.Polygons.GetFeature(oid).Shape, IPolygon)
-            Dim pts As List(Of Double()) = Vertices(oid, host.Polygons)
-            ' A vertex is put in the middle of a side, and the ring is one curve from there round.
-            Assert.Equal(16, pts.Count)
-            Assert.Equal(pts(0)(0), pts(pts.Count - 1)(0), 6)
-            Assert.Equal(pts(0)(1), pts(pts.Count - 1)(1), 6)
-            Dim area As Double = CType(shape, IArea).Area
-            Assert.True(area > 0 And area < 400)
-        Finally
-            SettingsAccess.Settings.BezierSmoothness = before
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"BezierSmoothness"},
+                       Sub()
+                           SettingsAccess.Settings.BezierSmoothness = 3
+                           Dim oid As Integer = host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 30, 30, 30, 30, 10, 10, 10))
+                           host.StartEditing(host.PolygonLayer)
+                           Dim tool As New CytaRen.ETSmoothBezier()
+                           host.HandOver(tool)
+                           Assert.Equal(0, DragBox(tool, 5, 35, 35, 5))
+                           Dim shape As IPolygon = CType(host.Polygons.GetFeature(oid).Shape, IPolygon)
+                           Dim pts As List(Of Double()) = Vertices(oid, host.Polygons)
+                           ' A vertex is put in the middle of a side, and the ring is one curve from there round.
+                           Assert.Equal(16, pts.Count)
+                           Assert.Equal(pts(0)(0), pts(pts.Count - 1)(0), 6)
+                           Assert.Equal(pts(0)(1), pts(pts.Count - 1)(1), 6)
+                           Dim area As Double = CType(shape, IArea).Area
+                           Assert.True(area > 0 And area < 400)
+                       End Sub)
     End Sub
 
     <Fact>
@@ -284,145 +256,120 @@ Public Class SmoothSelectTests
 
     <Fact>
     Public Sub DensifyToolSplitsTheLinesInTheBoxToTheLengthSetWithS()
-        Dim tol1 As Double = SettingsAccess.Settings.DenTol1
-        Dim tol2 As Double = SettingsAccess.Settings.DenTol2
-        Try
-            Dim oid As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 20, 10))
-            host.StartEditing(host.LineLayer)
-            Dim tool As New CytaRen.ETDensify()
-            host.HandOver(tool)
-            Host.AnswerTwo("2", "0.1")
-            Assert.Equal(0, PressS(tool))
-            Assert.Equal(2.0, SettingsAccess.Settings.DenTol1)
-            Assert.Equal(0.1, SettingsAccess.Settings.DenTol2)
-            Assert.Equal(0, DragBox(tool, 5, 15, 25, 5))
-            Dim pts As List(Of Double()) = Vertices(oid)
-            Assert.Equal(6, pts.Count)
-            AssertAt(12, 10, pts(1))
-            AssertAt(20, 10, pts(5))
-            Assert.Equal(1, host.Editor.Operations.Count)
-        Finally
-            SettingsAccess.Settings.DenTol1 = tol1
-            SettingsAccess.Settings.DenTol2 = tol2
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"DenTol1", "DenTol2"},
+                       Sub()
+                           Dim oid As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 20, 10))
+                           host.StartEditing(host.LineLayer)
+                           Dim tool As New CytaRen.ETDensify()
+                           host.HandOver(tool)
+                           Host.AnswerTwo("2", "0.1")
+                           Assert.Equal(0, PressS(tool))
+                           Assert.Equal(2.0, SettingsAccess.Settings.DenTol1)
+                           Assert.Equal(0.1, SettingsAccess.Settings.DenTol2)
+                           Assert.Equal(0, DragBox(tool, 5, 15, 25, 5))
+                           Dim pts As List(Of Double()) = Vertices(oid)
+                           Assert.Equal(6, pts.Count)
+                           AssertAt(12, 10, pts(1))
+                           AssertAt(20, 10, pts(5))
+                           Assert.Equal(1, host.Editor.Operations.Count)
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub DensifyToolAsksForTheTolerancesWhenSetToAskEachTime()
-        Dim tol1 As Double = SettingsAccess.Settings.DenTol1
-        Dim tol2 As Double = SettingsAccess.Settings.DenTol2
-        Dim askEach As Boolean = SettingsAccess.Settings.GenParEach
-        Try
-            SettingsAccess.Settings.GenParEach = True
-            Dim oid As Integer = host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 20, 20, 20, 20, 10, 10, 10))
-            host.StartEditing(host.PolygonLayer)
-            Dim tool As New CytaRen.ETDensify()
-            host.HandOver(tool)
-            Host.AnswerTwo("5", "0")
-            Assert.Equal(0, DragBox(tool, 5, 25, 25, 5))
-            ' Each 10-unit side in two: 8 vertices and the closing one.
-            Assert.Equal(9, Vertices(oid, host.Polygons).Count)
-            Assert.Equal(5.0, SettingsAccess.Settings.DenTol1)
-            Assert.Equal(0.0, SettingsAccess.Settings.DenTol2)
-            ' A first tolerance of 0 is refused with a message, and the shape stays.
-            Host.AnswerTwo("0", "1")
-            Assert.Equal(1, DragBox(tool, 5, 25, 25, 5))
-            Assert.Equal(9, Vertices(oid, host.Polygons).Count)
-            Assert.Equal(5.0, SettingsAccess.Settings.DenTol1)
-        Finally
-            SettingsAccess.Settings.DenTol1 = tol1
-            SettingsAccess.Settings.DenTol2 = tol2
-            SettingsAccess.Settings.GenParEach = askEach
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"DenTol1", "DenTol2", "GenParEach"},
+                       Sub()
+                           SettingsAccess.Settings.GenParEach = True
+                           Dim oid As Integer = host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 20, 20, 20, 20, 10, 10, 10))
+                           host.StartEditing(host.PolygonLayer)
+                           Dim tool As New CytaRen.ETDensify()
+                           host.HandOver(tool)
+                           Host.AnswerTwo("5", "0")
+                           Assert.Equal(0, DragBox(tool, 5, 25, 25, 5))
+                           ' Each 10-unit side in two: 8 vertices and the closing one.
+                           Assert.Equal(9, Vertices(oid, host.Polygons).Count)
+                           Assert.Equal(5.0, SettingsAccess.Settings.DenTol1)
+                           Assert.Equal(0.0, SettingsAccess.Settings.DenTol2)
+                           ' A first tolerance of 0 is refused with a message, and the shape stays.
+                           Host.AnswerTwo("0", "1")
+                           Assert.Equal(1, DragBox(tool, 5, 25, 25, 5))
+                           Assert.Equal(9, Vertices(oid, host.Polygons).Count)
+                           Assert.Equal(5.0, SettingsAccess.Settings.DenTol1)
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub DensifyByAngleToolDensifiesTheLinesInTheBoxWithTheTolerancesSetWithS()
-        Dim tol1 As Double = SettingsAccess.Settings.DenATol1
-        Dim tol2 As Double = SettingsAccess.Settings.DenATol2
-        Try
-            Dim oid As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 20, 10))
-            host.StartEditing(host.LineLayer)
-            Dim tool As New CytaRen.ETDensifyByAngle()
-            host.HandOver(tool)
-            Host.AnswerTwo("2.5", "0.5")
-            Assert.Equal(0, PressS(tool))
-            Assert.Equal(2.5, SettingsAccess.Settings.DenATol1)
-            Assert.Equal(0.5, SettingsAccess.Settings.DenATol2)
-            Assert.Equal(0, DragBox(tool, 5, 15, 25, 5))
-            Dim pts As List(Of Double()) = Vertices(oid)
-            Assert.Equal(5, pts.Count)
-            AssertAt(12.5, 10, pts(1))
-        Finally
-            SettingsAccess.Settings.DenATol1 = tol1
-            SettingsAccess.Settings.DenATol2 = tol2
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"DenATol1", "DenATol2"},
+                       Sub()
+                           Dim oid As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 20, 10))
+                           host.StartEditing(host.LineLayer)
+                           Dim tool As New CytaRen.ETDensifyByAngle()
+                           host.HandOver(tool)
+                           Host.AnswerTwo("2.5", "0.5")
+                           Assert.Equal(0, PressS(tool))
+                           Assert.Equal(2.5, SettingsAccess.Settings.DenATol1)
+                           Assert.Equal(0.5, SettingsAccess.Settings.DenATol2)
+                           Assert.Equal(0, DragBox(tool, 5, 15, 25, 5))
+                           Dim pts As List(Of Double()) = Vertices(oid)
+                           Assert.Equal(5, pts.Count)
+                           AssertAt(12.5, 10, pts(1))
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub DensifyCommandDensifiesTheSelectionWithTheAnsweredTolerances()
         Dim tol1 As Double = SettingsAccess.Settings.DenTol1
-        Try
-            Dim oid As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 20, 10))
-            Dim other As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 20, 20, 20))
-            CType(host.LineLayer, IFeatureSelection).Add(host.Lines.GetFeature(oid))
-            host.StartEditing(host.LineLayer)
-            Dim command As New CytaRen.ETDensifyCommand()
-            host.HandOver(command)
-            Host.AnswerTwo("2", "0.5")
-            Assert.Equal(0, Messages(AddressOf command.OnClick))
-            Assert.Equal(6, Vertices(oid).Count)
-            Assert.Equal(2, Vertices(other).Count)
-            ' The answer is not saved.
-            Assert.Equal(tol1, SettingsAccess.Settings.DenTol1)
-        Finally
-            SettingsAccess.Settings.DenTol1 = tol1
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"DenTol1"},
+                       Sub()
+                           Dim oid As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 20, 10))
+                           Dim other As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 20, 20, 20))
+                           CType(host.LineLayer, IFeatureSelection).Add(host.Lines.GetFeature(oid))
+                           host.StartEditing(host.LineLayer)
+                           Dim command As New CytaRen.ETDensifyCommand()
+                           host.HandOver(command)
+                           Host.AnswerTwo("2", "0.5")
+                           Assert.Equal(0, Messages(AddressOf command.OnClick))
+                           Assert.Equal(6, Vertices(oid).Count)
+                           Assert.Equal(2, Vertices(other).Count)
+                           ' The answer is not saved.
+                           Assert.Equal(tol1, SettingsAccess.Settings.DenTol1)
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub GeneralizeToolDropsTheVerticesWithinTheToleranceSetWithS()
-        Dim tol As Double = SettingsAccess.Settings.GenTol
-        Try
-            Dim oid As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 15, 10.5, 20, 10, 25, 15, 30, 10))
-            host.StartEditing(host.LineLayer)
-            Dim tool As New CytaRen.ETGeneralize()
-            host.HandOver(tool)
-            Host.AnswerNumber("1")
-            Assert.Equal(0, PressS(tool))
-            Assert.Equal(1.0, SettingsAccess.Settings.GenTol)
-            Assert.Equal(0, DragBox(tool, 5, 20, 35, 5))
-            Dim pts As List(Of Double()) = Vertices(oid)
-            Assert.Equal(4, pts.Count)
-            AssertAt(20, 10, pts(1))
-            AssertAt(25, 15, pts(2))
-        Finally
-            SettingsAccess.Settings.GenTol = tol
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"GenTol"},
+                       Sub()
+                           Dim oid As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 15, 10.5, 20, 10, 25, 15, 30, 10))
+                           host.StartEditing(host.LineLayer)
+                           Dim tool As New CytaRen.ETGeneralize()
+                           host.HandOver(tool)
+                           Host.AnswerNumber("1")
+                           Assert.Equal(0, PressS(tool))
+                           Assert.Equal(1.0, SettingsAccess.Settings.GenTol)
+                           Assert.Equal(0, DragBox(tool, 5, 20, 35, 5))
+                           Dim pts As List(Of Double()) = Vertices(oid)
+                           Assert.Equal(4, pts.Count)
+                           AssertAt(20, 10, pts(1))
+                           AssertAt(25, 15, pts(2))
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub GeneralizeCommandGeneralizesTheSelectionWithTheAnsweredTolerance()
-        Dim tol As Double = SettingsAccess.Settings.GenTol
-        Try
-            Dim oid As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 15, 10.5, 20, 10, 25, 15, 30, 10))
-            CType(host.LineLayer, IFeatureSelection).Add(host.Lines.GetFeature(oid))
-            host.StartEditing(host.LineLayer)
-            Dim command As New CytaRen.ETGeneralizeCommand()
-            host.HandOver(command)
-            Host.AnswerNumber("6")
-            Assert.Equal(0, Messages(AddressOf command.OnClick))
-            Assert.Equal(2, Vertices(oid).Count)
-            Assert.Equal(6.0, SettingsAccess.Settings.GenTol)
-        Finally
-            SettingsAccess.Settings.GenTol = tol
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"GenTol"},
+                       Sub()
+                           Dim oid As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 15, 10.5, 20, 10, 25, 15, 30, 10))
+                           CType(host.LineLayer, IFeatureSelection).Add(host.Lines.GetFeature(oid))
+                           host.StartEditing(host.LineLayer)
+                           Dim command As New CytaRen.ETGeneralizeCommand()
+                           host.HandOver(command)
+                           Host.AnswerNumber("6")
+                           Assert.Equal(0, Messages(AddressOf command.OnClick))
+                           Assert.Equal(2, Vertices(oid).Count)
+                           Assert.Equal(6.0, SettingsAccess.Settings.GenTol)
+                       End Sub)
     End Sub
 
     ' ---- selection ----
@@ -436,131 +383,116 @@ Public Class SmoothSelectTests
 
     <Fact>
     Public Sub BoxSelectsNewAddsWithShiftAndTakesOnlyWholeFeaturesWithTheRightButton()
-        Dim layer As String = SettingsAccess.Settings.Selection_Layer
-        Try
-            SettingsAccess.Settings.Selection_Layer = "<none>"
-            ThreeSquares()
-            host.StartEditing(host.PolygonLayer)
-            Dim tool As New CytaRen.ETSelectByBox()
-            host.HandOver(tool)
-            Assert.Equal(0, DragBox(tool, 5, 25, 35, 5))
-            Assert.Equal({1, 2}, Selected(host.PolygonLayer))
-            Assert.Equal(0, DragBox(tool, 55, 75, 65, 65))
-            Assert.Equal({3}, Selected(host.PolygonLayer))
-            Assert.Equal(0, DragBox(tool, 5, 25, 15, 15, 1, 1))
-            Assert.Equal({1, 3}, Selected(host.PolygonLayer))
-            Assert.Equal(0, DragBox(tool, 5, 25, 35, 5, 2))
-            Assert.Equal({1}, Selected(host.PolygonLayer))
-        Finally
-            SettingsAccess.Settings.Selection_Layer = layer
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"Selection_Layer"},
+                       Sub()
+                           SettingsAccess.Settings.Selection_Layer = "<none>"
+                           ThreeSquares()
+                           host.StartEditing(host.PolygonLayer)
+                           Dim tool As New CytaRen.ETSelectByBox()
+                           host.HandOver(tool)
+                           Assert.Equal(0, DragBox(tool, 5, 25, 35, 5))
+                           Assert.Equal({1, 2}, Selected(host.PolygonLayer))
+                           Assert.Equal(0, DragBox(tool, 55, 75, 65, 65))
+                           Assert.Equal({3}, Selected(host.PolygonLayer))
+                           Assert.Equal(0, DragBox(tool, 5, 25, 15, 15, 1, 1))
+                           Assert.Equal({1, 3}, Selected(host.PolygonLayer))
+                           Assert.Equal(0, DragBox(tool, 5, 25, 35, 5, 2))
+                           Assert.Equal({1}, Selected(host.PolygonLayer))
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub BoxSelectsOnTheLayerPickedWithSUntilDClearsIt()
-        Dim layer As String = SettingsAccess.Settings.Selection_Layer
-        Try
-            ThreeSquares()
-            host.Points.AddFeature(Host.Pt(15, 15))
-            host.StartEditing(host.PolygonLayer)
-            Dim tool As New CytaRen.ETSelectByBox()
-            host.HandOver(tool)
-            tool.OnMouseMove(0, 0, Host.Px(50), Host.Py(50))
-            Host.Answer(Of ComboPromptWithFlagsForm)(Sub(f)
-                                                         f.ChoiceCombo.Text = "Points"
-                                                         f.OkButton.PerformClick()
-                                                     End Sub)
-            Assert.Equal(0, Messages(Sub() tool.OnKeyUp(Asc("S"), 0)))
-            Assert.Equal("Points", SettingsAccess.Settings.Selection_Layer)
-            Assert.Equal(0, DragBox(tool, 5, 25, 35, 5))
-            Assert.Equal({1}, Selected(host.PointLayer))
-            Assert.Empty(Selected(host.PolygonLayer))
-            Assert.Equal(0, Messages(Sub() tool.OnKeyUp(Asc("D"), 0)))
-            Assert.Equal("<none>", SettingsAccess.Settings.Selection_Layer)
-            Assert.Equal(0, DragBox(tool, 5, 25, 35, 5))
-            Assert.Equal({1, 2}, Selected(host.PolygonLayer))
-        Finally
-            SettingsAccess.Settings.Selection_Layer = layer
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"Selection_Layer"},
+                       Sub()
+                           ThreeSquares()
+                           host.Points.AddFeature(Host.Pt(15, 15))
+                           host.StartEditing(host.PolygonLayer)
+                           Dim tool As New CytaRen.ETSelectByBox()
+                           host.HandOver(tool)
+                           tool.OnMouseMove(0, 0, Host.Px(50), Host.Py(50))
+                           Host.Answer(Of ComboPromptWithFlagsForm)(Sub(f)
+                                                                        f.ChoiceCombo.Text = "Points"
+                                                                        f.OkButton.PerformClick()
+                                                                    End Sub)
+                           Assert.Equal(0, Messages(Sub() tool.OnKeyUp(Asc("S"), 0)))
+                           Assert.Equal("Points", SettingsAccess.Settings.Selection_Layer)
+                           Assert.Equal(0, DragBox(tool, 5, 25, 35, 5))
+                           Assert.Equal({1}, Selected(host.PointLayer))
+                           Assert.Empty(Selected(host.PolygonLayer))
+                           Assert.Equal(0, Messages(Sub() tool.OnKeyUp(Asc("D"), 0)))
+                           Assert.Equal("<none>", SettingsAccess.Settings.Selection_Layer)
+                           Assert.Equal(0, DragBox(tool, 5, 25, 35, 5))
+                           Assert.Equal({1, 2}, Selected(host.PolygonLayer))
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub CircleSelectsOnThePickedLayerWithoutAnEditSession()
-        Dim layer As String = SettingsAccess.Settings.Selection_Layer
-        Try
-            ThreeSquares()
-            Dim tool As New CytaRen.ETSelectByCircle()
-            host.HandOver(tool)
-            Host.Answer(Of ComboPromptWithFlagsForm)(Sub(f)
-                                                         f.ChoiceCombo.Text = "Polygons"
-                                                         f.OkButton.PerformClick()
-                                                     End Sub)
-            Assert.Equal(0, Messages(Sub() tool.OnKeyUp(83, 0)))
-            ' A circle round (25, 15) of radius 6 reaches both bottom squares.
-            Assert.Equal(0, DragBox(tool, 25, 15, 31, 15))
-            Assert.Equal({1, 2}, Selected(host.PolygonLayer))
-            ' With the right button only squares wholly inside: a circle of radius 10 round (15, 15).
-            Assert.Equal(0, DragBox(tool, 15, 15, 25, 15, 2))
-            Assert.Equal({1}, Selected(host.PolygonLayer))
-            Assert.Equal(0, DragBox(tool, 65, 65, 66, 65, 1, 1))
-            Assert.Equal({1, 3}, Selected(host.PolygonLayer))
-        Finally
-            SettingsAccess.Settings.Selection_Layer = layer
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"Selection_Layer"},
+                       Sub()
+                           ThreeSquares()
+                           Dim tool As New CytaRen.ETSelectByCircle()
+                           host.HandOver(tool)
+                           Host.Answer(Of ComboPromptWithFlagsForm)(Sub(f)
+                                                                        f.ChoiceCombo.Text = "Polygons"
+                                                                        f.OkButton.PerformClick()
+                                                                    End Sub)
+                           Assert.Equal(0, Messages(Sub() tool.OnKeyUp(83, 0)))
+                           ' A circle round (25, 15) of radius 6 reaches both bottom squares.
+                           Assert.Equal(0, DragBox(tool, 25, 15, 31, 15))
+                           Assert.Equal({1, 2}, Selected(host.PolygonLayer))
+                           ' With the right button only squares wholly inside: a circle of radius 10 round (15, 15).
+                           Assert.Equal(0, DragBox(tool, 15, 15, 25, 15, 2))
+                           Assert.Equal({1}, Selected(host.PolygonLayer))
+                           Assert.Equal(0, DragBox(tool, 65, 65, 66, 65, 1, 1))
+                           Assert.Equal({1, 3}, Selected(host.PolygonLayer))
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub PolygonSelectsWhatItTouchesOnTheEditLayerAfterD()
-        Dim layer As String = SettingsAccess.Settings.Selection_Layer
-        Try
-            SettingsAccess.Settings.Selection_Layer = "Points"
-            ThreeSquares()
-            host.StartEditing(host.PolygonLayer)
-            Dim tool As New CytaRen.ETSelectByPolygon()
-            host.HandOver(tool)
-            Assert.Equal(0, Messages(Sub() tool.OnKeyUp(68, 0)))
-            ' A triangle that reaches into the first square and the top one, not the second.
-            For Each xy As Double() In {New Double() {5, 5}, New Double() {65, 65}, New Double() {15, 50}}
-                host.Map.Display.RecordPoint(Host.Px(xy(0)), Host.Py(xy(1)))
-            Next
-            Assert.Equal(0, Messages(Sub() tool.OnMouseDown(1, 0, Host.Px(5), Host.Py(5))))
-            Assert.Equal({1, 3}, Selected(host.PolygonLayer))
-            For Each xy As Double() In {New Double() {35, 5}, New Double() {45, 5}, New Double() {40, 15}}
-                host.Map.Display.RecordPoint(Host.Px(xy(0)), Host.Py(xy(1)))
-            Next
-            Assert.Equal(0, Messages(Sub() tool.OnMouseDown(1, 1, Host.Px(35), Host.Py(5))))
-            Assert.Equal({1, 2, 3}, Selected(host.PolygonLayer))
-        Finally
-            SettingsAccess.Settings.Selection_Layer = layer
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"Selection_Layer"},
+                       Sub()
+                           SettingsAccess.Settings.Selection_Layer = "Points"
+                           ThreeSquares()
+                           host.StartEditing(host.PolygonLayer)
+                           Dim tool As New CytaRen.ETSelectByPolygon()
+                           host.HandOver(tool)
+                           Assert.Equal(0, Messages(Sub() tool.OnKeyUp(68, 0)))
+                           ' A triangle that reaches into the first square and the top one, not the second.
+                           For Each xy As Double() In {New Double() {5, 5}, New Double() {65, 65}, New Double() {15, 50}}
+                               host.Map.Display.RecordPoint(Host.Px(xy(0)), Host.Py(xy(1)))
+                           Next
+                           Assert.Equal(0, Messages(Sub() tool.OnMouseDown(1, 0, Host.Px(5), Host.Py(5))))
+                           Assert.Equal({1, 3}, Selected(host.PolygonLayer))
+                           For Each xy As Double() In {New Double() {35, 5}, New Double() {45, 5}, New Double() {40, 15}}
+                               host.Map.Display.RecordPoint(Host.Px(xy(0)), Host.Py(xy(1)))
+                           Next
+                           Assert.Equal(0, Messages(Sub() tool.OnMouseDown(1, 1, Host.Px(35), Host.Py(5))))
+                           Assert.Equal({1, 2, 3}, Selected(host.PolygonLayer))
+                       End Sub)
     End Sub
 
     <Fact>
     Public Sub PolylineSelectsTheFeaturesTheLineCrossesOnThePickedLayer()
-        Dim layer As String = SettingsAccess.Settings.Selection_Layer
-        Try
-            ThreeSquares()
-            host.StartEditing(host.LineLayer)
-            Dim tool As New CytaRen.ETSelectByPolyline()
-            host.HandOver(tool)
-            Host.Answer(Of ComboPromptWithFlagsForm)(Sub(f)
-                                                         f.ChoiceCombo.Text = "Polygons"
-                                                         f.OkButton.PerformClick()
-                                                     End Sub)
-            Assert.Equal(0, Messages(Sub() tool.OnKeyUp(83, 0)))
-            host.Map.Display.RecordDrag(Host.Px(5), Host.Py(15), Host.Px(35), Host.Py(15))
-            Assert.Equal(0, Messages(Sub() tool.OnMouseDown(1, 0, Host.Px(5), Host.Py(15))))
-            Assert.Equal({1, 2}, Selected(host.PolygonLayer))
-            host.Map.Display.RecordDrag(Host.Px(50), Host.Py(65), Host.Px(65), Host.Py(65))
-            Assert.Equal(0, Messages(Sub() tool.OnMouseDown(1, 1, Host.Px(50), Host.Py(65))))
-            Assert.Equal({1, 2, 3}, Selected(host.PolygonLayer))
-        Finally
-            SettingsAccess.Settings.Selection_Layer = layer
-            SettingsAccess.Settings.Save()
-        End Try
+        Host.Restoring({"Selection_Layer"},
+                       Sub()
+                           ThreeSquares()
+                           host.StartEditing(host.LineLayer)
+                           Dim tool As New CytaRen.ETSelectByPolyline()
+                           host.HandOver(tool)
+                           Host.Answer(Of ComboPromptWithFlagsForm)(Sub(f)
+                                                                        f.ChoiceCombo.Text = "Polygons"
+                                                                        f.OkButton.PerformClick()
+                                                                    End Sub)
+                           Assert.Equal(0, Messages(Sub() tool.OnKeyUp(83, 0)))
+                           host.Map.Display.RecordDrag(Host.Px(5), Host.Py(15), Host.Px(35), Host.Py(15))
+                           Assert.Equal(0, Messages(Sub() tool.OnMouseDown(1, 0, Host.Px(5), Host.Py(15))))
+                           Assert.Equal({1, 2}, Selected(host.PolygonLayer))
+                           host.Map.Display.RecordDrag(Host.Px(50), Host.Py(65), Host.Px(65), Host.Py(65))
+                           Assert.Equal(0, Messages(Sub() tool.OnMouseDown(1, 1, Host.Px(50), Host.Py(65))))
+                           Assert.Equal({1, 2, 3}, Selected(host.PolygonLayer))
+                       End Sub)
     End Sub
 End Class

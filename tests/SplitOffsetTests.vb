@@ -19,17 +19,7 @@ Public Class SplitOffsetTests
     ''' copies, join types and prompt flag, the chamfer and fillet sizes and the angle tolerance.
     ''' </summary>
     Private Shared Sub KeepingSettings(action As Action)
-        Dim s = SettingsAccess.Settings
-        Dim offset = (s.OffDist, s.OffCopies, s.OffMit, s.OffBev, s.OffRound, s.OffParEach)
-        Dim corner = (s.Chamfer, s.Fillet, s.AngleTolerance)
-        Try
-            action()
-        Finally
-            s.OffDist = offset.OffDist : s.OffCopies = offset.OffCopies : s.OffParEach = offset.OffParEach
-            s.OffMit = offset.OffMit : s.OffBev = offset.OffBev : s.OffRound = offset.OffRound
-            s.Chamfer = corner.Chamfer : s.Fillet = corner.Fillet : s.AngleTolerance = corner.AngleTolerance
-            s.Save()
-        End Try
+        Host.Restoring({"OffDist", "OffCopies", "OffMit", "OffBev", "OffRound", "OffParEach", "Chamfer", "Fillet", "AngleTolerance"}, action)
     End Sub
 
     ''' <summary>Presses the button at (x1, y1), moves to (x2, y2) and releases it there.</summary>
