@@ -7,7 +7,7 @@ Public Class FormsTests
     Private ReadOnly host As New Host()
 
     <Fact>
-    Public Sub SettingsDialogSavesAChangedValue()
+    Public Sub SettingsDialogSavesAChangedValueForTheNextStart()
         Dim before As Integer = SettingsAccess.Settings.MaxNodes
         Host.Restoring({"MaxNodes"},
                        Sub()
@@ -17,6 +17,10 @@ Public Class FormsTests
                                                         End Sub)
                            Call New CytaRen.ETOpenSettingsAlternative().OnClick()
                            Assert.Equal(before + 7, SettingsAccess.Settings.MaxNodes)
+                           ' The next start reads the file: the changed value, and the default of a setting never changed.
+                           SettingsAccess.Settings.Reload()
+                           Assert.Equal(before + 7, SettingsAccess.Settings.MaxNodes)
+                           Assert.Equal("Center", SettingsAccess.Settings.rectInsertion)
                        End Sub)
     End Sub
 
