@@ -254,15 +254,16 @@ Public Class CleaningTests
     End Sub
 
     <Fact>
-    Public Sub CleanPolygonsCommandGivesOverlappingPolygonsVerticesWhereTheirBoundariesCross()
+    Public Sub CleanPolygonsCommandSplitsOverlappingPolygonsIntoFacesCoveringTheirUnionOnce()
+        host.Polygons.AddFeature(Host.Shape(Of Polygon)(60, 60, 60, 70, 70, 70, 70, 60, 60, 60))
         TwoOverlappingSquares()
         Assert.Equal(0, host.Click(New CytaRen.ETCleanPolygonsCommand()))
-        Assert.Equal({400.0, 400.0}, Areas(host.Polygons))
-        For Each shape As String In Shapes(host.Polygons)
-            Assert.Equal(7, Split(shape, ", ").Length)
-            Assert.Contains("30 20", Split(shape, ", "))
-            Assert.Contains("20 30", Split(shape, ", "))
+        Assert.Equal({100.0, 100.0, 300.0, 300.0}, Areas(host.Polygons))
+        Dim union As IGeometry = New Polygon()
+        For Each f As IFeature In Host.Features(host.Polygons)
+            union = CType(union, ITopologicalOperator).Union(f.Shape)
         Next
+        Assert.Equal(800.0, CType(union, IArea).Area, 6)
     End Sub
 
     <Fact>
@@ -320,11 +321,8 @@ Public Class CleaningTests
     End Sub
 
     <Fact>
-    Public Sub ValidateEditsSnapsEveryShapeToTheResolutionOfItsSpatialReference()
-        Dim line As IGeometry = Host.Shape(Of Polyline)(10.00004, 10, 20.00006, 10)
-        ' A stored shape carries its class's spatial reference, as in ArcMap.
-        line.SpatialReference = CType(host.Lines, IGeoDataset).SpatialReference
-        host.Lines.AddFeature(line)
+    Public Sub ValidateEditsSnapsShapesStoredWithoutASpatialReferenceToTheResolutionOfTheirClass()
+        host.Lines.AddFeature(Host.Shape(Of Polyline)(10.00004, 10, 20.00006, 10))
         host.StartEditing(host.LineLayer)
         Assert.Equal(0, host.Click(New CytaRen.ETValidateEdits()))
         Dim snapped As IPointCollection = CType(host.Lines.GetFeature(1).Shape, IPointCollection)

@@ -51,10 +51,10 @@ Public Class CogoVertexTests
         Return xy.ToArray()
     End Function
 
-    ''' <summary>Drags the tool's rubber box from map point (x1, y1) to (x2, y2).</summary>
-    Private Sub BoxWith(tool As ESRI.ArcGIS.ADF.BaseClasses.BaseTool, x1 As Double, y1 As Double, x2 As Double, y2 As Double)
+    ''' <summary>Drags the tool's rubber box from map point (x1, y1) to (x2, y2) with the button (the left one unless given).</summary>
+    Private Sub BoxWith(tool As ESRI.ArcGIS.ADF.BaseClasses.BaseTool, x1 As Double, y1 As Double, x2 As Double, y2 As Double, Optional button As Integer = 1)
         host.Map.Display.RecordDrag(Host.Px(x1), Host.Py(y1), Host.Px(x2), Host.Py(y2))
-        tool.OnMouseDown(1, 0, Host.Px(x1), Host.Py(y1))
+        tool.OnMouseDown(button, 0, Host.Px(x1), Host.Py(y1))
     End Sub
 
     ''' <summary>A line of two parts: (x1, y1)-(x2, y2) and (x3, y3)-(x4, y4).</summary>
@@ -375,12 +375,14 @@ Public Class CogoVertexTests
     End Sub
 
     <Fact>
-    Public Sub QuickDeleteDeletesTheFeaturesTheBoxMeets()
-        host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 40, 10))
+    Public Sub QuickDeleteTakesOnlyWhatLiesWithinTheBoxWithTheRightButtonAndWhatItMeetsWithTheLeft()
+        Dim crossing As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 40, 10))
+        host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 12, 15, 12))
         Dim kept As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 40, 50))
         Dim tool = host.Ready(New CytaRen.ETQuickDelete(), host.LineLayer)
+        BoxWith(tool, 5, 15, 20, 5, 2)
+        Assert.Equal({crossing, kept}, host.Lines.OIDs)
         BoxWith(tool, 5, 15, 20, 5)
-        Assert.Equal(1, host.Lines.FeatureCount(Nothing))
-        Assert.NotNull(host.Lines.GetFeature(kept))
+        Assert.Equal({kept}, host.Lines.OIDs)
     End Sub
 End Class

@@ -146,13 +146,15 @@ Namespace CogoTools
         ''' The number of features of the class that intersect pGeometry (an envelope, line, polygon or
         ''' point in the class's spatial reference), searched on the shape field sShapeField and
         ''' returned in pSRef. A field name the class lacks, as an empty one, means the class's shape
-        ''' field. -1 when the count cannot be made.
+        ''' field. The quick delete's mode Shape_Element_INDEM counts only the features that lie
+        ''' within pGeometry (Contains); Shape_Element_EINSCHLI, as every other name, those it meets.
+        ''' -1 when the count cannot be made.
         ''' </summary>
         Friend Function ET_GetFeatureCountByGeometry(ByVal pGeometry As IGeometry, ByVal pFeatureClass As IFeatureClass, _
                                                      ByVal pSRef As ISpatialReference, ByVal sShapeField As String) As Integer
             Try
                 If pGeometry Is Nothing OrElse pFeatureClass Is Nothing Then Return -1
-                Return pFeatureClass.FeatureCount(IntersectFilter(pGeometry, pFeatureClass, pSRef, sShapeField))
+                Return pFeatureClass.FeatureCount(SearchFilter(pGeometry, pFeatureClass, pSRef, sShapeField))
             Catch
                 Return -1
             End Try
@@ -160,7 +162,7 @@ Namespace CogoTools
 
         ''' <summary>
         ''' A non-recycling update cursor (the callers update and delete through it) over the
-        ''' features of the class that intersect pGeometry, with the
+        ''' features of the class that pGeometry meets (or contains, for Shape_Element_INDEM), with the
         ''' same filter as ET_GetFeatureCountByGeometry. sSubFields limits the fields read (the shape
         ''' field is always read); an empty list, or one naming a field the class lacks, reads all
         ''' fields. Nothing when the search cannot be made.
@@ -170,7 +172,7 @@ Namespace CogoTools
                                             ByVal sSubFields As String) As IFeatureCursor
             Try
                 If pGeometry Is Nothing OrElse pFeatureClass Is Nothing Then Return Nothing
-                Dim pFilter As ISpatialFilter = IntersectFilter(pGeometry, pFeatureClass, pSRef, sShapeField)
+                Dim pFilter As ISpatialFilter = SearchFilter(pGeometry, pFeatureClass, pSRef, sShapeField)
                 Dim sFields As String = CheckedSubFields(pFeatureClass, sSubFields, pFilter.GeometryField)
                 If sFields.Length > 0 Then pFilter.SubFields = sFields
                 Return pFeatureClass.Update(pFilter, False)
@@ -179,12 +181,12 @@ Namespace CogoTools
             End Try
         End Function
 
-        Private Function IntersectFilter(ByVal pGeometry As IGeometry, ByVal pFeatureClass As IFeatureClass, _
+        Private Function SearchFilter(ByVal pGeometry As IGeometry, ByVal pFeatureClass As IFeatureClass, _
                                          ByVal pSRef As ISpatialReference, ByVal sShapeField As String) As ISpatialFilter
             Dim pFilter As ISpatialFilter = New SpatialFilter
             pFilter.Geometry = pGeometry
             pFilter.GeometryField = ShapeFieldOf(pFeatureClass, sShapeField)
-            pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
+            pFilter.SpatialRel = If(sShapeField = ETGTCommonApp.Shape_Element_INDEM, esriSpatialRelEnum.esriSpatialRelContains, esriSpatialRelEnum.esriSpatialRelIntersects)
             If pSRef IsNot Nothing Then pFilter.OutputSpatialReference(pFilter.GeometryField) = pSRef
             Return pFilter
         End Function

@@ -567,7 +567,7 @@ HARD_ERROR:
     End Function
 
     ''' <summary>
-    ''' Turns each FID's edge bag into polygons through ET_GetPgSegsX. Returns a bag of polygons per
+    ''' Turns each FID's edge bag into polygons through ET_ConvertGeometries. Returns a bag of polygons per
     ''' FID, or Nothing on cancel or error.
     ''' </summary>
     Public Function ET_PolygonsFromEdges(ByVal plDic As Dictionary(Of Integer, IGeometryCollection), _
@@ -626,7 +626,7 @@ HARD_ERROR:
                 plOutRing = New GeometryBagClass
                 pPolygonBag = plDic(lKey)
 
-                pGeomCollection = ET_GetPgSegsX(pPolygonBag, pApp, False)
+                pGeomCollection = ArcGeometryConverter.ET_ConvertGeometries(pPolygonBag, pApp, False)
 
                 'if this part yields more than one feature, then the polygon has holes in it - only consider the outer bounds
                 iType = pGeomCollection.GeometryCount
@@ -799,113 +799,6 @@ HARD_ERROR:
             bCont = ET_KillProgDlg(pProgDlg, pStepPro, pTrackCancel)
         End Try
 
-    End Function
-
-    ''' <summary>
-    ''' Joins the edges of one polygon (the polylines in pEdges, as ET_GetPolygonEdges collects them)
-    ''' end to end into closed rings, and returns the rings as polygons in a geometry bag. Without
-    ''' bNestHoles every ring is a polygon of its own, so a polygon with a hole gives two: its
-    ''' outer ring filled, and the hole. With bNestHoles the rings form one polygon in which the
-    ''' inner rings are holes. From each unused edge the ring is continued by the first unused edge
-    ''' that starts or ends where it ends (within the XY tolerance of the edges' spatial reference),
-    ''' reversed when needed, until it is back at its start; a chain that does not close gives no
-    ''' polygon. pApp, the application the caller works in, is not needed here.
-    ''' </summary>
-    Public Function ET_GetPgSegsX(ByVal pEdges As IGeometryCollection, ByVal pApp As IApplication, ByVal bNestHoles As Boolean) As IGeometryCollection
-        Dim pResult As IGeometryCollection = New GeometryBagClass
-        If pEdges Is Nothing Then Return pResult
-
-        ' Each part of each edge, as a path of its own.
-        Dim pParts As New List(Of IPath)
-        Dim pSRef As ISpatialReference = Nothing
-        For i As Integer = 0 To pEdges.GeometryCount - 1
-            Dim pEdge As IGeometryCollection = TryCast(pEdges.Geometry(i), IGeometryCollection)
-            If pEdge Is Nothing Then Continue For
-            If pSRef Is Nothing Then pSRef = CType(pEdge, IGeometry).SpatialReference
-            For j As Integer = 0 To pEdge.GeometryCount - 1
-                Dim pPart As IPath = TryCast(pEdge.Geometry(j), IPath)
-                If pPart Is Nothing OrElse pPart.IsEmpty Then Continue For
-                pParts.Add(pPart)
-            Next
-        Next
-
-        Dim dTol As Double = 0
-        Dim pTolerance As ISpatialReferenceTolerance = TryCast(pSRef, ISpatialReferenceTolerance)
-        If pTolerance IsNot Nothing Then dTol = pTolerance.XYTolerance
-        Dim SamePlace = Function(p1 As IPoint, p2 As IPoint) Math.Abs(p1.X - p2.X) <= dTol And Math.Abs(p1.Y - p2.Y) <= dTol
-
-        Dim bUsed(pParts.Count - 1) As Boolean
-        Dim pRings As New List(Of IRing)
-        For iStart As Integer = 0 To pParts.Count - 1
-            If bUsed(iStart) Then Continue For
-            bUsed(iStart) = True
-
-            Dim pRing As ISegmentCollection = New Ring
-            pRing.AddSegmentCollection(CType(pParts(iStart), ISegmentCollection))
-            Dim pFirst As IPoint = pParts(iStart).FromPoint
-            Dim pEnd As IPoint = pParts(iStart).ToPoint
-            Dim bClosed As Boolean = SamePlace(pFirst, pEnd)
-
-            Do Until bClosed
-                Dim iNext As Integer = -1
-                Dim bReverse As Boolean = False
-                For k As Integer = 0 To pParts.Count - 1
-                    If bUsed(k) Then Continue For
-                    If SamePlace(pParts(k).FromPoint, pEnd) Then
-                        iNext = k
-                        Exit For
-                    End If
-                    If SamePlace(pParts(k).ToPoint, pEnd) Then
-                        iNext = k
-                        bReverse = True
-                        Exit For
-                    End If
-                Next
-                If iNext < 0 Then Exit Do
-
-                bUsed(iNext) = True
-                Dim pNext As IPath = pParts(iNext)
-                If bReverse Then
-                    pNext = CType(CType(pNext, IClone).Clone, IPath)
-                    pNext.ReverseOrientation()
-                End If
-                pRing.AddSegmentCollection(CType(pNext, ISegmentCollection))
-                pEnd = pNext.ToPoint
-                bClosed = SamePlace(pFirst, pEnd)
-            Loop
-
-            If bClosed Then
-                CType(pRing, IRing).Close()
-                pRings.Add(CType(pRing, IRing))
-            End If
-        Next
-
-        Dim pPolygon As IGeometryCollection
-        Dim pTopo As ITopologicalOperator
-        If bNestHoles Then
-            If pRings.Count = 0 Then Return pResult
-            pPolygon = New Polygon
-            For Each pRing As IRing In pRings
-                pPolygon.AddGeometry(pRing)
-            Next
-            CType(pPolygon, IGeometry).SpatialReference = pSRef
-            pTopo = pPolygon
-            pTopo.IsKnownSimple = False
-            pTopo.Simplify()
-            If Not CType(pPolygon, IGeometry).IsEmpty Then pResult.AddGeometry(CType(pPolygon, IGeometry))
-        Else
-            For Each pRing As IRing In pRings
-                pPolygon = New Polygon
-                pPolygon.AddGeometry(pRing)
-                CType(pPolygon, IGeometry).SpatialReference = pSRef
-                pTopo = pPolygon
-                pTopo.IsKnownSimple = False
-                pTopo.Simplify()
-                If Not CType(pPolygon, IGeometry).IsEmpty Then pResult.AddGeometry(CType(pPolygon, IGeometry))
-            Next
-        End If
-
-        Return pResult
     End Function
 
     ''' <summary>

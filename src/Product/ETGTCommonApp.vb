@@ -39,9 +39,10 @@ Namespace ETGTCommonApp
         Friend Const Const_edit_layername As String = ""
 
         ''' <summary>
-        ''' The two box-selection modes of the quick delete tool (left button inclusive, the other
-        ''' buttons the other mode). Each is passed to the LayerUtilities searches as the shape
-        ''' field; as no class has a field of either name, both search the class's shape field.
+        ''' The two box-selection modes of the quick delete tool, passed to the LayerUtilities searches
+        ''' in place of the shape field (no class has a field of either name, so both search the
+        ''' class's shape field): the left button's EINSCHLI takes what the box meets, the other
+        ''' buttons' INDEM only what lies within the box.
         ''' </summary>
         Friend Const Shape_Element_EINSCHLI As String = "EINSCHLI"
         Friend Const Shape_Element_INDEM As String = "INDEM"

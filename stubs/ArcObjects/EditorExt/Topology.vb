@@ -1,6 +1,7 @@
 ' Part of the stand-in for ArcObjects (ESRI.ArcGIS.EditorExt): the topology extension, its map topology
 ' and the topology graph (a small working replacement: the linework of the features is noded with
-' NetTopologySuite, and each edge knows the features it lies on). Written for this project; not ESRI's code.
+' NetTopologySuite, each edge knows the features it lies on and the polygons on each side of it).
+' Written for this project; not ESRI's code.
 Option Strict Off
 
 Imports System.Collections.Generic
@@ -344,8 +345,16 @@ Namespace ESRI.ArcGIS.EditorExt
                             Exit For
                         End If
                     Next
-                    If Not onIt Then Continue For
                     Dim parent As New esriTopologyParent With {.m_pFC = s.FeatureClass, .m_FID = s.OID}
+                    If Not onIt Then
+                        ' An edge within a polygon (another polygon's boundary crossing it) parts two of
+                        ' its faces: the polygon is on both sides.
+                        If s.IsPolygon AndAlso s.Geometry.Contains(factory.CreatePoint(mid)) Then
+                            edge.Lefts.Add(parent)
+                            edge.Rights.Add(parent)
+                        End If
+                        Continue For
+                    End If
                     edge.AllParents.Add(parent)
                     If s.IsPolygon Then
                         If s.Geometry.Covers(leftPt) Then edge.Lefts.Add(parent)

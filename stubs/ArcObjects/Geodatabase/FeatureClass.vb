@@ -284,7 +284,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         Friend Sub StoreRow(f As Feature)
             If f.m_deleted Then Throw New System.Runtime.InteropServices.COMException("The feature has been deleted.")
             Dim isNew As Boolean = f.m_isNew OrElse Not m_rows.ContainsKey(f.OID)
-            m_rows(f.OID) = CopyRow(f.m_values, True)
+            m_rows(f.OID) = StoredRow(f.m_values)
             f.m_isNew = False
             m_workspace.OnRowStored(f, isNew)
         End Sub
@@ -292,11 +292,19 @@ Namespace ESRI.ArcGIS.Geodatabase
         Friend Function InsertBuffer(buffer As FeatureBuffer) As Integer
             Dim oid As Integer = m_nextOid
             m_nextOid += 1
-            Dim values = CopyRow(buffer.m_values, True)
+            Dim values = StoredRow(buffer.m_values)
             values(0) = oid
             m_rows(oid) = values
             m_workspace.OnRowStored(New Feature(Me, oid, CopyRow(values, True), False), True)
             Return oid
+        End Function
+
+        ''' <summary>A copy of the row to store: its shape carries the class's spatial reference, as a geodatabase's does.</summary>
+        Private Function StoredRow(values As Object()) As Object()
+            Dim stored = CopyRow(values, True)
+            Dim g = TryCast(stored(ShapeFieldIndex), IGeometry)
+            If g IsNot Nothing AndAlso SpatialReference IsNot Nothing Then g.SpatialReference = SpatialReference
+            Return stored
         End Function
 
         Friend Sub DeleteRow(f As Feature)
