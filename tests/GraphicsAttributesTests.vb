@@ -259,10 +259,11 @@ Public Class GraphicsAttributesTests
     End Sub
 
     <Fact>
-    Public Sub GraphicsDialogListsTheNamesAndKindsAndTheSelectedCount()
-        AddGraphic(New PolygonElementClass(), Host.Shape(Of Polygon)(10, 10, 10, 20, 20, 20, 10, 10), "a", True)
-        AddGraphic(New LineElementClass(), Host.Shape(Of Polyline)(30, 10, 40, 10), "b", False)
-        AddGraphic(New LineElementClass(), Host.Shape(Of Polyline)(30, 20, 40, 20), "b", False)
+    Public Sub GraphicsDialogSelectsGroupsAndDeletesTheGraphicsOfTheChosenNameAndKind()
+        Dim kept As IElement = AddGraphic(New PolygonElementClass(), Host.Shape(Of Polygon)(10, 10, 10, 20, 20, 20, 10, 10), "a", True)
+        Dim lines As IElement() = {AddGraphic(New LineElementClass(), Host.Shape(Of Polyline)(30, 10, 40, 10), "b", False),
+                                   AddGraphic(New LineElementClass(), Host.Shape(Of Polyline)(30, 20, 40, 20), "b", False)}
+        AddGraphic(New PolygonElementClass(), Host.Shape(Of Polygon)(50, 10, 50, 20, 60, 20, 50, 10), "b", False)
         Dim command As New CytaRen.ETSelGraphicsCommand()
         host.HandOver(command)
         command.OnClick()
@@ -271,6 +272,21 @@ Public Class GraphicsAttributesTests
             Assert.Equal({"a", "b"}, dialog.NamesComboBox.Items.Cast(Of String)().ToArray())
             Assert.Equal(2, dialog.TypesComboBox.Items.Count)
             Assert.Equal("1", dialog.SelectedLabel.Text)
+            dialog.NamesComboBox.SelectedItem = "b"
+            dialog.TypesComboBox.SelectedItem = esriGeometryType.esriGeometryPolyline.ToString()
+            dialog.SelectButton.PerformClick()
+            Assert.Equal("2", dialog.SelectedLabel.Text)
+            Assert.All(lines, Sub(g) Assert.True(host.Map.ElementSelected(g)))
+            dialog.GroupElementsButton.PerformClick()
+            Dim group As IGroupElement = Graphics().OfType(Of IGroupElement)().Single()
+            Assert.Equal(lines, {group.Element(0), group.Element(1)})
+            Assert.Equal(3, Graphics().Count)
+            dialog.DeleteButton.PerformClick()
+            Assert.Equal(2, Graphics().Count)
+            Assert.Contains(kept, Graphics())
+            Assert.Equal("0", dialog.SelectedLabel.Text)
+            dialog.CloseButton.PerformClick()
+            Assert.False(dialog.Visible)
         Finally
             dialog.Close()
         End Try
@@ -302,15 +318,40 @@ Public Class GraphicsAttributesTests
     End Sub
 
     <Fact>
+    Public Sub GraphicsToShapesConvertStoresThePolygonAndClosedLineGraphicsAsPolygonsAndDeletesThem()
+        AddGraphic(New PolygonElementClass(), Host.Shape(Of Polygon)(10, 10, 10, 20, 20, 20, 20, 10, 10, 10), "", False)
+        AddGraphic(New LineElementClass(), Host.Shape(Of Polyline)(30, 10, 40, 10, 40, 20, 30, 10), "", False)
+        host.StartEditing(host.PolygonLayer)
+        Dim command As New CytaRen.ETGraphicsToShapes()
+        host.HandOver(command)
+        ' The kinds are told apart by hidden (empty) names, so each group's pass takes every graphic;
+        ' with Delete ticked the first pass removes what it stored and the next finds nothing.
+        Host.Answer(Of PolygonOptionsForm)(Sub(f)
+                                               f.DeleteCheckBox.Checked = True
+                                               f.ConvertButton.PerformClick()
+                                           End Sub)
+        command.OnClick()
+        Dim shapes As List(Of IFeature) = Host.Features(host.Polygons)
+        Assert.All(shapes, Sub(f) Assert.Equal(esriGeometryType.esriGeometryPolygon, f.Shape.GeometryType))
+        Assert.Equal({50.0, 100.0}, shapes.Select(Function(f) Math.Round(Math.Abs(CType(f.Shape, IArea).Area), 6)).OrderBy(Function(a) a).ToArray())
+        Assert.Empty(Graphics())
+        Assert.Equal(1, host.Editor.Operations.Count)
+    End Sub
+
+    <Fact>
     Public Sub CopyAttributesLoadsTheClickedSourceValuesAndPastesThemOnTheClickedTarget()
         host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 20, 20, 20, 20, 10, 10, 10), "NAME", "park")
         Dim target As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(30, 10, 50, 10), "NAME", "road")
         Dim tool = host.Ready(New CytaRen.ETCopyAttributes(), host.LineLayer)
         Dim form As AttributeEditorForm = AppContext.ModuleHost
         Try
-            form._cmbSource.Text = "Polygons"
-            form._cmbTarget.Text = "Lines"
-            form._pFlexGridAtt.Rows.Add("NAME", "NAME", True, "")
+            ' The form lists the map's feature layers and, once both are chosen, the target's fields.
+            Assert.Equal({"Points", "Lines", "Polygons"}, form._cmbSource.Items.Cast(Of String)().ToArray())
+            form._cmbSource.SelectedItem = "Polygons"
+            form._cmbTarget.SelectedItem = "Lines"
+            Dim row As DataGridViewRow = form._pFlexGridAtt.Rows.Cast(Of DataGridViewRow)().Single()
+            Assert.Equal({"NAME", "NAME"}, {row.Cells(0).Value, row.Cells(1).Value})
+            row.Cells(2).Value = True
             tool.OnMouseDown(2, 0, Host.Px(15), Host.Py(15))
             Assert.Equal("park", form._pFlexGridAtt.Rows(0).Cells(3).Value)
             tool.OnMouseDown(1, 0, Host.Px(40), Host.Py(10))
@@ -439,7 +480,8 @@ Public Class GraphicsAttributesTests
         Try
             form._cmbSource.Text = "Polygons"
             form._cmbTarget.Text = "Lines"
-            form._pFlexGridAtt.Rows.Add("NAME", "NAME", True, "null")
+            form._pFlexGridAtt.Rows(0).Cells(2).Value = True
+            form._pFlexGridAtt.Rows(0).Cells(3).Value = "null"
             tool.OnMouseDown(1, 0, Host.Px(40), Host.Py(10))
             Assert.True(IsDBNull(host.Lines.GetFeature(target).Value(host.Lines.FindField("NAME"))))
             Assert.Equal(0, host.Editor.Operations.Count)

@@ -9,6 +9,36 @@ Partial Friend Class AttributeEditorForm
         InitializeComponent()
     End Sub
 
+    ''' <summary>Lists the focus map's feature layers as sources and targets.</summary>
+    Private Sub AttributeEditorForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        For Each pLayer As ESRI.ArcGIS.Carto.IFeatureLayer In LayerUtilities.FocusMapFeatureLayers()
+            _cmbSource.Items.Add(pLayer.Name)
+            _cmbTarget.Items.Add(pLayer.Name)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Refills the grid when a layer is chosen: one row per editable field of the target layer,
+    ''' with the source layer's field of the same name (empty when it has none), the target field,
+    ''' the tick and the value.
+    ''' </summary>
+    Private Sub LayerCombo_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles _cmbSource.TextChanged, _cmbTarget.TextChanged
+        _pFlexGridAtt.Rows.Clear()
+        Dim pTarget As ESRI.ArcGIS.Carto.IFeatureLayer = LayerUtilities.GetFeatureLayerByName(_cmbTarget.Text)
+        If pTarget Is Nothing Then Exit Sub
+        Dim pSource As ESRI.ArcGIS.Carto.IFeatureLayer = LayerUtilities.GetFeatureLayerByName(_cmbSource.Text)
+        Dim pFields As ESRI.ArcGIS.Geodatabase.IFields = pTarget.FeatureClass.Fields
+        For i As Integer = 0 To pFields.FieldCount - 1
+            Dim pField As ESRI.ArcGIS.Geodatabase.IField = pFields.Field(i)
+            If pField.Type = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeGeometry Then Continue For
+            If pField.Type = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeOID Then Continue For
+            If Not pField.Editable Then Continue For
+            Dim sSource As String = ""
+            If pSource IsNot Nothing AndAlso pSource.FeatureClass.FindField(pField.Name) >= 0 Then sSource = pField.Name
+            _pFlexGridAtt.Rows.Add(sSource, pField.Name, False, "")
+        Next
+    End Sub
+
     Public WriteOnly Property ActiveDocument() As ESRI.ArcGIS.ArcMapUI.IMxDocument
         Set(ByVal Value As ESRI.ArcGIS.ArcMapUI.IMxDocument)
             m_pMxDocument = Value

@@ -10,5 +10,22 @@ Partial Friend Class ElementGroupingForm
         InitializeComponent()
     End Sub
 
+    ''' <summary>Selects the graphics of the chosen name and type, in place of the selection.</summary>
+    Private Sub SelectButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SelectButton.Click
+        SelectedLabel.Text = CStr(GraphicsDrawing.SelectGraphicElements(NamesComboBox.Text, TypesComboBox.Text))
+    End Sub
+
+    Private Sub GroupElementsButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles GroupElementsButton.Click
+        If GraphicsDrawing.DeleteGraphicElement(True) Then SelectedLabel.Text = "1"
+    End Sub
+
+    Private Sub DeleteButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles DeleteButton.Click
+        If GraphicsDrawing.DeleteGraphicElement() Then SelectedLabel.Text = "0"
+    End Sub
+
+    Private Sub CloseButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CloseButton.Click
+        Me.Close()
+    End Sub
+
 End Class
 End Namespace

@@ -496,9 +496,10 @@ Namespace CogoTools
 
         ''' <summary>
         ''' Deletes the selected graphic elements of the focus map and redraws the area they covered.
-        ''' True when an element was deleted.
+        ''' With bGroup they are put back as one group element holding them, which is selected. True
+        ''' when an element was deleted.
         ''' </summary>
-        Public Function DeleteGraphicElement() As Boolean
+        Public Function DeleteGraphicElement(Optional ByVal bGroup As Boolean = False) As Boolean
             Dim pMxDoc As IMxDocument = Nothing
             Try
                 Dim pApp As IApplication = CType(AppContext.MxApplication, IApplication)
@@ -512,11 +513,17 @@ Namespace CogoTools
                 If pElements.Count = 0 Then Return False
 
                 Dim pEnvelope As IEnvelope = New EnvelopeClass
+                Dim pGroup As IGroupElement = New GroupElementClass
                 For Each pElement As IElement In pElements
                     If Not pElement.Geometry Is Nothing Then pEnvelope.Union(pElement.Geometry.Envelope)
                     pSelect.UnselectElement(pElement)
                     pContainer.DeleteElement(pElement)
+                    If bGroup Then pGroup.AddElement(pElement)
                 Next
+                If bGroup Then
+                    pContainer.AddElement(CType(pGroup, IElement), 0)
+                    pSelect.SelectElement(CType(pGroup, IElement))
+                End If
                 CType(pMxDoc.FocusMap, IActiveView).PartialRefresh(esriViewDrawPhase.esriViewGraphics, Nothing, pEnvelope)
                 Return True
             Catch ex As Exception
@@ -524,6 +531,33 @@ Namespace CogoTools
                 Return False
             Finally
                 ArcObjectHelpers.ET_ReleaseObject(CObj(pMxDoc))
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Makes a new selection of the focus map's graphic elements: those named sName whose
+        ''' geometry is of the kind sType (as the graphic-elements dialog lists them). Returns the
+        ''' number selected.
+        ''' </summary>
+        Public Function SelectGraphicElements(ByVal sName As String, ByVal sType As String) As Integer
+            Try
+                Dim pMap As IMap = CType(CType(AppContext.MxApplication, IApplication).Document, IMxDocument).FocusMap
+                Dim pContainer As IGraphicsContainer = CType(pMap, IGraphicsContainer)
+                Dim pSelect As IGraphicsContainerSelect = CType(pMap, IGraphicsContainerSelect)
+                pSelect.UnselectAllElements()
+                pContainer.Reset()
+                Dim pElement As IElement = pContainer.Next()
+                Do While pElement IsNot Nothing
+                    If CType(pElement, IElementProperties).Name = sName AndAlso pElement.Geometry IsNot Nothing Then
+                        If pElement.Geometry.GeometryType.ToString() = sType Then pSelect.SelectElement(pElement)
+                    End If
+                    pElement = pContainer.Next()
+                Loop
+                CType(pMap, IActiveView).PartialRefresh(esriViewDrawPhase.esriViewGraphicSelection, Nothing, Nothing)
+                Return pSelect.ElementSelectionCount
+            Catch ex As Exception
+                MsgBox(Err.Description & StringTable.GetString(4275), MsgBoxStyle.OkOnly)
+                Return 0
             End Try
         End Function
 

@@ -266,7 +266,7 @@ Namespace CogoTools
         End Function
 
         ''' <summary>The feature layers of the focus map, group layers included, in map order.</summary>
-        Private Function FocusMapFeatureLayers() As List(Of IFeatureLayer)
+        Friend Function FocusMapFeatureLayers() As List(Of IFeatureLayer)
             Dim pLayers As New List(Of IFeatureLayer)
             Dim pApp As IApplication = TryCast(AppContext.MxApplication, IApplication)
             If pApp Is Nothing Then pApp = TryCast(AppContext.HookApplication, IApplication)

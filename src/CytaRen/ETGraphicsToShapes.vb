@@ -263,6 +263,17 @@ Namespace CytaRen
                 pCursor.SetCursor(2)
                 '04/12/2010
 
+                ' Convert closes the dialog with OK and Close with Cancel. The conversion is one
+                ' edit operation.
+                If result = DialogResult.OK Then
+                    pEditor.StartOperation()
+                    ConvertGroup(pFrmSelect, pFrmSelect.PolygonsGroup, pFrmSelect.Pg1Option, pFrmSelect.PgOption, pFrmSelect.PgAllLabel, pFrmSelect.PgSelLabel, StringTable.GetString(1992), pFeatureLayer, pInvalidArea, pMxApp)
+                    ConvertGroup(pFrmSelect, pFrmSelect.PolylinesGroup, pFrmSelect.Pl1Option, pFrmSelect.Pl2Option, pFrmSelect.PlAllLabel, pFrmSelect.PlSelLabel, StringTable.GetString(3024), pFeatureLayer, pInvalidArea, pMxApp)
+                    ConvertGroup(pFrmSelect, pFrmSelect.PointsGroup, pFrmSelect.Pnt1Option, pFrmSelect.Pnt2Option, pFrmSelect.PntAllLabel, pFrmSelect.PntSelLabel, StringTable.GetString(1085), pFeatureLayer, pInvalidArea, pMxApp)
+                    pInvalidArea.Invalidate(CShort(ESRI.ArcGIS.Display.esriScreenCache.esriAllScreenCaches))
+                    pEditor.StopOperation(MyBase.m_caption)
+                End If
+
             Catch ex As Exception
                 MsgBox("Error Number: " & Err.Number & vbCrLf & _
                        "Error Description: " & Err.Description & vbCrLf & _
@@ -284,6 +295,31 @@ Namespace CytaRen
             End Try
         End Sub
 
+
+        ''' <summary>
+        ''' Stores the map's graphics of one kind (sIn1: polygon, polyline or point) as features of
+        ''' the layer through ET_Gr2ShapeDo, with the options of the dialog: all or only the selected
+        ''' graphics, or none when the group is set to none or disabled for this layer. The layer's
+        ''' type gives the output kind; the priority list holds the modes -2 to 2 in order.
+        ''' </summary>
+        Private Sub ConvertGroup(ByVal pFrm As PolygonOptionsForm, ByVal pGroup As GroupBox, ByVal pSelOption As RadioButton, ByVal pNoneOption As RadioButton, _
+                                 ByVal pAllLabel As Label, ByVal pSelLabel As Label, ByVal sIn1 As String, _
+                                 ByVal pFLayer As ESRI.ArcGIS.Carto.IFeatureLayer, ByVal pInvalidArea As ESRI.ArcGIS.Geodatabase.IInvalidArea, _
+                                 ByVal pApp As ESRI.ArcGIS.Framework.IApplication)
+            If Not pGroup.Enabled Or pNoneOption.Checked Then Exit Sub
+            Dim sOut As String = StringTable.GetString(3024)
+            Select Case pFrm.TypeLabel.Text
+                Case "POLYGON"
+                    sOut = StringTable.GetString(1992)
+                Case "POINT"
+                    sOut = StringTable.GetString(1085)
+            End Select
+            Dim lCount As Integer = CInt(If(pSelOption.Checked, pSelLabel.Text, pAllLabel.Text))
+            GraphicsGenerators.ET_Gr2ShapeDo(pFLayer, pInvalidArea, sIn1, sOut, pFrm.AddPriorityCombo.SelectedIndex - 2, _
+                                             pFrm.PolylineActionCombo.Text, pFrm.PolygonActionCombo.Text, pFrm.Pl2PgActionCombo.Text, _
+                                             pSelOption.Checked, lCount, Val(pFrm.BufferTextBox.Text), pFrm.DeleteCheckBox.Checked, _
+                                             SettingsAccess.Settings.AddressOver, pApp)
+        End Sub
 
         ''' <summary>
         ''' Sub to Check if Output ShapeFile Exist and Check if Output Parameters are OK.

@@ -1,4 +1,4 @@
-' Part of the stand-in for ArcObjects (ESRI.ArcGIS.Carto): graphic elements, element collections and the
+' Part of the stand-in for ArcObjects (ESRI.ArcGIS.Carto): graphic and group elements, element collections and the
 ' invalid area, a plain stand-in for the ArcMap host (they hold what they are given). Written for this
 ' project; not ESRI's code.
 Option Strict Off
@@ -87,6 +87,39 @@ Namespace ESRI.ArcGIS.Carto
 
     Public Class RectangleElementClass
         Inherits RectangleElement
+    End Class
+
+    ''' <summary>Graphics held as one: its geometry is the envelope around its elements.</summary>
+    Public Class GroupElement
+        Inherits Element
+        Implements IGroupElement
+
+        Private ReadOnly m_elements As New List(Of IElement)
+
+        Public Sub AddElement(element As IElement) Implements IGroupElement.AddElement
+            m_elements.Add(element)
+            Dim env As IEnvelope = New Envelope()
+            For Each e As IElement In m_elements
+                If e.Geometry IsNot Nothing Then env.Union(e.Geometry.Envelope)
+            Next
+            Geometry = env
+        End Sub
+
+        Public ReadOnly Property ElementCount As Integer Implements IGroupElement.ElementCount
+            Get
+                Return m_elements.Count
+            End Get
+        End Property
+
+        Public ReadOnly Property Element(index As Integer) As IElement Implements IGroupElement.Element
+            Get
+                Return m_elements(index)
+            End Get
+        End Property
+    End Class
+
+    Public Class GroupElementClass
+        Inherits GroupElement
     End Class
 
     Public Class ElementCollection

@@ -150,6 +150,12 @@ Namespace ESRI.ArcGIS.Carto
     Public Interface IRectangleElement
     End Interface
 
+    Public Interface IGroupElement
+        Sub AddElement(element As IElement)
+        ReadOnly Property ElementCount As Integer
+        ReadOnly Property Element(index As Integer) As IElement
+    End Interface
+
     Public Interface IElementCollection
         Sub Add(element As IElement, Optional zorder As Integer = -1)
         ReadOnly Property Count As Integer
