@@ -356,6 +356,24 @@ Public Class CleaningTests
         Assert.Equal({"20 20"}, Overlay(New CytaRen.ETDrawDupPoints(), host.PointLayer))
     End Sub
 
+    ''' <summary>
+    ''' The overlay draws in the running program: its click refreshes the view, which redraws once the call has
+    ''' returned and the host's message loop runs; the test raises no AfterDraw.
+    ''' </summary>
+    <Fact>
+    Public Sub DrawDupPointsDrawsItsMarkersWhenTheViewRedrawsAfterItsRefresh()
+        host.Points.AddFeature(Host.Pt(20, 20))
+        host.Points.AddFeature(Host.Pt(20, 20))
+        Dim command As New CytaRen.ETDrawDupPoints()
+        host.HandOver(command)
+        host.StartEditing(host.PointLayer)
+        command.OnClick()
+        Assert.Empty(host.Map.Display.Drawn)
+        Application.DoEvents()
+        Assert.Equal(1, host.Map.Display.Drawn.Count)
+        Assert.Equal(20.0, CType(host.Map.Display.Drawn(0).Geometry, IPoint).X, 6)
+    End Sub
+
     <Fact>
     Public Sub DrawDupPolylinesDrawsEachLineDuplicatingAnEarlierOne()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 50, 10))

@@ -484,4 +484,31 @@ Public Class GraphicsAttributesTests
         Assert.Equal(1, shown())
         Assert.Equal(2, host.Polygons.FeatureCount(Nothing))
     End Sub
+
+    ''' <summary>
+    ''' The copy commands follow the editor as their handlers compute it: on once editing has started and a
+    ''' feature of the target is selected; clearing the selection turns off copy shapes, which needs one, while
+    ''' the others only ask for an editable target, so stopping the session turns off those that answer it.
+    ''' </summary>
+    <Fact>
+    Public Sub CopyCommandsTurnEnabledWithTheEditSessionAndTheSelection()
+        Dim oid As Integer = host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 15, 20, 15, 20, 10, 10, 10))
+        Dim copyShapes As New CytaRen.ETCopyShapes(), array As New CytaRen.ETRectangularArray()
+        Dim selectAndCopy As New CytaRen.ETSelectAndCopy(), fromLayer As New CytaRen.ETCopyFromLayerCommand()
+        Dim commands As BaseCommand() = {copyShapes, array, selectAndCopy, fromLayer}
+        For Each command As BaseCommand In commands
+            host.HandOver(command)
+        Next
+        Assert.All(commands, Sub(c) Assert.False(c.Enabled))
+        host.StartEditing(host.PolygonLayer)
+        Dim selection As IFeatureSelection = host.PolygonLayer
+        selection.SelectionSet.Add(oid)
+        selection.SelectionChanged()
+        Assert.All(commands, Sub(c) Assert.True(c.Enabled))
+        host.Map.ClearSelection()
+        Assert.Equal({False, True, True, True}, commands.Select(Function(c) c.Enabled))
+        host.Editor.StopEditing(True)
+        Assert.False(array.Enabled)
+        Assert.False(selectAndCopy.Enabled)
+    End Sub
 End Class

@@ -33,6 +33,11 @@ Friend Class Host
         For Each open As Form In Application.OpenForms.Cast(Of Form)().ToArray()
             If open.Modal Then open.Close()
         Next
+        ' A redraw an earlier test's view left waiting (its Refresh returned, the message loop had not run) is
+        ' drawn now, before this test sets its application, its message boxes answered.
+        Dim shown = MessageBoxes.Watch()
+        Application.DoEvents()
+        shown()
         Dim sr As New ProjectedCoordinateSystem("Test")
         Points = Workspace.CreateFeatureClass("Points", esriGeometryType.esriGeometryPoint, False, False, sr, New Field("NAME", esriFieldType.esriFieldTypeString, 20))
         Lines = Workspace.CreateFeatureClass("Lines", esriGeometryType.esriGeometryPolyline, False, False, sr, New Field("NAME", esriFieldType.esriFieldTypeString, 20))

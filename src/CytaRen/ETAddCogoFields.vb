@@ -134,10 +134,10 @@ Namespace CytaRen
         End Get
     End Property
 
-    Private Sub m_pEditorEvents_OnStartEditing()
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
     End Sub
 
-    Private Sub m_pEditorEvents_OnStopEditing()
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
     End Sub
 
     Public Overrides Sub OnClick()

@@ -155,7 +155,7 @@ Namespace CytaRen
     ''' The refresh here causes another draw. Switching the state to string 101 stops the next
     ''' AfterDraw from refreshing again, so there is one refresh per request.
     ''' </summary>
-    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             Select Case m_drawState
                 Case StringTable.GetString(94)

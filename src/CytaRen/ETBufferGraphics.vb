@@ -156,7 +156,7 @@ Public NotInheritable Class ETBufferGraphics
         End Get
     End Property
 
-    Private Sub DrawBufferCircle(ByVal hDC As ESRI.ArcGIS.Display.IDisplay, ByVal ET_ViewDrawPhase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub DrawBufferCircle(ByVal hDC As ESRI.ArcGIS.Display.IDisplay, ByVal ET_ViewDrawPhase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 
         Try
 

@@ -142,7 +142,7 @@ Public NotInheritable Class ETCentroidGraphics
     End Property
 
 
-    Private Sub ActiveViewAfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub ActiveViewAfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' Refreshing redraws the view, which raises another after-draw. Switching the state
             ' away from string 94 limits this to one refresh.

@@ -165,7 +165,7 @@ Public NotInheritable Class ETChamferAll
         End Get
     End Property
 
-    Private Sub setEnableState()
+    Private Sub setEnableState() Handles m_pEditorEvents.OnStartEditing
         Try
             m_enabled2 = LayerUtilities.IsValidEditLayer(ETExtNameEdit)
 
@@ -180,7 +180,7 @@ Public NotInheritable Class ETChamferAll
 
     End Sub
 
-    Private Sub setEnableStateAtEditStopping()
+    Private Sub setEnableStateAtEditStopping() Handles m_pEditorEvents.OnStopEditing
         Try
             'get the update state
             m_enabled2 = LayerUtilities.IsValidEditLayer(ETExtNameEdit)
@@ -195,7 +195,7 @@ Public NotInheritable Class ETChamferAll
 
     End Sub
 
-    Private Sub refreshOnAfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub refreshOnAfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' After one refresh the flag is switched, so the refresh's own redraw does not trigger
             ' another one.

@@ -141,7 +141,7 @@ Namespace CytaRen
             End Get
         End Property
 
-        Private Sub EnabledLocal()
+        Private Sub EnabledLocal() Handles m_pEditorEvents.OnStartEditing
             Try
 
                 ' On any error the command is disabled and the error is shown.
@@ -153,7 +153,7 @@ Namespace CytaRen
             End Try
         End Sub
 
-        Private Sub EnabledLocalCheck()
+        Private Sub EnabledLocalCheck() Handles m_pEditorEvents.OnStopEditing
             Try
 
                 ' Unlike EnabledLocal, a failure here shows the error but leaves the previous

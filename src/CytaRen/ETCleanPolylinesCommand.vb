@@ -134,7 +134,7 @@ Namespace CytaRen
             End Get
         End Property
 
-        Private Sub EnabledLocal()
+        Private Sub EnabledLocal() Handles m_pEditorEvents.OnStartEditing
             Try
 
                 ' The layer check uses a different string-table id from the polygon command. On
@@ -147,7 +147,7 @@ Namespace CytaRen
             End Try
         End Sub
 
-        Private Sub EnabledLocalCheck()
+        Private Sub EnabledLocalCheck() Handles m_pEditorEvents.OnStopEditing
             Try
 
                 ' A failure here shows the error but leaves the previous m_bEnabled unchanged.

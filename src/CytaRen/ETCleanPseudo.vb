@@ -125,7 +125,7 @@ Public NotInheritable Class ETCleanPseudo
         End Get
     End Property
 
-    Private Sub CheckEditor()
+    Private Sub CheckEditor() Handles m_pEditorEvents.OnStartEditing
         Try
             m_enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch
@@ -134,7 +134,7 @@ Public NotInheritable Class ETCleanPseudo
         End Try
     End Sub
 
-    Private Sub CheckEditor2()
+    Private Sub CheckEditor2() Handles m_pEditorEvents.OnStopEditing
         Try
             m_enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch

@@ -137,7 +137,7 @@ Public Const EventsId As String = "fed392ef-3794-4b5d-86e0-2306a2f9d8e9"
     End Property
 
     ' Sub to initialize my events.
-    Private Sub InitializeEvents()
+    Private Sub InitializeEvents() Handles m_pEditorEvents.OnStartEditing
 
 
         Try
@@ -169,7 +169,7 @@ Public Const EventsId As String = "fed392ef-3794-4b5d-86e0-2306a2f9d8e9"
 
     End Sub
 
-    Private Sub UninitializeEvents()
+    Private Sub UninitializeEvents() Handles m_pEditorEvents.OnStopEditing
 
 
         Try

@@ -139,7 +139,7 @@ Public NotInheritable Class ETConvexGraphics
         End Get
     End Property
 
-    Private Sub ET_RefreshActiveView1(ByVal Display As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub ET_RefreshActiveView1(ByVal Display As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 
         Try
             If m_strLayerName = "InterruptLabeltoken" Then

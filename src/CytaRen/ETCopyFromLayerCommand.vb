@@ -112,7 +112,7 @@ Namespace CytaRen
         End Get
     End Property
 
-    Private Sub m_pEditorEvents_EditSketchModified()
+    Private Sub m_pEditorEvents_EditSketchModified() Handles m_pEditorEvents.OnSketchModified
         Try
             m_bEditing = LayerUtilities.IsValidEditLayer("esriEditorEditing")
         Catch
@@ -125,7 +125,7 @@ Namespace CytaRen
         End Try
     End Sub
 
-    Private Sub m_pEditorEvents_OnSelectionChanged()
+    Private Sub m_pEditorEvents_OnSelectionChanged() Handles m_pEditorEvents.OnSelectionChanged
         Try
             m_bEditing = LayerUtilities.IsValidEditLayer("esriEditorEditing")
         Catch

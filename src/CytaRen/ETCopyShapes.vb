@@ -153,7 +153,7 @@ Public NotInheritable Class ETCopyShapes
     ''' etEnabled is reset first, so any early exit leaves the tool disabled. It becomes true only
     ''' when the current edit layer has a feature class and at least one selected feature.
     ''' </summary>
-    Private Sub etDisableButton()
+    Private Sub etDisableButton() Handles m_pEditorEvents.OnSelectionChanged
         Try
 
             Dim pEditLayers As esriEditor.IEditLayers
@@ -184,7 +184,7 @@ Public NotInheritable Class ETCopyShapes
 
     End Sub
 
-    Private Sub etDisableButton1()
+    Private Sub etDisableButton1() Handles m_pEditorEvents.OnCurrentLayerChanged
         Try
 
             Dim pEditLayers As esriEditor.IEditLayers
@@ -213,7 +213,7 @@ Public NotInheritable Class ETCopyShapes
     End Sub
 
 
-    Private Sub etDisableButton2()
+    Private Sub etDisableButton2() Handles m_pEditorEvents.OnStartEditing
         Try
 
             Dim pEditLayers As esriEditor.IEditLayers
@@ -242,7 +242,7 @@ Public NotInheritable Class ETCopyShapes
 
     End Sub
 
-    Private Sub etClearFlash(ByVal Display As Display.IDisplay, ByVal Phase As Carto.esriViewDrawPhase)
+    Private Sub etClearFlash(ByVal Display As Display.IDisplay, ByVal Phase As Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' The view is refreshed only while strFlash holds the first marker. Switching it
             ' afterwards makes later calls do nothing until strFlash is set again.

@@ -149,7 +149,7 @@ Public NotInheritable Class ETDeleteVerices
 #End Region
 
 #End Region
-    Private Sub PopulateHasStorageToolEnabled()
+    Private Sub PopulateHasStorageToolEnabled() Handles m_pEditorEvents.OnStartEditing
         Try
             ' Enable this command if the current layer is a feature class
             toolEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
@@ -160,7 +160,7 @@ Public NotInheritable Class ETDeleteVerices
 
         End Try
     End Sub
-    Private Sub PopulateNeedsEditingToolEnabled()
+    Private Sub PopulateNeedsEditingToolEnabled() Handles m_pEditorEvents.OnStopEditing
         Try
             ' Enable this command if the current layer is a feature class
             toolEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))

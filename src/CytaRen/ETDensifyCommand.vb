@@ -115,7 +115,7 @@ Public NotInheritable Class ETDensifyCommand
         End Get
     End Property
 
-    Private Sub IsSALicensed()
+    Private Sub IsSALicensed() Handles m_pEditorEvents.OnStartEditing
         Try
             bEnabled = LayerUtilities.IsValidEditLayer("StandardArcEditor")
         Catch ex As Exception

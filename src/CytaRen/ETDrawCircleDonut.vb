@@ -194,7 +194,7 @@ Public NotInheritable Class ETDrawCircleDonut
         End Get
     End Property
 
-    Private Sub checkEditEnvironment()
+    Private Sub checkEditEnvironment() Handles m_pEditorEvents.OnStartEditing
         Try
 
             m_CurrentLayerSelected = LayerUtilities.IsValidEditLayer(GT_LAYERS) Or LayerUtilities.IsValidEditLayer(glAnno_point, False, False)
@@ -222,7 +222,7 @@ Public NotInheritable Class ETDrawCircleDonut
         End Try
     End Sub
 
-    Private Sub updateEditEnvironment()
+    Private Sub updateEditEnvironment() Handles m_pEditorEvents.OnStopEditing
         Try
 
             m_CurrentLayerSelected = LayerUtilities.IsValidEditLayer(GT_LAYERS) Or LayerUtilities.IsValidEditLayer(glAnno_point, False, False)
@@ -247,7 +247,7 @@ Public NotInheritable Class ETDrawCircleDonut
         End Try
     End Sub
 
-    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' The refresh raises another draw, so the flag is cleared to stop it from refreshing
             ' again and again.

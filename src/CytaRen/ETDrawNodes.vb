@@ -167,7 +167,7 @@ Namespace CytaRen
             End Get
         End Property
 
-        Private Sub DrawNodes_SingleClick()
+        Private Sub DrawNodes_SingleClick() Handles m_pEditorEvents.OnStartEditing
             Dim pMxDoc As IMxDocument = Nothing
             Dim pAV As IActiveView = Nothing
 
@@ -209,7 +209,7 @@ Namespace CytaRen
 
         End Sub
 
-        Private Sub DrawNodes_DoubleClick()
+        Private Sub DrawNodes_DoubleClick() Handles m_pEditorEvents.OnStopEditing
             Try
 
                 'Set our flag if the command is enabled or not

@@ -140,7 +140,7 @@ Public NotInheritable Class ETDrawOverlaps
         End Get
     End Property
 
-    Private Sub GetEditSketchEnabled()
+    Private Sub GetEditSketchEnabled() Handles m_pEditorEvents.OnStartEditing
         Try
             m_enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
         Catch ex As Exception
@@ -149,7 +149,7 @@ Public NotInheritable Class ETDrawOverlaps
         End Try
     End Sub
 
-    Private Sub GetEditEnabled()
+    Private Sub GetEditEnabled() Handles m_pEditorEvents.OnStopEditing
         Try
             '''' Get notice when Edit mode is enabled or disabled
             m_enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
@@ -158,7 +158,7 @@ Public NotInheritable Class ETDrawOverlaps
         End Try
     End Sub
 
-    Private Sub DrawCreatedOverlap(ByVal Display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub DrawCreatedOverlap(ByVal Display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' Refreshes once when the name holds the first value, then switches it so later draw
             ' calls do not refresh again.

@@ -161,7 +161,7 @@ Public NotInheritable Class ETDrawPieSegment
         End Get
     End Property
 
-    Private Sub UpdateOnStartEditing()
+    Private Sub UpdateOnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             m_boolean_Enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) Or LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
             If m_boolean_Enabled Then
@@ -180,7 +180,7 @@ Public NotInheritable Class ETDrawPieSegment
         End Try
     End Sub
 
-    Private Sub UpdateOnCurrentLayerChanged()
+    Private Sub UpdateOnCurrentLayerChanged() Handles m_pEditorEvents.OnCurrentLayerChanged
         Try
             m_boolean_Enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) Or LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
             If m_boolean_Enabled Then
@@ -197,7 +197,7 @@ Public NotInheritable Class ETDrawPieSegment
         End Try
     End Sub
 
-    Private Sub RefreshAfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub RefreshAfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' The refresh itself triggers another draw. Resetting sOpName makes this happen once
             ' per matching operation instead of looping.

@@ -146,7 +146,7 @@ Public NotInheritable Class ETDrawPointA
     End Property
 
 
-    Private Sub SetButtons()
+    Private Sub SetButtons() Handles m_pEditorEvents.OnCurrentTaskChanged
         Try
             bEditing = LayerUtilities.IsValidEditLayer("EXTRACTTOOL")
             If bEditing Then
@@ -163,7 +163,7 @@ Public NotInheritable Class ETDrawPointA
         End Try
     End Sub
 
-    Private Sub UpdateEditState()
+    Private Sub UpdateEditState() Handles m_pEditorEvents.OnStartEditing
         Try
             bEditing = LayerUtilities.IsValidEditLayer("EXTRACTTOOL")
             If bEditing Then
@@ -193,7 +193,7 @@ Public NotInheritable Class ETDrawPointA
         End Try
     End Sub
 
-    Private Sub ETOnAfterScreenDraw(ByVal Display As IDisplay, ByVal Phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub ETOnAfterScreenDraw(ByVal Display As IDisplay, ByVal Phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' wname is switched right after the refresh, so this runs only once. Otherwise each
             ' redraw caused by the refresh would start another one.

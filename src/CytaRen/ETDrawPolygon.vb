@@ -154,7 +154,7 @@ Public NotInheritable Class ETDrawPolygon
         End Get
     End Property
 
-    Private Sub ET_GetEditState()
+    Private Sub ET_GetEditState() Handles m_pEditorEvents.OnStartEditing
         Try
             eT_Is_Editing = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) Or LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
             If Not eT_Is_Editing Then Exit Sub
@@ -179,7 +179,7 @@ Public NotInheritable Class ETDrawPolygon
         End Try
     End Sub
 
-    Private Sub ET_GetEditState_Event()
+    Private Sub ET_GetEditState_Event() Handles m_pEditorEvents.OnStopEditing
         Try
             eT_Is_Editing = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024)) Or LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
             If Not eT_Is_Editing Then Exit Sub

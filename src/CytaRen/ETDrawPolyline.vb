@@ -146,7 +146,7 @@ Public NotInheritable Class ETDrawPolyline
             Return m_bEnabled
         End Get
     End Property
-    Private Sub chkEnebled()
+    Private Sub chkEnebled() Handles m_pEditorEvents.OnStartEditing
         Try
             m_bEnabled = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024)) Or CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(1992), False, False)
             If m_bEnabled Then
@@ -166,7 +166,7 @@ Public NotInheritable Class ETDrawPolyline
         End Try
     End Sub
 
-    Private Sub chkEnebled2()
+    Private Sub chkEnebled2() Handles m_pEditorEvents.OnStopEditing
         Try
             m_bEnabled = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024)) Or CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(1992), False, False)
             If m_bEnabled Then

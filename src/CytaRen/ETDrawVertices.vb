@@ -107,7 +107,7 @@ Namespace CytaRen
             End Get
         End Property
 
-        Private Sub RefreshLayerState()
+        Private Sub RefreshLayerState() Handles m_pEditorEvents.OnStartEditing
             Dim pActiveView As IActiveView = Nothing
             Dim pMxDoc As IMxDocument = Nothing
 
@@ -135,7 +135,7 @@ Namespace CytaRen
             End Try
         End Sub
 
-        Private Sub UpdateLayerState()
+        Private Sub UpdateLayerState() Handles m_pEditorEvents.OnStopEditing
             Try
                 m_layerExists = LayerUtilities.IsValidEditLayer("ET_Vertices")
             Catch ex As Exception

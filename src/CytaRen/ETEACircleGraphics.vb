@@ -145,7 +145,7 @@ Public NotInheritable Class ETEACircleGraphics
         End Get
     End Property
 
-    Private Sub drawOverlay(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub drawOverlay(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 
         Try
             ' The view is refreshed only while refreshScreen holds the &H5E string. It is then

@@ -143,7 +143,7 @@ Public NotInheritable Class ETEnvelopeGraphics
         End Get
     End Property
 
-    Private Sub drawOverlay(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub drawOverlay(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' The view is refreshed only while refreshScreen holds the &H5E string. It is then
             ' switched so the draw that Refresh triggers does not refresh again.

@@ -124,7 +124,7 @@ Public NotInheritable Class ETExplode
     ''' Sets availability from the product authorization check. On error, it turns the tool off and
     ''' shows the error number, description and source.
     ''' </summary>
-    Private Sub test()
+    Private Sub test() Handles m_pEditorEvents.OnStartEditing
         Try
 
             'Enable it 
@@ -147,7 +147,7 @@ Public NotInheritable Class ETExplode
     ''' Same check as test, but on error vbwYerlesik keeps its previous value and a different
     ''' closing message is shown.
     ''' </summary>
-    Private Sub test2()
+    Private Sub test2() Handles m_pEditorEvents.OnStopEditing
         Try
 
             'Enable it 

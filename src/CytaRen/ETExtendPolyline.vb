@@ -143,7 +143,7 @@ Public NotInheritable Class ETExtendPolyline
         End Get
     End Property
 
-    Private Sub CheckEditStateOrDisable()
+    Private Sub CheckEditStateOrDisable() Handles m_pEditorEvents.OnStartEditing
         Try
             ' Unlike CheckEditState, a failure here forces the tool off instead of keeping its
             ' previous state.
@@ -153,7 +153,7 @@ Public NotInheritable Class ETExtendPolyline
             Dim a = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4492))
         End Try
     End Sub
-    Private Sub CheckEditState()
+    Private Sub CheckEditState() Handles m_pEditorEvents.OnStopEditing
         Try
             m_toolEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch ex As Exception
@@ -161,7 +161,7 @@ Public NotInheritable Class ETExtendPolyline
         End Try
     End Sub
 
-    Private Sub RefreshAfterDraw(ByVal adisplay As IDisplay, ByVal aphase As esriViewDrawPhase)
+    Private Sub RefreshAfterDraw(ByVal adisplay As IDisplay, ByVal aphase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             If m_drawState = StringTable.GetString(94) Then
                 '''' focusMapChanged occurs just before anything is drawn into the new map

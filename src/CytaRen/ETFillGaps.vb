@@ -106,7 +106,7 @@ Public NotInheritable Class ETFillGaps
 
                 m_pEditorEvents = CType(m_editor, ESRI.ArcGIS.Editor.Editor)
 
-                ' m_canEnable is only set by the editor and document change handlers, so it stays
+                ' m_canEnable is only set by the start- and stop-editing handlers, so it stays
                 ' False until one of them has run.
                 MyBase.m_enabled = m_canEnable
 
@@ -134,7 +134,7 @@ Public NotInheritable Class ETFillGaps
     End Property
 
 
-    Private Sub IHelperPublishTabInfoEvents_OnEditorChanged()
+    Private Sub IHelperPublishTabInfoEvents_OnEditorChanged() Handles m_pEditorEvents.OnStartEditing
 
         Try
             m_canEnable = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
@@ -147,7 +147,7 @@ Public NotInheritable Class ETFillGaps
 
     End Sub
 
-    Private Sub IHelperPublishTabInfoEvents_OnDocumentChanged()
+    Private Sub IHelperPublishTabInfoEvents_OnDocumentChanged() Handles m_pEditorEvents.OnStopEditing
 
         Try
 
@@ -160,7 +160,7 @@ Public NotInheritable Class ETFillGaps
     End Sub
 
 
-    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' The view refreshes once when the state matches, then the state changes, so the
             ' AfterDraw raised by that refresh does not refresh again.

@@ -151,7 +151,7 @@ Public NotInheritable Class ETFlip
     End Property
 
 
-    Private Sub Initialize()
+    Private Sub Initialize() Handles m_pEditorEvents.OnStartEditing
         Try
             ' On a failed check the tool is disabled and the message reports that the user lacks
             ' Flip permission.
@@ -162,7 +162,7 @@ Public NotInheritable Class ETFlip
         End Try
     End Sub
 
-    Private Sub ETActivateTask()
+    Private Sub ETActivateTask() Handles m_pEditorEvents.OnStopEditing
         Try
             ' Unlike Initialize, a failure here leaves m_isEnabled at its previous value.
             m_isEnabled = LayerUtilities.IsValidEditLayer(ToolImageResources.index_Cad)
@@ -172,7 +172,7 @@ Public NotInheritable Class ETFlip
     End Sub
 
 
-    Private Sub ETActivateTaskFromUI(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub ETActivateTaskFromUI(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' Refreshes only once for the "100" flag, then clears it so later draw phases do not
             ' refresh again.

@@ -120,7 +120,7 @@ Public NotInheritable Class ETFlipCommand
     End Property
 
 
-    Private Sub Initialize()
+    Private Sub Initialize() Handles m_pEditorEvents.OnStartEditing
         Try
             ' On a failed check the command is disabled and the message reports missing Flip
             ' permission.
@@ -131,7 +131,7 @@ Public NotInheritable Class ETFlipCommand
         End Try
     End Sub
 
-    Private Sub ETActivateTask()
+    Private Sub ETActivateTask() Handles m_pEditorEvents.OnStopEditing
         Try
             ' Unlike Initialize, a failure here leaves m_isEnabled unchanged.
             m_isEnabled = LayerUtilities.IsValidEditLayer(ToolImageResources.index_Cad)

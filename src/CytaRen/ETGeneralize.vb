@@ -154,7 +154,7 @@ Public NotInheritable Class ETGeneralize
     ''' <summary>
     ''' Recomputes availability from lg. Any failure disables the tool before the error is shown.
     ''' </summary>
-    Private Sub EditorStateChanged()
+    Private Sub EditorStateChanged() Handles m_pEditorEvents.OnStartEditing
         Try
 
             m_isEnabled = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024))
@@ -172,7 +172,7 @@ Public NotInheritable Class ETGeneralize
     ''' <summary>
     ''' Unlike EditorStateChanged, a failure here keeps the previous m_isEnabled value.
     ''' </summary>
-    Private Sub EditorRefreshed()
+    Private Sub EditorRefreshed() Handles m_pEditorEvents.OnStopEditing
         Try
             m_isEnabled = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(3024))
 
@@ -189,7 +189,7 @@ Public NotInheritable Class ETGeneralize
     ''' The state is changed right after Refresh, so the redraw that Refresh causes does not refresh
     ''' again.
     ''' </summary>
-    Private Sub ActiveViewAfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub ActiveViewAfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
 
             If m_rubberState = CogoTools.StringTable.GetString(94) Then

@@ -125,7 +125,7 @@ Public NotInheritable Class ETGeneralizeCommand
         End Get
     End Property
 
-    Private Sub EditorStateChanged()
+    Private Sub EditorStateChanged() Handles m_pEditorEvents.OnStartEditing
 
         Try
             ' This uses a different lg argument than the tool, so availability can differ from
@@ -142,7 +142,7 @@ Public NotInheritable Class ETGeneralizeCommand
         End Try
     End Sub
 
-    Private Sub EditorRefreshed()
+    Private Sub EditorRefreshed() Handles m_pEditorEvents.OnStopEditing
         Try
             ' A failure here keeps the previous m_isEnabled value.
             m_isEnabled = CogoTools.LayerUtilities.IsValidEditLayer(CogoTools.StringTable.GetString(4483))

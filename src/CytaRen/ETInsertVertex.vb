@@ -152,7 +152,7 @@ Public NotInheritable Class ETInsertVertex
         End Try
     End Sub
 
-    Private Sub m_pEditorEvents_OnStartEditing()
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             g_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch ex As Exception
@@ -164,7 +164,7 @@ Public NotInheritable Class ETInsertVertex
     ''' Runs after each map draw. A "0" in m_cachedPoints asks for one more refresh, and setting it
     ''' to "1" stops that refresh from repeating on every draw.
     ''' </summary>
-    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             If m_cachedPoints = ("0") Then
                 m_pActiveView.Refresh()

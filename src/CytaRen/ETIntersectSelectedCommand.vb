@@ -131,7 +131,7 @@ Public NotInheritable Class ETIntersectSelectedCommand
         End Try
     End Sub
 
-    Private Sub m_pEditorEvents_OnStartEditing()
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             g_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch ex As Exception

@@ -154,7 +154,7 @@ Public NotInheritable Class ETMergePolygons
         End Get
     End Property
 
-    Private Sub Provera1()
+    Private Sub Provera1() Handles m_pEditorEvents.OnStartEditing
         Try
             ' On error Provera1 forces the tool disabled. Provera2 keeps the previous enabled
             ' state.
@@ -164,14 +164,14 @@ Public NotInheritable Class ETMergePolygons
             Dim result As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4492), MsgBoxStyle.OkOnly)
         End Try
     End Sub
-    Private Sub Provera2()
+    Private Sub Provera2() Handles m_pEditorEvents.OnStopEditing
         Try
             m_enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
         Catch
             Dim result As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575), MsgBoxStyle.OkOnly)
         End Try
     End Sub
-    Private Sub MapPaint(ByVal pDisplay As IDisplay, ByVal DrawPhase As esriViewDrawPhase)
+    Private Sub MapPaint(ByVal pDisplay As IDisplay, ByVal DrawPhase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' The flag is switched right after the refresh, so one change causes only one refresh.
             If m_sPromena = StringTable.GetString(94) Then

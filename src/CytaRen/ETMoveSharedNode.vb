@@ -127,12 +127,12 @@ Public NotInheritable Class ETMoveSharedNode
                     AppContext.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
                     m_Editor = EditorAccess.GetEditor()
 
-                    ' Assigning to the WithEvents field hooks up the current-task handler that
-                    ' sets m_EnabledCached.
+                    ' Assigning to the WithEvents field hooks up the current-task and current-layer
+                    ' handlers that set m_EnabledCached.
                     m_pEditorEvents = m_Editor
 
 
-                    ' m_EnabledCached is still False here unless the current-task handler has
+                    ' m_EnabledCached is still False here unless one of those handlers has
                     ' already run.
                     MyBase.m_enabled = m_EnabledCached ' make sure that edit session is active before enabling command
 
@@ -160,7 +160,7 @@ Public NotInheritable Class ETMoveSharedNode
     End Property
 
 
-    Private Sub Get_CurrentLayerMakeup()
+    Private Sub Get_CurrentLayerMakeup() Handles m_pEditorEvents.OnCurrentLayerChanged
         Try
             m_EnabledCached = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
 
@@ -190,8 +190,8 @@ Public NotInheritable Class ETMoveSharedNode
 
     ''' <summary>
     ''' Runs on OnCurrentTaskChanged. Enabled returns m_EnabledCached, so the tool becomes available
-    ''' only after this handler finds an active edit session. Shape types other than polyline and
-    ''' polygon leave m_polygonMode unchanged.
+    ''' only after this handler or the current-layer one finds an active edit session. Shape types
+    ''' other than polyline and polygon leave m_polygonMode unchanged.
     ''' </summary>
     Private Sub m_pEditorEvents_OnCurrentFeatureChanged() Handles m_pEditorEvents.OnCurrentTaskChanged
         Try

@@ -129,8 +129,8 @@ Public NotInheritable Class ETOffsetDouble
     End Sub
 
     ''' <summary>
-    ''' Enabled reports m_blnEnabled, not MyBase.m_enabled. It is recomputed whenever the editor
-    ''' creates a feature.
+    ''' Enabled reports m_blnEnabled, not MyBase.m_enabled. It is recomputed whenever editing starts
+    ''' or the editor creates a feature.
     ''' </summary>
     Public Overrides ReadOnly Property Enabled() As Boolean
         Get
@@ -138,7 +138,7 @@ Public NotInheritable Class ETOffsetDouble
         End Get
     End Property
 
-    Private Sub FrmETOffsetDoubleLoad()
+    Private Sub FrmETOffsetDoubleLoad() Handles m_pEditorEvents.OnStartEditing
         Try
             m_blnEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch

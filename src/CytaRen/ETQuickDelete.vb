@@ -153,7 +153,7 @@ Public NotInheritable Class ETQuickDelete
         End Get
     End Property
 
-    Private Sub getVariable()
+    Private Sub getVariable() Handles m_pEditorEvents.OnStartEditing
         Try
             pEn = LayerUtilities.IsValidEditLayer("ET_GeoWorks")
         Catch ex As Exception
@@ -170,7 +170,7 @@ Public NotInheritable Class ETQuickDelete
 
     End Sub
 
-    Private Sub changeVariable()
+    Private Sub changeVariable() Handles m_pEditorEvents.OnStopEditing
         Try
             pEn = LayerUtilities.IsValidEditLayer("ET_GeoWorks")
         Catch ex As Exception

@@ -106,7 +106,7 @@ Public NotInheritable Class ETRectangularArray
     ''' <summary>
     ''' On error the command is disabled before the message is shown.
     ''' </summary>
-    Private Sub updateEnable()
+    Private Sub updateEnable() Handles m_pEditorEvents.OnStartEditing
         Try
             bNonZero = LayerUtilities.IsValidEditLayer(StringTable.GetString(64))
         Catch ex As Exception
@@ -124,7 +124,7 @@ Public NotInheritable Class ETRectangularArray
     ''' <summary>
     ''' Performs the same check as updateEnable, but an error keeps the previous bNonZero value.
     ''' </summary>
-    Private Sub UpdateEnabledState()
+    Private Sub UpdateEnabledState() Handles m_pEditorEvents.OnStopEditing
         Try
             bNonZero = LayerUtilities.IsValidEditLayer(StringTable.GetString(64))
         Catch ex As Exception

@@ -146,7 +146,7 @@ Public NotInheritable Class ETRemoveDupPoints
         End Get
     End Property
 
-    Private Sub CheckEnableState()
+    Private Sub CheckEnableState() Handles m_pEditorEvents.OnStartEditing
 
         'Check for toolkit license
 
@@ -163,7 +163,7 @@ Public NotInheritable Class ETRemoveDupPoints
 
     End Sub
 
-    Private Sub SetEnableState()
+    Private Sub SetEnableState() Handles m_pEditorEvents.OnStopEditing
 
         'Check for toolkit license
 
@@ -178,7 +178,7 @@ Public NotInheritable Class ETRemoveDupPoints
 
     End Sub
 
-    Private Sub m_pActiveViewEvents_AfterDraw(ByVal Display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal Display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
 
             Select Case m_strMousePos

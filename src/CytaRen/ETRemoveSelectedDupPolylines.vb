@@ -124,7 +124,7 @@ Public NotInheritable Class ETRemoveSelectedDupPolylines
 
     End Property
 
-    Private Sub IsRunning()
+    Private Sub IsRunning() Handles m_pEditorEvents.OnStartEditing
         'Update command enabled status based on the presence of an open Edit Session.
         Try
             m_bEditable = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
@@ -134,7 +134,7 @@ Public NotInheritable Class ETRemoveSelectedDupPolylines
         End Try
     End Sub
 
-    Private Sub IsRunning2()
+    Private Sub IsRunning2() Handles m_pEditorEvents.OnStopEditing
         'Update command enabled status based on the presence of an open Edit Session.
         Try
             m_bEditable = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))

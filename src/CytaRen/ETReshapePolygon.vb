@@ -203,7 +203,7 @@ Public NotInheritable Class ETReshapePolygon
     ''' Rechecks whether the edit layer qualifies and updates Enabled. On error the tool is
     ''' disabled.
     ''' </summary>
-    Private Sub ET_GetSketchedData()
+    Private Sub ET_GetSketchedData() Handles m_pEditorEvents.OnStartEditing
         Try
             m_blnCommandEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
         Catch ex As Exception
@@ -216,7 +216,7 @@ Public NotInheritable Class ETReshapePolygon
     ''' <summary>
     ''' Same check, but an error leaves the previous enabled state unchanged.
     ''' </summary>
-    Private Sub ET_GetSketchedData2()
+    Private Sub ET_GetSketchedData2() Handles m_pEditorEvents.OnStopEditing
         Try
             m_blnCommandEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(1992), False, False)
         Catch ex As Exception
@@ -225,7 +225,7 @@ Public NotInheritable Class ETReshapePolygon
 
     End Sub
 
-    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' Refresh the Active View when requested
             If sRefresh = StringTable.GetString(94) Then

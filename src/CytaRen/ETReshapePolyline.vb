@@ -142,7 +142,7 @@ Public NotInheritable Class ETReshapePolyline
         End Get
     End Property
 
-    Private Sub set_boolean_command_flag()
+    Private Sub set_boolean_command_flag() Handles m_pEditorEvents.OnStartEditing
         Try
             m_enabled = CogoTools.LayerUtilities.IsValidEditLayer("ET_Base_Function")
         Catch ex As Exception
@@ -157,7 +157,7 @@ Public NotInheritable Class ETReshapePolyline
 
     End Sub
 
-    Private Sub reset_command_flag()
+    Private Sub reset_command_flag() Handles m_pEditorEvents.OnStopEditing
         Try
             m_enabled = CogoTools.LayerUtilities.IsValidEditLayer("ET_Base_Function")
         Catch ex As Exception

@@ -206,7 +206,7 @@ Namespace CytaRen
         ''' Re-evaluates availability and reads the current edit target's shape to set
         ''' m_isPolygonTarget. On failure it disables the tool and shows the error.
         ''' </summary>
-        Private Sub ETgetEditErrors()
+        Private Sub ETgetEditErrors() Handles m_pEditorEvents.OnStartEditing
 
             Try
                 '*************************************
@@ -241,7 +241,7 @@ Namespace CytaRen
         ''' Same check as ETgetEditErrors, but a failure only reports the error and leaves
         ''' m_isEnabled as already set.
         ''' </summary>
-        Private Sub ETcheckEditLayer()
+        Private Sub ETcheckEditLayer() Handles m_pEditorEvents.OnStopEditing
 
             Try
                 '*************************************
@@ -273,7 +273,7 @@ Namespace CytaRen
         ''' The draw-phase signature matches a view draw handler. Changing m_status before leaving
         ''' means the refresh happens once, not on every redraw that the refresh itself causes.
         ''' </summary>
-        Private Sub getStatus(ByVal display As IDisplay, ByVal viewDrawPhase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+        Private Sub getStatus(ByVal display As IDisplay, ByVal viewDrawPhase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
             Try
                 If Me.m_status = StringTable.GetString(94) Then
                     Me.m_activeView.Refresh()

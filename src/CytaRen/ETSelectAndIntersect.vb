@@ -149,7 +149,7 @@ Public NotInheritable Class ETSelectAndIntersect
         End Get
     End Property
 
-    Private Sub Et_SelectAndInteresct_Products_in_Use()
+    Private Sub Et_SelectAndInteresct_Products_in_Use() Handles m_pEditorEvents.OnStartEditing
         Try
             m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch ex As Exception
@@ -163,7 +163,7 @@ Public NotInheritable Class ETSelectAndIntersect
         End Try
     End Sub
 
-    Private Sub Et_SelectAndInteresct_Max_Products()
+    Private Sub Et_SelectAndInteresct_Max_Products() Handles m_pEditorEvents.OnStopEditing
         Try
             m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch ex As Exception
@@ -173,7 +173,7 @@ Public NotInheritable Class ETSelectAndIntersect
         End Try
     End Sub
 
-    Private Sub etDisp(ByVal Display As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub etDisp(ByVal Display As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
 
             ' The view refreshes once after the msgs(94) marker is seen. Resetting the marker

@@ -143,7 +143,7 @@ Namespace CytaRen
 
 #Region "Editor events"
 
-        Private Sub SetEditorStatus()
+        Private Sub SetEditorStatus() Handles m_pEditorEvents.OnStartEditing
 
             Try
                 m_editEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
@@ -158,7 +158,7 @@ Namespace CytaRen
 
         End Sub
 
-        Private Sub Set_CadEditor_Status()
+        Private Sub Set_CadEditor_Status() Handles m_pEditorEvents.OnStopEditing
 
             Try
                 m_editEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
@@ -173,7 +173,7 @@ Namespace CytaRen
 
 #End Region
 
-        Private Sub AfterDraw(ByVal display As IDisplay, ByVal PhaseDrawn As esriViewDrawPhase)
+        Private Sub AfterDraw(ByVal display As IDisplay, ByVal PhaseDrawn As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 
             Try
 

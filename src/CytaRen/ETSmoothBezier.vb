@@ -173,7 +173,7 @@ Public NotInheritable Class ETSmoothBezier
         End Get
     End Property
 
-    Private Sub m_pEditor_OnStopEditing()
+    Private Sub m_pEditor_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
             pBool = LayerUtilities.IsValidEditLayer(sCross_Section_Pts)
 
@@ -190,7 +190,7 @@ Public NotInheritable Class ETSmoothBezier
     ''' <summary>
     ''' Unlike the stop-editing handler, an error here leaves pBool unchanged.
     ''' </summary>
-    Private Sub RefreshEnabledState()
+    Private Sub RefreshEnabledState() Handles m_pEditorEvents.OnStartEditing
         Try
             pBool = LayerUtilities.IsValidEditLayer(sCross_Section_Pts)
 
@@ -206,7 +206,7 @@ Public NotInheritable Class ETSmoothBezier
     ''' flag makes the refresh happen only once.
     ''' </summary>
     Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, _
-                                             ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+                                             ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         'Handle this event to drawing on top of the map
         Try
             If DisplayString = System_Strings.Param_NoDisplay Then

@@ -143,7 +143,7 @@ Public NotInheritable Class ETSmoothTSpline
         End Try
     End Sub
 
-    Private Sub ET_CheckLicensesWS()
+    Private Sub ET_CheckLicensesWS() Handles m_pEditorEvents.OnStartEditing
         Try
             eg_blnEnabled = LayerUtilities.IsValidEditLayer("Jmap")
         Catch ex As Exception

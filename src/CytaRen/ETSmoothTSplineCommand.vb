@@ -131,7 +131,7 @@ Public NotInheritable Class ETSmoothTSplineCommand
     ''' <summary>
     ''' If the extension check throws, the command is disabled and the error details are shown.
     ''' </summary>
-    Private Sub ET_Enabled()
+    Private Sub ET_Enabled() Handles m_pEditorEvents.OnStartEditing
         Try
             m_blnEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch
@@ -146,7 +146,7 @@ Public NotInheritable Class ETSmoothTSplineCommand
     ''' <summary>
     ''' Unlike ET_Enabled, a failure here keeps whatever m_blnEnabled held before.
     ''' </summary>
-    Private Sub ET_Disabled()
+    Private Sub ET_Disabled() Handles m_pEditorEvents.OnStopEditing
         Try
             m_blnEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch

@@ -167,7 +167,7 @@ Public NotInheritable Class ETSplitAllVertices
         End Get
     End Property
 
-    Private Sub ET_Enabled()
+    Private Sub ET_Enabled() Handles m_pEditorEvents.OnStartEditing
         Try
             m_blnEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch
@@ -179,7 +179,7 @@ Public NotInheritable Class ETSplitAllVertices
 
     End Sub
 
-    Private Sub ET_Disabled()
+    Private Sub ET_Disabled() Handles m_pEditorEvents.OnStopEditing
         Try
 
 
@@ -192,7 +192,7 @@ Public NotInheritable Class ETSplitAllVertices
 
     End Sub
 
-    Private Sub ET_DrawCascade(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub ET_DrawCascade(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' The flag is switched after Refresh, so the refresh runs once and does not fire again
             ' on the draw it triggers.

@@ -163,7 +163,7 @@ Public NotInheritable Class ETSplitDistance
 #End Region
 
 
-    Private Sub getEnable()
+    Private Sub getEnable() Handles m_pEditorEvents.OnStartEditing
         Try
 
             blnEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
@@ -183,7 +183,7 @@ Public NotInheritable Class ETSplitDistance
 
     End Sub
 
-    Private Sub getEditEnable()
+    Private Sub getEditEnable() Handles m_pEditorEvents.OnStopEditing
         Try
 
             blnEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
@@ -200,7 +200,7 @@ Public NotInheritable Class ETSplitDistance
 
     End Sub
 
-    Private Sub efAfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub efAfterDraw(ByVal display As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 
         Try
             ' Refresh triggers another draw and so another call here, so resetting strEvent right

@@ -143,7 +143,7 @@ Public NotInheritable Class ETSplitPoint
         End Get
     End Property
 
-    Private Sub EnableControl()
+    Private Sub EnableControl() Handles m_pEditorEvents.OnStartEditing
         Try
             m_enabled = LayerUtilities.IsValidEditLayer(cGeorecordStay)
 
@@ -154,7 +154,7 @@ Public NotInheritable Class ETSplitPoint
         End Try
     End Sub
 
-    Private Sub ResetControl()
+    Private Sub ResetControl() Handles m_pEditorEvents.OnStopEditing
         Try
             m_enabled = LayerUtilities.IsValidEditLayer(cGeorecordStay)
         Catch ex As Exception

@@ -143,7 +143,7 @@ Public NotInheritable Class ETSplitPolygonByArea
         End Get
     End Property
 
-    Private Sub EditorEvents_OnStartEditing()
+    Private Sub EditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             ' Start and stop editing both rerun the same extension check, and a failure here
             ' always leaves the tool disabled.
@@ -154,7 +154,7 @@ Public NotInheritable Class ETSplitPolygonByArea
         End Try
     End Sub
 
-    Private Sub EditorEvents_OnStopEditing()
+    Private Sub EditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
             m_bEnabled = LayerUtilities.IsValidEditLayer(EXTENSION_Editor_UID, False, False)
         Catch ex As Exception
@@ -163,7 +163,7 @@ Public NotInheritable Class ETSplitPolygonByArea
     End Sub
 
     Private Sub APP_ActiveViewEventsAfterDraw(ByVal Display As ESRI.ArcGIS.Display.IDisplay, _
-                                        ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+                                        ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' Runs the extra refresh once per request; switching the status to "Done" keeps the
             ' redraw caused by Refresh from firing this handler into another refresh.

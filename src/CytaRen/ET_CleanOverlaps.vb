@@ -176,7 +176,7 @@ Public NotInheritable Class ETCleanOverlaps
         End Try
     End Sub
 
-    Private Sub ActiveView_AfterDraw(ByVal a As ESRI.ArcGIS.Display.IDisplay, ByVal b As esriViewDrawPhase)
+    Private Sub ActiveView_AfterDraw(ByVal a As ESRI.ArcGIS.Display.IDisplay, ByVal b As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' Refresh causes another draw and so another AfterDraw. Switching msLastAction to
             ' entry 6 makes this refresh run once per action instead of looping.

@@ -111,7 +111,7 @@ Public NotInheritable Class JaldeDor
         End Get
     End Property
 
-    Private Sub RefreshActiveView()
+    Private Sub RefreshActiveView() Handles m_pEditorEvents.OnStartEditing
         Dim iDoc As IMxDocument = Nothing
         Dim iActView As IActiveView = Nothing
         Try
@@ -139,7 +139,7 @@ Public NotInheritable Class JaldeDor
         End Try
     End Sub
 
-    Private Sub UpdateEnabled()
+    Private Sub UpdateEnabled() Handles m_pEditorEvents.OnStopEditing
         Try
             m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483), False, True)
         Catch

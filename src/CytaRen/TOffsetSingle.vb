@@ -137,7 +137,7 @@ Namespace CytaRen
         End Get
     End Property
 
-    Private Sub SetEditorVars()
+    Private Sub SetEditorVars() Handles m_pEditorEvents.OnStartEditing
 
         Try
             m_enabled = LayerUtilities.IsValidEditLayer("saveedits_etgt") ' for runtime
@@ -149,7 +149,7 @@ Namespace CytaRen
 
     End Sub
 
-    Private Sub SetEditorMapVars()
+    Private Sub SetEditorMapVars() Handles m_pEditorEvents.OnStopEditing
 
         Try
             m_enabled = LayerUtilities.IsValidEditLayer("saveedits_etgt") ' for runtime
@@ -163,7 +163,7 @@ Namespace CytaRen
     ''' <summary>
     ''' Setting the mode to "Done" stops the redraw caused by Refresh from refreshing again.
     ''' </summary>
-    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+    Private Sub m_pActiveViewEvents_AfterDraw(ByVal display As IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 
         Try
             If mOffsetMode = "Active" Then

@@ -34,7 +34,8 @@ Namespace ESRI.ArcGIS.Carto
     ''' <summary>
     ''' A map and its active view. The host adds layers (AddLayer), sets the display (ScreenDisplay.
     ''' Transformation) and fires the view events with RaiseAfterDraw / RaiseSelectionChanged.
-    ''' Refresh and PartialRefresh are counted, not drawn.
+    ''' Refresh and PartialRefresh are counted, and the view redraws once the call has returned:
+    ''' AfterDraw is raised for each phase asked for (see Redraw).
     ''' </summary>
     Public Class Map
         Implements IMap, IActiveView, IGraphicsContainer, IGraphicsContainerSelect, IActiveViewEvents_Event, ISelectionEvents, IMapAdmin2
@@ -47,6 +48,9 @@ Namespace ESRI.ArcGIS.Carto
         Private m_spatialReference As ISpatialReference
         Private ReadOnly m_partialRefreshes As New List(Of esriViewDrawPhase)
         Private ReadOnly m_versionEvents As New List(Of String)
+        Private m_phasesToDraw As esriViewDrawPhase
+        Private m_drawing As Boolean
+        Private m_window As System.Windows.Forms.Control
 
         Public Event AfterDraw As IActiveViewEvents_AfterDrawEventHandler Implements IActiveViewEvents_Event.AfterDraw
         Public Event SelectionChanged As IActiveViewEvents_SelectionChangedEventHandler Implements IActiveViewEvents_Event.SelectionChanged
@@ -293,11 +297,51 @@ Namespace ESRI.ArcGIS.Carto
 
         Public Sub Refresh() Implements IActiveView.Refresh
             RefreshCount += 1
+            Invalidate(esriViewDrawPhase.esriViewAll)
         End Sub
 
         Public Sub PartialRefresh(phase As esriViewDrawPhase, data As Object, envelope As IEnvelope) Implements IActiveView.PartialRefresh
             m_partialRefreshes.Add(phase)
             If m_partialRefreshes.Count > 10000 Then m_partialRefreshes.RemoveRange(0, 5000)
+            Invalidate(phase)
+        End Sub
+
+        ''' <summary>
+        ''' Asks for the phases to be drawn after the caller returns, as ArcMap's view does: the host's map
+        ''' window (the control whose handle is ScreenDisplay.hWnd) repaints and its Paint draws them; with no
+        ''' such window the draw waits in this thread's message queue. A refresh asked for while AfterDraw
+        ''' runs belongs to the draw under way, so a handler that refreshes there does not redraw for ever.
+        ''' </summary>
+        Private Sub Invalidate(phases As esriViewDrawPhase)
+            If m_drawing Then Return
+            Dim waiting As Boolean = m_phasesToDraw <> esriViewDrawPhase.esriViewNone
+            m_phasesToDraw = m_phasesToDraw Or phases
+            Dim window As System.Windows.Forms.Control = System.Windows.Forms.Control.FromHandle(New IntPtr(m_display.hWnd))
+            If window IsNot Nothing Then
+                If window IsNot m_window Then AddHandler window.Paint, Sub(s, e) Redraw()
+                m_window = window
+                window.Invalidate()
+            ElseIf Not waiting Then
+                If m_window Is Nothing Then m_window = New System.Windows.Forms.Control()
+                If Not m_window.IsHandleCreated Then m_window.CreateControl()
+                m_window.BeginInvoke(New Action(AddressOf Redraw))
+            End If
+        End Sub
+
+        ''' <summary>Draws the phases asked for since the last draw: raises AfterDraw for each, in drawing order.</summary>
+        Private Sub Redraw()
+            Dim phases As esriViewDrawPhase = m_phasesToDraw
+            m_phasesToDraw = esriViewDrawPhase.esriViewNone
+            m_drawing = True
+            Try
+                Dim phase As esriViewDrawPhase = esriViewDrawPhase.esriViewBackground
+                While phase <= esriViewDrawPhase.esriViewForeground
+                    If (phases And phase) <> 0 Then RaiseEvent AfterDraw(m_display, phase)
+                    phase = CType(phase * 2, esriViewDrawPhase)
+                End While
+            Finally
+                m_drawing = False
+            End Try
         End Sub
 
         ' ---- graphics container ----
