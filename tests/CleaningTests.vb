@@ -32,34 +32,22 @@ Public Class CleaningTests
         command.OnClick()
         host.Map.RaiseAfterDraw(esriViewDrawPhase.esriViewGeography)
         Assert.Equal(0, shown())
-        Dim places As New List(Of String)
-        For Each record As DrawRecord In host.Map.Display.Drawn
-            Dim pc As IPointCollection = TryCast(record.Geometry, IPointCollection)
-            If pc Is Nothing Then
-                Dim p As IPoint = CType(record.Geometry, IPoint)
-                places.Add(Math.Round(p.X, 4) & " " & Math.Round(p.Y, 4))
-            Else
-                places.Add(String.Join(", ", Enumerable.Range(0, pc.PointCount).Select(Function(i) Math.Round(pc.Point(i).X, 4) & " " & Math.Round(pc.Point(i).Y, 4))))
-            End If
-        Next
-        places.Sort(StringComparer.Ordinal)
-        Return places.ToArray()
+        Return host.Map.Display.Drawn.Select(Function(record) Place(record.Geometry)).OrderBy(Function(s) s, StringComparer.Ordinal).ToArray()
+    End Function
+
+    ''' <summary>A point as "x y", a line or polygon as "x y, x y, ...", rounded to 4 places.</summary>
+    Private Shared Function Place(g As IGeometry) As String
+        Dim pc As IPointCollection = TryCast(g, IPointCollection)
+        If pc Is Nothing Then
+            Dim p As IPoint = CType(g, IPoint)
+            Return Math.Round(p.X, 4) & " " & Math.Round(p.Y, 4)
+        End If
+        Return String.Join(", ", Enumerable.Range(0, pc.PointCount).Select(Function(i) Math.Round(pc.Point(i).X, 4) & " " & Math.Round(pc.Point(i).Y, 4)))
     End Function
 
     ''' <summary>The shapes of the features of the class, as "x y, x y, ..." each, sorted.</summary>
     Private Shared Function Shapes(fc As IFeatureClass) As String()
-        Dim all As New List(Of String)
-        For Each f As IFeature In Host.Features(fc)
-            Dim pc As IPointCollection = TryCast(f.Shape, IPointCollection)
-            If pc Is Nothing Then
-                Dim p As IPoint = CType(f.Shape, IPoint)
-                all.Add(Math.Round(p.X, 4) & " " & Math.Round(p.Y, 4))
-            Else
-                all.Add(String.Join(", ", Enumerable.Range(0, pc.PointCount).Select(Function(i) Math.Round(pc.Point(i).X, 4) & " " & Math.Round(pc.Point(i).Y, 4))))
-            End If
-        Next
-        all.Sort(StringComparer.Ordinal)
-        Return all.ToArray()
+        Return Host.Features(fc).Select(Function(f) Place(f.Shape)).OrderBy(Function(s) s, StringComparer.Ordinal).ToArray()
     End Function
 
     ''' <summary>The areas of the features of the class, smallest first.</summary>
