@@ -79,9 +79,15 @@ Namespace CogoTools
                         End If
                     End If
 
-                    ' If a part cannot be cast to IPolyline4, the exception is caught below and
-                    ' the whole call returns Nothing.
-                    pIPolyLine = pGeomCollection.Geometry(lCtr) 'here to preserve arc/circular curve
+                    ' A part that is not a polyline (a path or a ring) has its segments copied into
+                    ' a new polyline, so arcs are kept.
+                    Dim pPart As ESRI.ArcGIS.Geometry.IGeometry = pGeomCollection.Geometry(lCtr)
+                    If TypeOf pPart Is ESRI.ArcGIS.Geometry.IPolyline4 Then
+                        pIPolyLine = pPart 'here to preserve arc/circular curve
+                    Else
+                        pIPolyLine = New ESRI.ArcGIS.Geometry.Polyline
+                        CType(pIPolyLine, ESRI.ArcGIS.Geometry.ISegmentCollection).AddSegmentCollection(CType(pPart, ESRI.ArcGIS.Geometry.ISegmentCollection))
+                    End If
                     ' Empty parts take no part number. Parts [A, empty, B] are numbered 0 and 1.
                     If pIPolyLine.IsEmpty Then GoTo skipPart
                     pETPnts = New List(Of CytaRen.clsET_Point)
