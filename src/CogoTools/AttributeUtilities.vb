@@ -89,7 +89,7 @@ Partial Friend Module AttributeUtilities
 
                                     'Attention： pF2 is feature you need to save ,pf1 is your editable feature.
 
-                                    pF2.Value(ifID) = pF2.Value(ifID)
+                                    pF2.Value(ifID) = pf1.Value(ifID)
 
                                 End If
                             End If
@@ -490,6 +490,7 @@ Partial Friend Module AttributeUtilities
                 End If
             End If
 
+            ET_PasteAttributes = True
             pFeature = pFeatureCursor.NextFeature()
 
             Do Until pFeature Is Nothing
@@ -499,7 +500,7 @@ Partial Friend Module AttributeUtilities
                     pGeo = pFeature.Shape
                     ' Updates go through the same cursor the feature came from, as UpdateFeature
                     ' requires.
-                    ET_PasteAttributes = ET_UpdateAttributes(pFeatureCursor, pFeature, pFC, bEditing, fieldDic)
+                    ET_PasteAttributes = ET_UpdateAttributes(pFeatureCursor, pFeature, pFC, bEditing, fieldDic) AndAlso ET_PasteAttributes
                     pRefresh.Add(pGeo)
                 End If
 
@@ -507,7 +508,7 @@ Partial Friend Module AttributeUtilities
 
             Loop
 
-            Return True
+            Return ET_PasteAttributes
 
         Catch ex As Exception
             MsgBox(Err.Description & vbCrLf & OID)
@@ -538,6 +539,8 @@ Partial Friend Module AttributeUtilities
         Dim dcm_FieldID As Dictionary(Of Integer, String)
         Dim pField As ESRI.ArcGIS.Geodatabase.IField
         Dim valField As String
+        Dim pOwnEditor As ESRI.ArcGIS.Geodatabase.IWorkspaceEdit = Nothing
+        Dim bOwnOperation As Boolean = False
 
         Try
             bGetID = ET_HasField(pTargetFClass, ID)
@@ -645,7 +648,9 @@ Partial Friend Module AttributeUtilities
             ' workspace is not SDE. Otherwise the caller's session covers the update.
             If bEditing = False AndAlso strType <> "SDE" Then
                 pEditor.StartEditing(True)
+                pOwnEditor = pEditor
                 pEditor.StartEditOperation()
+                bOwnOperation = True
             End If
 
             i = 4 '//Update featureCursor
@@ -655,6 +660,7 @@ Partial Friend Module AttributeUtilities
 
             If bEditing = False AndAlso strType <> "SDE" Then
                 pEditor.StopEditOperation()
+                bOwnOperation = False
                 ' True saves the edits when the session closes.
                 pEditor.StopEditing(True)
             End If
@@ -667,6 +673,10 @@ Partial Friend Module AttributeUtilities
 
         Catch ex As Exception
             MsgBox(Err.Description & vbCrLf & i)
+            If Not pOwnEditor Is Nothing AndAlso pOwnEditor.IsBeingEdited() Then
+                If bOwnOperation Then pOwnEditor.AbortEditOperation()
+                pOwnEditor.StopEditing(False)
+            End If
             Return False
         End Try
 
