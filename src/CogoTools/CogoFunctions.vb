@@ -97,6 +97,7 @@ Namespace CogoTools
 
 
                             ipMSegC = CType(pPLI, ISegmentCollection)
+                            Dim bFetOK As Boolean = True
                             For iSeg = 0 To ipMSegC.SegmentCount() - 1
 
                                 pCurSeg = ipMSegC.Segment(iSeg)
@@ -129,15 +130,16 @@ Namespace CogoTools
 
                                     If bOK = False Then
                                         bITs = False
+                                        bFetOK = False
                                     End If
 
 
                                 End If
 
                             Next iSeg
-                            ' Deletion follows all of this feature's segments, whatever each
-                            ' insert returned.
-                            pFet.Delete()
+                            ' Deletion follows all of this feature's segments, and only when
+                            ' every insert returned True.
+                            If bFetOK Then pFet.Delete()
                         End If
                     End If
 
@@ -325,6 +327,7 @@ Namespace CogoTools
                     If fType = StringTable.GetString(16966) Then
 
                         .Type = esriFieldType.esriFieldTypeString
+                        .Length = fWidth
                         .DefaultValue = dstr
 
                     ElseIf fType = StringTable.GetString(16973) Then
@@ -345,11 +348,11 @@ Namespace CogoTools
                     End If
                 End With
 
-                ' Any error, including one from AddField, is caught and dropped, so the caller
-                ' gets no sign that a field was not added.
+                ' Any error, including one from AddField, is passed on to the caller, so a
+                ' field that was not added is reported.
                 pFeatureClass.AddField(pField)
             Catch
-
+                Throw
             End Try
         End Sub
 
