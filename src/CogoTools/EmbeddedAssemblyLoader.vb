@@ -13,12 +13,13 @@ Friend Class EmbeddedAssemblyLoader
             For Each n In assem.GetManifestResourceNames()
                 ' The resource name must match the assembly's simple name exactly.
                 If serName = n Then
-                    Dim stream As IO.Stream = assem.GetManifestResourceStream(serName)
-                    Dim assemblyBytes As Byte() = ResourceReader.ReadStreamToEnd(stream)
-                    ' The assembly is loaded from bytes, so it has no file location.
-                    Dim asm As System.Reflection.Assembly = System.Reflection.Assembly.Load(assemblyBytes)
-                    _assembly = asm
-                    Return
+                    Using stream As IO.Stream = assem.GetManifestResourceStream(serName)
+                        Dim assemblyBytes As Byte() = ResourceReader.ReadStreamToEnd(stream)
+                        ' The assembly is loaded from bytes, so it has no file location.
+                        Dim asm As System.Reflection.Assembly = System.Reflection.Assembly.Load(assemblyBytes)
+                        _assembly = asm
+                        Return
+                    End Using
                 End If
             Next
         End If
