@@ -1077,6 +1077,14 @@ Other:
                 lFieldIndex = -1
             End If
 
+            If lFieldIndex <> -1 Then
+                If IsDBNull(pFeature.Value(lFieldIndex)) = False Then
+                    sName = pFeature.Value(lFieldIndex).ToString
+                Else
+                    sName = ""
+                End If
+            End If
+
             dRatio = dSplitLength / dLength
             If dRatio > 1 Then
                 MsgBox(StringTable.GetString(18384))
@@ -1794,6 +1802,9 @@ Other:
                     If TypeOf pElement Is ESRI.ArcGIS.Carto.IEllipseElement Or TypeOf pElement Is ESRI.ArcGIS.Carto.ICircleElement Or TypeOf pElement Is ESRI.ArcGIS.Carto.IPolygonElement Or TypeOf pElement Is ESRI.ArcGIS.Carto.IRectangleElement Or TypeOf pElement Is ESRI.ArcGIS.Carto.IFillShapeElement Then
                         If sIn1 = StringTable.GetString(1992) Then
                             pPolycurve3 = CType(pElement.Geometry, ESRI.ArcGIS.Geometry.IPolycurve2)
+                            If TypeOf pElement Is ESRI.ArcGIS.Carto.IEllipseElement Then
+                                pPolycurve3.DensifyByAngle(999999, 0.1)
+                            End If
                             pPolycurve3.SpatialReference = pMap.SpatialReference
                             pPolycurve3.Project(pOutSpatialRef)
                             If sOut = StringTable.GetString(1992) Then
