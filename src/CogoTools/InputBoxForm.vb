@@ -122,6 +122,7 @@ Friend Class InputBoxForm
             Case Else
                 Dim emptyResult As String = ""
                 Me.Close()
+                Return emptyResult
         End Select
 
         ' Both buttons are set either way, so exactly one side is checked.
