@@ -576,6 +576,7 @@ Namespace CogoTools
                 If sAction = StringTable.GetString(8948) Then
                     ' The search uses the polygon itself, so it also returns the lines just stored
                     ' or split above.
+                    ArcObjectHelpers.ET_ReleaseObject(pFeatureCursor)
                     pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pPolygon, pFClass, pSpatialref, StringTable.GetString(266), StringTable.GetString(474))
                     pRelationalOperator = pPolygon
                     ' The relational operator is taken on the boundary here because pPolyline is
@@ -1954,6 +1955,7 @@ Namespace CogoTools
                 End If
             End If
 
+            ArcObjectHelpers.ET_ReleaseObject(pFeatureCursor)
             pFeatureCursor = Nothing
             If bReturn = True Then
                 ET_AddPolygonA = True
@@ -1965,7 +1967,7 @@ CleanUp:
             pSpatialref = Nothing
             pRelOp = Nothing
             pTopoOperator = Nothing
-            pFeatureCursor = Nothing
+            ArcObjectHelpers.ET_ReleaseObject(pFeatureCursor)
             pPolygon = Nothing
             pDifference = Nothing
             pRemainder = Nothing
@@ -2007,6 +2009,8 @@ ErrorHandler:
             Dim pField As IField
             Dim FieldName As String
             Dim pXFieldName As String = ""
+            Dim pWEdit As IWorkspaceEdit = Nothing
+            Dim bSessionStarted As Boolean = False
 
             Try
                 ' The class may have the field checked by ET_HasField, and ET_FieldBelong may name
@@ -2091,7 +2095,6 @@ ErrorHandler:
                 ' The shape is set after the attributes, just before storing.
                 pFeature.Shape = pGeom
                 Dim pEditWorkspace As IWorkspace
-                Dim pWEdit As IWorkspaceEdit
                 Dim sEditName As String = ""
                 lErrNumber = 2
                 pEditWorkspace = LayerUtilities.ET_GetEditWorkspace(pTargetFClass, sEditName)
@@ -2105,6 +2108,7 @@ ErrorHandler:
                         ' StopEditing(True) below saves the edits.
                         pWEdit.StartEditing(True)
                         pWEdit.StartEditOperation()
+                        bSessionStarted = True
                     End If
                 End If
                 lErrNumber = 4
@@ -2128,6 +2132,10 @@ ErrorHandler:
 
             Catch ex As Exception
                 MsgBox(Err.Description + StringTable.GetString(14669) + CStr(lErrNumber))
+                If bSessionStarted Then
+                    pWEdit.AbortEditOperation()
+                    pWEdit.StopEditing(False)
+                End If
                 Return False
 
             Finally
