@@ -171,6 +171,7 @@ Partial Module PolylineOperations
                 pTmpFeat = pTmpFeatCursor.NextFeature()
             Loop
 
+            Call ArcObjectHelpers.ET_ReleaseObject(pTmpFeatCursor)
             pTmpFeatCursor = Nothing
             ' With no crossing on the tangent, nothing is written and False is returned without a
             ' message.
@@ -226,6 +227,7 @@ Partial Module PolylineOperations
                         End If
                         pFeature = pFeatureCursor.NextFeature()
                     Loop
+                    Call ArcObjectHelpers.ET_ReleaseObject(pFeatureCursor)
                     If pInterFeature Is Nothing Then
                         ET_ExtendPolyline2 = False
                         Exit Function
@@ -897,7 +899,6 @@ HaveNextFeature:
                 ProgIndex = ProgIndex + 1
 
             Loop
-            ET_Explode = True
             Exit Function
         Catch
             MsgBox(Err.Description & My.Resources.str23120)
@@ -1401,7 +1402,8 @@ HaveNextFeature:
     ''' <summary>
     ''' Finds the crossings between every pair of features in fDic and returns them as split
     ''' vertices: one entry per feature per point, with Pos measured along that feature. Returns
-    ''' Nothing for an empty dictionary and a single-element array when nothing crosses.
+    ''' Nothing for an empty dictionary or on an error, and a single-element array when nothing
+    ''' crosses.
     ''' </summary>
     Function ET_GetIntFeatures2(ByVal fDic As Dictionary(Of Integer, IFeature), ByVal iPrec As Integer) As etVertex()
         Dim pSFeatureID As Integer
@@ -1443,9 +1445,8 @@ HaveNextFeature:
             stepP.MaxRange = fCount + 1
             stepP.StepValue = lStep
 
-            ' The array is sized for five entries per ordered pair. With 10 features that is 10 *
-            ' 10 * 5 = 500, so indices run from 0 to 500. More entries than that raise an index
-            ' error, which lands in the Catch and returns the single-element array.
+            ' The array starts with five entries per ordered pair. With 10 features that is 10 *
+            ' 10 * 5 = 500, so indices run from 0 to 500. It grows where the crossings need more.
             Dim iValue As Integer = fCount * fCount * 5
             ReDim pVertexArray(iValue)
 
@@ -1472,6 +1473,7 @@ HaveNextFeature:
                     ' skipped for that pair.
                     pIntCollectTo = pTmpTopoOper.Intersect(pPolyline2, esriGeometryDimension.esriGeometry0Dimension)
                     If pIntCollectTo.GeometryCount > 0 Then
+                        ReDim Preserve pVertexArray(Math.Max(UBound(pVertexArray), lCount + 2 * pIntCollectTo.GeometryCount))
                         For j = 0 To pIntCollectTo.GeometryCount - 1
                             pPoint2 = CType(pIntCollectTo.Geometry(j), IPoint)
 
@@ -1502,6 +1504,7 @@ HaveNextFeature:
                     ' entries, two for each feature.
                     pIntCollectTo = pTmpTopoOper.Intersect(pTFeature.Shape, esriGeometryDimension.esriGeometry1Dimension)
                     If pIntCollectTo.GeometryCount > 0 Then
+                        ReDim Preserve pVertexArray(Math.Max(UBound(pVertexArray), lCount + 4 * pIntCollectTo.GeometryCount))
                         For j = 0 To pIntCollectTo.GeometryCount - 1
                             pPath2 = CType(pIntCollectTo.Geometry(j), IPath)
                             pPoint2 = New ESRI.ArcGIS.Geometry.Point
@@ -1559,6 +1562,7 @@ HaveNexTk0:
                     stepP.Step()
                     stepP.Show()
                 End If
+                ProgIndex = ProgIndex + 1
 
             Next pSFeatureID
 
@@ -1582,7 +1586,7 @@ HaveNexTk0:
 
             MsgBox(Err.Description & My.Resources.str23631 & lJuns)
             ReDim pVertexArray(0)
-            ET_GetIntFeatures2 = pVertexArray
+            ET_GetIntFeatures2 = Nothing
             Exit Function
         End Try
     End Function
@@ -1949,11 +1953,12 @@ HaveNexTk0:
             pZPoint.ZAware = bHasZ
             pMPoint.MAware = bHasM
             iJun0 = 21
-            ' Z and M start from the domain maximum and rise to the largest value found at the
-            ' touched ends. Values that ET_PointXYZOK rejects are ignored.
+            ' Z and M start from the domain minimum, or from -999999999 without a domain, and
+            ' rise to the largest value found at the touched ends. Values that ET_PointXYZOK
+            ' rejects are ignored.
             If bHasZ = True Or bHasM = True Then
-                iJun1 = zMax
-                iJun2 = mMax
+                iJun1 = Math.Min(zMax, zmin)
+                iJun2 = Math.Min(mMax, mMin)
                 For Each iPt In hashJun.Keys
                     pFeature = pFeatureClass.GetFeature(iPt)
                     pPLine = CType(pFeature.Shape, IPolyline)
@@ -2270,7 +2275,7 @@ HaveNexTk0:
                                                     objFeature.Value(iFI1) = CDbl(pDelFeature.Value(iFI1)) + CDbl(objFeature.Value(iFI1))
                                                 Case Else
                                                     iJun0 = 86
-                                                    If Len(attRulesDic(pKey)) > 0 Then
+                                                    If Len(sPairField) > 0 Then
                                                         ' The other rules read pKey and its pair field as
                                                         ' the two ends of a numeric range and join the two
                                                         ' features' ranges. Example: a survivor from 10 to
@@ -2501,7 +2506,7 @@ HaveNexTk0:
 
                     ' With bCopy False the offset replaces the source, which is deleted. With
                     ' bCopy True both remain.
-                    If bCopy = False Then
+                    If bCopy = False And bSuccess = True Then
                         pFeature.Delete()
                     End If
                 End If
@@ -2555,6 +2560,7 @@ HaveNexTk0:
         Dim lStep As Integer
         Dim uFeature As Integer
         Dim bSuccess As Boolean
+        Dim bFeatOK As Boolean
 
         Try
             uFeature = pFeatureClass.FeatureCount(Nothing)
@@ -2597,6 +2603,7 @@ HaveNexTk0:
                     pConstruct = New Polyline
                     pConstruct.ConstructOffset(CType(pInPLine, IPolycurve), dOffDist * -1, vMethod + 1)
                     pOutPLine2 = CType(pConstruct, IPolyline)
+                    bFeatOK = False
                     If Not pOutPLine Is Nothing Then
                         ' Offsets are inserted only when both sides produced a shape. Otherwise
                         ' nothing is inserted for that feature, and a message follows the loop.
@@ -2607,9 +2614,9 @@ HaveNexTk0:
                             pOutPLine2.SpatialReference = pMapSRef
                             pOutPLine2.Project(pInSref)
                             iJun0 = 98
-                            bSuccess = PolygonEditor.ET_InsertFeature(pFeatureCursor2, pFeatureBuffer, pFeature, pOutPLine, Nothing)
+                            bFeatOK = PolygonEditor.ET_InsertFeature(pFeatureCursor2, pFeatureBuffer, pFeature, pOutPLine, Nothing)
 
-                            bSuccess = PolygonEditor.ET_InsertFeature(pFeatureCursor2, pFeatureBuffer, pFeature, pOutPLine2, Nothing)
+                            If PolygonEditor.ET_InsertFeature(pFeatureCursor2, pFeatureBuffer, pFeature, pOutPLine2, Nothing) = False Then bFeatOK = False
 
                             iJun0 = 99
                             pRefresh.Add(pOutPLine)
@@ -2621,7 +2628,8 @@ HaveNexTk0:
 
                     End If
 
-                    If bCopy = False Then
+                    If bFeatOK = False Then bSuccess = False
+                    If bCopy = False And bFeatOK = True Then
                         pFeature.Delete()
                     End If
                 End If
@@ -2730,8 +2738,8 @@ HaveNextFeature:
                     If pOutPLine.IsEmpty = False Then
                         pOutPLine.SpatialReference = pMapSRef
                         pOutPLine.Project(pInSref)
-                        pFeatureCursor2 = pFeatureClass.Insert(True)
-                        pFeatureBuffer = pFeatureClass.CreateFeatureBuffer
+                        If pFeatureCursor2 Is Nothing Then pFeatureCursor2 = pFeatureClass.Insert(True)
+                        If pFeatureBuffer Is Nothing Then pFeatureBuffer = pFeatureClass.CreateFeatureBuffer
 
                         iJun0 = 98
 
