@@ -60,7 +60,7 @@ Module PolylineReshaper
             eStep = 5
             Dim bRet As Boolean = pPolyline.Reshape(pPath)
 
-            pTopoOp = pReshPolyline
+            pTopoOp = pPolyline
             pTopoOp.IsKnownSimple = False
             pTopoOp.Simplify()
             ' Reshape can move the line's ends, so the saved original end points are put back and
