@@ -171,7 +171,7 @@ Partial Module PolylineSplitter
                 pFeature.Delete()
             End If
 
-            ET_SplitInPoint2 = True
+            ET_SplitInPoint2 = bSuccess
             Exit Function
 
         Catch ex As Exception
@@ -305,7 +305,10 @@ Partial Module PolylineSplitter
                         dPosition(0) = curFromPosition
                         dPosition(1) = curToPosition
 
-                        ET_InsertSplitFeature(pInsertFeatureCursor, pInsertFeatureBuffer, dPosition, updateDic, curDic, pOrigFeature, pSubCurve, bOver)
+                        If ET_InsertSplitFeature(pInsertFeatureCursor, pInsertFeatureBuffer, dPosition, updateDic, curDic, pOrigFeature, pSubCurve, bOver) = -1 Then
+                            ET_DoSplitPolylineLocal2 = False
+                            Exit Function
+                        End If
 
                         iEditOpSeq = 26
                         ' The start position advances only after a piece is inserted, so skipped
@@ -358,7 +361,10 @@ Partial Module PolylineSplitter
             If (pSubCurve.IsEmpty) Then
                 GoTo FeatureDoneLocal
             Else
-                ET_InsertSplitFeature(pInsertFeatureCursor, pInsertFeatureBuffer, dPosition, updateDic, curDic, pOrigFeature, pSubCurve, bOver)
+                If ET_InsertSplitFeature(pInsertFeatureCursor, pInsertFeatureBuffer, dPosition, updateDic, curDic, pOrigFeature, pSubCurve, bOver) = -1 Then
+                    ET_DoSplitPolylineLocal2 = False
+                    Exit Function
+                End If
             End If
         End If
 
@@ -428,7 +434,7 @@ ErrHandler:
 
                         Select Case splitMode
                             Case StringTable.GetString(24500) ' Null
-                                pInsertFeatureBuffer.Value(oriFidx) = ""
+                                pInsertFeatureBuffer.Value(oriFidx) = DBNull.Value
                             Case StringTable.GetString(24511) ' duplicate
                                 ET_DuplicateAttTemplate(pInsertFeatureBuffer, pOrigFeature, relAttFidx, oriFidx)
                             Case StringTable.GetString(14094) 'Proportional value
@@ -454,11 +460,11 @@ ErrHandler:
                                         dPosition0 = CInt(pOrigFeature.Value(relAttFidx))
                                         dPosition1 = CInt(pOrigFeature.Value(origPairFidx))
 
-                                        ' Zero means the field has not been seeded yet, so the
+                                        ' Zero on the first piece means the field has not been seeded yet, so the
                                         ' first piece starts at the original from-value. Later
                                         ' pieces continue from the running value left by the
                                         ' previous piece.
-                                        If curDic(attField) = 0 Then
+                                        If curDic(attField) = 0 And l0 = 0 Then
                                             curDic(attField) = dPosition0
                                         End If
 
@@ -808,7 +814,7 @@ ErrHandler:
             End With
 
             pTopologyOperator = pSplitPolyline
-            ' Capacity grows with the square of the feature count. For example, 4 features give 81
+            ' Initial capacity grows with the square of the feature count. For example, 4 features give 81
             ' slots.
             ReDim newPArray(iProgressBarMax * iProgressBarMax * 5)
             iProgSplitCount = 1
@@ -822,6 +828,7 @@ ErrHandler:
 
                 If pGeometryCollection.GeometryCount > 0 Then
                     iProgSplitCount = 3
+                    ReDim Preserve newPArray(Math.Max(UBound(newPArray), iStep + pGeometryCollection.GeometryCount))
                     For pjpp = 0 To pGeometryCollection.GeometryCount - 1
                         pIntPoint = pGeometryCollection.Geometry(pjpp)
                         newPArray(iStep) = New etVertex(0, 0, 0, 0, -1, -1)
@@ -839,6 +846,7 @@ ErrHandler:
                     pGeometryCollection = pTopologyOperator.Intersect(pFeatureGeometry, esriGeometryDimension.esriGeometry1Dimension)
 
                     If pGeometryCollection.GeometryCount > 0 Then
+                        ReDim Preserve newPArray(Math.Max(UBound(newPArray), iStep + 2 * pGeometryCollection.GeometryCount))
                         For pjpp = 0 To pGeometryCollection.GeometryCount - 1
                             pIntPath = pGeometryCollection.Geometry(pjpp)
                             pIntPoint = New PointClass
@@ -867,6 +875,7 @@ ErrHandler:
                     pStepProgressor.Step()
                     pStepProgressor.Show()
                 End If
+                iProgPos += 1
             Next
 
             ' When iStep is 0, ReDim to -1 leaves an empty array, which the caller checks.
