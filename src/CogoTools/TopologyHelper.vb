@@ -613,6 +613,15 @@ HARD_ERROR:
             bCont = ET_InitProgDlg(pProgDlg, pStepPro, pTrackCancel, lTotal, 1, Label, msg, True)
 
             Dim lKey As Integer
+            ' The polygons of every FID are built first. A FID whose edges give a single polygon
+            ' claims it here, so a FID whose edges enclose it too, such as the feature round an
+            ' island, does not keep a copy of it.
+            Dim pFacesDic As New Dictionary(Of Integer, IGeometryCollection)
+            For Each lKey In plDic.Keys
+                pFacesDic.Add(lKey, ArcGeometryConverter.ET_ConvertGeometries(plDic(lKey), pApp, False))
+                If pFacesDic(lKey).GeometryCount = 1 Then sPgList.Add(ET_PgCompString(pFacesDic(lKey).Geometry(0)))
+            Next
+
             lIdx = 0
             For Each lKey In plDic.Keys
 
@@ -626,13 +635,13 @@ HARD_ERROR:
                 plOutRing = New GeometryBagClass
                 pPolygonBag = plDic(lKey)
 
-                pGeomCollection = ArcGeometryConverter.ET_ConvertGeometries(pPolygonBag, pApp, False)
+                pGeomCollection = pFacesDic(lKey)
 
                 'if this part yields more than one feature, then the polygon has holes in it - only consider the outer bounds
                 iType = pGeomCollection.GeometryCount
 
-                ' A single resulting polygon is kept without the centroid or duplicate check and
-                ' is not added to sPgList, so later copies of it are not caught.
+                ' A single resulting polygon is kept without the centroid or duplicate check. It
+                ' is in sPgList already, so other copies of it are not kept.
                 If iType = 1 Then
                     plOutRing.AddGeometry(pGeomCollection.Geometry(0))
                     pPgDic.Add(lKey, plOutRing)
