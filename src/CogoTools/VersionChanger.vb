@@ -121,14 +121,14 @@ Partial Module VersionChanger
                     If Not pDataset Is Nothing Then
                         Call ET_ChangeRelQueryTable(pDataset, pOldWorkspace, pNewWorkspace, pCollectionTableVersionChanges)
                         Dim pFeatClass As IFeatureClass
-                        ' If the name does not exist in the new version, the exception ends the
-                        ' whole loop, so later layers keep their old version.
-                        pFeatClass = pNewWorkspace.OpenTable(pDataset.Name)
                         Dim pworksp As IWorkspace
                         pworksp = pDataset.Workspace
                         ' This is a reference comparison, so layers from any other workspace are
                         ' left as they are.
                         If pworksp Is pOldWorkspace Then
+                            ' If the name does not exist in the new version, the exception ends the
+                            ' whole loop, so later layers keep their old version.
+                            pFeatClass = pNewWorkspace.OpenTable(pDataset.Name)
 
                             If pFeatClass Is Nothing Then
                             Else
