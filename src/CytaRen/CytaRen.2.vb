@@ -21,18 +21,20 @@ Class CytaRen
     <ComRegisterFunction()> _
     <ComVisible(False)> _
       Public Shared Sub Register(ByVal t As Type)
-        ' Keyed by assembly-qualified name, unlike the command classes, which use their CLSID key.
-        MxCommands.Register(t.AssemblyQualifiedName)
-        MxTools.Register(t.AssemblyQualifiedName)
-        MxExtensions.Register(t.AssemblyQualifiedName)
+        ' Keyed by the CLSID key, like the command classes.
+        Dim regKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", t.GUID)
+        MxCommands.Register(regKey)
+        MxTools.Register(regKey)
+        MxExtensions.Register(regKey)
     End Sub
 
     <ComUnregisterFunction()> _
     <ComVisible(False)> _
     Public Shared Sub Unregister(ByVal t As Type)
-        MxCommands.Unregister(t.AssemblyQualifiedName)
-        MxTools.Unregister(t.AssemblyQualifiedName)
-        MxExtensions.Unregister(t.AssemblyQualifiedName)
+        Dim regKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", t.GUID)
+        MxCommands.Unregister(regKey)
+        MxTools.Unregister(regKey)
+        MxExtensions.Unregister(regKey)
     End Sub
 
 End Class
