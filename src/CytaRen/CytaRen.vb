@@ -173,6 +173,7 @@ Namespace CytaRen
 
                         'Assigning value;
                         CogoTools.AppContext.MxApplication = CType(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
+                        _mxDoc = CType(CType(hook, ESRI.ArcGIS.Framework.IApplication).Document, ESRI.ArcGIS.ArcMapUI.IMxDocument)
                         CogoTools.AppContext.AppSession.G_MXDocument = _mxDoc
                         ' The same hook object is stored a second time under its framework
                         ' IApplication interface for code that needs the generic application.
