@@ -295,7 +295,7 @@ Public NotInheritable Class ETBufferGraphics
 
                 Dim str_Layer_Name_1 As String
                 Dim str_Layer_Name_2 As String
-                str_Layer_Name_1 = AppContext.AppSession.cmb_to.Text
+                str_Layer_Name_1 = Trim(AppContext.AppSession.cmb_to.Text)
                 str_Layer_Name_2 = AppContext.AppSession.cmb_without.Text
                 pFeatLayer = LayerUtilities.GetFeatureLayerByName(str_Layer_Name_1)
 
@@ -310,7 +310,7 @@ Public NotInheritable Class ETBufferGraphics
                 Temp_SpatialRef = pGeoDataset.SpatialReference
 
                 'convert to map coordinate 
-                pEnv = CType(.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing), IEnvelope)
+                pEnv = CType(.TrackNew(pActiveView.ScreenDisplay, Nothing), IEnvelope)
                 ' A cancelled drag yields no envelope, and nothing is selected.
                 If pEnv Is Nothing Then Exit Sub
                 ' Tagged with the map's reference first, so Project can convert it into the
