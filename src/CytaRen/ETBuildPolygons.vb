@@ -165,6 +165,7 @@ Public NotInheritable Class ETBuildPolygons
         Dim AppHk As IApplication
 
         Dim pInvArea As ESRI.ArcGIS.Geodatabase.IInvalidArea
+        Dim bool_OperationStarted As Boolean = False
         Try
             AppHk = CType(AppContext.MxApplication, IApplication)
 
@@ -251,12 +252,14 @@ Public NotInheritable Class ETBuildPolygons
             ' Start and stop bracket the run and the redraw. All features it creates form one
             ' operation, named by the command caption.
             m_pEditor.StartOperation()
+            bool_OperationStarted = True
             ETBoolean_ResultsOK = PolygonEditor.ET_BuildPolygonRun(pFeatLayer, pFeatLayerCat, dbl_Count, ET_UseSizeCriterion_Polygons, pInvArea, CType(AppContext.MxApplication, AppRef))
             ' The whole extent of the edited layer's dataset is invalidated, not only the areas
             ' that changed.
             pInvArea.Add(pGeoDataSet.Extent)
             pInvArea.Invalidate(-2)
             m_pEditor.StopOperation(StringTable.GetString(13117))
+            bool_OperationStarted = False
 
 
             ' Refreshes the target layer's table only after the operation has been stopped.
@@ -264,6 +267,10 @@ Public NotInheritable Class ETBuildPolygons
 
 
         Catch ex As Exception
+            If bool_OperationStarted Then
+                bool_OperationStarted = False
+                m_pEditor.AbortOperation()
+            End If
             Msgbox_Result = MsgBox("AN ERROR has occurred!" & vbCrLf & _
             "Error Number : " & Err.Number & "     " & vbCrLf & _
             "Description    : " & Err.Description & "     " & vbCrLf & _
