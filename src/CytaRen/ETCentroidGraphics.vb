@@ -220,7 +220,7 @@ Public NotInheritable Class ETCentroidGraphics
             pMxDocument = CType(pDoc.Document, IMxDocument)
             pMap = pMxDocument.FocusMap
             pActiveView = CType(pMap, IActiveView)
-            sGeotable = AppContext.AppSession.txtGeoTable.Text
+            sGeotable = Trim(AppContext.AppSession.txtGeoTable.Text)
             sCampo = AppContext.AppSession.txtField.Text
             pFeatureLayer = LayerUtilities.GetFeatureLayerByName(sGeotable)
             ' A missing layer or feature class ends the click quietly, without a message.
@@ -235,7 +235,7 @@ Public NotInheritable Class ETCentroidGraphics
             pSpatialReference = pGeoDataset.SpatialReference
             ' This blocks while the user drags. If no envelope comes back, nothing further
             ' happens.
-            PEnvelope = CType(pRubberArea.TrackNew(pMxDocument.ActiveView.ScreenDisplay, Nothing), IEnvelope)
+            PEnvelope = CType(pRubberArea.TrackNew(pActiveView.ScreenDisplay, Nothing), IEnvelope)
             If PEnvelope Is Nothing Then
                 Exit Sub
             End If
