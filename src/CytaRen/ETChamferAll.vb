@@ -287,6 +287,7 @@ Public NotInheritable Class ETChamferAll
         Dim pINV As ESRI.ArcGIS.Geodatabase.IInvalidArea
         Dim pMC As ESRI.ArcGIS.Framework.IMouseCursor
         Dim pRB As ESRI.ArcGIS.Display.IRubberBand
+        Dim bOpStarted As Boolean = False
         Try
 
             pEditor = EditorAccess.GetEditor()
@@ -355,6 +356,7 @@ Public NotInheritable Class ETChamferAll
             ' StartOperation and StopOperation wrap the whole run, so every corner changed on this
             ' feature is undone as one edit named by message 102052.
             m_pEditor.StartOperation()
+            bOpStarted = True
             bContinue = ChamferTools.ET_ChamferAllRun(pFCur, pFC, pF, _
                 pINV, eSearchBuffer, _
                 False, AppContext.MxApplication)
@@ -362,6 +364,7 @@ Public NotInheritable Class ETChamferAll
             ' is redrawn.
             pINV.Invalidate(-2)
             m_pEditor.StopOperation(gERRMSGS(Lang, 102052))
+            bOpStarted = False
             'refresh table
             TableWindowHelper.ET_RefreshTable(pFLayer)
         Catch ex As System.Exception
@@ -369,6 +372,7 @@ Public NotInheritable Class ETChamferAll
                 & C.cDes & CStr(Err.Description) _
                 & C.cSrc & CStr(Err.Source) _
                 & C.cFld & CStr(B.cOnMouseDown)
+            If bOpStarted Then m_pEditor.AbortOperation()
             Dim answer As Integer = MsgBox(Msg, , Nothing)
         Finally
             ArcObjectHelpers.ET_ReleaseObject(eMxDocument)
