@@ -148,6 +148,7 @@ Public NotInheritable Class ETCleanDangles
         Try
             m_enabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
         Catch
+            m_enabled = False
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4575), , Nothing)
             Exit Sub
         End Try
@@ -249,6 +250,7 @@ Public NotInheritable Class ETCleanDangles
         Dim pGeoDataset As IGeoDataset
         Dim pSpatialRef As ISpatialReference
         Dim MyTempCursor As IMouseCursor
+        Dim bOperationOpen As Boolean = False
         Try
             pEditor = EditorAccess.GetEditor()
             b_Moved_Correctly = True
@@ -260,7 +262,7 @@ Public NotInheritable Class ETCleanDangles
             pActiveView = pMap
             pEditLayers = pEditor
             pRubberEnv = New RubberEnvelope
-            pGeometry = pRubberEnv.TrackNew(pDoc.ActiveView.ScreenDisplay, Nothing)
+            pGeometry = pRubberEnv.TrackNew(pActiveView.ScreenDisplay, Nothing)
             b_Moved_Correctly = False
             ' A Nothing rectangle ends the click before any selection or edit.
             If pGeometry Is Nothing Then Exit Sub
@@ -306,6 +308,7 @@ Public NotInheritable Class ETCleanDangles
             ' both. Every path after this call must reach StopOperation, or the editor is left
             ' with an open operation.
             pEditor.StartOperation()
+            bOperationOpen = True
             Dim bTest As Boolean = SettingsAccess.Settings.AddressOver
             Dim bTesty As Boolean
 
@@ -315,6 +318,7 @@ Public NotInheritable Class ETCleanDangles
             ' changed, and dangle removal is skipped.
             If bTesty = False Then
                 pEditor.StopOperation(StringTable.GetString(76298))
+                bOperationOpen = False
                 TableWindowHelper.ET_RefreshTable(pFLayer)
                 Exit Sub
             End If
@@ -326,11 +330,13 @@ Public NotInheritable Class ETCleanDangles
             ' cache.
             pInvalidArea.Invalidate(-2)
             pEditor.StopOperation(StringTable.GetString(76298))
+            bOperationOpen = False
             TableWindowHelper.ET_RefreshTable(pFLayer)
 
             Exit Sub
         Catch
             Dim MyStr As MsgBoxResult
+            If bOperationOpen Then pEditor.AbortOperation()
             MyStr = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4711), , Nothing)
             Exit Sub
         Finally
