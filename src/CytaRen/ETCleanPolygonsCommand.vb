@@ -167,6 +167,7 @@ Namespace CytaRen
 
         Public Overloads Overrides Sub OnClick()
             Dim bRefreshTable As Boolean
+            Dim bOperationOpen As Boolean = False
 
             Dim EnvExtentX As Double
 
@@ -224,19 +225,22 @@ Namespace CytaRen
                 ' The cleanup runs inside one edit operation, so it undoes as a single step
                 ' labelled with the command caption.
                 Me.m_pEditor.StartOperation()
+                bOperationOpen = True
                 bRefreshTable = TopologyCleanup.ET_TopoCleanPg(pTargetFeatureClass, EnvExtentX, n, attRulesX)
                 Me.m_pEditor.StopOperation(StringTable.GetString(25031))
+                bOperationOpen = False
                 ' The table is refreshed only after StopOperation, so it shows the finished edit.
                 TableWindowHelper.ET_RefreshTable(pEditFeatLayer)
 
             Catch
+                If bOperationOpen Then Me.m_pEditor.AbortOperation()
                 Dim bR As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(5289))
             Finally
                 ' COM objects are released explicitly here, while the remaining references are
                 ' only cleared.
                 ArcObjectHelpers.ET_ReleaseObject(pDocument)
                 ArcObjectHelpers.ET_ReleaseObject(pMap)
-                ArcObjectHelpers.ET_ReleaseObject(pEditLayers)
+                pEditLayers = Nothing
                 ArcObjectHelpers.ET_ReleaseObject(pFeatCursor)
                 pEditFeatLayer = Nothing
                 pInvalidArea = Nothing
