@@ -180,6 +180,7 @@ Namespace CytaRen
 
             'Create cursor
             Dim bRefreshTable As Boolean
+            Dim bOpStarted As Boolean = False
             Try
                 m_pApplication = AppContext.MxApplication
 
@@ -206,20 +207,23 @@ Namespace CytaRen
                 ' The cleanup runs inside one edit operation, so it undoes as a single step
                 ' labelled with the command caption.
                 Me.m_pEditor.StartOperation()
+                bOpStarted = True
                 bRefreshTable = TopologyCleanup.ET_TopoCleanPl(pTargetFeatureClass, EnvExtentY, attRulesX)
 
                 Me.m_pEditor.StopOperation(StringTable.GetString(25105))
+                bOpStarted = False
                 ' The table is refreshed only after StopOperation, so it shows the finished edit.
                 TableWindowHelper.ET_RefreshTable(pEditFeatLayer)
 
             Catch
                 Dim bR As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(25136))
+                If bOpStarted Then Me.m_pEditor.AbortOperation()
             Finally
                 ' COM objects are released explicitly here, while the remaining references are
                 ' only cleared.
                 ArcObjectHelpers.ET_ReleaseObject(pDocument)
                 ArcObjectHelpers.ET_ReleaseObject(pMap)
-                ArcObjectHelpers.ET_ReleaseObject(pEditLayers)
+                pEditLayers = Nothing
                 pEditFeatLayer = Nothing
                 pInvalidArea = Nothing
                 pCursor = Nothing
