@@ -225,6 +225,7 @@ Public NotInheritable Class ETCleanPseudo
         Dim pSpatialReference As ESRI.ArcGIS.Geometry.ISpatialReference
         Dim pInvalidArea As ESRI.ArcGIS.Geodatabase.IInvalidArea
         Dim pCursor As ESRI.ArcGIS.Framework.IMouseCursor
+        Dim bOpStarted As Boolean = False
 
         Try
             Dim lngRecCnt As Integer
@@ -244,7 +245,7 @@ Public NotInheritable Class ETCleanPseudo
             pAV = pMap
             pEditLayers = pEdit
             pTrackingRubber = New RubberEnvelope
-            pEnv = pTrackingRubber.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing)
+            pEnv = pTrackingRubber.TrackNew(pAV.ScreenDisplay, Nothing)
             m_bgMouse = False
 
             ' No rectangle was drawn, so nothing is changed; the Finally block still releases the
@@ -292,17 +293,20 @@ Public NotInheritable Class ETCleanPseudo
             ' Wrapping the merge in one Start/StopOperation pair makes it a single undo step,
             ' named by string 77267.
             pEdit.StartOperation()
+            bOpStarted = True
 
             Dim RVal As Boolean = PolylineOperations.ET_RemovePseudo(pFeatLyr, pFeatCur, lngFld, lngRecCnt, pInvalidArea, pEnv, AppContext.MxApplication)
             ' -2 invalidates all screen caches, so every layer is redrawn over the area the merge
             ' collected.
             pInvalidArea.Invalidate(-2)
             pEdit.StopOperation(StringTable.GetString(77267))
+            bOpStarted = False
 
             'Update attribute table
             TableWindowHelper.ET_RefreshTable(pFeatLyr)
 
         Catch
+            If bOpStarted Then pEdit.AbortOperation()
             Dim response As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description + StringTable.GetString(357) & Err.Source + StringTable.GetString(1214))
         Finally
             ' These COM objects are released in Finally so they are freed on the early exits as
