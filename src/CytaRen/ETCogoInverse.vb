@@ -203,6 +203,7 @@ Public NotInheritable Class ETCogoInverse
         m_EditLayers = Nothing
         m_FeatureCursor = Nothing
         Dim m_SpatialReference As ISpatialReference
+        Dim m_OperationOpen As Boolean = False
 
         Try
 
@@ -290,6 +291,7 @@ Public NotInheritable Class ETCogoInverse
             ' Every early exit comes before this call, so each path that opens an operation
             ' reaches StopOperation unless an exception is thrown.
             g_pEngineEditor.StartOperation()
+            m_OperationOpen = True
 
             Dim m_Result As Boolean
 
@@ -300,6 +302,7 @@ Public NotInheritable Class ETCogoInverse
             m_InvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
             ' stop the editing operation
             g_pEngineEditor.StopOperation(StringTable.GetString(5264))
+            m_OperationOpen = False
             ' The table is refreshed only after StopOperation, so it shows the committed values.
             TableWindowHelper.ET_RefreshTable(m_FeatureLayer)
 
@@ -309,6 +312,10 @@ Public NotInheritable Class ETCogoInverse
                "Message: " & Err.Description & ControlChars.NewLine & _
                "Source: " & Err.Source & ControlChars.NewLine & _
                "Function: 'OnMouseDown'"
+            If m_OperationOpen Then
+                g_pEngineEditor.AbortOperation()
+                m_OperationOpen = False
+            End If
             Dim s As MsgBoxResult
             s = MsgBox(msg)
 
