@@ -1056,7 +1056,7 @@ Partial Friend Class CogoForm
     ''' Fills the attribute grids with the fields of the editor's current layer, once per layer, so
     ''' values typed for that layer stay: PFlexGridAtt gets the editable attribute fields (name,
     ''' use, value), gridcodeconfig every field but the shape in table order, the object ID first
-    ''' (the select-inverse tool, which fills its values, starts at row 1).
+    ''' (the select-inverse tool fills in their values, from row 0).
     ''' </summary>
     Private Sub loadAttributeFields()
         Dim pLayer As IFeatureLayer = currentLayer()

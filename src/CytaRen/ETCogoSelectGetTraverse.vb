@@ -358,6 +358,10 @@ Public Const EventsId As String = "fed392ef-3794-4b5d-86e0-2306a2f9d8e9"
                 'get the traverse
                 Dim bol As Boolean
                 bol = CogoFunctions.GetTraverseFromFeature(pGeo, nZ, nM)
+                If Not bol Then
+                    Beep()
+                    Exit Sub
+                End If
 
                 'populate the form with the feture attributes
                 GetFeatureAttributes(pFeature)
@@ -494,8 +498,8 @@ Public Const EventsId As String = "fed392ef-3794-4b5d-86e0-2306a2f9d8e9"
         ' Provide an option on the form to select fields to change
         Try
 
-            ' The loop starts at row 1, so the grid's first row is never read or written.
-            For inx = 1 To AppContext.ExtensionHost.gridcodeconfig.RowCount - 1
+            ' The loop starts at row 0, so every row of the grid is read.
+            For inx = 0 To AppContext.ExtensionHost.gridcodeconfig.RowCount - 1
 
                 ' A row whose name cell holds no value throws here. The empty Catch then ends the
                 ' loop silently and leaves all later rows as they were.
