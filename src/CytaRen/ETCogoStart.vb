@@ -175,6 +175,7 @@ Public NotInheritable Class ETCogoStart
 
             ' The form is closed when editing stops, so it cannot stay open outside an edit
             ' session.
+            m_blnEnable = False
             If Not AppContext.ExtensionHost Is Nothing Then
                 AppContext.ExtensionHost.Close()
                 AppContext.ExtensionHost = Nothing
@@ -226,9 +227,9 @@ Public NotInheritable Class ETCogoStart
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(5289))
         Finally
             ' Runs after both success and failure.
-            ArcObjectHelpers.ET_ReleaseObject(pMxDoc)
+            pMxDoc = Nothing
             ArcObjectHelpers.ET_ReleaseObject(pMap)
-            ArcObjectHelpers.ET_ReleaseObject(pEditLayers)
+            pEditLayers = Nothing
             ArcObjectHelpers.ET_ReleaseObject(pFeatureCursor)
             pLayer = Nothing
             pInvalidArea = Nothing
