@@ -150,6 +150,7 @@ Namespace CytaRen
         mapCurrentMap = Nothing
         editlayers = Nothing
         Dim invalidarea As IInvalidArea
+        Dim bOperationOpen As Boolean = False
         Try
             Dim DoCopy As Boolean
             Dim AddressOver As Boolean
@@ -251,12 +252,14 @@ Namespace CytaRen
             ' Started only after every prompt and check, so an early return leaves no open
             ' operation. Everything up to StopOperation undoes as one step.
             m_pEditor.StartOperation()
+            bOperationOpen = True
             AddressOver = SettingsAccess.Settings.AddressOver
             DoCopy = PolygonEditor.ET_CopySelectedFromLayer(flayer, sourceLayer.Name, invalidarea, Nothing, CStr(polylineoption), CStr(polygonoption), plpolygonoption, prival, bufferdistance, CType(AppContext.MxApplication, AppRef), AddressOver, i)
             ' Redraws the whole destination extent, not just the copied features.
             invalidarea.Add(iGeoDataset.Extent)
             invalidarea.Invalidate(-2)
             m_pEditor.StopOperation("Copy Selected Features From Selected Features on layer")
+            bOperationOpen = False
             TableWindowHelper.ET_RefreshTable(flayer)
             Exit Sub
         Catch ex As Exception
@@ -264,6 +267,7 @@ Namespace CytaRen
                     "Error Message: " & Err.Description & vbCrLf & _
                     "Error Source: " & Err.Source & vbCrLf & _
                     "Error occurred in ET_CopyFromLayerCommand.OnClick procedure.", MsgBoxStyle.OkOnly)
+            If bOperationOpen Then m_pEditor.AbortOperation()
             Exit Sub
         Finally
             ' Finally also runs on the early Returns above, so the document and map are released
