@@ -231,6 +231,7 @@ Public NotInheritable Class ETDeleteVerices
         Dim pMouseCurs_ As IMouseCursor
         Dim pIndex As Integer
         Dim result As Boolean
+        Dim opStarted As Boolean = False
         Try
             pEditor = EditorAccess.GetEditor()
             m_DeletingByArea = True
@@ -286,6 +287,7 @@ Public NotInheritable Class ETDeleteVerices
             ' them; it is opened only after every early exit above, so cancelling never leaves an
             ' empty operation.
             pEditor.StartOperation()
+            opStarted = True
 
             'get by area much faster 1/13/2006
             pFeatCur = LayerUtilities.ET_SearchByGeometry(pEnv_, pFeatCls, m_SR, StringTable.GetString(266), StringTable.GetString(474))
@@ -299,11 +301,13 @@ Public NotInheritable Class ETDeleteVerices
             ' the map and not only from the edit sketch.
             pInvArea.Invalidate(esriScreenCache.esriAllScreenCaches)
             pEditor.StopOperation(StringTable.GetString(77797))    ' saving edits
+            opStarted = False
 
             ' The table is refreshed only after StopOperation, so it shows the committed geometry.
             Call TableWindowHelper.ET_RefreshTable(pFeatLyr)
 
         Catch ex As Exception
+            If opStarted Then pEditor.AbortOperation()
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(1214), MsgBoxStyle.OkOnly)
         Finally
             ' Only these three are released as COM objects; the other references are simply
