@@ -153,6 +153,7 @@ Public NotInheritable Class ETDensifyCommand
         Dim bRes As Boolean
         Dim pInvalidEnvelope As ESRI.ArcGIS.Geodatabase.IInvalidArea
         Dim pMouseCursor As IMouseCursor
+        Dim bOpStarted As Boolean = False
 
         Try
             Dim pApp As IApplication
@@ -221,6 +222,7 @@ Public NotInheritable Class ETDensifyCommand
 
             ' Everything up to StopOperation becomes one undoable edit named "Densify features".
             m_pEditor.StartOperation()
+            bOpStarted = True
             bRes = PolylineOperations.ET_Densify(pFeatCur, "1", dTol1, dTol2, pSrRef, iSrRefMap, iWSPos, pInvalidEnvelope, AppContext.MxApplication)
 
             ' The whole layer extent is redrawn in every screen cache, not only the changed
@@ -229,10 +231,14 @@ Public NotInheritable Class ETDensifyCommand
             pInvalidEnvelope.Invalidate(CShort(ESRI.ArcGIS.Display.esriScreenCache.esriAllScreenCaches))
 
             m_pEditor.StopOperation("Densify features")
+            bOpStarted = False
 
             Call TableWindowHelper.ET_RefreshTable(pSelFLyr)
 
         Catch ex As Exception
+            If bOpStarted Then
+                m_pEditor.AbortOperation()
+            End If
             Dim ret As MsgBoxResult = MsgBox(ERROR01 & Err.Number & CRLF & ERROR02 & Err.Description & CRLF & ERROR03 & Err.Source & CRLF & "Disme", , )
         Finally
             ' Finally also runs after the Exit Sub branches above, so these references are
