@@ -332,6 +332,7 @@ Namespace CytaRen
 
                                 Dim pLocalCirc As ICircularArc = pLocalCircArc
                                 Dim ZFound As Boolean = startDraw(pLocalCirc)
+                                boolCircleEsc = False
                             End If
                         End If
                     Case 68 'letter "d"
@@ -674,13 +675,18 @@ Namespace CytaRen
                 ' StartOperation and StopOperation group the add into a single undoable edit,
                 ' named by entry 79719.
                 m_Editor.StartOperation()
-                Dim boolOver As Boolean = SettingsAccess.Settings.AddressOver
-                If boolMulEnt Then
-                    boolSuccess = PolygonEditor.ET_AddPolygon(pLayer, polymod, shPriority, pinvalidArea)
-                Else
-                    boolSuccess = PolygonEditor.ET_PolygonAsPolyline(pLayer, polymod, pinvalidArea, lngFC, strDefQA, strDefltQuickAction, boolOver)
-                End If
-                m_Editor.StopOperation(StringTable.GetString(79719))
+                Try
+                    Dim boolOver As Boolean = SettingsAccess.Settings.AddressOver
+                    If boolMulEnt Then
+                        boolSuccess = PolygonEditor.ET_AddPolygon(pLayer, polymod, shPriority, pinvalidArea)
+                    Else
+                        boolSuccess = PolygonEditor.ET_PolygonAsPolyline(pLayer, polymod, pinvalidArea, lngFC, strDefQA, strDefltQuickAction, boolOver)
+                    End If
+                    m_Editor.StopOperation(StringTable.GetString(79719))
+                Catch
+                    m_Editor.AbortOperation()
+                    Throw
+                End Try
 
                 TableWindowHelper.ET_RefreshTable(pLayer)
                 pinvalidArea.Display = m_Editor.Display
