@@ -399,6 +399,7 @@ Public NotInheritable Class ETDrawPolygon
         Dim pSpRef As ISpatialReference
         ' This default legend is used when the polygon action matches no case.
         Dim ls_legend As String = StringTable.GetString(2122)
+        Dim lb_InOperation As Boolean = False
         Try
 
             Dim lb_IsCutter As Boolean
@@ -479,6 +480,7 @@ Public NotInheritable Class ETDrawPolygon
             ' Both feature-creation paths run inside one edit operation, so the result undoes as a
             ' single step.
             lo_Editor.StartOperation()
+            lb_InOperation = True
             Dim isAddressOver As Boolean
             isAddressOver = SettingsAccess.Settings.AddressOver
             If eT_IsLine Then
@@ -490,15 +492,20 @@ Public NotInheritable Class ETDrawPolygon
                                                  isCut, ls_legend, isAddressOver)
             End If
             lo_Editor.StopOperation(StringTable.GetString(2129))
+            lb_InOperation = False
 
             ' 'Refresh the table if it is opened.
             TableWindowHelper.ET_RefreshTable(pFeatureLayer)
             ' The display must be set before Invalidate can repaint the changed area.
             pInvalidArea.Display = lo_Editor.Display
-            ' With no screen cache, the area is redrawn fully so the new features appear.
-            pInvalidArea.Invalidate(CType(esriScreenCache.esriNoScreenCache, Short))
+            ' All screen caches are invalidated, so the area is redrawn fully and the new features appear.
+            pInvalidArea.Invalidate(CType(esriScreenCache.esriAllScreenCaches, Short))
 
         Catch ex As Exception
+            If lb_InOperation Then
+                EditorAccess.GetEditor().AbortOperation()
+                lb_InOperation = False
+            End If
             Dim result As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number _
                                                        & StringTable.GetString(352) & Err.Description _
                                                        & StringTable.GetString(357) & Err.Source & StringTable.GetString(2158))
