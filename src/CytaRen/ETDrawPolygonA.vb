@@ -603,7 +603,7 @@ Public NotInheritable Class ETDrawPolygonA
                         bChecked = aCheckboxCell.Value
                         If bChecked Then
                             sFldValue = aFeature.Value(aFldIndx).ToString
-                            If Not (sFldValue Is Global.System.DBNull.Value) Then
+                            If Not (aFeature.Value(aFldIndx) Is Global.System.DBNull.Value) Then
                                 AppContext.ToolHost.AttributeGrid.Rows(aRow).Cells(2).Value = Trim(sFldValue)
                             Else
                                 AppContext.ToolHost.AttributeGrid.Rows(aRow).Cells(2).Value = c_ET_Null
