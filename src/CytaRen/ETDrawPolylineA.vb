@@ -168,7 +168,8 @@ Public NotInheritable Class ETDrawPolylineA
         Get
 
             ' The tool is enabled only after a version check passes. This happens in OnCreate when
-            ' editing is already running, and again on every feature create or change.
+            ' editing is already running, and again when editing starts and on every feature create
+            ' or change. Stopping the edit session disables it.
             Return m_bEditing
 
         End Get
@@ -225,9 +226,22 @@ Public NotInheritable Class ETDrawPolylineA
 
     End Sub
 
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
+
+        Try
+            m_bEditing = LayerUtilities.IsValidEditLayer(StringTable.GetString(3024))
+
+        Catch
+            m_bEditing = False
+
+        End Try
+
+    End Sub
+
     Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
 
         Try
+            m_bEditing = False
 
             'Display off
             If Not AppContext.ToolHost Is Nothing Then
@@ -708,7 +722,7 @@ Public NotInheritable Class ETDrawPolylineA
 
     Private Sub getSelectedFeatures(ByVal env As IEnvelope, ByVal pFClass As IFeatureClass, ByVal ProjectedSpatRef As ISpatialReference, ByVal pPolyCurveClass As IFeatureClass)
 
-        Dim pFeatureCursor As IFeatureCursor
+        Dim pFeatureCursor As IFeatureCursor = Nothing
 
         Try
 
@@ -747,7 +761,7 @@ Public NotInheritable Class ETDrawPolylineA
                     If booldgv_checkbox_edit_value = True Then
 
                         strvalue = pFeature.Value(nrfield).ToString()
-                        If strvalue Is System.DBNull.Value Then
+                        If IsDBNull(pFeature.Value(nrfield)) Then
                             AppContext.ToolHost.AttributeGrid.Rows(intdgvrow).Cells(2).Value = StringTable.GetString(487)
                         Else
                             ' The copied value is trimmed. Unchecked rows are cleared instead, so
@@ -763,6 +777,9 @@ Public NotInheritable Class ETDrawPolylineA
             boolrefresh = AppContext.ToolHost.AttributeGrid.RefreshEdit()
 
         Catch
+
+        Finally
+            ArcObjectHelpers.ET_ReleaseObject(pFeatureCursor)
 
         End Try
 
