@@ -447,6 +447,7 @@ Public NotInheritable Class ETDrawSpline
         Dim pFeatureCursor As ESRI.ArcGIS.Geodatabase.IFeatureCursor = Nothing
         Dim sDescriptIon As String = spline_tr
         Dim pCurve As IPolycurve2
+        Dim bOpStarted As Boolean = False
         Try
             Dim m_pMxApplication As ESRI.ArcGIS.Framework.IApplication
             Dim lDens1 As Double
@@ -547,6 +548,7 @@ Public NotInheritable Class ETDrawSpline
                     ' The add is wrapped in one edit operation, so it is undone as a single step
                     ' named spline_draw_cap.
                     etEditor.StartOperation()
+                    bOpStarted = True
                     If m_bPolyFeature Then
                         ' sPriority is only read from settings for polygon layers.
                         bOK = PolygonEditor.ET_AddPolygon(ETDataLayer, pgeom, sPriority, ETInvalidArea)
@@ -556,6 +558,7 @@ Public NotInheritable Class ETDrawSpline
                         bOK = PolygonEditor.ET_AddPolyline(ETDataLayer, pgeom, ETInvalidArea, GraphicType, bAppend, sDescriptIon, bWhereTo, CType(AppContext.MxApplication, ESRI.ArcGIS.Framework.AppRef))
                     End If
                     etEditor.StopOperation(spline_draw_cap)
+                    bOpStarted = False
                     TableWindowHelper.ET_RefreshTable(ETDataLayer)
 
                     ETInvalidArea.Display = etEditor.Display
@@ -565,6 +568,7 @@ Public NotInheritable Class ETDrawSpline
             End If
 
         Catch ex As Exception
+            If bOpStarted Then EditorAccess.GetEditor().AbortOperation()
             Dim nRec As MsgBoxResult = MsgBox( _
                                 "Error Number: " & Err.Number & _
                                 ebCrLf & "Description: " & Err.Description & _
