@@ -192,7 +192,8 @@ Namespace CytaRen
 
                 Exit Sub
             Catch ex As Exception
-                ' Errors here are swallowed without a message.
+                ' Errors here are reported with a message.
+                MsgBox("Error: " & Err.Number & vbNewLine & Err.Description & vbNewLine & Err.Source & vbNewLine & "ETDrawVertices.OnClick")
                 Exit Sub
             Finally
                 ArcObjectHelpers.ET_ReleaseObject(pMxDoc)
@@ -261,11 +262,11 @@ Namespace CytaRen
                         lWidth = pRectangle.right - pRectangle.left
                         pEnvelope = pDispTrans.VisibleBounds
                         pPixelSizeReal = pEnvelope.Width
-                        ' This is map units per device pixel. For example, visible bounds 1000
-                        ' units wide over a 500-pixel frame give 2 units per pixel.
-                        pPixelSizeApprox = pPixelSizeReal / lWidth
-                        ' Sizes below one pixel are raised to 1.1 pixels' worth, so 1 becomes 2.2
-                        ' in the example above. This floor applies only when a reference scale is
+                        ' This is the symbol size in points that draws as one device pixel once
+                        ' the reference scale is applied at the current scale.
+                        pPixelSizeApprox = (72.0 / pDispTrans.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
+                        ' Sizes below one pixel are raised to 1.1 pixels' worth. This floor
+                        ' applies only when a reference scale is
                         ' set.
                         If dSize < pPixelSizeApprox Then
                             dSize = pPixelSizeApprox * 1.1

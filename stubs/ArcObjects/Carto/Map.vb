@@ -74,9 +74,6 @@ Namespace ESRI.ArcGIS.Carto
             End Set
         End Property
 
-        ''' <summary>Dots per inch used to turn pixels into paper length for MapScale.</summary>
-        Public Property Dpi As Double = 96
-
         ''' <summary>Map units per metre (1 for metre-based maps) used for MapScale.</summary>
         Public Property MetersPerMapUnit As Double = 1
 
@@ -86,13 +83,13 @@ Namespace ESRI.ArcGIS.Carto
         ''' </summary>
         Public Property MapScale As Double Implements IMap.MapScale
             Get
-                Dim paperMetersPerPixel As Double = 0.0254 / Dpi
-                Return m_display.Transformation.Resolution * MetersPerMapUnit / paperMetersPerPixel
+                Dim paperMetersPerPixel As Double = 0.0254 / m_display.Transformation.Resolution
+                Return m_display.Transformation.UnitsPerPixel * MetersPerMapUnit / paperMetersPerPixel
             End Get
             Set(value As Double)
                 If value <= 0 Then Return
-                Dim paperMetersPerPixel As Double = 0.0254 / Dpi
-                m_display.Transformation.Resolution = value * paperMetersPerPixel / MetersPerMapUnit
+                Dim paperMetersPerPixel As Double = 0.0254 / m_display.Transformation.Resolution
+                m_display.Transformation.UnitsPerPixel = value * paperMetersPerPixel / MetersPerMapUnit
             End Set
         End Property
 

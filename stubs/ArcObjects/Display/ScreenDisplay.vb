@@ -93,8 +93,11 @@ Namespace ESRI.ArcGIS.Display
             End Get
         End Property
 
+        ''' <summary>The device's dots (pixels) per inch.</summary>
+        Public Property Resolution As Double = 96 Implements IDisplayTransformation.Resolution
+
         ''' <summary>Map units per pixel along x.</summary>
-        Public Property Resolution As Double Implements IDisplayTransformation.Resolution
+        Public Property UnitsPerPixel As Double
             Get
                 Return (m_xmax - m_xmin) / DeviceWidth
             End Get
@@ -127,11 +130,11 @@ Namespace ESRI.ArcGIS.Display
         End Sub
 
         Public Function ToMapDistance(deviceDistance As Double) As Double Implements IDisplayTransformation.ToMapDistance
-            Return deviceDistance * Resolution
+            Return deviceDistance * UnitsPerPixel
         End Function
 
         Public Function FromMapDistance(mapDistance As Double) As Double Implements IDisplayTransformation.FromMapDistance
-            Dim r = Resolution
+            Dim r = UnitsPerPixel
             If r = 0 Then Return 0
             Return mapDistance / r
         End Function
