@@ -190,6 +190,7 @@ Public NotInheritable Class ETExplode
         Dim pEnvelope As IEnvelope
         Dim pInvalidAreaObj As ESRI.ArcGIS.Geodatabase.IInvalidArea
         Dim pMouseCursor As ESRI.ArcGIS.Framework.IMouseCursor
+        Dim bOperationOpen As Boolean = False
         Try
             Dim pApp As IApplication
             pApp = AppContext.MxApplication
@@ -253,6 +254,7 @@ Public NotInheritable Class ETExplode
 
             ' Opening the operation before ET_Explode puts every split into a single undo step.
             m_pEditor.StartOperation()
+            bOperationOpen = True
 
             Dim Result_ As Boolean = PolylineOperations.ET_Explode(pFeaturelayer, pFeatureCursor, OwnerCount_, pInvalidAreaObj, pSpatialRef, AppContext.MxApplication)
 
@@ -264,6 +266,7 @@ Public NotInheritable Class ETExplode
             ' The operation name uses the same string as m_caption, so undo lists this step under
             ' the tool's caption.
             m_pEditor.StopOperation(StringTable.GetString(86410))
+            bOperationOpen = False
 
             ' The table window is refreshed so rows added by the explode show up without reopening
             ' it.
@@ -276,13 +279,14 @@ Public NotInheritable Class ETExplode
             stEx = stEx & StringTable.GetString(352) & Err.Description
             stEx = stEx & StringTable.GetString(357) & Err.Source
             stEx = stEx & StringTable.GetString(5289)
+            If bOperationOpen Then m_pEditor.AbortOperation()
             Dim st As MsgBoxResult = MsgBox(stEx, vbOKOnly)
         Finally
             ' Called whether the edit succeeded or failed, including the early returns, so the
             ' feature cursor does not outlive this method.
             ArcObjectHelpers.ET_ReleaseObject(pMXDoc)
             ArcObjectHelpers.ET_ReleaseObject(pFocusMap)
-            ArcObjectHelpers.ET_ReleaseObject(pEditLayers)
+            pEditLayers = Nothing
             ArcObjectHelpers.ET_ReleaseObject(pFeatureCursor)
             pFeaturelayer = Nothing
             pInvalidAreaObj = Nothing
