@@ -180,6 +180,7 @@ Public NotInheritable Class ETExplodeCommand
         Dim pSpatialRef As ISpatialReference
         Dim pInvalidAreaObj As ESRI.ArcGIS.Geodatabase.IInvalidArea
         Dim pMouseCursor As ESRI.ArcGIS.Framework.IMouseCursor
+        Dim bOperationStarted As Boolean = False
         Try
             Dim pApp As IApplication
             pApp = AppContext.MxApplication
@@ -222,6 +223,7 @@ Public NotInheritable Class ETExplodeCommand
 
             ' Opening the operation before ET_Explode puts every split into a single undo step.
             m_pEditor.StartOperation()
+            bOperationStarted = True
 
             Dim Result_ As Boolean = PolylineOperations.ET_Explode(pFeaturelayer, pFeatureCursor, OwnerCount_, pInvalidAreaObj, pSpatialRef, AppContext.MxApplication)
             ' The redraw happens before StopOperation closes the operation.
@@ -230,6 +232,7 @@ Public NotInheritable Class ETExplodeCommand
             ' The undo name uses string 26796, not the caption string 26835, so it differs from
             ' the button text.
             m_pEditor.StopOperation(StringTable.GetString(26796))
+            bOperationStarted = False
             TableWindowHelper.ET_RefreshTable(pFeaturelayer)
 
         Catch
@@ -239,12 +242,15 @@ Public NotInheritable Class ETExplodeCommand
             stEx = stEx & StringTable.GetString(357) & Err.Source
             stEx = stEx & StringTable.GetString(5289)
             Dim st As MsgBoxResult = MsgBox(stEx, vbOKOnly)
+            If bOperationStarted Then
+                m_pEditor.AbortOperation()
+            End If
         Finally
             ' Runs after success, failure or the early return, so the feature cursor is released
             ' in every case.
             ArcObjectHelpers.ET_ReleaseObject(pMXDoc)
             ArcObjectHelpers.ET_ReleaseObject(pFocusMap)
-            ArcObjectHelpers.ET_ReleaseObject(pEditLayers)
+            pEditLayers = Nothing
             ArcObjectHelpers.ET_ReleaseObject(pFeatureCursor)
             pFeaturelayer = Nothing
             pInvalidAreaObj = Nothing
