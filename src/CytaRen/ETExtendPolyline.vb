@@ -291,6 +291,7 @@ Public NotInheritable Class ETExtendPolyline
         Dim result As Boolean
         Dim pInvalidArea As IInvalidArea
         Dim pMouseCursor As IMouseCursor
+        Dim opOpen As Boolean = False
         Try
             m_isDrawing = False
 
@@ -374,11 +375,13 @@ Public NotInheritable Class ETExtendPolyline
             j = 61
             ' Everything between StartOperation and StopOperation becomes a single undo step.
             m_editor.StartOperation()
+            opOpen = True
 
             j = 7
             result = PolylineOperations.ET_ExtendPolyline2(puncho, pLayer, searchSpatialRef, m_startPoint, m_endPoint, searchEnv, fuz, pInvalidArea, nofchangeofappl, SettingsAccess.Settings.AddressOver, CType(AppContext.HookApplication, AppRef))
 
             m_editor.StopOperation(StringTable.GetString(86909))
+            opOpen = False
 
             TableWindowHelper.ET_RefreshTable(pLayer)
 
@@ -387,6 +390,7 @@ Public NotInheritable Class ETExtendPolyline
             j = 8
             Exit Sub
         Catch ex As Exception
+            If opOpen Then m_editor.AbortOperation()
             Dim a = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(86944) & j)
 
             Exit Sub
