@@ -155,6 +155,7 @@ Public NotInheritable Class ETFlipCommand
         pEditLayers = Nothing
         pFeatureCursor = Nothing
         Dim dbool As Boolean
+        Dim opStarted As Boolean = False
 
         Try
             'Create Variables
@@ -184,6 +185,7 @@ Public NotInheritable Class ETFlipCommand
             pMouseCursor.SetCursor(2)
             ' Started only after the cursor check, so an empty layer adds no undo step.
             m_Editor.StartOperation()
+            opStarted = True
             dbool = PolylineOperations.ET_Flip(pFeatureCursor, number, pInvalidArea, CType(AppContext.MxApplication, AppRef))
 
             ' Flipped points may lie anywhere in the layer, so the whole dataset extent is
@@ -191,9 +193,11 @@ Public NotInheritable Class ETFlipCommand
             pInvalidArea.Add(pGeoDataset.Extent)
             pInvalidArea.Invalidate(esriScreenCache.esriNoScreenCache)
             m_Editor.StopOperation("ETFlip")
+            opStarted = False
             TableWindowHelper.ET_RefreshTable(pFeatureLayer)
 
         Catch ex As Exception
+            If opStarted Then m_Editor.AbortOperation()
             MsgBox("Error:" & Err.Number & vbNewLine & "Description:" & Err.Description & vbNewLine & "Source: " & Err.Source & vbNewLine & "ET Flip Error!")
         Finally
             ' Finally also runs on the early Return, so these references are released on every
