@@ -116,6 +116,7 @@ Namespace CytaRen
 
                         'Disable the command if there is no workspace.  Otherwise enable for now, 
                         'OnClick will handle additional checks.
+                        ETSetButtonEnableState()
                         MyBase.m_enabled = m_bCommandEnable
 
                     Else
@@ -131,8 +132,8 @@ Namespace CytaRen
         End Sub
 
         ''' <summary>
-        ''' Only m_bCommandEnable decides the state. It stays False until the editor first raises
-        ''' OnContextMenu and a workspace check succeeds.
+        ''' Only m_bCommandEnable decides the state. It is computed when the command is created
+        ''' and again each time the editor raises OnContextMenu.
         ''' </summary>
         Public Overrides ReadOnly Property Enabled() As Boolean
             Get
@@ -208,6 +209,7 @@ Namespace CytaRen
             Dim iOffsetX As Integer
             Dim iOffsetY As Integer
             Dim pCursor As ESRI.ArcGIS.Framework.IMouseCursor '04/12/2010
+            Dim bOperationOpen As Boolean = False
 
             Try
 
@@ -267,14 +269,17 @@ Namespace CytaRen
                 ' edit operation.
                 If result = DialogResult.OK Then
                     pEditor.StartOperation()
+                    bOperationOpen = True
                     ConvertGroup(pFrmSelect, pFrmSelect.PolygonsGroup, pFrmSelect.Pg1Option, pFrmSelect.PgOption, pFrmSelect.PgAllLabel, pFrmSelect.PgSelLabel, StringTable.GetString(1992), pFeatureLayer, pInvalidArea, pMxApp)
                     ConvertGroup(pFrmSelect, pFrmSelect.PolylinesGroup, pFrmSelect.Pl1Option, pFrmSelect.Pl2Option, pFrmSelect.PlAllLabel, pFrmSelect.PlSelLabel, StringTable.GetString(3024), pFeatureLayer, pInvalidArea, pMxApp)
                     ConvertGroup(pFrmSelect, pFrmSelect.PointsGroup, pFrmSelect.Pnt1Option, pFrmSelect.Pnt2Option, pFrmSelect.PntAllLabel, pFrmSelect.PntSelLabel, StringTable.GetString(1085), pFeatureLayer, pInvalidArea, pMxApp)
                     pInvalidArea.Invalidate(CShort(ESRI.ArcGIS.Display.esriScreenCache.esriAllScreenCaches))
                     pEditor.StopOperation(MyBase.m_caption)
+                    bOperationOpen = False
                 End If
 
             Catch ex As Exception
+                If bOperationOpen Then pEditor.AbortOperation()
                 MsgBox("Error Number: " & Err.Number & vbCrLf & _
                        "Error Description: " & Err.Description & vbCrLf & _
                        "Error Source: " & Err.Source & vbCrLf & _
@@ -292,6 +297,7 @@ Namespace CytaRen
                 pGeoDataset = Nothing
                 pSpatialReference = Nothing
                 pEnv = Nothing
+                pFrmSelect.Dispose()
             End Try
         End Sub
 
