@@ -152,6 +152,7 @@ Public NotInheritable Class ETIntersectSelectedCommand
         Dim m_pMouseCursor As IMouseCursor
         Dim g_pMxDoc As IMxDocument = Nothing
         Dim invalidArea As IInvalidArea
+        Dim bOperationStarted As Boolean = False
 
         Try
             Dim bAddressForOverlay As Boolean
@@ -190,6 +191,7 @@ Public NotInheritable Class ETIntersectSelectedCommand
             ' The intersection and its redraw sit between StartOperation and StopOperation, so the
             ' result undoes as one step.
             g_pEditor.StartOperation()
+            bOperationStarted = True
             bAddressForOverlay = SettingsAccess.Settings.AddressOver
 
             bIntersected = PolylineOperations.ET_SelectAndIntersect2(pFL, pFCursor, intPolyClass, invalidArea, fuzzyDistance, bAddressForOverlay)
@@ -200,6 +202,7 @@ Public NotInheritable Class ETIntersectSelectedCommand
             invalidArea.Add(pDS.Extent)
             invalidArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
             g_pEditor.StopOperation("Intersect Selected Polygon")
+            bOperationStarted = False
 
             TableWindowHelper.ET_RefreshTable(pFL)
             ' Leaving here still runs the Finally block, so the COM objects below are released on
@@ -207,6 +210,9 @@ Public NotInheritable Class ETIntersectSelectedCommand
             Exit Sub
         Catch ex As Exception
             MsgBox("blo Error, perhatikan call stack!" & vbCrLf & "Error Number: " & Err.Number & vbCrLf & "Error Description: " & Err.Description & vbCrLf & "Error Source: " & Err.Source & vbCrLf & "End of Report" & vbCrLf & "Actor: ETIntersectSelectedCommand.Click", , Nothing)
+            If bOperationStarted Then
+                g_pEditor.AbortOperation()
+            End If
         Finally
             ArcObjectHelpers.ET_ReleaseObject(g_pMxDoc)
             ArcObjectHelpers.ET_ReleaseObject(g_pMap)
