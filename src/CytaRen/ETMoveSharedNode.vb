@@ -282,6 +282,7 @@ Public NotInheritable Class ETMoveSharedNode
         dic_Shared = Nothing
         ' Erases the agent last drawn at m_snapPoint.
         m_Editor.InvertAgent(m_snapPoint, 0)
+        m_lastMouseMoveValid = False
 
         Deactivate = True
 
@@ -508,6 +509,7 @@ Public NotInheritable Class ETMoveSharedNode
         pMap = Nothing
         pFeatureCursor = Nothing
         Dim pPoint As IPoint
+        Dim bOperationOpen As Boolean = False
 
         Try
 
@@ -529,7 +531,7 @@ Public NotInheritable Class ETMoveSharedNode
 
             ' The snapped point is taken from map coordinates into the feature class coordinates
             ' before it is written to the features.
-            pPoint = m_snapPoint
+            pPoint = CType(CType(m_snapPoint, IClone).Clone(), IPoint)
             pPoint.SpatialReference = pMap.SpatialReference
             pPoint.Project(pISR)
 
@@ -539,12 +541,14 @@ Public NotInheritable Class ETMoveSharedNode
                 ' StartOperation and StopOperation wrap the updates of every feature in dic_Shared
                 ' into one undo step named "Move Shared Point".
                 m_Editor.StartOperation()
+                bOperationOpen = True
                 If m_polygonMode Then
                     bResponse = PolygonEditor.ET_UpdateSharedPolygon(pFeatureClass, pPoint, dic_Shared, AppContext.MxApplication)
                 Else
                     bResponse = PolygonEditor.ET_UpdateShared(pFeatureClass, pPoint, dic_Shared, AppContext.MxApplication)
                 End If
                 m_Editor.StopOperation("Move Shared Point")
+                bOperationOpen = False
                 ' This refreshes an open attribute table so it shows the new shapes.
                 TableWindowHelper.ET_RefreshTable(pFeatureLayer)
                 m_SelectMode = False
@@ -560,6 +564,7 @@ Public NotInheritable Class ETMoveSharedNode
             pMxdoc.ActiveView.Refresh()
 
         Catch ex As Exception
+            If bOperationOpen Then m_Editor.AbortOperation()
             MsgBox("Error: " & Err.Number & vbCrLf & Err.Description & vbCrLf _
                     & Err.Source & vbCrLf & "Error in GDBTool107 'ETrSharedMultiPointFeature.vb'. Function: 'MouseUp'")
         Finally
