@@ -290,6 +290,7 @@ Namespace CytaRen
             Dim pGeoDataset As IGeoDataset = Nothing
             Dim pLayerSpatialRef As ISpatialReference = Nothing
             Dim pFeatureClass As IFeatureClass = Nothing
+            Dim bOperationOpen As Boolean = False
             Try
                 ' This is cleared first so later moves stop driving the feedback even if the rest
                 ' of this handler fails.
@@ -421,6 +422,7 @@ Namespace CytaRen
                 ' The offsets are made inside one edit operation so all copies undo as a single
                 ' step.
                 Me.m_pEditor.StartOperation()
+                bOperationOpen = True
 
                 lStep = 41
                 Dim bResult As Boolean
@@ -430,6 +432,7 @@ Namespace CytaRen
 
                 lStep = 42
                 Me.m_pEditor.StopOperation(StringTable.GetString(91210))
+                bOperationOpen = False
                 TableWindowHelper.ET_RefreshTable(pFeatureLayer)
                 lStep = 5
                 ' All screen caches are invalidated so the new features draw over any cached
@@ -438,6 +441,9 @@ Namespace CytaRen
 
             Catch ex As Exception
                 MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(91239) & CStr(lStep))
+                If bOperationOpen Then
+                    Me.m_pEditor.AbortOperation()
+                End If
             Finally
                 ArcObjectHelpers.ET_ReleaseObject(pDoc)
                 ArcObjectHelpers.ET_ReleaseObject(pMap)
