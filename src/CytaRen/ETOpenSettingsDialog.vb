@@ -73,6 +73,7 @@ Public NotInheritable Class ETOpenSettingsDialog
                     ' Stores the application and hands it to the shared settings form, which other
                     ' commands in AppContext can reach.
                     AppContext.MxApplication = CType(hook, IMxApplication)
+                    m_pMxDoc = CType(CType(hook, IApplication).Document, IMxDocument)
                     AppContext.CommandForm.Doc = m_pMxDoc
                     AppContext.CommandForm.Application = CType(hook, IApplication)
                     MyBase.m_enabled = True
