@@ -188,8 +188,8 @@ Public NotInheritable Class ETRandomPntOnPlGraphics
         ' becomes 2 and 3.5 becomes 4.
         dMinimumDistance = obj.getModalResult(StringTable.GetString(9919), m_nNumber, StringTable.GetString(9946), False, pEnv1)
 
-        ' Zero or a negative value keeps the previous count and shows a message.
-        If Not (dMinimumDistance > 0) Then
+        ' A value that rounds to zero or below keeps the previous count and shows a message.
+        If Not (Math.Round(dMinimumDistance) > 0) Then
             MsgBox(StringTable.GetString(6788))
             Exit Sub
         Else
@@ -218,7 +218,7 @@ Public NotInheritable Class ETRandomPntOnPlGraphics
                     Dim dMinimumDistance As Double
                     dMinimumDistance = obj.getModalResult(StringTable.GetString(9919), m_nNumber, StringTable.GetString(9946), False, argEnvelope)
 
-                    If Not (dMinimumDistance > 0) Then
+                    If Not (Math.Round(dMinimumDistance) > 0) Then
                         MsgBox(StringTable.GetString(6788))
                         Exit Sub
                     Else
