@@ -167,9 +167,10 @@ Public NotInheritable Class ETRectangularArray
         Dim gActiveSpatialReference As ESRI.ArcGIS.Geometry.ISpatialReference
         Dim g_pFeatCur As ESRI.ArcGIS.Geodatabase.IFeatureCursor
         g_pFeatCur = Nothing
+        Dim Dialog1 As GridSizeDialog = Nothing
 
         Try
-            Dim Dialog1 As New GridSizeDialog
+            Dialog1 = New GridSizeDialog
 
             g_App = AppContext.MxApplication
             pDoc = g_App.Document
@@ -275,6 +276,9 @@ Public NotInheritable Class ETRectangularArray
             g_pFeatCls = Nothing
             pGeoDset = Nothing
             _rect = Nothing
+            If Not Dialog1 Is Nothing Then
+                Dialog1.Dispose()
+            End If
         End Try
 
     End Sub
