@@ -263,6 +263,7 @@ Public NotInheritable Class ETRemoveDupPoints
         Dim pEnvelope As IEnvelope
         Dim tmpGeoDataset As IGeoDataset
         Dim pArea As IArea
+        Dim blnOpStarted As Boolean = False
 
         Try
             pEditor = EditorAccess.GetEditor()
@@ -319,6 +320,7 @@ Public NotInheritable Class ETRemoveDupPoints
             Invalid.Display = pEditor.Display
             ' Everything up to StopOperation forms a single undoable edit named by string 27888.
             pEditor.StartOperation()
+            blnOpStarted = True
 
             ppFCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFeatureClass, pSpatialReference, StringTable.GetString(266), StringTable.GetString(474))
 
@@ -331,6 +333,7 @@ Public NotInheritable Class ETRemoveDupPoints
             'Refresh the view
             Invalid.Invalidate(esriScreenCache.esriAllScreenCaches)
             pEditor.StopOperation(StringTable.GetString(27888))
+            blnOpStarted = False
 
             ' The attribute table is refreshed after the operation closes, so it shows the deleted
             ' rows.
@@ -339,6 +342,7 @@ Public NotInheritable Class ETRemoveDupPoints
             Dim s As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number _
                                            & StringTable.GetString(352) & Err.Description _
                                            & StringTable.GetString(357) & Err.Source & StringTable.GetString(1214))
+            If blnOpStarted Then pEditor.AbortOperation()
 
         Finally
             ' COM references are released explicitly. This block also runs after the early exits,
