@@ -242,6 +242,7 @@ Public NotInheritable Class ETRemoveRedundant
 
         Dim bool As Boolean
         Dim pMouseCursor As IMouseCursor
+        Dim bOperationOpen As Boolean = False
 
         Try
 
@@ -291,6 +292,7 @@ Public NotInheritable Class ETRemoveRedundant
             ' Everything between StartOperation and StopOperation becomes a single undo step named
             ' by the string passed to StopOperation.
             pEditor.StartOperation()
+            bOperationOpen = True
 
 
             pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pEnv, pFeatureClass, pSpatialReference, StringTable.GetString(266), StringTable.GetString(474))
@@ -303,6 +305,7 @@ Public NotInheritable Class ETRemoveRedundant
             ' operation is closed.
             invArea.Invalidate(esriScreenCache.esriAllScreenCaches)
             pEditor.StopOperation(StringTable.GetString(93257))
+            bOperationOpen = False
 
             ' Edits do not show in an open attribute table on their own, so it is refreshed after
             ' the operation completes.
@@ -311,6 +314,10 @@ Public NotInheritable Class ETRemoveRedundant
 
         Catch ex As Exception
 
+            If bOperationOpen Then
+                bOperationOpen = False
+                pEditor.AbortOperation()
+            End If
             MsgBox(StringTable.GetString(339) + CStr(Err.Number) + StringTable.GetString(352) + Err.Description + StringTable.GetString(357) + Err.Source + StringTable.GetString(1214), MsgBoxStyle.OkOnly)
         Finally
             'Be sure to release objects from memory.
