@@ -166,6 +166,7 @@ Public NotInheritable Class ETRemoveSelectedDupPolylines
         Dim lngNumberOfDups As Integer
         Dim pInvArea As IInvalidArea
         Dim pMouseCursor As IMouseCursor
+        Dim bOperationStarted As Boolean = False
 
         Try
             pApp = CogoTools.AppContext.MxApplication
@@ -198,6 +199,7 @@ Public NotInheritable Class ETRemoveSelectedDupPolylines
             ' Deletions are wrapped in one operation so a single undo restores all removed
             ' duplicates.
             m_pEditor.StartOperation()
+            bOperationStarted = True
 
             rtnDataDP = PolylineOperations.ET_RemoveDupPolylines(pFeatureClass, pFeatureCursor, lngNumberOfDups, pInvArea, CType(CogoTools.AppContext.MxApplication, AppRef))
             ' Removed features can lie anywhere in the layer, so the whole dataset extent is
@@ -207,6 +209,7 @@ Public NotInheritable Class ETRemoveSelectedDupPolylines
 
             ' Closing the operation commits the deletions under the label from the string table.
             m_pEditor.StopOperation(StringTable.GetString(27888))
+            bOperationStarted = False
 
             ' The attribute table is refreshed so deleted rows disappear from an open table
             ' window.
@@ -214,6 +217,10 @@ Public NotInheritable Class ETRemoveSelectedDupPolylines
 
         Catch ex As Exception
 
+            If bOperationStarted Then
+                bOperationStarted = False
+                m_pEditor.AbortOperation()
+            End If
             MsgBox(StringTable.GetString(339) + CStr(Err.Number) + StringTable.GetString(352) + Err.Description + StringTable.GetString(357) + Err.Source + StringTable.GetString(4275), MsgBoxStyle.OkOnly)
         Finally
             'deallocate objects
