@@ -431,6 +431,7 @@ Public NotInheritable Class ETReshapePolygon
         Dim bla As Boolean
         Dim lSelection As Integer
         Dim pVal As Short
+        Dim bOpStarted As Boolean = False
 
         Dim pEditor As IEditor
         Dim pDoc As IMxDocument = Nothing
@@ -502,8 +503,10 @@ Public NotInheritable Class ETReshapePolygon
                 ' Wrapping the reshape in an edit operation makes it a single undoable step, named
                 ' by the string passed to StopOperation.
                 pEditor.StartOperation()
+                bOpStarted = True
                 bla = PolygonBuilder.ET_ReshapeLayerPoly(pFeatureLayer, polygon, pVal, pEnvelope, newPoint, AppContext.MxApplication)
                 pEditor.StopOperation(StringTable.GetString(94158))
+                bOpStarted = False
                 TableWindowHelper.ET_RefreshTable(pFeatureLayer)
 
 
@@ -514,6 +517,7 @@ Public NotInheritable Class ETReshapePolygon
 
             End If
         Catch ex As Exception
+            If bOpStarted Then pEditor.AbortOperation()
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(2158))
         Finally
             ArcObjectHelpers.ET_ReleaseObject(pDoc)
