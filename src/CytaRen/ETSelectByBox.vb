@@ -295,6 +295,7 @@ Public NotInheritable Class ETSelectByBox
             ' Project needs a source reference, so the map's spatial reference is assigned first.
             ' This puts the box in the layer's coordinates, matching the feature class the filter
             ' runs against.
+            Dim pMapEnv As IEnvelope = CType(CType(pEnvCTracker, IClone).Clone(), IEnvelope)
             pEnvCTracker.Project(pSpatRef)
 
             'Create a spatial filter and set it's geometry to the extent envelope
@@ -337,7 +338,7 @@ Public NotInheritable Class ETSelectByBox
             pActiveView.PartialRefresh(ESRI.ArcGIS.Carto.esriViewDrawPhase.esriViewGeoSelection, Nothing, Nothing)
 
             ' Only the dragged box area is redrawn, not the whole view.
-            pActiveView.PartialRefresh(ESRI.ArcGIS.Carto.esriViewDrawPhase.esriViewGeography, Nothing, pEnvCTracker)
+            pActiveView.PartialRefresh(ESRI.ArcGIS.Carto.esriViewDrawPhase.esriViewGeography, Nothing, pMapEnv)
         Catch ex As Exception
 
             MsgBox("Error Num " & CStr(Err.Number) & " " & Err.Description & " " & Err.Source & "Occurred While Attempting to create trace feature", MsgBoxStyle.OkOnly, Nothing)
