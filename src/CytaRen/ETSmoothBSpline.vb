@@ -287,6 +287,7 @@ Namespace CytaRen
             Dim CurrentSR As ESRI.ArcGIS.Geometry.ISpatialReference
             Dim newDraw As IInvalidArea
             Dim MouseCursor As ESRI.ArcGIS.Framework.IMouseCursor
+            Dim operationOpen As Boolean = False
             Try
 
                 ' Get the Editor
@@ -371,6 +372,7 @@ Namespace CytaRen
                 ' StartOperation and StopOperation wrap every feature changed by ET_SmoothRun. The
                 ' whole drag then undoes as one step named by string 28334.
                 pCadEditor.StartOperation()
+                operationOpen = True
                 MouseCursor = New ESRI.ArcGIS.Framework.MouseCursor
                 MouseCursor.SetCursor(2)
                 Dim bresult As Boolean = PolylineOperations.ET_SmoothRun(CurrentFeatureClass, focusCursor, StringTable.GetString(23329), BSmoothness, BFreeDom, bufferDistance, newDraw, CurrentSR, AppContext.MxApplication)
@@ -379,11 +381,13 @@ Namespace CytaRen
                 newDraw.Invalidate(CShort(ESRI.ArcGIS.Display.esriScreenCache.esriAllScreenCaches))
 
                 pCadEditor.StopOperation(StringTable.GetString(28334))
+                operationOpen = False
 
                 ' The attribute table window is refreshed so open tables show the edited features.
                 TableWindowHelper.ET_RefreshTable(currentLayer)
 
             Catch ex As Exception
+                If operationOpen Then pCadEditor.AbortOperation()
                 MsgBox( _
                     StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & _
                     StringTable.GetString(357) & Err.Source & StringTable.GetString(1214), _
