@@ -329,6 +329,7 @@ Public NotInheritable Class ETSmoothBezier
         Dim parAllBoth As Boolean
         Dim addToSelect As Boolean
         Dim tmpString As String
+        Dim opStarted As Boolean = False
 
         Try
             pEditor = EditorAccess.getEditor()
@@ -419,6 +420,7 @@ Public NotInheritable Class ETSmoothBezier
             ' Smoothing runs between StartOperation and StopOperation, so all features changed by
             ' one drag undo as a single step named by StopOperation.
             pEditor.StartOperation()
+            opStarted = True
 
             pMouseCursor = New MouseCursor
             pMouseCursor.SetCursor(2)
@@ -430,10 +432,12 @@ Public NotInheritable Class ETSmoothBezier
             pInvalidArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
 
             pEditor.StopOperation(Base_Strings.Commands_ETSmoothBezier_Name)
+            opStarted = False
 
             TableWindowHelper.ET_RefreshTable(pLayer)
 
         Catch ex As Exception
+            If opStarted Then pEditor.AbortOperation()
             Dim pResp As MsgBoxResult
             pResp = MsgBox(Base_Strings.Err_Msg_Start & CStr(Err.Number) & Base_Strings.Err_Msg_NxtLn & Err.Description & Base_Strings.Err_Msg_NxtLn & Err.Source & Base_Strings.Err_Msg_NxtLn & Base_Strings.Commands_ETSmoothBezier_Name & Base_Strings.Err_Msg_End)
         Finally
