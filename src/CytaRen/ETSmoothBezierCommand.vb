@@ -153,6 +153,7 @@ Public NotInheritable Class ETSmoothBezierCommand
         Dim pMouseCursor As IMouseCursor
         Dim pMxDoc As IMxDocument = Nothing
         Dim pInvalidArea As IInvalidArea
+        Dim bOperationOpen As Boolean = False
 
         Try
             Dim pETDlgOptions As RangePromptForm
@@ -214,6 +215,7 @@ Public NotInheritable Class ETSmoothBezierCommand
             ' StartOperation and StopOperation wrap the smoothing so it undoes as one step
             ' labelled with the command name.
             pEditor.StartOperation()
+            bOperationOpen = True
 
             bIsOK = PolylineOperations.ET_SmoothRun(pPolylineFeatureClass, pPolylineFeatureCursor, c_sToolBookSmoothBezier, iSmoothness, 0, lFieldIndex, pInvalidArea, pSpatRefLayer, AppContext.MxApplication)
 
@@ -223,11 +225,13 @@ Public NotInheritable Class ETSmoothBezierCommand
             pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
 
             pEditor.StopOperation(c_sToolBookSmoothBezier)
+            bOperationOpen = False
 
             ' The attribute table is refreshed so the edited rows show their new values.
             Call TableWindowHelper.ET_RefreshTable(pPolyLineLayer)
 
         Catch
+            If bOperationOpen Then pEditor.AbortOperation()
             MsgBox("Unexpected Error:  " & Err.Number & "   " & Err.Description & vbCrLf & "Source:  " & Err.Source & vbCrLf & "Error Getting Something")
         Finally
             ' These runs whether the edit succeeded, was abandoned or failed. Releasing the cursor
