@@ -170,6 +170,7 @@ Public NotInheritable Class ETSmoothTSplineCommand
         Dim etMouseCursor As IMouseCursor
         Dim ext_contract As Boolean
         Dim currentCount As Integer
+        Dim blnOpStarted As Boolean = False
 
         pMap = Nothing
         etEditLayers = Nothing
@@ -243,6 +244,7 @@ Public NotInheritable Class ETSmoothTSplineCommand
 
             ' All smoothing edits sit inside one operation, so one undo reverts the whole run.
             etEditor.StartOperation()
+            blnOpStarted = True
 
             ext_contract = PolylineOperations.ET_SmoothRun(pFClass, etFeatureCursor, StringTable.GetString(23344), tempSmT, tempTens, currentCount, pInvalidArea, sPSpatialRef, AppContext.MxApplication)
 
@@ -252,11 +254,13 @@ Public NotInheritable Class ETSmoothTSplineCommand
             pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
 
             etEditor.StopOperation(StringTable.GetString(28545))
+            blnOpStarted = False
 
             TableWindowHelper.ET_RefreshTable(pFeatLayer)
 
 
         Catch
+            If blnOpStarted Then etEditor.AbortOperation()
             MsgBox(StringTable.GetString(339) & Err.Number & _
              StringTable.GetString(352) & Err.Description & _
              StringTable.GetString(357) & Err.Source & _
