@@ -359,7 +359,7 @@ Public NotInheritable Class ETVerticesToGraphics
             oActiveView = pMap
             Dim strLayerName As String
             Dim strFieldName As String
-            strLayerName = AppContext.AppSession.Txt_LayerName.Text
+            strLayerName = Trim(AppContext.AppSession.Txt_LayerName.Text)
             strFieldName = AppContext.AppSession.Cmb_VertexFieldID.Text
             ' The layer and the field are read from the session controls on each click, so changes
             ' there apply to the next rectangle.
