@@ -229,6 +229,7 @@ Public NotInheritable Class ETCleanOverlaps
         Dim pGeoDataset As IGeoDataset
         Dim pRubberBand As IRubberBand = New RubberEnvelope
         Dim pCursor As IFeatureCursor = Nothing
+        Dim bOperationStarted As Boolean = False
 
         Try
             pEditor = EditorAccess.GetEditor()
@@ -274,6 +275,7 @@ Public NotInheritable Class ETCleanOverlaps
                 ' Every change made by the clean happens between StartOperation and StopOperation,
                 ' so one undo reverts the whole rectangle.
                 pEditor.StartOperation()
+                bOperationStarted = True
 
                 pCursor = LayerUtilities.ET_SearchByGeometry(pEnv, pFeatureClass, pSpatialReference, "SHAPE", "")
                 pMouseCursor = New MouseCursor
@@ -285,6 +287,7 @@ Public NotInheritable Class ETCleanOverlaps
                 ' Redraw all screen caches for the area collected during the clean.
                 pInvalidArea.Invalidate(-2)
                 pEditor.StopOperation(ETPubFunctions.g_CSTR_pub07)
+                bOperationStarted = False
                 ' Refresh the attribute table only after StopOperation, so it shows the committed
                 ' edits.
                 Call TableWindowHelper.ET_RefreshTable(pFeatureLayer)
@@ -292,6 +295,9 @@ Public NotInheritable Class ETCleanOverlaps
 
         Catch
             MsgBox("Error No：" & Err.Number & vbCr & "Error Description：" & Err.Description & vbCr & "Error Source：" & Err.Source & vbCr & "Finding No Right！" & CStr(aa))
+            If bOperationStarted Then
+                pEditor.AbortOperation()
+            End If
         Finally
             ' Exit Sub inside Try still runs Finally, so these COM references are released on
             ' every path, including cancel, zero count and errors.
@@ -466,6 +472,7 @@ Public NotInheritable Class ETCleanOverlapsCommand
         Dim pMouseCursor As IMouseCursor
         Dim aEvent As Boolean
         Dim l_pMxApp As IApplication
+        Dim bOperationStarted As Boolean = False
         Try
             l_pMxApp = CType(AppContext.MxApplication, IApplication)
             pMxDoc = l_pMxApp.Document
@@ -485,6 +492,7 @@ Public NotInheritable Class ETCleanOverlapsCommand
             pMouseCursor = New MouseCursor
             pMouseCursor.SetCursor(2)
             m_CurrentEditor.StartOperation()
+            bOperationStarted = True
             ' A count of 0 with no envelope tells the clean to work on the whole current edit
             ' layer.
             aEvent = PolygonBuilder.ET_CleanOverlaps(pFeatureLayer, lRecordCount, pInvalidArea, Nothing, CType(AppContext.MxApplication, AppRef))
@@ -493,10 +501,14 @@ Public NotInheritable Class ETCleanOverlapsCommand
             ' StopOperation uses the same operation name as the rectangle tool, so both show the
             ' same undo entry.
             m_CurrentEditor.StopOperation(ETPubFunctions.g_CSTR_pub07)
+            bOperationStarted = False
             Call TableWindowHelper.ET_RefreshTable(pFeatureLayer)
 
         Catch
             Dim reply As MsgBoxResult = MsgBox("Error No：" & Err.Number & vbCr & "Error Description：" & Err.Description & vbCr & "Error Source：" & Err.Source & vbCr & " OnClick Error！")
+            If bOperationStarted Then
+                m_CurrentEditor.AbortOperation()
+            End If
         Finally
             Call ArcObjectHelpers.ET_ReleaseObject(pMxDoc)
             Call ArcObjectHelpers.ET_ReleaseObject(pMap)
