@@ -68,7 +68,8 @@ Namespace CytaRen
     targePath = Me.GetType().Assembly.Location
     Dim Somethingtost As String = StringTable.GetString(133007) + Mero + StringTable.GetString(133036) + targePath + StringTable.GetString(34988)
     ' Process.Start returns without waiting, so Install can finish before the external step ends.
-    Dim qw As Process = Process.Start(regprocid, Somethingtost)
+    Using qw As Process = Process.Start(regprocid, Somethingtost)
+    End Using
   End Sub    'Install
 
 
@@ -97,7 +98,8 @@ Namespace CytaRen
     Dim targePath As String
     targePath = Me.GetType().Assembly.Location
     Dim Somethingtost As String = StringTable.GetString(133007) + Mero + StringTable.GetString(133047) + targePath + StringTable.GetString(34988)
-    Dim qw As Process = Process.Start(regprocid, Somethingtost)
+    Using qw As Process = Process.Start(regprocid, Somethingtost)
+    End Using
 
   End Sub     'Uninstall
 
