@@ -292,6 +292,7 @@ Namespace CytaRen
         Dim pEnvP As IEnvelope
         Dim pEditLayers As IEditLayers
         Dim pSR As ISpatialReference
+        Dim OpOpen As Boolean
 
         pMap = Nothing
         outCursor = Nothing
@@ -413,11 +414,13 @@ Namespace CytaRen
             ' The offset is wrapped in one edit operation, so it can be undone as a single "Offset
             ' Polyline" step.
             m_Editor.StartOperation()
+            OpOpen = True
             Cnt = 41
             ' The released point decides on which side the copy is placed.
             YesNo = PolylineOperations.ET_OffsetPolyline(pFC, outCursor, mSecondPT, OffOptions, OffDist, Collinear, pInvalidArea, SR, pSR)
             Cnt = 42
             m_Editor.StopOperation("Offset Polyline")
+            OpOpen = False
             TableWindowHelper.ET_RefreshTable(FClayer)
             Cnt = 5
             ' Redraws the area collected by pInvalidArea during the offset.
@@ -425,6 +428,9 @@ Namespace CytaRen
 
         Catch ex As Exception
             MsgBox("Error " & Err.Number & ": " & Err.Description & " in " & Err.Source & vbNewLine & " in Temp Offset_Single Cnt = " & Cnt)
+            If OpOpen Then
+                m_Editor.AbortOperation()
+            End If
         Finally
 
             ' Finally also runs on each Exit Sub above, so these references are released on every
