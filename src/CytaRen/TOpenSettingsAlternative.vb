@@ -125,6 +125,7 @@ Namespace CytaRen
 
             ' Modal: the call returns only after the user closes the form.
             OpenSettingsForm.ShowDialog()
+            OpenSettingsForm.Dispose()
         Catch ex As Exception
             Dim msg As MsgBoxResult = MsgBox(Err.Description)
         End Try
