@@ -136,7 +136,7 @@ Public Class clsTopology
 
                 If blnHideProg Then
 
-                    ComputeProgressSteps(CInt(fileLen), step1, step2)
+                    ComputeProgressSteps(100, step1, step2)
 
                     frmProg.initStep("Creating topology ... ", "", 0, step1, step2)
                     frmProg.Show()
@@ -1015,6 +1015,10 @@ Public Class clsTopology
 
             oWriter.Write(outerRingCnt)
 
+            If Not frmProg Is Nothing Then
+                blnHideProg = True
+            End If
+
             If blnHideProg Then
 
                 ComputeProgressSteps(_pList.Count, step1, step2)
@@ -1272,6 +1276,10 @@ Public Class clsTopology
         blnHideProg = False
 
         Try
+
+            If Not frmProg Is Nothing Then
+                blnHideProg = True
+            End If
 
             If blnHideProg Then
 
