@@ -22,7 +22,7 @@ Public Class frmETGTCommand
     Private Sub RunPanel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RunPanel.Click
 
         Try
-            Dim frmETGTCommandRes As New SettingsForm
+            Using frmETGTCommandRes As New SettingsForm
             frmETGTCommandRes.TabSettings.SelectedIndex = SettingsAccess.Settings.CurTab
             ' Tab 4 gets its own captions for the defaults and apply buttons, while every other
             ' tab shares one pair.
@@ -38,6 +38,7 @@ Public Class frmETGTCommand
             Dim rFCM As System.Windows.Forms.DialogResult
             ' The dialog is modal, so this window waits here until it closes.
             rFCM = frmETGTCommandRes.ShowDialog()
+            End Using
         Catch ex As Exception
             'Standard Error Message for ArcGIS Defense
             Dim y = MsgBox(Err.Description)
