@@ -553,6 +553,7 @@ nextLoopB:
                 'only use one Toolbar and add each tool'
                 'sub-menu to this bar IF it doesn't exist '
                 '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
+                errStep = 1
                 pApp = CType(CogoTools.AppContext.MxApplication, ESRI.ArcGIS.Framework.IApplication)
                 pDoc = pApp.Document()
                 GTCommands = CType(pDoc.CommandBars.Find(StringTable.GetString(28834), False, False), ESRI.ArcGIS.Framework.ICommandBar) 'localizable text'
@@ -594,6 +595,7 @@ nextLoopB:
                 '''''''''''''''''''''''''
                 'delete maint menu items'
                 '''''''''''''''''''''''''
+                errStep = 2
                 GTCommand = GTCommands.Find(uidEditTools, False)
                 If GTCommand Is Nothing = False Then GTCommand.Delete()
                 GTCommand = GTCommands.Find(uidSaveFeature, False)
