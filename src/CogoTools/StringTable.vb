@@ -10,8 +10,9 @@ Friend Class StringTable
         If _resourceBytes Is Nothing Then
             Dim assem As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
             ' The resource name is the assembly's simple name repeated twice.
-            Dim stream As IO.Stream = assem.GetManifestResourceStream(assem.GetName.Name + assem.GetName.Name)
-            _resourceBytes = ResourceReader.ReadStreamToEnd(stream)
+            Using stream As IO.Stream = assem.GetManifestResourceStream(assem.GetName.Name + assem.GetName.Name)
+                _resourceBytes = ResourceReader.ReadStreamToEnd(stream)
+            End Using
         End If
     End Sub
 
