@@ -178,6 +178,21 @@ Public Class GraphicsAttributesTests
     End Sub
 
     <Fact>
+    Public Sub PointAtDistanceIsLabelledWithTheLinesValueOfTheLabelField()
+        host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 30, 10), "NAME", "road")
+        AppContext.AppSession.textLayer.Text = "Lines"
+        AppContext.AppSession.textDistance.Text = "NAME"
+        Dim tool As New CytaRen.ETGraphicPointAtDistance()
+        host.HandOver(tool)
+        Host.Answer(Of InputDialog)(Sub(f)
+                                        f.InputTextBox.Text = "5"
+                                        f.OkButton.PerformClick()
+                                    End Sub)
+        tool.OnMouseDown(1, 0, Host.Px(20), Host.Py(10))
+        Assert.Equal({"road"}, Graphics().Select(Function(g) ElementName(g)).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub PointAtADistanceBeyondTheLinesEndIsRefused()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 30, 10))
         AppContext.AppSession.textLayer.Text = "Lines"
