@@ -255,6 +255,16 @@ Public Class CleaningTests
     End Sub
 
     <Fact>
+    Public Sub CleanPolygonsCommandLeavesAnIslandInsideAPolygonToTheIslandAlone()
+        host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 50, 50, 50, 50, 10, 10, 10), "NAME", "lot")
+        host.Polygons.AddFeature(Host.Shape(Of Polygon)(20, 20, 20, 30, 30, 30, 30, 20, 20, 20), "NAME", "island")
+        host.StartEditing(host.PolygonLayer)
+        Assert.Equal(0, host.Click(New CytaRen.ETCleanPolygonsCommand()))
+        Assert.Equal({100.0, 1500.0}, Areas(host.Polygons))
+        Assert.Equal({"island", "lot"}, host.Names(host.Polygons))
+    End Sub
+
+    <Fact>
     Public Sub CleanOverlapsCutsTheSharedAreaFromTheLaterPolygonInTheBox()
         TwoOverlappingSquares()
         Assert.Equal(0, Drag(New CytaRen.ETCleanOverlaps(), 5, 95, 95, 5))
