@@ -160,6 +160,22 @@ Public Class SplitOffsetTests
     End Sub
 
     <Fact>
+    Public Sub OffsetDoubleKeepsAClosedLineWhoseInnerCopyComesOutEmpty()
+        host.Lines.AddFeature(Host.Shape(Of Polyline)(20, 20, 20, 30, 30, 30, 30, 20, 20, 20), "NAME", "ring")
+        Dim tool = host.Ready(New CytaRen.ETOffsetDouble(), host.LineLayer)
+        Dim shown = MessageBoxes.Watch()
+        KeepingSettings(Sub()
+                            SettingsAccess.Settings.OffParEach = True
+                            Host.AnswerNumber("8")
+                            host.Map.Display.RecordDrag(Host.Px(15), Host.Py(35), Host.Px(35), Host.Py(15))
+                            tool.OnMouseDown(1, 0, Host.Px(15), Host.Py(35))
+                        End Sub)
+        Assert.Equal(1, shown())
+        Assert.Equal({"ring"}, host.Names(host.Lines))
+        Assert.Equal({40.0}, host.Lengths(host.Lines))
+    End Sub
+
+    <Fact>
     Public Sub OffsetMultiAddsTheAskedNumberOfCopiesToTheDraggedSide()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 50, 50), "NAME", "road")
         Dim tool = host.Ready(New CytaRen.ETOffsetMulti(), host.LineLayer)
