@@ -232,6 +232,18 @@ Public Class CleaningTests
     End Sub
 
     <Fact>
+    Public Sub IntersectSelectedSplitsTwoLinesThatCrossElevenTimes()
+        host.Lines.AddFeature(Host.Shape(Of Polyline)(0, 50, 120, 50))
+        host.Lines.AddFeature(Host.Shape(Of Polyline)(5, 40, 15, 60, 25, 40, 35, 60, 45, 40, 55, 60, 65, 40, 75, 60, 85, 40, 95, 60, 105, 40, 115, 60))
+        host.StartEditing(host.LineLayer)
+        CType(host.LineLayer, IFeatureSelection).SelectionSet.Add(1)
+        CType(host.LineLayer, IFeatureSelection).SelectionSet.Add(2)
+        Assert.Equal(0, host.Click(New CytaRen.ETIntersectSelectedCommand()))
+        Assert.Equal(24, host.Lines.FeatureCount(Nothing))
+        Assert.Equal(120.0 + 11 * Math.Sqrt(500), host.Lengths(host.Lines).Sum(), 4)
+    End Sub
+
+    <Fact>
     Public Sub CleanPolylinesCommandNodesTheWholeLayerAtItsCrossings()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 90, 50), "NAME", "h")
         host.Lines.AddFeature(Host.Shape(Of Polyline)(30, 40, 30, 70), "NAME", "v")
