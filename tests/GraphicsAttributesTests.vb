@@ -259,6 +259,18 @@ Public Class GraphicsAttributesTests
     End Sub
 
     <Fact>
+    Public Sub VerticesToGraphicsFindsTheLayerNamedWithSpacesRoundAsItsEnabledStateDoes()
+        host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 20, 10), "NAME", "v")
+        AppContext.AppSession.Txt_LayerName.Text = " Lines "
+        AppContext.AppSession.Cmb_VertexFieldID.Text = "NAME"
+        Dim tool As New CytaRen.ETVerticesToGraphics()
+        host.HandOver(tool)
+        Assert.True(tool.Enabled)
+        Drag(tool, 1, 5, 25, 25, 5)
+        Assert.Equal(2, Graphics().Count)
+    End Sub
+
+    <Fact>
     Public Sub RenameGivesTheSelectedGraphicsTheTypedName()
         Dim chosen As IElement = AddGraphic(New PolygonElementClass(), Host.Shape(Of Polygon)(10, 10, 10, 20, 20, 20, 10, 10), "a", True)
         Dim other As IElement = AddGraphic(New LineElementClass(), Host.Shape(Of Polyline)(30, 10, 40, 10), "b", False)
