@@ -413,6 +413,20 @@ Public Class CleaningTests
     End Sub
 
     <Fact>
+    Public Sub DrawVerticesKeepsTheMarkerSizeWhenZoomedOutFromTheReferenceScale()
+        Host.Restoring({"VerticesLayer", "VertexSize"},
+                       Sub()
+                           SettingsAccess.Settings.VerticesLayer = "Lines"
+                           SettingsAccess.Settings.VertexSize = 2
+                           host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 50, 10))
+                           host.Map.ReferenceScale = 5000
+                           host.Map.MapScale = 10000
+                           Assert.Equal({"10 10", "50 10"}, Overlay(New CytaRen.ETDrawVertices(), host.LineLayer))
+                           Assert.Equal(2.0, CType(host.Map.Display.Drawn(0).Symbol, IMarkerSymbol).Size, 6)
+                       End Sub)
+    End Sub
+
+    <Fact>
     Public Sub JaldeDorMarksTheVerticesWithoutZ()
         Dim linesZ As FeatureClass = host.Workspace.CreateFeatureClass("LinesZ", esriGeometryType.esriGeometryPolyline, True, False, CType(host.Lines, IGeoDataset).SpatialReference)
         Dim layer As New FeatureLayer(linesZ, "LinesZ")
