@@ -192,7 +192,7 @@ Public NotInheritable Class ETValidateEdits
             ' Runs on success and on error alike.
             ArcObjectHelpers.ET_ReleaseObject(pMxDoc)
             ArcObjectHelpers.ET_ReleaseObject(V_newMap)
-            ArcObjectHelpers.ET_ReleaseObject(V_Layers)
+            V_Layers = Nothing
             pLayer = Nothing
             pInvalidArea = Nothing
             pCursor = Nothing
