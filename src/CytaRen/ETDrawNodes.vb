@@ -351,19 +351,16 @@ Namespace CytaRen
                         pMarkerSize = CogoTools.SettingsAccess.Settings.NodeSize
 
                         'Here we check if the referencescale for the focus map is larger than 0
-                        '    if so the symbol size is kept at least as large as one pixel in map units
+                        '    if so the symbol size is kept at least as large as one pixel
                         If (pMxDoc.FocusMap.ReferenceScale > 0) Then
 
-                            ' Worked example: a device frame 500 pixels wide showing 1000 map
-                            ' units gives 2 units per pixel. A NodeSize of 1.5 is then raised to
-                            ' 2.2. A NodeSize of 3 is left unchanged.
                             pRect = pDT.DeviceFrame
                             lViewWidthPixel = pRect.right - pRect.left
                             pEnvTL = pDT.VisibleBounds
                             dMapWidth = pEnvTL.Width
 
-                            'Compute map units per pixel for the focus map.
-                            dUnitsPerPixel = dMapWidth / lViewWidthPixel
+                            'Compute the size in points that draws as one pixel at the reference scale.
+                            dUnitsPerPixel = (72.0 / pDT.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
 
                             'we need this to fit symbol on new scale........
                             If pMarkerSize < dUnitsPerPixel Then pMarkerSize = dUnitsPerPixel * 1.1
