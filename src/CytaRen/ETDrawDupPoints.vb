@@ -306,9 +306,8 @@ Namespace CytaRen
                     pMarkerSymbol = New ESRI.ArcGIS.Display.SimpleMarkerSymbol
                     pMarkerSymbol.Style = ESRI.ArcGIS.Display.esriSimpleMarkerStyle.esriSMSCircle
                     ' This is the default marker size. When the map has a reference scale, the
-                    ' size is raised to 1.1 times the map units per device pixel if it is smaller.
-                    ' For example, 20000 units across 1000 pixels gives 20, so the size becomes
-                    ' 22; 1000 units across 500 pixels gives 2, so 7 stays.
+                    ' size is raised to 1.1 times the size in points that draws as one device
+                    ' pixel at the reference scale, if it is smaller.
                     dMarkSize = 7
 
                     If pMxDoc.FocusMap.ReferenceScale > 0 Then
@@ -316,7 +315,7 @@ Namespace CytaRen
                         dMapPix = pras.right - pras.left
                         pEnv = pDisplayTransform.VisibleBounds
                         dMapWd = pEnv.Width
-                        dEnvWidth = dMapWd / dMapPix
+                        dEnvWidth = (72.0 / pDisplayTransform.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
                         If dMarkSize < dEnvWidth Then
                             dMarkSize = dEnvWidth * 1.1
                         End If
