@@ -242,14 +242,13 @@ Public NotInheritable Class ETDrawArrows
                     End Select
 
                     ' With a reference scale set, the arrow size has a lower limit of two device
-                    ' pixels in map units: 1000 map units over 500 pixels gives 2 per pixel, so
-                    ' the minimum size is 4.
+                    ' pixels, in points at the reference scale.
                     If pMxDoc.FocusMap.ReferenceScale > 0 Then
                         pDeviceRect = pTransf.DeviceFrame
                         dDevXmax = pDeviceRect.right - pDeviceRect.left
                         pEnv = pTransf.VisibleBounds
                         dXmin = pEnv.Width
-                        dHalfMapXmin = dXmin / dDevXmax
+                        dHalfMapXmin = (72.0 / pTransf.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
                         If dOverSize < (dHalfMapXmin * 2) Then
                             dOverSize = (dHalfMapXmin * 2)
                         End If
