@@ -304,8 +304,8 @@ Namespace CytaRen
                     pPolylineSymbol = New ESRI.ArcGIS.Display.SimpleLineSymbol
                     pPolylineSymbol.Style = ESRI.ArcGIS.Display.esriSimpleLineStyle.esriSLSSolid
                     ' Unlike the fixed point marker, the width comes from the settings. With a
-                    ' reference scale it is raised to 1.1 times the map units per device pixel if
-                    ' smaller: 20000 units across 1000 pixels gives 20, so the width becomes 22.
+                    ' reference scale it is raised to 1.1 times the width in points that draws as
+                    ' one device pixel at the reference scale, if smaller.
                     dPolylineWd = CogoTools.SettingsAccess.Settings.DupWidth
 
                     If pMxDoc.FocusMap.ReferenceScale > 0 Then
@@ -313,7 +313,7 @@ Namespace CytaRen
                         dMapPix = pras.right - pras.left
                         pEnv = pDisplayTransform.VisibleBounds
                         dMapWd = pEnv.Width
-                        dEnvWidth = dMapWd / dMapPix
+                        dEnvWidth = (72.0 / pDisplayTransform.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
                         If dPolylineWd < dEnvWidth Then
                             dPolylineWd = dEnvWidth * 1.1
                         End If
