@@ -301,9 +301,8 @@ Public NotInheritable Class ETDrawGaps
                 devicerect = m_pDispTrans.DeviceFrame
                 devicedistance = (devicerect.right - devicerect.left)
                 vardistance = m_pDispTrans.VisibleBounds.Width
-                ' For example, visible bounds 500 map units wide over a 1000-pixel frame give 0.5
-                ' map units per pixel, so a configured width of 0.2 becomes 0.55.
-                mapunitsperpixel = vardistance / devicedistance
+                ' The width in points that draws as one pixel at the reference scale.
+                mapunitsperpixel = (72.0 / m_pDispTrans.Resolution) * mxdoc.FocusMap.MapScale / mxdoc.FocusMap.ReferenceScale
                 'if it is a black outline, don't draw the selected geometry widths that large, because it covers up square corners, etc.
                 If theoutlinewidth < mapunitsperpixel Then
                     ' This only runs when the map has a reference scale; outlines narrower than
