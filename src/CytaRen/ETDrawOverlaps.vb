@@ -270,9 +270,8 @@ Public NotInheritable Class ETDrawOverlaps
                 Dim lngDeviceFrameWidth As Long = pDevRect.right - pDevRect.left
                 pVisibleBounds = m_pDisplayTrans.VisibleBounds
                 Dim dblVisibleBoundsWidth As Double = pVisibleBounds.Width
-                ' Map units per screen pixel. With 1000 map units visible across 500 pixels this
-                ' is 2, so a set width of 1.5 is raised to 2.2.
-                Dim dblPixelWidth As Double = dblVisibleBoundsWidth / lngDeviceFrameWidth
+                ' The width in points that draws as one screen pixel at the reference scale.
+                Dim dblPixelWidth As Double = (72.0 / m_pDisplayTrans.Resolution) * pMxDocument.FocusMap.MapScale / pMxDocument.FocusMap.ReferenceScale
 
                 '''' Verify if the line is not to thin for the current map
                 If dblLineOverWidth < dblPixelWidth Then dblLineOverWidth = (dblPixelWidth * 1.1)
