@@ -226,6 +226,7 @@ Public NotInheritable Class ETFlip
         Dim pInvalidArea As IInvalidArea
         Dim g_select_rubber As IRubberBand
         Dim dbool As Boolean
+        Dim opStarted As Boolean = False
         eFeatureCursor = Nothing
 
         Try
@@ -268,6 +269,7 @@ Public NotInheritable Class ETFlip
             ' Everything between StartOperation and StopOperation undoes as a single "ET Flip"
             ' step.
             m_editor.StartOperation()
+            opStarted = True
             eFeatureCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFeatureClass, pSpatialReference, "Lk", "")
 
             pMouseCursor = New ESRI.ArcGIS.Framework.MouseCursor
@@ -276,10 +278,12 @@ Public NotInheritable Class ETFlip
             dbool = PolylineOperations.ET_Flip(eFeatureCursor, aa, pInvalidArea, CType(AppContext.MxApplication, AppRef))
             pInvalidArea.Invalidate(esriScreenCache.esriNoScreenCache)
             m_editor.StopOperation("ET Flip")
+            opStarted = False
 
             ' Refreshes any open attribute table so the flipped values show.
             TableWindowHelper.ET_RefreshTable(pFeatureLayer)
         Catch ex As Exception
+            If opStarted Then m_editor.AbortOperation()
             MsgBox("Error:" & Err.Number & vbNewLine & "Description:" & Err.Description & vbNewLine & "Source: " & Err.Source & vbNewLine & "ET Flip Error !")
         Finally
             ' Finally runs on the early Returns too, so these COM references are always released.
