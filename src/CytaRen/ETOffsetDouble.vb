@@ -246,6 +246,7 @@ Public NotInheritable Class ETOffsetDouble
         Dim pMap As IMap = Nothing
         Dim pDelFCursor As IFeatureCursor = Nothing
         Dim t_pApp As NumericPromptForm = New NumericPromptForm()
+        Dim bOperationOpen As Boolean = False
         Try
 
             Dim Answer As MsgBoxResult
@@ -332,6 +333,7 @@ Public NotInheritable Class ETOffsetDouble
             ' All offset copies are made between StartOperation and StopOperation, so they undo as
             ' one named step.
             pEditor.StartOperation()
+            bOperationOpen = True
             pWaitCursor = New MouseCursorClass()
             pWaitCursor.SetCursor(2)
             Dim DiffErrorCode As Boolean = PolylineOperations.ET_OffsetDouble(pFeatClass, pDelFCursor, featurecount, JoinType, dDist, b_isshift, pInvalidArea, pInSpatRef,
@@ -339,12 +341,14 @@ Public NotInheritable Class ETOffsetDouble
             ' -2 invalidates all screen caches for the area collected by ET_OffsetDouble.
             pInvalidArea.Invalidate(-2)
             pEditor.StopOperation(StringTable.GetString(90426))
+            bOperationOpen = False
             TableWindowHelper.ET_RefreshTable(pFeatLayer)
 
         Catch
             Dim sA As String
             Dim Answer As MsgBoxResult
             sA = StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(1214)
+            If bOperationOpen Then pEditor.AbortOperation()
             Answer = MsgBox(sA)
         Finally
             ' These COM references are released on every path out of the method, including the
