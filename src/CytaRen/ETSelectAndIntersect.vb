@@ -252,6 +252,7 @@ Public NotInheritable Class ETSelectAndIntersect
         Dim pEditLayers As IEditLayers
         Dim pMouseSet As IMouseCursor
         Dim bAddATOnOff As Boolean
+        Dim bOperationStarted As Boolean = False
 
         Try
             'Get the editor
@@ -320,6 +321,7 @@ Public NotInheritable Class ETSelectAndIntersect
                 ' Everything up to StopOperation becomes one undoable edit, named by msgs(96239).
                 ' StopOperation is reached only on the normal path.
                 pEditor.StartOperation()
+                bOperationStarted = True
                 pFeatCurs = LayerUtilities.ET_SearchByGeometry(pBox, pFeatClass, pSpRef, StringTable.GetString(266), StringTable.GetString(474))
 
                 pMouseSet = New MouseCursor
@@ -332,11 +334,13 @@ Public NotInheritable Class ETSelectAndIntersect
                 ' the operation is closed.
                 pInvalidArea.Invalidate(-2)
                 pEditor.StopOperation(StringTable.GetString(96239))
+                bOperationStarted = False
                 ' The open attribute table is refreshed so it shows the edited features.
                 Call TableWindowHelper.ET_RefreshTable(pLayer)
             End If
 
         Catch ex As Exception
+            If bOperationStarted Then pEditor.AbortOperation()
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(1214))
         Finally
             ' Only these three objects are released explicitly. The others are just dropped.
