@@ -158,6 +158,7 @@ Public NotInheritable Class ETValidateEdits
         Dim pInvalidArea As IInvalidArea
         Dim pGeoDataset As IGeoDataset
         Dim activeDataFrame As ESRI.ArcGIS.Geometry.IEnvelope
+        Dim bOperationOpen As Boolean = False
         Try
             Dim pApp As IApplication = AppContext.MxApplication
             pMxDoc = pApp.Document
@@ -176,16 +177,19 @@ Public NotInheritable Class ETValidateEdits
             ' Everything the validation changes falls inside this one operation, so it undoes as
             ' one step.
             m_Editor.StartOperation()
+            bOperationOpen = True
             redrawBool = PolygonEditor.ET_ValidateEdits(pFeatureClassT, AppContext.MxApplication)
             ' The whole dataset extent is redrawn because repairs can touch features anywhere in
             ' the layer, not only in the visible extent.
             pInvalidArea.Add(pGeoDataset.Extent)
             pInvalidArea.Invalidate(-2)
             m_Editor.StopOperation(StringTable.GetString(28739))
+            bOperationOpen = False
             ' Open attribute tables are refreshed so they show the repaired values.
             TableWindowHelper.ET_RefreshTable(pLayer)
 
         Catch ex As Exception
+            If bOperationOpen Then m_Editor.AbortOperation()
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(27080), vbOKOnly)
             Exit Sub
         Finally
