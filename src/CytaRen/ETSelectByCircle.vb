@@ -334,10 +334,10 @@ Namespace CytaRen
                 'get the data frame's extent in world coordinates
                 pPGon.SpatialReference = pMap.SpatialReference
                 ' The circle is drawn in the map's spatial reference and projected into the
-                ' feature class's, so the filter geometry matches the data. The envelope taken
-                ' next is therefore in the layer's coordinates.
-                pPGon.Project(pSpatialReference)
+                ' feature class's, so the filter geometry matches the data. The envelope for the
+                ' redraw is taken first, so it stays in the map's coordinates.
                 pEnvelope = pPGon.Envelope
+                pPGon.Project(pSpatialReference)
 
 
                 'create spatial filter
