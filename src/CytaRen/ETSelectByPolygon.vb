@@ -265,9 +265,9 @@ Public NotInheritable Class ETSelectByPolygon
             ' has a source system to convert from into the layer's own system, where the filter is
             ' evaluated.
             v_nPoly.SpatialReference = v_Map.SpatialReference
+            Env_Exp = v_nPoly.Envelope
             v_nPoly.Project(Target_Spatial_Reference)
 
-            Env_Exp = v_nPoly.Envelope
 
             'Spatial Filter
             crossSpatialFilter = New SpatialFilter
