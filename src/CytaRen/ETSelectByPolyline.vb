@@ -291,9 +291,9 @@ Public NotInheritable Class ETSelectByPolyline
             ' before projecting it into the feature class's reference, or the filter would compare
             ' mismatched coordinates.
             ipNewLine.SpatialReference = pMap.SpatialReference
+            newEnvelope = ipNewLine.Envelope
             ipNewLine.Project(pSRSpatialReference)
 
-            newEnvelope = ipNewLine.Envelope
 
             ' CREATE QUERY
             gQueryFilter = New SpatialFilter
