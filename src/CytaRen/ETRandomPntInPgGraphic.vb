@@ -161,12 +161,12 @@ Namespace CytaRen
       ' accepted.
       Dim dPC As Double = CF_Set_Parameter_Input.getModalResult(StringTable.GetString(9919), m_strNbRandomPts, StringTable.GetString(9946), False, pEnvelope)
 
-      If dPC > 0 Then
+      If Math.Round(dPC) > 0 Then
         ' CInt rounds half to even, so an entry of 2.5 gives 2 and 3.5 gives 4. A value above
         ' Int32.MaxValue raises an OverflowException, which nothing in this method catches.
         m_strNbRandomPts = CInt(dPC)
       Else
-        ' A zero or negative answer keeps the previous count.
+        ' An answer that rounds to zero or below keeps the previous count.
         Dim s As MsgBoxResult = MsgBox(StringTable.GetString(6788), MsgBoxStyle.OkOnly)
         Exit Sub
       End If
@@ -193,7 +193,7 @@ Namespace CytaRen
             Dim CF_Set_Parameter_Input As New NumericPromptForm
             Dim dPC As Double = CF_Set_Parameter_Input.getModalResult(StringTable.GetString(9919), m_strNbRandomPts, StringTable.GetString(9946), False, pEnv)
 
-            If dPC > 0 Then
+            If Math.Round(dPC) > 0 Then
               m_strNbRandomPts = CInt(dPC)
             Else
               Dim s As MsgBoxResult = MsgBox(StringTable.GetString(6788), MsgBoxStyle.OkOnly)
