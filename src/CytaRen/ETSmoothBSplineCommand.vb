@@ -130,6 +130,7 @@ Public NotInheritable Class ETSmoothBSplineCommand
         pFeatLayer As IFeatureLayer, pFeatureClass As IFeatureClass, pFeatureCursor As IFeatureCursor = Nothing, pInvArea As IInvalidArea, pEnv As IEnvelope, pMouse As IMouseCursor
         Dim SmoothNess As Short, Freedom As Short
         Dim InputVals As String
+        Dim bOperationOpen As Boolean = False
         Try
             Dim pApp As IApplication = AppContext.MxApplication
             pMxDoc = pApp.Document
@@ -184,14 +185,17 @@ Public NotInheritable Class ETSmoothBSplineCommand
             ' All feature changes made by ET_SmoothRun are grouped into one undoable "Generalize
             ' B-Spline" step.
             m_pEditor.StartOperation()
+            bOperationOpen = True
             conFlag = PolylineOperations.ET_SmoothRun(pFeatureClass, pFeatureCursor, "", SmoothNess, Freedom, lock, pInvArea, pSRC, AppContext.MxApplication)
             ' The whole dataset extent is redrawn because smoothed features can move outside the
             ' selected area.
             pInvArea.Add(pGDS.Extent)
             pInvArea.Invalidate(esriScreenCache.esriAllScreenCaches)
             m_pEditor.StopOperation("Generalize B-Spline")
+            bOperationOpen = False
             TableWindowHelper.ET_RefreshTable(pFeatLayer)
         Catch
+            If bOperationOpen Then m_pEditor.AbortOperation()
             Dim msgResult As MsgBoxResult = MsgBox("Error Number " & Err.Number & ": " & Err.Description & vbNewLine & Err.Source & " Module_ETCommand")
         Finally
             ' This runs on success and on failure, so the selection cursor and COM references are
