@@ -263,6 +263,7 @@ Public NotInheritable Class ETSmoothTSpline
         Dim pFeatCursor As IFeatureCursor
         Dim pInvalidArea As IInvalidArea
         Dim pRubEnv As IRubberBand
+        Dim bOperationOpen As Boolean = False
         pMxd = Nothing
         pMap = Nothing
         pFeatCursor = Nothing
@@ -352,6 +353,7 @@ Public NotInheritable Class ETSmoothTSpline
 
             'Start the process
             pEd.StartOperation()
+            bOperationOpen = True
             'Change the mouse cursor whilte processing is active
             pMouseCursor = New MouseCursor
             pMouseCursor.SetCursor(2)
@@ -371,12 +373,14 @@ Public NotInheritable Class ETSmoothTSpline
             ' All smoothing edits since StartOperation form a single undo step labelled with
             ' ENG_GeneratorTSDesc.
             pEd.StopOperation(ENG_GeneratorTSDesc)
+            bOperationOpen = False
 
 
             ' Refreshes the attribute table so it matches the edited geometry.
             TableWindowHelper.ET_RefreshTable(pFl)
 
         Catch ex As Exception
+            If bOperationOpen Then pEd.AbortOperation()
             Dim strMsg As String
             strMsg = ENG_ErrorText & Err.Number
             strMsg = strMsg & ENG_ErrorDesc & Err.Description
