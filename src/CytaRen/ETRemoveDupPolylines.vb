@@ -216,6 +216,7 @@ Public NotInheritable Class ETRemoveDupPolylines
         Dim pMouseCursor As IMouseCursor
         Dim pInvalidArea As IInvalidArea
         Dim pRubberEnvelope2 As IRubberBand
+        Dim bOperationOpen As Boolean = False
         Try
             pIEditor = EditorAccess.GetEditor
             ' True only while the rubber band is being tracked. It is cleared right after TrackNew
@@ -280,6 +281,7 @@ Public NotInheritable Class ETRemoveDupPolylines
             ' "Remove Duplicated Polylines". The early exits above run before this line, so a
             ' cancelled drag or an empty area adds nothing to the undo stack.
             pIEditor.StartOperation()
+            bOperationOpen = True
             pIFeatureCursor = LayerUtilities.ET_SearchByGeometry(pPoly, pIFeatureClass, pISpatialReference, "mark", StringTable.GetString(474))
 
             pMouseCursor = New MouseCursor
@@ -293,8 +295,10 @@ Public NotInheritable Class ETRemoveDupPolylines
 
             'Stop the edit operation
             pIEditor.StopOperation("Remove Duplicated Polylines")
+            bOperationOpen = False
             TableWindowHelper.ET_RefreshTable(pIFeatureLayer)
         Catch
+            If bOperationOpen Then pIEditor.AbortOperation()
             Dim nReturn As MsgBoxResult = MsgBox("Error Number is " & Err.Number & ". The Error description is " & Err.Description & ". The error source is " & Err.Source & ". in the Procedure 'RemoveDupPolylines_OnMouseDown'", MsgBoxStyle.OkOnly, )
         Finally
             ' Finally also runs on each Exit Sub above, so these objects are released on every
