@@ -360,6 +360,7 @@ Public NotInheritable Class ETReshapePolyline
         Dim pInvalidArea As IInvalidArea
         Dim pMxDoc As IMxDocument = Nothing
         Dim pMap As IMap = Nothing
+        Dim pOpenEditor As IEditor = Nothing
 
         Try
             Dim inflg As Boolean
@@ -442,8 +443,10 @@ Public NotInheritable Class ETReshapePolyline
                     ' StartOperation and StopOperation put the reshape into one undoable edit,
                     ' labelled with string 94941.
                     pEtEditor.StartOperation()
+                    pOpenEditor = pEtEditor
                     rtnFlag = CogoTools.PolylineReshaper.ET_ReshapePolyline(pFeatCls, pFeatCursor, pFeat, pPolycurve, pInvalidArea)
                     pEtEditor.StopOperation(CogoTools.StringTable.GetString(94941))
+                    pOpenEditor = Nothing
                     CogoTools.TableWindowHelper.ET_RefreshTable(pFeatLayer)
                     ' This redraws only the areas the reshape added to pInvalidArea, across all
                     ' screen caches.
@@ -452,6 +455,7 @@ Public NotInheritable Class ETReshapePolyline
             End If
             Exit Sub
         Catch ex As Exception
+            If Not pOpenEditor Is Nothing Then pOpenEditor.AbortOperation()
             Dim tmpstr As MsgBoxResult
             tmpstr = MsgBox("Error Num:" & Err.Number & vbCrLf & _
                     "Error Msg:" & Err.Description & vbCrLf & _
