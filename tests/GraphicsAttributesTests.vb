@@ -246,6 +246,23 @@ Public Class GraphicsAttributesTests
     End Sub
 
     <Fact>
+    Public Sub RandomPointsOnTheLineKeepTheCountWhenTheAnswerRoundsToNone()
+        host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 30, 10))
+        AppContext.AppSession.txtLayerName.Text = "Lines"
+        AppContext.AppSession.txtDiscriminator.Text = ""
+        Dim tool As New CytaRen.ETRandomPntOnPlGraphics()
+        host.HandOver(tool)
+        Host.AnswerNumber("3")
+        tool.OnClick()
+        Host.AnswerNumber("0.4")
+        Dim shown = MessageBoxes.Watch()
+        tool.OnClick()
+        Assert.Equal(1, shown())
+        Drag(tool, 1, 5, 35, 35, 5)
+        Assert.Equal(3, Graphics().Count)
+    End Sub
+
+    <Fact>
     Public Sub EachVertexBecomesAPointGraphic()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 20, 10, 20, 20), "NAME", "v")
         AppContext.AppSession.Txt_LayerName.Text = "Lines"
