@@ -99,6 +99,18 @@ Public Class GraphicsAttributesTests
     End Sub
 
     <Fact>
+    Public Sub CentroidFindsTheLayerTypedWithBlanksAroundItsNameAsEnabledDoes()
+        host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 20, 30, 20, 30, 10, 10, 10))
+        AppContext.AppSession.txtGeoTable.Text = " Polygons "
+        AppContext.AppSession.txtField.Text = ""
+        Dim tool As New CytaRen.ETCentroidGraphics()
+        host.HandOver(tool)
+        Assert.True(tool.Enabled)
+        Drag(tool, 1, 5, 25, 35, 5)
+        Assert.Equal(1, Graphics().Count)
+    End Sub
+
+    <Fact>
     Public Sub ConvexHullOfEachLineOrOfAllWithTheRightButton()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 20, 10, 15, 12, 20, 20))
         host.Lines.AddFeature(Host.Shape(Of Polyline)(30, 10, 40, 10, 35, 12, 40, 20))
