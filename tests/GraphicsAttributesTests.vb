@@ -85,6 +85,20 @@ Public Class GraphicsAttributesTests
     End Sub
 
     <Fact>
+    Public Sub BufferFindsTheLayerTypedWithBlanksAroundItsNameAsEnabledDoes()
+        host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 20, 10))
+        AppContext.AppSession.cmb_to.Text = "Lines "
+        AppContext.AppSession.cmb_without.Text = ""
+        Dim tool As New CytaRen.ETBufferGraphics()
+        host.HandOver(tool)
+        Assert.True(tool.Enabled)
+        Host.AnswerNumber("2")
+        tool.OnClick()
+        Drag(tool, 1, 5, 15, 25, 5)
+        Assert.Equal(1, Graphics().Count)
+    End Sub
+
+    <Fact>
     Public Sub CentroidDrawsAPointAtEachPolygonsCentroid()
         host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 20, 30, 20, 30, 10, 10, 10))
         AppContext.AppSession.txtGeoTable.Text = "Polygons"
