@@ -232,7 +232,7 @@ Namespace CytaRen
             Dim flayerName As String
             Dim tarea As String
 
-            flayerName = AppContext.AppSession.txtLayerName.Text
+            flayerName = Trim(AppContext.AppSession.txtLayerName.Text)
             tarea = AppContext.AppSession.txtTargetArea.Text
             pFeatLayer = LayerUtilities.getFeatureLayerByname(flayerName)
 
