@@ -226,7 +226,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
 
       Dim tr_area As IArea
       ' The layer and field are read on each press, so selector changes apply to the next drag.
-      Dim lyr_name As String = AppContext.AppSession.LayerSelector.Text
+      Dim lyr_name As String = Trim(AppContext.AppSession.LayerSelector.Text)
       sf_fld = AppContext.AppSession.FieldSelector.Text
       pFLayer = LayerUtilities.GetFeatureLayerByName(lyr_name)
       If pFLayer Is Nothing Then
