@@ -232,7 +232,7 @@ Public NotInheritable Class ETEnvelopeGraphics
             pMap = doc.FocusMap
             pActiveView = CType(pMap, IActiveView)
             ' Layer and ID field names are read once, when the button is pressed.
-            Dim layerName As String = AppContext.AppSession.cboLayerSource.Text
+            Dim layerName As String = Trim(AppContext.AppSession.cboLayerSource.Text)
             Dim idFieldName As String = AppContext.AppSession.cboIDSource.Text
 
             '*** Get the Layer
