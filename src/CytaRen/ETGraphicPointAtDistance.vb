@@ -231,7 +231,7 @@ Public NotInheritable Class ETGraphicPointAtDistance
 
             'Get a one pixel box around the mouse down location
             lyrEnvelope.Expand(pMxDoc.SearchTolerance, pMxDoc.SearchTolerance, False)
-            sLayer = AppContext.AppSession.textLayer.Text
+            sLayer = Trim(AppContext.AppSession.textLayer.Text)
             sDistanceUnits = AppContext.AppSession.textDistance.Text
 
             'Check for the layer
