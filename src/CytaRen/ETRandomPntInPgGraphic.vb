@@ -239,7 +239,7 @@ Namespace CytaRen
         pActiveView = pMap
 
         'get the active layer
-        Dim strNameFeatLyr As String = AppContext.AppSession.ET_ListeLayers.Text
+        Dim strNameFeatLyr As String = Trim(AppContext.AppSession.ET_ListeLayers.Text)
         Dim strGroundTypeLyr As String = AppContext.AppSession.ET_ListeTypeField.Text
         pFeatLayer = LayerUtilities.GetFeatureLayerByName(strNameFeatLyr)
 
