@@ -246,7 +246,7 @@ Namespace CytaRen
 
             ' TrackNew returns only after the user finishes the rectangle. A Nothing result ends
             ' the click with no changes.
-            a1 = CType(cir.TrackNew(mxdoc.ActiveView.ScreenDisplay, Nothing), IEnvelope)
+            a1 = CType(cir.TrackNew(activeview1.ScreenDisplay, Nothing), IEnvelope)
             If a1 Is Nothing Then Exit Sub
 
             ' The envelope is given the map's spatial reference first, so that projecting it lands
