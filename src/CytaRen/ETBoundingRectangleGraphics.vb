@@ -244,7 +244,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
       pSpRef = pGeoDataset.SpatialReference
 
       ' The user drags out a rectangle here. A Nothing result ends the tool without searching.
-      env_mod = pRubberEnv.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing)
+      env_mod = pRubberEnv.TrackNew(pActiveView.ScreenDisplay, Nothing)
 
       If env_mod Is Nothing Then
         Exit Sub
