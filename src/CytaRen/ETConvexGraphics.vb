@@ -243,7 +243,7 @@ Public NotInheritable Class ETConvexGraphics
             pSpatialRef = pGeoDataset.SpatialReference
 
             'track envelope
-            pEnv = CType(pRubberEnv.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing), IEnvelope)
+            pEnv = CType(pRubberEnv.TrackNew(pActiveView.ScreenDisplay, Nothing), IEnvelope)
             ' If tracking returns no envelope, nothing is queried.
             If pEnv Is Nothing Then Exit Sub
 
