@@ -370,7 +370,7 @@ Namespace CytaRen
                 pRubberEnv = New RubberEnvelopeClass
                 ' TrackNew returns once the user finishes the rectangle, and MouseDown is cleared
                 ' right after. A Nothing envelope ends the handler with no edit.
-                pEnv = pRubberEnv.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing)
+                pEnv = pRubberEnv.TrackNew(pActiveView.ScreenDisplay, Nothing)
                 MouseDown = False
                 If pEnv Is Nothing Then GoTo errHandler
 
