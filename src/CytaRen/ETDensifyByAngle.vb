@@ -326,7 +326,7 @@ Densify", dTol1, dTol2, "", "", "", "", , , pEnv)
             pRubberBand = New RubberEnvelope
             ' TrackNew blocks until the user finishes dragging the rectangle, and it returns
             ' Nothing when no rectangle results, which ends the click here.
-            rEnv = pRubberBand.TrackNew(Toolx.ActiveView.ScreenDisplay, Nothing)
+            rEnv = pRubberBand.TrackNew(pActiveView.ScreenDisplay, Nothing)
 
             mBlnEdit = False
 
