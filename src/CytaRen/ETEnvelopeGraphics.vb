@@ -244,7 +244,7 @@ Public NotInheritable Class ETEnvelopeGraphics
             pGeomSpaceRef = pGeoData.SpatialReference
 
             '  Create new envelope for EnvelopeGraphics
-            pEnvelope = CType(rubberball.TrackNew(doc.ActiveView.ScreenDisplay, Nothing), IEnvelope)
+            pEnvelope = CType(rubberball.TrackNew(pActiveView.ScreenDisplay, Nothing), IEnvelope)
 
             'if the drag event didn't occur then exit
             If pEnvelope Is Nothing Then Exit Sub
