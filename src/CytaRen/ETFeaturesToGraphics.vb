@@ -268,7 +268,7 @@ Namespace CytaRen
                 ' TrackNew blocks while the user drags and returns Nothing if no rectangle is
                 ' drawn. The returned envelope is in map coordinates, not in the layer's
                 ' coordinates.
-                pEnvelope = pRubberBand.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing)
+                pEnvelope = pRubberBand.TrackNew(pActiveView.ScreenDisplay, Nothing)
                 If pEnvelope Is Nothing Then Exit Sub
 
                 ' The map's reference must be set before Project so the projection starts from the
