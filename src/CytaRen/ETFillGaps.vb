@@ -279,7 +279,7 @@ Public NotInheritable Class ETFillGaps
             pEditlayers = CType(pEditor, ESRI.ArcGIS.Editor.IEditLayers)
             pRubberBand = New ESRI.ArcGIS.Display.RubberEnvelopeClass
             ' TrackNew waits until the drag ends; Nothing means no box was drawn.
-            pEnv = CType(pRubberBand.TrackNew(pMxDocument.ActiveView.ScreenDisplay, Nothing), ESRI.ArcGIS.Geometry.IEnvelope)
+            pEnv = CType(pRubberBand.TrackNew(pActiveView.ScreenDisplay, Nothing), ESRI.ArcGIS.Geometry.IEnvelope)
 
             m_isTracking = False
 
