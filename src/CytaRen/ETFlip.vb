@@ -244,7 +244,7 @@ Public NotInheritable Class ETFlip
             pEditLayers = CType(m_editor, IEditLayers)
 
             g_select_rubber = New RubberEnvelope
-            pEnvelope = g_select_rubber.TrackNew(pPro.ActiveView.ScreenDisplay, Nothing)
+            pEnvelope = g_select_rubber.TrackNew(pActiveView.ScreenDisplay, Nothing)
             mouseDown = False
 
             ' Without an envelope nothing is searched and no edit operation is started.
