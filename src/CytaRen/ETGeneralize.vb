@@ -319,7 +319,7 @@ Public NotInheritable Class ETGeneralize
             by_rubberEnvelope = New RubberEnvelopeClass
             'track the rectangle interactively and return envelope
 
-            by_Env = CType(by_rubberEnvelope.TrackNew(l_pMxDocument.ActiveView.ScreenDisplay, Nothing), IEnvelope)
+            by_Env = CType(by_rubberEnvelope.TrackNew(l_pEditorActiveView.ScreenDisplay, Nothing), IEnvelope)
             m_restoreRubberBand = False    'reset flag for Rubber envelope
 
 
