@@ -270,7 +270,7 @@ Public NotInheritable Class ETQuickDelete
             pRubberBand = New RubberEnvelope
             ' TrackNew runs the whole drag inside this call, which is why OnMouseUp has nothing to
             ' do.
-            pEnvelope = pRubberBand.TrackNew(pDoc.ActiveView.ScreenDisplay, Nothing)
+            pEnvelope = pRubberBand.TrackNew(pActiveView.ScreenDisplay, Nothing)
             m_MouseClick = False
 
             'Check the user selected a rectangle
