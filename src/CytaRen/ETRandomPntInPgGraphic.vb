@@ -259,7 +259,7 @@ Namespace CytaRen
         pFeatClassSR = pGeoDataset.SpatialReference
 
         'track the dragged rectangle
-        pEnvelope = pRubberBand.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing)
+        pEnvelope = pRubberBand.TrackNew(pActiveView.ScreenDisplay, Nothing)
 
         If pEnvelope Is Nothing Then
           Exit Sub
