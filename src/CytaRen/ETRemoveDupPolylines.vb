@@ -233,7 +233,7 @@ Public NotInheritable Class ETRemoveDupPolylines
 
             'Track a polygon Envelope
             pRubberEnvelope2 = New RubberEnvelope
-            pPoly = pRubberEnvelope2.TrackNew(pMxDocument.ActiveView.ScreenDisplay, Nothing)
+            pPoly = pRubberEnvelope2.TrackNew(pIActiveView.ScreenDisplay, Nothing)
 
             m_bCanSearch = False
 
