@@ -548,7 +548,7 @@ Namespace CytaRen
 
                 ' TrackNew blocks while the user drags. Nothing means no rectangle was drawn, and
                 ' the tool does nothing.
-                pEnvelope = pRubberEnv.TrackNew(fMapDoc.ActiveView.ScreenDisplay, Nothing)
+                pEnvelope = pRubberEnv.TrackNew(fActiveView.ScreenDisplay, Nothing)
 
                 If pEnvelope Is Nothing Then
                     Exit Sub
