@@ -273,7 +273,7 @@ Public NotInheritable Class ETSelectAndIntersect
             pRBand = New RubberEnvelope
             ' TrackNew blocks until the drag ends. A Nothing result exits before any edit
             ' operation is opened.
-            pBox = pRBand.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing)
+            pBox = pRBand.TrackNew(pAView.ScreenDisplay, Nothing)
 
             mbAbort = False
             If pBox Is Nothing Then Exit Sub
