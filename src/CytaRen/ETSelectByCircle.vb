@@ -311,7 +311,7 @@ Namespace CytaRen
 
                 ' Tracking lasts while the user drags the circle. A Nothing result ends the click
                 ' with the selection unchanged.
-                pCircArc = pRubberC.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing)
+                pCircArc = pRubberC.TrackNew(pActiveView.ScreenDisplay, Nothing)
                 If pCircArc Is Nothing Then
                     Exit Sub
                 End If
