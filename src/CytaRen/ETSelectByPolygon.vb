@@ -246,7 +246,7 @@ Public NotInheritable Class ETSelectByPolygon
             Dim rectangle As New RubberPolygon
             Dim v_nPoly As IPolygon
 
-            v_nPoly = rectangle.TrackNew(v_doc.ActiveView.ScreenDisplay, Nothing)
+            v_nPoly = rectangle.TrackNew(v_Av.ScreenDisplay, Nothing)
 
             ' TrackNew gives Nothing when the sketch is cancelled, and then nothing is selected or
             ' refreshed.
