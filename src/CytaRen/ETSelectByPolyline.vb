@@ -273,7 +273,7 @@ Public NotInheritable Class ETSelectByPolyline
             ipRubberband = New RubberLineClass
             ' Blocks until the user finishes the line. It returns Nothing when the user cancels,
             ' which leaves the selection untouched.
-            ipNewLine = ipRubberband.TrackNew(pDoc.ActiveView.ScreenDisplay, Nothing)
+            ipNewLine = ipRubberband.TrackNew(pActiveView.ScreenDisplay, Nothing)
             If (ipNewLine Is Nothing) Then
                 Exit Sub
             End If
