@@ -286,7 +286,7 @@ Public NotInheritable Class ETSmoothTSpline
             pRubEnv = New RubberEnvelope
             ' TrackNew blocks until the drag ends. It returns Nothing on cancel, so the tool exits
             ' before any edit begins.
-            pEnv = pRubEnv.TrackNew(pMxd.ActiveView.ScreenDisplay, Nothing)
+            pEnv = pRubEnv.TrackNew(pAv.ScreenDisplay, Nothing)
             eg_blnWorking = False
             If pEnv Is Nothing Then Exit Sub
             'Define what feature layer will be isntersected
