@@ -56,13 +56,13 @@ Public NotInheritable Class ETSmoothTSpline
     End Sub
 
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
-        ' The category key is the class GUID in its default hyphenated form, without braces.
-        Dim sCat As String = String.Format("{0}", registerType.GUID)
+        ' The category key is the class's CLSID registry key, with the GUID in braces.
+        Dim sCat As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         MxCommands.Register(sCat)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim sCat As String = String.Format("{0}", registerType.GUID)
+        Dim sCat As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         MxCommands.Unregister(sCat)
     End Sub
 #End Region
