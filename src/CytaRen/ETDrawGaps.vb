@@ -47,13 +47,13 @@ Public NotInheritable Class ETDrawGaps
 #Region "ArcGIS Component Category Registrar generated code"
 	Private Shared Sub ET_ArcGISCategoryRegistration(ByVal registerType As Type)
 		' The doubled braces give literal braces, for example
-		' "CLSID{3c16f6a2-53d2-4df1-9104-b02f7dff668f}".
-		Dim key As String = String.Format("CLSID{{{0}}}",registerType.GUID)
+		' "HKEY_CLASSES_ROOT\CLSID\{3c16f6a2-53d2-4df1-9104-b02f7dff668f}".
+		Dim key As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}",registerType.GUID)
 		MxCommands.Register(key)
 
 	End Sub
 	Private Shared Sub ET_ArcGISCategoryUnregistration(ByVal registerType As Type)
-		Dim key As String = String.Format("CLSID{{{0}}}",registerType.GUID)
+		Dim key As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}",registerType.GUID)
 		MxCommands.Unregister(key)
 
 	End Sub
