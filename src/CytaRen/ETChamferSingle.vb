@@ -265,6 +265,7 @@ Public NotInheritable Class ETChamferSingle
     Dim Chamfer As Double
     Dim counter As Integer
 
+    Dim bOpStarted As Boolean = False
     Try
       myEditor = EditorAccess.GetEditor()
       m_mouseDownStarted = True
@@ -335,14 +336,17 @@ Public NotInheritable Class ETChamferSingle
       ' Start and Stop bracket the edit so it is undone as one step; the invalidate comes before
       ' StopOperation.
       m_editor.StartOperation()
+      bOpStarted = True
       returnState = ChamferTools.ET_ChamferSingleRun(myFeatureCursor, myFeatureClass, myFeature, myMapPoint, myInvalidArea, Chamfer, False, CType(AppContext.MxApplication, AppRef))
       myInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
       m_editor.StopOperation(StringTable.GetString(102364))
+      bOpStarted = False
 
       Call TableWindowHelper.ET_RefreshTable(myLayer)
 
 
     Catch ex As Exception
+      If bOpStarted Then m_editor.AbortOperation()
       Dim dummy As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4711))
       Exit Try
     Finally
