@@ -292,6 +292,7 @@ Public NotInheritable Class ETCopyAttributes
         Dim pMxDoc As IMxDocument = Nothing
         pTargetCursor = Nothing
         pMap = Nothing
+        Dim bOpStarted As Boolean = False
         Try
             Dim bAttributesCopied As Boolean
             Dim dTol As Double
@@ -424,12 +425,14 @@ Public NotInheritable Class ETCopyAttributes
                     ' string 300.
                     If bDataChanged = True Then
                         pEditor.StartOperation()
+                        bOpStarted = True
                     End If
 
                     bAttributesCopied = AttributeUtilities.ET_PasteAttributes(pTargetLayer, pTargetCursor, pInvalidArea, pNameValues, bDataChanged, CType(AppContext.MxApplication, AppRef))
 
                     If bDataChanged = True Then
                         pEditor.StopOperation(StringTable.GetString(300))
+                        bOpStarted = False
                         TableWindowHelper.ET_RefreshTable(pTargetLayer)
                     End If
                     pInvalidArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
@@ -443,6 +446,7 @@ Public NotInheritable Class ETCopyAttributes
             End Select
 
         Catch ex As Exception
+            If bOpStarted Then EditorAccess.GetEditor().AbortOperation()
             Dim resp As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(368))
         Finally
             ArcObjectHelpers.ET_ReleaseObject(pMxDoc)
