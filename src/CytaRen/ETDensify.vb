@@ -339,6 +339,7 @@ Namespace CytaRen
             Dim pInvalDisplay As ESRI.ArcGIS.Geodatabase.IInvalidArea
             Dim pMouseCursor As IMouseCursor
             Dim pGDS As IGeoDataset
+            Dim bOpStarted As Boolean = False
             Try
 
                 Dim bBoolean As Boolean
@@ -460,6 +461,7 @@ Namespace CytaRen
                 ' StartOperation and StopOperation wrap the densify so the change is recorded as
                 ' one edit operation named by ET_Densification.
                 pEditor.StartOperation()
+                bOpStarted = True
 
 
                 pMouseCursor = New MouseCursorClass
@@ -474,6 +476,7 @@ Namespace CytaRen
                 pInvalDisplay.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
 
                 pEditor.StopOperation(ET_Densification)
+                bOpStarted = False
 
                 TableWindowHelper.ET_RefreshTable(pFeatureLayer)
 
@@ -483,6 +486,7 @@ errHandler:
 
 NoError:
             Catch ex As Exception
+                If bOpStarted Then pEditor.AbortOperation()
                 MsgBox("Error: " & Err.Number & " Description: " & Err.Description & " Source: " & Err.Source & " in Sub OnMouseDown(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer)")
 
             Finally
