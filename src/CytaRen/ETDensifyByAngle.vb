@@ -299,6 +299,7 @@ Densify", dTol1, dTol2, "", "", "", "", , , pEnv)
         Dim ivap As ESRI.ArcGIS.Geodatabase.IInvalidArea
         Dim pRubberBand As IRubberBand
 
+        Dim bOpStarted As Boolean = False
         Try
 
             pEditor = EditorAccess.GetEditor()
@@ -415,6 +416,7 @@ Densify", ptx, pty, "", "", "", "", , , rEnv)
 
             'Doit
             pEditor.StartOperation()
+            bOpStarted = True
             cursor = New MouseCursor
             cursor.SetCursor(2) ' waiting cursor
 
@@ -425,6 +427,7 @@ Densify", ptx, pty, "", "", "", "", , , rEnv)
             ivap.Invalidate(esriScreenCache.esriAllScreenCaches)
 
             pEditor.StopOperation(m_caption)
+            bOpStarted = False
 
             ' The attribute table of the edited layer is refreshed so it shows the densified
             ' features.
@@ -433,6 +436,7 @@ Densify", ptx, pty, "", "", "", "", , , rEnv)
             Exit Sub
 
         Catch ex As Exception
+            If bOpStarted Then pEditor.AbortOperation()
             errMsg = MsgBox("Nr " & Err.Number & vbNewLine & Err.Description & vbNewLine & Err.Source & vbLf & "Error within: OnMouseDown", MsgBoxStyle.OkOnly)
         Finally
             'Clean up
