@@ -724,6 +724,7 @@ Public NotInheritable Class ETDrawCircleDonut
         Dim strActionMessage As String = glPl_PolygonBoundary
         Dim strPolygonAction As String
 
+        Dim bOpStarted As Boolean = False
         Try
 
             TrueArcs = SettingsAccess.Settings.True_Arcs
@@ -868,6 +869,7 @@ Public NotInheritable Class ETDrawCircleDonut
             ' The add routine and the table refresh run inside one edit operation, so a ring is
             ' undone in one step.
             pEditor.StartOperation()
+            bOpStarted = True
             Dim changeOptions As Boolean = SettingsAccess.Settings.AddressOver
 
             If IsPolygonLayer = True Then
@@ -877,6 +879,7 @@ Public NotInheritable Class ETDrawCircleDonut
             End If
 
             pEditor.StopOperation(glETDrawCircleMessage)
+            bOpStarted = False
 
             TableWindowHelper.ET_RefreshTable(pFeatureLayer)
 
@@ -886,6 +889,7 @@ Public NotInheritable Class ETDrawCircleDonut
             pInvalidArea.Invalidate(-2)
 
         Catch
+            If bOpStarted Then pEditor.AbortOperation()
             Dim Response As MsgBoxResult = MsgBox("Error Number:" & Err.Number & ControlChars.NewLine & _
                                             Err.Description & ControlChars.NewLine & _
                                             "Module:" & Err.Source & ControlChars.NewLine & _
