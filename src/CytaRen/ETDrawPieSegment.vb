@@ -507,6 +507,7 @@ Public NotInheritable Class ETDrawPieSegment
         pMap = Nothing
         Dim sOperationName As String = StringTable.GetString(2122)
 
+        Dim bOpStarted As Boolean = False
         Try
             Dim eAction As String
             Dim enableToChangeGeometryByArc As Boolean = SettingsAccess.Settings.True_Arcs
@@ -569,6 +570,7 @@ Public NotInheritable Class ETDrawPieSegment
 
             ' Start and stop wrap the add in one edit operation, so a single undo removes it.
             pEditor.StartOperation()
+            bOpStarted = True
             Dim bAddressOver As Boolean = SettingsAccess.Settings.AddressOver
             If bMultiSegment Then
                 meBoolOver = PolygonEditor.ET_AddPolygon(pTargetLayer, CType(pPathLine, IPolygon), iPriority, pInvalidArea)
@@ -576,12 +578,14 @@ Public NotInheritable Class ETDrawPieSegment
                 meBoolOver = PolygonEditor.ET_PolygonAsPolyline(pTargetLayer, CType(pPathLine, IPolygon), pInvalidArea, lRet, bMultiSegmentByUser, sOperationName, bAddressOver)
             End If
             pEditor.StopOperation(StringTable.GetString(82860))
+            bOpStarted = False
 
             TableWindowHelper.ET_RefreshTable(pTargetLayer)
             ' Redraws only the area the add marked as changed, bypassing the screen cache.
             pInvalidArea.Display = pEditor.Display
             pInvalidArea.Invalidate(CShort(esriScreenCache.esriNoScreenCache))
         Catch ex As System.Exception
+            If bOpStarted Then pEditor.AbortOperation()
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(79746) & CurrID, MsgBoxStyle.OkOnly)
             meBoolOver = False
         Finally
