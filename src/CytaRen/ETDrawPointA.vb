@@ -282,6 +282,7 @@ Public NotInheritable Class ETDrawPointA
         Dim pMxApp As IApplication
         Dim pMxDoc As IMxDocument = Nothing
         Dim pMap As IMap = Nothing
+        Dim bOpStarted As Boolean = False
         Try
             Dim pPoint As IPoint = pCurPoint
             ETAttribute(pPoint)
@@ -316,6 +317,7 @@ Public NotInheritable Class ETDrawPointA
                     ' The insert runs inside one edit operation, so it is undone as a single step
                     ' under the name given to StopOperation.
                     pEditor.StartOperation()
+                    bOpStarted = True
 
                     ' The dictionary is filled from the grid after the operation starts and before
                     ' the add.
@@ -325,6 +327,7 @@ Public NotInheritable Class ETDrawPointA
 
                     'Make sure you call StopOperation
                     pEditor.StopOperation(StringTable.GetString(1187))
+                    bOpStarted = False
                     TableWindowHelper.ET_RefreshTable(pFeatLayer)
 
                     pInvalidArea.Display = pEditor.Display
@@ -341,6 +344,7 @@ Public NotInheritable Class ETDrawPointA
             End Select
 
         Catch ex As Exception
+            If bOpStarted Then EditorAccess.GetEditor().AbortOperation()
             Dim result As MsgBoxResult
             result = MsgBox("Error Number:" & Err.Number & vbTab & _
                          "Error Description:" & Err.Description & vbTab & _
