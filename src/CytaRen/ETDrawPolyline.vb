@@ -434,6 +434,7 @@ Public NotInheritable Class ETDrawPolyline
 
         sCamp = CogoTools.StringTable.GetString(2122)
 
+        Dim bOpStarted As Boolean = False
         Try
 
             Dim pedi As IEditor = CogoTools.EditorAccess.GetEditor()
@@ -558,8 +559,10 @@ Public NotInheritable Class ETDrawPolyline
                     ' Each add is wrapped in its own edit operation, so one double-click is one
                     ' undo step.
                     pedi.StartOperation()
+                    bOpStarted = True
                     bRes = CogoTools.PolygonEditor.ET_AddPolygon(pFLoc, CType(pGeOb, IPolygon), Prioridad, invalA)
                     pedi.StopOperation(CogoTools.StringTable.GetString(3063))
+                    bOpStarted = False
                 Else
                     If CogoTools.ArcObjectHelpers.IsInvalidPolyline(CType(pPolyline2, IPolyline)) Then
                         MsgBox(CogoTools.StringTable.GetString(83605))
@@ -571,8 +574,10 @@ Public NotInheritable Class ETDrawPolyline
                     If lidx >= 1 Then ' si val=0,=-2 ,-3, definiran comportamiento
 
                         pedi.StartOperation()
+                        bOpStarted = True
                         bRes = CogoTools.PolygonBuilder.ET_BuildPolygonFromPolyline(pFLoc, CType(pPolyline2, IPolyline), invalA)
                         pedi.StopOperation(CogoTools.StringTable.GetString(3063))
+                        bOpStarted = False
                     End If
                 End If
 
@@ -586,8 +591,10 @@ Public NotInheritable Class ETDrawPolyline
                 lidx = CogoTools.LayerUtilities.ET_GetFeatureCountByGeometry(pPolyline2, pfclass, M_moverSpatRef, CogoTools.StringTable.GetString(266))
 
                 pedi.StartOperation()
+                bOpStarted = True
                 bRes = CogoTools.PolygonEditor.ET_AddPolyline(pFLoc, CType(pPolyline2, IPolyline), invalA, lidx, bconf, sCamp, esAddressOver, CType(CogoTools.AppContext.MxApplication, AppRef))
                 pedi.StopOperation(CogoTools.StringTable.GetString(3063))
+                bOpStarted = False
 
             End If
 
@@ -598,6 +605,7 @@ Public NotInheritable Class ETDrawPolyline
 
 
         Catch
+            If bOpStarted Then CogoTools.EditorAccess.GetEditor().AbortOperation()
             Dim qq As MsgBoxResult
             qq = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number & CogoTools.StringTable.GetString(352) & Err.Description & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(3094)) 'localizable text
 
