@@ -607,6 +607,7 @@ Public NotInheritable Class ETDrawRectangle
         Dim bDidCreate As Boolean
         Dim lSREF As Integer
         Dim strErr As String = CogoTools.StringTable.GetString(2122)
+        Dim bOpStarted As Boolean = False
         Try
 
             Dim bTrueArcs As Boolean = CogoTools.SettingsAccess.Settings.True_Arcs
@@ -681,6 +682,7 @@ Public NotInheritable Class ETDrawRectangle
             ' StartOperation and StopOperation wrap the add as one edit operation, so one undo
             ' removes it.
             m_pEditor.StartOperation()
+            bOpStarted = True
             Dim AddressOver As Boolean
             AddressOver = CogoTools.SettingsAccess.Settings.AddressOver
             If m_bCreateTrueArc Then
@@ -689,6 +691,7 @@ Public NotInheritable Class ETDrawRectangle
                 bDidCreate = CogoTools.PolygonEditor.ET_PolygonAsPolyline(pFLayer, pPolygonOrig, pInvalidArea, lSREF, bIsKeepDirectionEnabled, strErr, AddressOver)
             End If
             m_pEditor.StopOperation(CogoTools.StringTable.GetString(84683))
+            bOpStarted = False
 
             Call CogoTools.TableWindowHelper.ET_RefreshTable(pFLayer)
             ' The invalid area is filled by PolygonEditor during the add and needs the editor's
@@ -701,6 +704,7 @@ Public NotInheritable Class ETDrawRectangle
             ET_AddPolygon = bDidCreate
 
         Catch
+            If bOpStarted Then m_pEditor.AbortOperation()
             MsgBox(CogoTools.StringTable.GetString(339) & Err.Number & CogoTools.StringTable.GetString(352) & Err.Description & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(84718) & RecordErr)
 
             ET_AddPolygon = False
