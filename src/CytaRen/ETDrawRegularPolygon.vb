@@ -643,6 +643,7 @@ Public NotInheritable Class ETDrawRegularPolygon
 
 
         pMsg = CogoTools.StringTable.GetString(2122)
+        Dim bOpStarted As Boolean = False
         Try
             vbArcs = CogoTools.SettingsAccess.Settings.True_Arcs
             If m_bIsPolygonLayer Then
@@ -702,6 +703,7 @@ Public NotInheritable Class ETDrawRegularPolygon
             ' Everything between StartOperation and StopOperation becomes one undo step named by
             ' the StopOperation string.
             Call m_pEditor.StartOperation()
+            bOpStarted = True
             bIsPolygon = CogoTools.SettingsAccess.Settings.AddressOver
             If m_bIsPolygonLayer Then
                 CopyPolygon = CogoTools.PolygonEditor.ET_AddPolygon(pFeatLayer, pPolygon, vbPriority, pInvalidArea)
@@ -709,6 +711,7 @@ Public NotInheritable Class ETDrawRegularPolygon
                 CopyPolygon = CogoTools.PolygonEditor.ET_PolygonAsPolyline(pFeatLayer, pPolygon, pInvalidArea, ID, vbAddress, pMsg, bIsPolygon)
             End If
             Call m_pEditor.StopOperation(CogoTools.StringTable.GetString(85560))
+            bOpStarted = False
             Call CogoTools.TableWindowHelper.ET_RefreshTable(pFeatLayer)
             ' The add calls collect their changed area into this object, and it is repainted only
             ' after the operation has ended.
@@ -716,6 +719,7 @@ Public NotInheritable Class ETDrawRegularPolygon
             pInvalidArea.Invalidate(CShort(-2))
 
         Catch
+            If bOpStarted Then m_pEditor.AbortOperation()
             Dim resultMsgBox As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number & CogoTools.StringTable.GetString(352) & Err.Description & CogoTools.StringTable.GetString(357) & Err.Source & CogoTools.StringTable.GetString(85607) & m_lSelCount)
             CopyPolygon = False
         Finally
