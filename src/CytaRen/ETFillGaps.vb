@@ -265,6 +265,7 @@ Public NotInheritable Class ETFillGaps
         Dim pSpatialReference As ESRI.ArcGIS.Geometry.ISpatialReference
         Dim pMexCrs As ESRI.ArcGIS.Framework.IMouseCursor
 
+        Dim bOpStarted As Boolean = False
         Try
 
 
@@ -328,6 +329,7 @@ Public NotInheritable Class ETFillGaps
 
             ' Every change between StartOperation and StopOperation undoes as a single step.
             pEditor.StartOperation()
+            bOpStarted = True
 
             pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pEnv, pFeatureclass, pSpatialReference, StringTable.GetString(266), StringTable.GetString(474))
 
@@ -339,10 +341,12 @@ Public NotInheritable Class ETFillGaps
             ' Redraws the touched area in every screen cache before the operation is closed.
             pRubberEnvelope.Invalidate(ESRI.ArcGIS.Display.esriScreenCache.esriAllScreenCaches)
             pEditor.StopOperation(StringTable.GetString(87379))
+            bOpStarted = False
             ' The attribute table is refreshed only after the operation is stopped.
             TableWindowHelper.ET_RefreshTable(pFeatureLayer)
 
         Catch ex As Exception
+            If bOpStarted Then pEditor.AbortOperation()
 
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(76927) & rcrder)
         Finally
