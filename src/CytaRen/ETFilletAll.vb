@@ -197,6 +197,7 @@ Public NotInheritable Class ETFilletAll
         Dim pGeoDataset As IGeoDataset, pSpatRef As ISpatialReference
         Dim pRefreshArea As IInvalidArea, pRubberBand As IRubberBand
         Dim pActiveAreaOn As Boolean, pMouseCursor As IMouseCursor
+        Dim bOpStarted As Boolean = False
         Try
             pEditor = EditorAccess.GetEditor()
             Fillet_OK = True
@@ -251,15 +252,18 @@ Public NotInheritable Class ETFilletAll
             pMouseCursor.SetCursor(2)
             ' Everything between StartOperation and StopOperation becomes one undoable edit.
             Me.pEditor.StartOperation()
+            bOpStarted = True
             bFilletDone = ChamferTools.ET_ChamferAllRun(pFCur, pFC, pFeature, pRefreshArea, dTolerance, True, CType(AppContext.MxApplication, AppRef))
             ' The invalidated areas are redrawn after the fillet run, so the screen shows the
             ' rounded corners.
             pRefreshArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
             Me.pEditor.StopOperation(StringTable.GetString(103120))
+            bOpStarted = False
             ' The attribute table is refreshed after the operation closes, so it shows the stored
             ' edits.
             TableWindowHelper.ET_RefreshTable(pLayer)
         Catch ex As Exception
+            If bOpStarted Then Me.pEditor.AbortOperation()
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4711), MsgBoxStyle.OkOnly)
 
         Finally
