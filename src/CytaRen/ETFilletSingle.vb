@@ -277,6 +277,7 @@ Public NotInheritable Class ETFilletSingle
         Dim pRubberBand As ESRI.ArcGIS.Display.IRubberBand
         Dim pMouseCursor As IMouseCursor
 
+        Dim bOpStarted As Boolean = False
         Try
 
             pEditor = EditorAccess.GetEditor()
@@ -375,6 +376,7 @@ Public NotInheritable Class ETFilletSingle
             ' Wrapping the run in an edit operation makes the fillet a single undo step, named by
             ' text 103416.
             m_editor.StartOperation()
+            bOpStarted = True
 
             isSelFinished = ChamferTools.ET_ChamferSingleRun(pFCursor, pFeatureClass, pFeature, pMouseMapLocation, pInvalidArea, IFillet, True, AppContext.MxApplication)
 
@@ -383,6 +385,7 @@ Public NotInheritable Class ETFilletSingle
             pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
 
             m_editor.StopOperation(ET_GetCommandText(103416))
+            bOpStarted = False
 
             ' The attribute table of the edited layer is refreshed so it reflects the changed
             ' feature.
@@ -390,6 +393,7 @@ Public NotInheritable Class ETFilletSingle
 
 
         Catch ex As Exception
+            If bOpStarted Then m_editor.AbortOperation()
             MsgBox("Danger: " & vbNewLine & " Error Number: " & Err.Number & vbNewLine & "Error Description: " & Err.Description & vbNewLine & _
             "Error Source:" & Err.Source & vbNewLine & "m_pMap_OnClick Dangle", _
                MsgBoxStyle.OkOnly)
