@@ -290,6 +290,7 @@ Public NotInheritable Class ETGeneralize
         Dim by_Dlg As New CogoTools.NumericPromptForm
         Dim by_GeoDsfc As IGeoDataset
 
+        Dim bOpStarted As Boolean = False
         Try
 
             l_pEditor = CogoTools.EditorAccess.GetEditor
@@ -381,6 +382,7 @@ Public NotInheritable Class ETGeneralize
 
             ' Everything between StartOperation and StopOperation becomes a single undo step.
             l_pEditor.StartOperation()
+            bOpStarted = True
             'changes cursor to Wait cursor.
             l_pMouseCursor = New ESRI.ArcGIS.Framework.MouseCursorClass
             l_pMouseCursor.SetCursor(2)
@@ -391,9 +393,11 @@ Public NotInheritable Class ETGeneralize
             ' in InvArea.
             InvArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
             l_pEditor.StopOperation(CogoTools.StringTable.GetString(27374))
+            bOpStarted = False
             CogoTools.TableWindowHelper.ET_RefreshTable(currentFeatureLayer)
 
         Catch ex1 As Exception
+            If bOpStarted Then l_pEditor.AbortOperation()
 
             Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number _
                     & CogoTools.StringTable.GetString(352) & Err.Description _
