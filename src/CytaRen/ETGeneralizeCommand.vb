@@ -176,6 +176,7 @@ Public NotInheritable Class ETGeneralizeCommand
 
         l_Cursor = Nothing
 
+        Dim bOpStarted As Boolean = False
         Try
 
             boHook = CogoTools.AppContext.MxApplication
@@ -239,6 +240,7 @@ Public NotInheritable Class ETGeneralizeCommand
             ' The operation starts only after the prompt, so cancelling never opens an edit
             ' operation.
             m_editor.StartOperation()
+            bOpStarted = True
 
             n_IsFirstPoint = CogoTools.PolylineOperations.ET_Generalize(l_Cursor, k_GenTol, fd_SRc, fd_SRn, bz_Parts, InvArea, CogoTools.AppContext.MxApplication)
             ' The whole dataset extent is added so the entire layer redraws, not just areas
@@ -249,9 +251,11 @@ Public NotInheritable Class ETGeneralizeCommand
             InvArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
 
             m_editor.StopOperation(CogoTools.StringTable.GetString(27374))
+            bOpStarted = False
             CogoTools.TableWindowHelper.ET_RefreshTable(currentFeatureLayer)
 
         Catch ex1 As System.Exception
+            If bOpStarted Then m_editor.AbortOperation()
 
             Dim response As MsgBoxResult = MsgBox(CogoTools.StringTable.GetString(339) & Err.Number _
                         & CogoTools.StringTable.GetString(352) & Err.Description _
