@@ -250,6 +250,7 @@ Public NotInheritable Class ETInsertVertex
 
         Dim pR As IRubberBand
 
+        Dim bOpStarted As Boolean = False
         Try
             pEditor = EditorAccess.GetEditor()
             m_bIsExtracted = True
@@ -320,6 +321,7 @@ Public NotInheritable Class ETInsertVertex
                         Case 1
                             bIsExtracted = False
                             g_pEditor.StartOperation()
+                            bOpStarted = True
 
                             bInserted = PolygonEditor.ET_InsertVertexRun(pFy, pFL, pFeature, pMouseLocation, searchRadius, invalidArea, pnt, bIsExtracted, CType(CogoTools.AppContext.MxApplication, AppRef))
 
@@ -329,6 +331,7 @@ Public NotInheritable Class ETInsertVertex
                         Case 2
                             bIsExtracted = False
                             g_pEditor.StartOperation()
+                            bOpStarted = True
                             bInserted = PolygonEditor.ET_InsertVertexRun(pFy, pFL, pFeature, pMouseLocation, searchRadius, invalidArea, pnt, bIsExtracted, CType(CogoTools.AppContext.MxApplication, AppRef))
                             pFeature = pFy.NextFeature()
                             bIsExtracted = True
@@ -345,6 +348,7 @@ Public NotInheritable Class ETInsertVertex
                         Case 1
                             bIsExtracted = False
                             g_pEditor.StartOperation()
+                            bOpStarted = True
                             bInserted = PolygonEditor.ET_InsertVertexRun(pFy, pFL, pFeature, pMouseLocation, searchRadius, invalidArea, pnt, bIsExtracted, CType(CogoTools.AppContext.MxApplication, AppRef))
                         Case Else
                             Exit Sub
@@ -357,8 +361,10 @@ Public NotInheritable Class ETInsertVertex
             ' Closes the operation opened in the chosen branch, so the insertion undoes as one
             ' step named "InsertVertex".
             g_pEditor.StopOperation("InsertVertex")
+            bOpStarted = False
             TableWindowHelper.ET_RefreshTable(pFL)
         Catch ex As Exception
+            If bOpStarted Then g_pEditor.AbortOperation()
             MsgBox("blo Error, perhatikan call stack!" & vbCrLf & "Error Number: " & Err.Number & vbCrLf & "Error Description: " & Err.Description & vbCrLf & "Error Source: " & Err.Source & vbCrLf & "End of Report" & vbCrLf & "Actor: InsertVertex.MouseDown", , Nothing)
         Finally
             ' Released in Finally so the COM references are dropped even after an error.
