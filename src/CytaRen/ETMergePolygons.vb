@@ -288,6 +288,7 @@ Public NotInheritable Class ETMergePolygons
         Dim lngError As Long
         Dim lngErr As Long
 
+        Dim bOpStarted As Boolean = False
         Try
             ' Tracking is cleared first, so an error below does not leave OnMouseMove moving a
             ' feedback that has already stopped.
@@ -344,16 +345,19 @@ Public NotInheritable Class ETMergePolygons
             ' The merge runs between StartOperation and StopOperation, so it becomes one undo step
             ' named by the StopOperation text.
             pEditor.StartOperation()
+            bOpStarted = True
 
             lngError = 6
             bGreska = PolygonBuilder.dq(m_pFLayer, m_pPt, m_pPt2, pInvalidArea, CType(AppContext.MxApplication, AppRef))
 
             lngError = 7
             pEditor.StopOperation(StringTable.GetString(89388))
+            bOpStarted = False
             TableWindowHelper.ET_RefreshTable(m_pFLayer)
             ' Invalidating all screen caches redraws the merged polygons on every cache layer.
             pInvalidArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
         Catch
+            If bOpStarted Then pEditor.AbortOperation()
             Dim result As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(86944) & lngError, MsgBoxStyle.OkOnly)
         Finally
             ' COM references to the document, map and cursor are released explicitly. The other
