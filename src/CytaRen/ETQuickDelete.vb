@@ -247,6 +247,7 @@ Public NotInheritable Class ETQuickDelete
         Dim del As Boolean
 
         Dim lKoorTransZeile As Integer
+        Dim bOpStarted As Boolean = False
         Try
             pEditor = EditorAccess.GetEditor()
 
@@ -317,6 +318,7 @@ Public NotInheritable Class ETQuickDelete
             ' All deletions up to StopOperation form a single undoable edit named "Quick Delete
             ' Layer...".
             pEditor.StartOperation()
+            bOpStarted = True
 
 
 
@@ -339,11 +341,13 @@ Public NotInheritable Class ETQuickDelete
             ' layer.
             pInvalidArea.Invalidate(CType(esriScreenCache.esriAllScreenCaches, Short))
             pEditor.StopOperation("Quick Delete Layer...")
+            bOpStarted = False
 
             ' Refreshes an open attribute table so the removed rows no longer show.
             TableWindowHelper.ET_RefreshTable(pFeatureLayer)
 
         Catch ex As Exception
+            If bOpStarted Then pEditor.AbortOperation()
             Dim errN As String = CStr(Err.Number)
             Dim errDesc As String = Err.Description
             Dim errSource As String = Err.Source
