@@ -502,6 +502,7 @@ Namespace CytaRen
             Dim geodata As IGeoDataset
             Dim mouseCursor As IMouseCursor
 
+            Dim bOpStarted As Boolean = False
             Try
 
                 pEditor = EditorAccess.GetEditor()
@@ -629,6 +630,7 @@ Namespace CytaRen
                 ' StartOperation and StopOperation wrap the copy so the user can undo it as a
                 ' single step under this operation name.
                 pEditor.StartOperation()
+                bOpStarted = True
                 mouseCursor = New ESRI.ArcGIS.Framework.MouseCursor
                 mouseCursor.SetCursor(2)
 
@@ -649,10 +651,12 @@ Namespace CytaRen
                 'Clean up
                 invalidArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
                 pEditor.StopOperation(StringTable.GetString(95626))
+                bOpStarted = False
 
                 ' Refresh the attribute table so the copied rows show without reopening it.
                 TableWindowHelper.ET_RefreshTable(currentLayer)
             Catch ex As Exception
+                If bOpStarted Then pEditor.AbortOperation()
                 MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description _
                     & StringTable.GetString(357) & Err.Source & StringTable.GetString(1214), MsgBoxStyle.OkOnly, Nothing)
             Finally
