@@ -275,6 +275,7 @@ Public NotInheritable Class ETSplitAllVertices
         pMap = Nothing
         pFClass = Nothing
 
+        Dim bOpStarted As Boolean = False
         Try
             etCurEditor = EditorAccess.GetEditor
             m_PutPoints = True
@@ -340,6 +341,7 @@ Public NotInheritable Class ETSplitAllVertices
             ' The split and its attribute updates sit inside one operation, so one undo reverts
             ' them.
             etEditor.StartOperation()
+            bOpStarted = True
 
             soSplitCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFClass, pSpatialRef, StringTable.GetString(266), StringTable.GetString(287))
 
@@ -355,12 +357,14 @@ Public NotInheritable Class ETSplitAllVertices
             pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
 
             etEditor.StopOperation(StringTable.GetString(99221))
+            bOpStarted = False
 
             TableWindowHelper.ET_RefreshTable(pFeatLayer)
 
             Exit Sub
 
         Catch
+            If bOpStarted Then etEditor.AbortOperation()
             MsgBox(StringTable.GetString(339) & Err.Number & _
              StringTable.GetString(352) & Err.Description & _
              StringTable.GetString(357) & Err.Source & _
