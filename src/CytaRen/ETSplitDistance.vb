@@ -303,6 +303,7 @@ Public NotInheritable Class ETSplitDistance
 
         Dim pEditor As IEditor
 
+        Dim bOpStarted As Boolean = False
         Try
             pEditor = EditorAccess.GetEditor()
             blnDigitizingStarted = True
@@ -418,6 +419,7 @@ Public NotInheritable Class ETSplitDistance
             ' StartOperation and StopOperation wrap the split so it becomes a single undoable
             ' edit.
             m_pEditor.StartOperation()
+            bOpStarted = True
             pMC = New MouseCursor
             pMC.SetCursor(2)
             blnSplitOK = PolylineSplitter.ET_SplitInPoint2(pFeatureLayer, pFeatureCursor, _
@@ -426,12 +428,14 @@ Public NotInheritable Class ETSplitDistance
 
             pInvalidArea.Invalidate(-2)
             m_pEditor.StopOperation(StringTable.GetString(99813))
+            bOpStarted = False
             ' The attribute table is refreshed so it shows the features produced by the split.
             TableWindowHelper.ET_RefreshTable(pFeatureLayer)
 
             Exit Sub 'finish everything off here
 
         Catch ex As Exception
+            If bOpStarted Then m_pEditor.AbortOperation()
 
             Dim myMessage As String
             myMessage = StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & _
