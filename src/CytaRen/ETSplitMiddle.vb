@@ -276,6 +276,7 @@ Public NotInheritable Class ETSplitMiddle
         Dim pInvalidArea As IInvalidArea
         Dim pRubberBand As IRubberBand
 
+        Dim bOpStarted As Boolean = False
         Try
 
             'Get the editor
@@ -334,6 +335,7 @@ Public NotInheritable Class ETSplitMiddle
             Dim booOverWrite As Boolean = SettingsAccess.Settings.AddressOver
             ' Everything from here to StopOperation becomes one undo step.
             m_editor.StartOperation()
+            bOpStarted = True
             'get features
             pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFeatureClass, pSpatialReference, StringTable.GetString(266), StringTable.GetString(287))
             pMxDoc = New MouseCursor
@@ -347,10 +349,12 @@ Public NotInheritable Class ETSplitMiddle
             pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
             ' The string passed here names the undo entry that the user sees.
             m_editor.StopOperation(StringTable.GetString(100410))
+            bOpStarted = False
             ' The attribute table is refreshed only after the operation is committed, so it shows
             ' the split features.
             TableWindowHelper.ET_RefreshTable(pFeatureLayer)
         Catch
+            If bOpStarted Then m_editor.AbortOperation()
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4711))
         Finally
             ' close izz cursor
