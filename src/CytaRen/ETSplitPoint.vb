@@ -251,6 +251,7 @@ Public NotInheritable Class ETSplitPoint
         Dim pCursor As ESRI.ArcGIS.Framework.IMouseCursor
         Dim b_AddressingOn As Boolean
 
+        Dim bOpStarted As Boolean = False
         Try
             pEditor = EditorAccess.GetEditor()
             m_MouseDown = True
@@ -306,6 +307,7 @@ Public NotInheritable Class ETSplitPoint
             ' StartOperation and StopOperation bracket the split so it is recorded as one undoable
             ' edit named by cSplitPt.
             mEditor.StartOperation()
+            bOpStarted = True
 
             pFeatCurs = LayerUtilities.ET_SearchByGeometry(pActiveEnv, pFeatCls, pSpatRef, cFNFID, StringTable.GetString(287))
 
@@ -318,11 +320,13 @@ Public NotInheritable Class ETSplitPoint
             ' closes.
             pInvalidArea.Invalidate(esriScreenCache.esriNoScreenCache)
             mEditor.StopOperation(cSplitPt)
+            bOpStarted = False
 
             'refresh data table
             TableWindowHelper.ET_RefreshTable(pLayer)
 
         Catch ex As Exception
+            If bOpStarted Then mEditor.AbortOperation()
             Dim i As Integer
             i = MsgBox("Error:" & Err.Number & vbCrLf & "Description:" & Err.Description & vbCrLf & "Source: " & Err.Source & vbCrLf & "System Level Error...No More Updates Possible")
         Finally
