@@ -270,6 +270,7 @@ Public NotInheritable Class ETSplitPolygonByArea
         Dim p_MapPolyLine As IPolyline
 
 
+        Dim bOpStarted As Boolean = False
         Try
 
 
@@ -401,9 +402,11 @@ Public NotInheritable Class ETSplitPolygonByArea
                     ' The split is wrapped in one edit operation so it appears as a single undo
                     ' step.
                     p_Editor.StartOperation()
+                    bOpStarted = True
                     pStatusRes = ChamferTools.ET_SplitPolygon2(pLayer, IFeat.OID, p_MapPolyLine, pInvalidArea, AppContext.HookApplication)
                     pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
                     p_Editor.StopOperation("Split Polygon Successful")
+                    bOpStarted = False
                     TableWindowHelper.ET_RefreshTable(pLayer)
                 End If
             Else
@@ -418,6 +421,7 @@ Public NotInheritable Class ETSplitPolygonByArea
 
             ' ------------------------------------------------------------------------------------- '
         Catch ex As Exception
+            If bOpStarted Then p_Editor.AbortOperation()
             Dim rta As MsgBoxResult = MsgBox("Error " & CStr(Err.Number) & ": " & Err.Description & " (" & Err.Source & ")" & " Main " & CStr(ValNumErr), MsgBoxStyle.OkOnly)
             Exit Sub
         Finally
