@@ -282,6 +282,7 @@ Public NotInheritable Class ETSplitVertex
         Dim vSplitReturn As Boolean
         Dim pInvalidAreaFeedback As ESRI.ArcGIS.Geodatabase.IInvalidArea
 
+        Dim bOpStarted As Boolean = False
         Try
             'Set a reference to the current editor
             pFEditor = EditorAccess.GetEditor()
@@ -357,6 +358,7 @@ Public NotInheritable Class ETSplitVertex
             ' Edits made between StartOperation and StopOperation form a single undoable
             ' operation, named by the string passed to StopOperation.
             pEditor.StartOperation()
+            bOpStarted = True
             pFeatCursor = LayerUtilities.ET_SearchByGeometry(pEnv, pFeatureClass, pTargetSpatRef, et_Config.SplitError3, vbNullString)
 
             pCursor = New MouseCursor
@@ -370,12 +372,14 @@ Public NotInheritable Class ETSplitVertex
             pInvalidAreaFeedback.Invalidate(-2)
 
             pEditor.StopOperation(et_Resources.ET_SPLITVERTICES_STOP)
+            bOpStarted = False
 
             ' The split changes feature rows, so an open attribute table for the layer is
             ' refreshed.
             TableWindowHelper.ET_RefreshTable(pFeatureLayer)
 
         Catch
+            If bOpStarted Then pEditor.AbortOperation()
             MsgBox("Error number: " & Err.Number & ". Error description: " & Err.Description & _
                        ". Error source: " & Err.Source & ". Error in part [public_sub_oncancel].", vbOKOnly)
         Finally
