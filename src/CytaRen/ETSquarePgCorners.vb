@@ -221,6 +221,7 @@ Public NotInheritable Class ETSquarePgCorners
         Dim intmp As ESRI.ArcGIS.Geometry.ISpatialReference
         Dim geoDataset As IGeoDataset
         Dim pRubberBand As ESRI.ArcGIS.Display.IRubberBand
+        Dim bOpStarted As Boolean = False
         Try
             m_Editor_V = EditorAccess.GetEditor()
             bolInvalidate = True
@@ -271,6 +272,7 @@ Public NotInheritable Class ETSquarePgCorners
                     ' Squaring all selected features falls inside one operation and undoes as one
                     ' step.
                     m_Editor.StartOperation()
+                    bOpStarted = True
                     pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFeatureClassTmp, intmp, StringTable.GetString(266), StringTable.GetString(287))
                     mouseCursor = New ESRI.ArcGIS.Framework.MouseCursor
                     mouseCursor.SetCursor(2)
@@ -280,12 +282,14 @@ Public NotInheritable Class ETSquarePgCorners
                     ' added.
                     pInvalidArea.Invalidate(-2)
                     m_Editor.StopOperation(StringTable.GetString(105833))
+                    bOpStarted = False
                     TableWindowHelper.ET_RefreshTable(pLayer)
                 Case Else
                     Beep()
             End Select
 
         Catch ex As Exception
+            If bOpStarted Then m_Editor.AbortOperation()
             MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4711))
             Exit Sub
         Finally
