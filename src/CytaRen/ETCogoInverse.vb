@@ -323,7 +323,7 @@ Public NotInheritable Class ETCogoInverse
             ' The COM references are released whether the click succeeded, exited early or failed.
             ArcObjectHelpers.ET_ReleaseObject(m_MxDoc)
             ArcObjectHelpers.ET_ReleaseObject(m_Map)
-            ArcObjectHelpers.ET_ReleaseObject(m_EditLayers)
+            m_EditLayers = Nothing
             ArcObjectHelpers.ET_ReleaseObject(m_FeatureCursor)
 
             m_FeatureLayer = Nothing
