@@ -380,6 +380,7 @@ Public NotInheritable Class ETDrawCircleDonut
                         oConstructArc.ConstructCircle(DonutCenterPoint, DefinedRadius, False)
                         Dim pArc As ICircularArc = oConstructArc
                         Dim bDrawn As Boolean = DrawDonuts(pArc)
+                        DefineDonutSize = False
                     End If
 
                 Case Keys.D
