@@ -541,7 +541,7 @@ Public NotInheritable Class ETCopyAttributes
                         ' access the value of the source feature. If more than one feature is found,
                         ' only the first one counts
                         strT2 = pSourceFeature.Value(iRValue).ToString
-                        If strT2 IsNot System.DBNull.Value Then
+                        If Not IsDBNull(pSourceFeature.Value(iRValue)) Then
                             AppContext.ModuleHost._pFlexGridAtt.Rows(rowIndex).Cells(3).Value = Trim(strT2)
                         Else
                             AppContext.ModuleHost._pFlexGridAtt.Rows(rowIndex).Cells(3).Value = StringTable.GetString(487)
@@ -552,6 +552,7 @@ Public NotInheritable Class ETCopyAttributes
 
                 Next
             End If
+            ArcObjectHelpers.ET_ReleaseObject(pCursor2)
             ' Ends any cell edit in progress, so the grid shows the values just written to column
             ' 3.
             Dim bReturn As Boolean = AppContext.ModuleHost._pFlexGridAtt.RefreshEdit
