@@ -471,6 +471,7 @@ Public NotInheritable Class ETDrawPointA
 
                 pFeature = pCusor.NextFeature
             Loop
+            ArcObjectHelpers.ET_ReleaseObject(pCusor)
 
             ' RefreshEdit makes a cell that is open for editing show the value just written.
             Dim pRefreshEditResult As Boolean = AppContext.ToolHost.AttributeGrid.RefreshEdit
