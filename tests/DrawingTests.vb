@@ -135,6 +135,22 @@ Public Class DrawingTests
     End Sub
 
     <Fact>
+    Public Sub DonutClickedAfterATypedCentreWasDrawnIsPlacedAtTheClick()
+        Dim tool = host.Ready(New CytaRen.ETDrawCircleDonut(), host.PolygonLayer)
+        Host.AnswerNumber("3")
+        tool.OnKeyUp(Asc("W"), 0)
+        tool.OnMouseMove(0, 0, Host.Px(50), Host.Py(50))
+        Host.AnswerTwo("20", "30")
+        tool.OnKeyUp(Asc("C"), 0)
+        Host.AnswerNumber("10")
+        tool.OnKeyUp(Asc("R"), 0)
+        host.Click(tool, 70, 60)
+        Assert.Equal(2, host.Polygons.FeatureCount(Nothing))
+        Dim ring As IEnvelope = host.Polygons.GetFeature(2).Shape.Envelope
+        Assert.Equal({60.0, 50.0, 80.0, 70.0}, {ring.XMin, ring.YMin, ring.XMax, ring.YMax})
+    End Sub
+
+    <Fact>
     Public Sub PieSegmentOfTheSetRadiusAngleAndDirectionIsPlacedAtTheClick()
         Host.Restoring({"PieRadius", "PieAngle", "PieDir"},
                        Sub()
