@@ -271,6 +271,18 @@ Public Class DrawingTests
     End Sub
 
     <Fact>
+    Public Sub PolylineWithAttributesIsOffWhileNoEditSessionRuns()
+        Dim tool As New CytaRen.ETDrawPolylineA()
+        host.HandOver(tool)
+        host.StartEditing(host.LineLayer)
+        Assert.True(tool.Enabled)
+        host.Editor.StopEditing(True)
+        Assert.False(tool.Enabled)
+        host.StartEditing(host.LineLayer)
+        Assert.True(tool.Enabled)
+    End Sub
+
+    <Fact>
     Public Sub PointWithAttributesIsAddedAtTheClick()
         Try
             Dim tool = host.Ready(New CytaRen.ETDrawPointA(), host.PointLayer)
