@@ -232,6 +232,18 @@ Public Class CleaningTests
     End Sub
 
     <Fact>
+    Public Sub IntersectSelectedSplitsTwoLinesThatCrossElevenTimes()
+        host.Lines.AddFeature(Host.Shape(Of Polyline)(0, 50, 120, 50))
+        host.Lines.AddFeature(Host.Shape(Of Polyline)(5, 40, 15, 60, 25, 40, 35, 60, 45, 40, 55, 60, 65, 40, 75, 60, 85, 40, 95, 60, 105, 40, 115, 60))
+        host.StartEditing(host.LineLayer)
+        CType(host.LineLayer, IFeatureSelection).SelectionSet.Add(1)
+        CType(host.LineLayer, IFeatureSelection).SelectionSet.Add(2)
+        Assert.Equal(0, host.Click(New CytaRen.ETIntersectSelectedCommand()))
+        Assert.Equal(24, host.Lines.FeatureCount(Nothing))
+        Assert.Equal(120.0 + 11 * Math.Sqrt(500), host.Lengths(host.Lines).Sum(), 4)
+    End Sub
+
+    <Fact>
     Public Sub CleanPolylinesCommandNodesTheWholeLayerAtItsCrossings()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 90, 50), "NAME", "h")
         host.Lines.AddFeature(Host.Shape(Of Polyline)(30, 40, 30, 70), "NAME", "v")
@@ -252,6 +264,16 @@ Public Class CleaningTests
             union = CType(union, ITopologicalOperator).Union(f.Shape)
         Next
         Assert.Equal(800.0, CType(union, IArea).Area, 6)
+    End Sub
+
+    <Fact>
+    Public Sub CleanPolygonsCommandLeavesAnIslandInsideAPolygonToTheIslandAlone()
+        host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 50, 50, 50, 50, 10, 10, 10), "NAME", "lot")
+        host.Polygons.AddFeature(Host.Shape(Of Polygon)(20, 20, 20, 30, 30, 30, 30, 20, 20, 20), "NAME", "island")
+        host.StartEditing(host.PolygonLayer)
+        Assert.Equal(0, host.Click(New CytaRen.ETCleanPolygonsCommand()))
+        Assert.Equal({100.0, 1500.0}, Areas(host.Polygons))
+        Assert.Equal({"island", "lot"}, host.Names(host.Polygons))
     End Sub
 
     <Fact>
@@ -387,6 +409,20 @@ Public Class CleaningTests
                                                                     End Sub)
                            Assert.Equal({"10 10", "50 10", "50 50"}, Overlay(New CytaRen.ETDrawVertices(), host.PolygonLayer))
                            Assert.Equal("Lines", SettingsAccess.Settings.VerticesLayer)
+                       End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DrawVerticesKeepsTheMarkerSizeWhenZoomedOutFromTheReferenceScale()
+        Host.Restoring({"VerticesLayer", "VertexSize"},
+                       Sub()
+                           SettingsAccess.Settings.VerticesLayer = "Lines"
+                           SettingsAccess.Settings.VertexSize = 2
+                           host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 50, 10))
+                           host.Map.ReferenceScale = 5000
+                           host.Map.MapScale = 10000
+                           Assert.Equal({"10 10", "50 10"}, Overlay(New CytaRen.ETDrawVertices(), host.LineLayer))
+                           Assert.Equal(2.0, CType(host.Map.Display.Drawn(0).Symbol, IMarkerSymbol).Size, 6)
                        End Sub)
     End Sub
 

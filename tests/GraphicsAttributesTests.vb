@@ -85,6 +85,20 @@ Public Class GraphicsAttributesTests
     End Sub
 
     <Fact>
+    Public Sub BufferFindsTheLayerTypedWithBlanksAroundItsNameAsEnabledDoes()
+        host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 20, 10))
+        AppContext.AppSession.cmb_to.Text = "Lines "
+        AppContext.AppSession.cmb_without.Text = ""
+        Dim tool As New CytaRen.ETBufferGraphics()
+        host.HandOver(tool)
+        Assert.True(tool.Enabled)
+        Host.AnswerNumber("2")
+        tool.OnClick()
+        Drag(tool, 1, 5, 15, 25, 5)
+        Assert.Equal(1, Graphics().Count)
+    End Sub
+
+    <Fact>
     Public Sub CentroidDrawsAPointAtEachPolygonsCentroid()
         host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 20, 30, 20, 30, 10, 10, 10))
         AppContext.AppSession.txtGeoTable.Text = "Polygons"
@@ -96,6 +110,18 @@ Public Class GraphicsAttributesTests
         Dim p As IPoint = CType(Graphics()(0).Geometry, IPoint)
         Assert.Equal(20, p.X, 6)
         Assert.Equal(15, p.Y, 6)
+    End Sub
+
+    <Fact>
+    Public Sub CentroidFindsTheLayerTypedWithBlanksAroundItsNameAsEnabledDoes()
+        host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 20, 30, 20, 30, 10, 10, 10))
+        AppContext.AppSession.txtGeoTable.Text = " Polygons "
+        AppContext.AppSession.txtField.Text = ""
+        Dim tool As New CytaRen.ETCentroidGraphics()
+        host.HandOver(tool)
+        Assert.True(tool.Enabled)
+        Drag(tool, 1, 5, 25, 35, 5)
+        Assert.Equal(1, Graphics().Count)
     End Sub
 
     <Fact>
@@ -178,6 +204,21 @@ Public Class GraphicsAttributesTests
     End Sub
 
     <Fact>
+    Public Sub PointAtDistanceIsLabelledWithTheLinesValueOfTheLabelField()
+        host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 30, 10), "NAME", "road")
+        AppContext.AppSession.textLayer.Text = "Lines"
+        AppContext.AppSession.textDistance.Text = "NAME"
+        Dim tool As New CytaRen.ETGraphicPointAtDistance()
+        host.HandOver(tool)
+        Host.Answer(Of InputDialog)(Sub(f)
+                                        f.InputTextBox.Text = "5"
+                                        f.OkButton.PerformClick()
+                                    End Sub)
+        tool.OnMouseDown(1, 0, Host.Px(20), Host.Py(10))
+        Assert.Equal({"road"}, Graphics().Select(Function(g) ElementName(g)).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub PointAtADistanceBeyondTheLinesEndIsRefused()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 30, 10))
         AppContext.AppSession.textLayer.Text = "Lines"
@@ -231,6 +272,23 @@ Public Class GraphicsAttributesTests
     End Sub
 
     <Fact>
+    Public Sub RandomPointsOnTheLineKeepTheCountWhenTheAnswerRoundsToNone()
+        host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 30, 10))
+        AppContext.AppSession.txtLayerName.Text = "Lines"
+        AppContext.AppSession.txtDiscriminator.Text = ""
+        Dim tool As New CytaRen.ETRandomPntOnPlGraphics()
+        host.HandOver(tool)
+        Host.AnswerNumber("3")
+        tool.OnClick()
+        Host.AnswerNumber("0.4")
+        Dim shown = MessageBoxes.Watch()
+        tool.OnClick()
+        Assert.Equal(1, shown())
+        Drag(tool, 1, 5, 35, 35, 5)
+        Assert.Equal(3, Graphics().Count)
+    End Sub
+
+    <Fact>
     Public Sub EachVertexBecomesAPointGraphic()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 20, 10, 20, 20), "NAME", "v")
         AppContext.AppSession.Txt_LayerName.Text = "Lines"
@@ -241,6 +299,18 @@ Public Class GraphicsAttributesTests
         Assert.Equal(3, Graphics().Count)
         Assert.All(Graphics(), Sub(g) Assert.Equal("v", ElementName(g)))
         Assert.Equal({10.0, 20.0, 20.0}, Graphics().Select(Function(g) CType(g.Geometry, IPoint).X).OrderBy(Function(x) x).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub VerticesToGraphicsFindsTheLayerNamedWithSpacesRoundAsItsEnabledStateDoes()
+        host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 10, 20, 10), "NAME", "v")
+        AppContext.AppSession.Txt_LayerName.Text = " Lines "
+        AppContext.AppSession.Cmb_VertexFieldID.Text = "NAME"
+        Dim tool As New CytaRen.ETVerticesToGraphics()
+        host.HandOver(tool)
+        Assert.True(tool.Enabled)
+        Drag(tool, 1, 5, 25, 25, 5)
+        Assert.Equal(2, Graphics().Count)
     End Sub
 
     <Fact>

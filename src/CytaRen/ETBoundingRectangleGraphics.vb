@@ -226,7 +226,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
 
       Dim tr_area As IArea
       ' The layer and field are read on each press, so selector changes apply to the next drag.
-      Dim lyr_name As String = AppContext.AppSession.LayerSelector.Text
+      Dim lyr_name As String = Trim(AppContext.AppSession.LayerSelector.Text)
       sf_fld = AppContext.AppSession.FieldSelector.Text
       pFLayer = LayerUtilities.GetFeatureLayerByName(lyr_name)
       If pFLayer Is Nothing Then
@@ -244,7 +244,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
       pSpRef = pGeoDataset.SpatialReference
 
       ' The user drags out a rectangle here. A Nothing result ends the tool without searching.
-      env_mod = pRubberEnv.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing)
+      env_mod = pRubberEnv.TrackNew(pActiveView.ScreenDisplay, Nothing)
 
       If env_mod Is Nothing Then
         Exit Sub

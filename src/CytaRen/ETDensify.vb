@@ -339,6 +339,7 @@ Namespace CytaRen
             Dim pInvalDisplay As ESRI.ArcGIS.Geodatabase.IInvalidArea
             Dim pMouseCursor As IMouseCursor
             Dim pGDS As IGeoDataset
+            Dim bOpStarted As Boolean = False
             Try
 
                 Dim bBoolean As Boolean
@@ -370,7 +371,7 @@ Namespace CytaRen
                 pRubberEnv = New RubberEnvelopeClass
                 ' TrackNew returns once the user finishes the rectangle, and MouseDown is cleared
                 ' right after. A Nothing envelope ends the handler with no edit.
-                pEnv = pRubberEnv.TrackNew(pMxDoc.ActiveView.ScreenDisplay, Nothing)
+                pEnv = pRubberEnv.TrackNew(pActiveView.ScreenDisplay, Nothing)
                 MouseDown = False
                 If pEnv Is Nothing Then GoTo errHandler
 
@@ -460,6 +461,7 @@ Namespace CytaRen
                 ' StartOperation and StopOperation wrap the densify so the change is recorded as
                 ' one edit operation named by ET_Densification.
                 pEditor.StartOperation()
+                bOpStarted = True
 
 
                 pMouseCursor = New MouseCursorClass
@@ -474,6 +476,7 @@ Namespace CytaRen
                 pInvalDisplay.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
 
                 pEditor.StopOperation(ET_Densification)
+                bOpStarted = False
 
                 TableWindowHelper.ET_RefreshTable(pFeatureLayer)
 
@@ -483,6 +486,7 @@ errHandler:
 
 NoError:
             Catch ex As Exception
+                If bOpStarted Then pEditor.AbortOperation()
                 MsgBox("Error: " & Err.Number & " Description: " & Err.Description & " Source: " & Err.Source & " in Sub OnMouseDown(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer)")
 
             Finally

@@ -47,13 +47,13 @@ Public NotInheritable Class ETDrawGaps
 #Region "ArcGIS Component Category Registrar generated code"
 	Private Shared Sub ET_ArcGISCategoryRegistration(ByVal registerType As Type)
 		' The doubled braces give literal braces, for example
-		' "CLSID{3c16f6a2-53d2-4df1-9104-b02f7dff668f}".
-		Dim key As String = String.Format("CLSID{{{0}}}",registerType.GUID)
+		' "HKEY_CLASSES_ROOT\CLSID\{3c16f6a2-53d2-4df1-9104-b02f7dff668f}".
+		Dim key As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}",registerType.GUID)
 		MxCommands.Register(key)
 
 	End Sub
 	Private Shared Sub ET_ArcGISCategoryUnregistration(ByVal registerType As Type)
-		Dim key As String = String.Format("CLSID{{{0}}}",registerType.GUID)
+		Dim key As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}",registerType.GUID)
 		MxCommands.Unregister(key)
 
 	End Sub
@@ -301,9 +301,8 @@ Public NotInheritable Class ETDrawGaps
                 devicerect = m_pDispTrans.DeviceFrame
                 devicedistance = (devicerect.right - devicerect.left)
                 vardistance = m_pDispTrans.VisibleBounds.Width
-                ' For example, visible bounds 500 map units wide over a 1000-pixel frame give 0.5
-                ' map units per pixel, so a configured width of 0.2 becomes 0.55.
-                mapunitsperpixel = vardistance / devicedistance
+                ' The width in points that draws as one pixel at the reference scale.
+                mapunitsperpixel = (72.0 / m_pDispTrans.Resolution) * mxdoc.FocusMap.MapScale / mxdoc.FocusMap.ReferenceScale
                 'if it is a black outline, don't draw the selected geometry widths that large, because it covers up square corners, etc.
                 If theoutlinewidth < mapunitsperpixel Then
                     ' This only runs when the map has a reference scale; outlines narrower than

@@ -235,7 +235,7 @@ Public NotInheritable Class ETEACircleGraphics
             pMap = doc.FocusMap
             pActiveView = CType(pMap, IActiveView)
             ' Layer and ID field names are read once, when the button is pressed.
-            Dim layerName As String = AppContext.AppSession.cboLayerSource.Text
+            Dim layerName As String = Trim(AppContext.AppSession.cboLayerSource.Text)
             Dim idFieldName As String = AppContext.AppSession.cboIDSource.Text
 
             '*** Get the Layer
@@ -247,7 +247,7 @@ Public NotInheritable Class ETEACircleGraphics
             pGeomSpaceRef = pGeoData.SpatialReference
 
             '  Create new envelope for EnvelopeGraphics
-            pEnvelope = CType(rubberball.TrackNew(doc.ActiveView.ScreenDisplay, Nothing), IEnvelope)
+            pEnvelope = CType(rubberball.TrackNew(pActiveView.ScreenDisplay, Nothing), IEnvelope)
 
             'if the drag event didn't occur then exit
             If pEnvelope Is Nothing Then Exit Sub

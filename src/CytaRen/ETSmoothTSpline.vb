@@ -56,13 +56,13 @@ Public NotInheritable Class ETSmoothTSpline
     End Sub
 
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
-        ' The category key is the class GUID in its default hyphenated form, without braces.
-        Dim sCat As String = String.Format("{0}", registerType.GUID)
+        ' The category key is the class's CLSID registry key, with the GUID in braces.
+        Dim sCat As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         MxCommands.Register(sCat)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim sCat As String = String.Format("{0}", registerType.GUID)
+        Dim sCat As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         MxCommands.Unregister(sCat)
     End Sub
 #End Region
@@ -263,6 +263,7 @@ Public NotInheritable Class ETSmoothTSpline
         Dim pFeatCursor As IFeatureCursor
         Dim pInvalidArea As IInvalidArea
         Dim pRubEnv As IRubberBand
+        Dim bOperationOpen As Boolean = False
         pMxd = Nothing
         pMap = Nothing
         pFeatCursor = Nothing
@@ -285,7 +286,7 @@ Public NotInheritable Class ETSmoothTSpline
             pRubEnv = New RubberEnvelope
             ' TrackNew blocks until the drag ends. It returns Nothing on cancel, so the tool exits
             ' before any edit begins.
-            pEnv = pRubEnv.TrackNew(pMxd.ActiveView.ScreenDisplay, Nothing)
+            pEnv = pRubEnv.TrackNew(pAv.ScreenDisplay, Nothing)
             eg_blnWorking = False
             If pEnv Is Nothing Then Exit Sub
             'Define what feature layer will be isntersected
@@ -352,6 +353,7 @@ Public NotInheritable Class ETSmoothTSpline
 
             'Start the process
             pEd.StartOperation()
+            bOperationOpen = True
             'Change the mouse cursor whilte processing is active
             pMouseCursor = New MouseCursor
             pMouseCursor.SetCursor(2)
@@ -371,12 +373,14 @@ Public NotInheritable Class ETSmoothTSpline
             ' All smoothing edits since StartOperation form a single undo step labelled with
             ' ENG_GeneratorTSDesc.
             pEd.StopOperation(ENG_GeneratorTSDesc)
+            bOperationOpen = False
 
 
             ' Refreshes the attribute table so it matches the edited geometry.
             TableWindowHelper.ET_RefreshTable(pFl)
 
         Catch ex As Exception
+            If bOperationOpen Then pEd.AbortOperation()
             Dim strMsg As String
             strMsg = ENG_ErrorText & Err.Number
             strMsg = strMsg & ENG_ErrorDesc & Err.Description
