@@ -123,7 +123,7 @@ Public Class clsTopology
 
             If File.Exists(binFileName) Then
                 Dim inFInfo As FileInfo
-                inFInfo = CogoTools.MyHost.Computer.FileSystem.GetFileInfo(binFileName)
+                inFInfo = My.Computer.FileSystem.GetFileInfo(binFileName)
                 Dim fileLen As Long = inFInfo.Length
                 inStream = New FileStream(binFileName, FileMode.Open, FileAccess.Read)
 
