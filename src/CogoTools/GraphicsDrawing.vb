@@ -429,9 +429,9 @@ Namespace CogoTools
                 End If
                 Select Case pShape.GeometryType
                     Case esriGeometryType.esriGeometryPolyline
-                        pSymbol = CType(ku(0, 128, 0, 4), ISymbol)
+                        pSymbol = ku(0, 128, 0, 4)
                     Case esriGeometryType.esriGeometryPoint, esriGeometryType.esriGeometryMultipoint
-                        pSymbol = CType(kv(0, 128, 0, 12), ISymbol)
+                        pSymbol = kv(0, 128, 0, 12)
                     Case Else
                         Return
                 End Select

@@ -269,7 +269,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
       pMouseCursorReset = New MouseCursor
       pMouseCursorReset.SetCursor(2)
 
-      go_next = GraphicsGenerators.ET_BoundingRectangleGraphics(CType(feat_cur, IFeatureCursor), sf_fld, fld_idx, CType(AppContext.MxApplication, AppRef))
+      go_next = GraphicsGenerators.ET_BoundingRectangleGraphics(feat_cur, sf_fld, fld_idx, CType(AppContext.MxApplication, AppRef))
 
     Catch ex As Exception
       qm_res = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(1214))

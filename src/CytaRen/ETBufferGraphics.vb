@@ -289,7 +289,7 @@ Public NotInheritable Class ETBufferGraphics
 
                 pMxDoc = CType(AppHk.Document, IMxDocument)
 
-                pMap = CType(pMxDoc.FocusMap, IMap)
+                pMap = pMxDoc.FocusMap
                 pActiveView = CType(pMap, IActiveView)
 
 

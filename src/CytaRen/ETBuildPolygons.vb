@@ -173,7 +173,7 @@ Public NotInheritable Class ETBuildPolygons
 
             Dim pSpatRef As ISpatialReference
             Dim pTemp_SpatialRef As ISpatialReference
-            pMap = CType(pMxDoc.FocusMap, IMap)
+            pMap = pMxDoc.FocusMap
             pTemp_SpatialRef = pMap.SpatialReference
 
             'use the visible extent as fence

@@ -315,8 +315,8 @@ Public NotInheritable Class ETChamferAll
             ' envelope. A tolerance of 5 gives a box 10 by 10 around the click.
             pEnv.Expand(eMxDocument.SearchTolerance, eMxDocument.SearchTolerance, False)
             pEditLayer = m_pEditor
-            pFLayer = CType(pEditLayer.CurrentLayer, IFeatureLayer)
-            pFC = CType(pFLayer.FeatureClass, IFeatureClass)
+            pFLayer = pEditLayer.CurrentLayer
+            pFC = pFLayer.FeatureClass
             pGeodataset = CType(pFC, IGeoDataset)
             pSRW = pGeodataset.SpatialReference
             ' The box is built in the focus map's spatial reference and then projected into the

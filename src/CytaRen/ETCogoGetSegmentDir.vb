@@ -218,7 +218,7 @@ Public NotInheritable Class ETCogoGetSegmentDir : Inherits BaseTool
             m_Mouse_Tracking = True
             Dim pMxApp As IApplication = CType(AppContext.MxApplication, IApplication)
             pMxDoc = CType(pMxApp.Document, IMxDocument)
-            pMap = CType(pMxDoc.FocusMap, IMap)
+            pMap = pMxDoc.FocusMap
             Dim pFMapSpaRef As ISpatialReference = pMap.SpatialReference
             pActiveView = CType(pMap, IActiveView)
             pEditLayers = CType(m_editor, IEditLayers)
@@ -229,7 +229,7 @@ Public NotInheritable Class ETCogoGetSegmentDir : Inherits BaseTool
             ' side; for example, a tolerance of 5 gives a 10 by 10 box.
             pEnv.Expand(pMxDoc.SearchTolerance, pMxDoc.SearchTolerance, False)
             pEditLayers = CType(m_editor, IEditLayers)
-            pFLyr = CType(pEditLayers.CurrentLayer, IFeatureLayer)
+            pFLyr = pEditLayers.CurrentLayer
             pFeatCls = pFLyr.FeatureClass
             pGeoDataset = CType(pFeatCls, IGeoDataset)
             pSpatialRef = pGeoDataset.SpatialReference

@@ -254,7 +254,7 @@ Namespace CytaRen
             m_pEditor.StartOperation()
             bOperationOpen = True
             AddressOver = SettingsAccess.Settings.AddressOver
-            DoCopy = PolygonEditor.ET_CopySelectedFromLayer(flayer, sourceLayer.Name, invalidarea, Nothing, CStr(polylineoption), CStr(polygonoption), plpolygonoption, prival, bufferdistance, CType(AppContext.MxApplication, AppRef), AddressOver, i)
+            DoCopy = PolygonEditor.ET_CopySelectedFromLayer(flayer, sourceLayer.Name, invalidarea, Nothing, polylineoption, polygonoption, plpolygonoption, prival, bufferdistance, CType(AppContext.MxApplication, AppRef), AddressOver, i)
             ' Redraws the whole destination extent, not just the copied features.
             invalidarea.Add(iGeoDataset.Extent)
             invalidarea.Invalidate(-2)

@@ -262,7 +262,7 @@ Public NotInheritable Class ETDrawArrows
 
                     'Check if editing is started on a valid featureclass
                     m_pEditLayer = CType(m_pEditor, IEditLayers)
-                    Dim pLayer As IFeatureLayer = CType(m_pEditLayer.CurrentLayer, IFeatureLayer)
+                    Dim pLayer As IFeatureLayer = m_pEditLayer.CurrentLayer
 
                     ' Without a current edit layer the arrows are switched off, and Checked then
                     ' shows the button unchecked.

@@ -265,11 +265,11 @@ Public NotInheritable Class ETDrawGaps
             mxdoc = pApp.Document
 
 
-            pMap = CType(mxdoc.FocusMap, IMap)
+            pMap = mxdoc.FocusMap
             pEditLayers = CType(m_pEditor, IEditLayers)
 
 
-            pCurrentLayer = CType(pEditLayers.CurrentLayer, IFeatureLayer)
+            pCurrentLayer = pEditLayers.CurrentLayer
             pFC = pCurrentLayer.FeatureClass
             lwrupdatecount = 2
             pDataset = CType(pFC, IGeoDataset)

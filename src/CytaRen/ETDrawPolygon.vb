@@ -441,7 +441,7 @@ Public NotInheritable Class ETDrawPolygon
             pDoc = CType(pApp.Document, IMxDocument)
             pMap = pDoc.FocusMap
             pEdit = CType(lo_Editor, IEditLayers)
-            pFeatureLayer = CType(pEdit.CurrentLayer, IFeatureLayer)
+            pFeatureLayer = pEdit.CurrentLayer
             pFeatureClass = pFeatureLayer.FeatureClass
             pGeoDataset = CType(pFeatureLayer, IGeoDataset)
             pSpRef = pGeoDataset.SpatialReference

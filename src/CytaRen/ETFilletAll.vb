@@ -219,10 +219,10 @@ Public NotInheritable Class ETFilletAll
             ' search tolerances wide.
             pEnv.Expand(pmxDoc.SearchTolerance, pmxDoc.SearchTolerance, False)
             pLayers = CType(Me.pEditor, IEditLayers)
-            pLayer = CType(pLayers.CurrentLayer, IFeatureLayer)
-            pFC = CType(pLayer.FeatureClass, IFeatureClass)
+            pLayer = pLayers.CurrentLayer
+            pFC = pLayer.FeatureClass
             pGeoDataset = CType(pFC, IGeoDataset)
-            pSpatRef = CType(pGeoDataset.SpatialReference, ISpatialReference)
+            pSpatRef = pGeoDataset.SpatialReference
             pEnv.SpatialReference = pMapSpatRef
             ' The spatial reference must be set before Project. Otherwise the box cannot be moved
             ' from map coordinates into the feature class's coordinates used by the query.

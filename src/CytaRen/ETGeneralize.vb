@@ -232,7 +232,7 @@ Public NotInheritable Class ETGeneralize
             ' The point comes from the last position stored by OnMouseMove. It needs
             ' m_displayTransformation from OnClick, otherwise the call throws into the Catch
             ' below.
-            Dim by_Env As IEnvelope = CType(m_displayTransformation.ToMapPoint(m_cursorX, m_cursorY).Envelope, IEnvelope)
+            Dim by_Env As IEnvelope = m_displayTransformation.ToMapPoint(m_cursorX, m_cursorY).Envelope
             by_Env.Expand(1.1, 1.1, True)
             ' Only the S key opens the prompt. Other keys still build the envelope but change
             ' nothing.
@@ -306,8 +306,8 @@ Public NotInheritable Class ETGeneralize
             l_pMxDocument = CType(l_pApp.Document, IMxDocument)
 
             'get the map
-            by_PMap = CType(l_pMxDocument.FocusMap, IMap)
-            fd_SRn = CType(by_PMap.SpatialReference, ESRI.ArcGIS.Geometry.ISpatialReference)
+            by_PMap = l_pMxDocument.FocusMap
+            fd_SRn = by_PMap.SpatialReference
             l_pEditorActiveView = CType(by_PMap, ESRI.ArcGIS.Carto.IActiveView)
 
             l_pEditLayers = l_pEditor

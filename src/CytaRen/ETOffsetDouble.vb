@@ -264,7 +264,7 @@ Public NotInheritable Class ETOffsetDouble
             pRubberBand = New RubberEnvelopeClass()
             ' TrackNew blocks until the user finishes dragging. m_DoSketch is True only while the
             ' rectangle is being tracked.
-            pEnvelope = DirectCast(pRubberBand.TrackNew(DirectCast(pActView.ScreenDisplay, IScreenDisplay), Nothing), IEnvelope)
+            pEnvelope = DirectCast(pRubberBand.TrackNew(pActView.ScreenDisplay, Nothing), IEnvelope)
             m_DoSketch = False
             ' With no rectangle, the method leaves before any edit operation starts; the Finally
             ' block still runs and releases the COM objects.

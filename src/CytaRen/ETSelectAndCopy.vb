@@ -602,7 +602,7 @@ Namespace CytaRen
                                                                                          StringTable.GetString(6779), _
                                                                                          False, _
                                                                                        Me.m_promptEnvelope)
-                                    If CDbl(nBuffer_Distance) > 0 Then
+                                    If nBuffer_Distance > 0 Then
                                         buffer_distance = nBuffer_Distance
                                         SettingsAccess.Settings.Buffer_Distance = buffer_distance
                                     Else

@@ -234,7 +234,7 @@ Public NotInheritable Class ETSplitDistance
         m_pActiveView = CType(pMxDoc.FocusMap, IActiveView)
         m_pDisplayTrans = m_pActiveView.ScreenDisplay.DisplayTransformation
         m_pActiveViewEvents = CType(pMxDoc.FocusMap, Map)
-        m_pScreenDisplay = CType(m_pActiveView.ScreenDisplay, IScreenDisplay)
+        m_pScreenDisplay = m_pActiveView.ScreenDisplay
     End Sub
 
     ''' <summary>
