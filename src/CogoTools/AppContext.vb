@@ -15,7 +15,7 @@ Namespace CogoTools
         Friend ReadOnly HelpFilePath As String = IO.Path.ChangeExtension(GetType(AppContext).Assembly.Location, ".chm")
 
         ''' <summary>Index of the owner window in SetWindowLong.</summary>
-        Private Const GWL_HWNDPARENT As Integer = -8
+        Friend Const GWL_HWNDPARENT As Integer = -8
 
         ''' <summary>A window's screen rectangle, as GetWindowRect fills it.</summary>
         Friend Structure RECT

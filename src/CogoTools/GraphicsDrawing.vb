@@ -591,7 +591,7 @@ Namespace CogoTools
                 If pForm.TypesComboBox.Items.Count > 0 Then pForm.TypesComboBox.SelectedIndex = 0
                 pForm.SelectedLabel.Text = CStr(pSelect.ElementSelectionCount)
 
-                AppContext.SetWindowLong(pForm.Handle.ToInt32, -8, pApp.hWnd)
+                AppContext.SetWindowLong(pForm.Handle.ToInt32, AppContext.GWL_HWNDPARENT, pApp.hWnd)
                 pForm.Show()
             Catch ex As Exception
                 MsgBox(Err.Description & StringTable.GetString(4275), MsgBoxStyle.OkOnly)

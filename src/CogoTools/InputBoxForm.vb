@@ -160,7 +160,7 @@ Friend Class InputBoxForm
 
         ' Reading Handle creates the window, and this runs before ShowDialog, so the dialog opens
         ' tied to the host window.
-        AppContext.SetWindowLong(Me.Handle.ToInt32(), -8, AppContext.ExtensionHost.Handle.ToInt32())
+        AppContext.SetWindowLong(Me.Handle.ToInt32(), AppContext.GWL_HWNDPARENT, AppContext.ExtensionHost.Handle.ToInt32())
 
         Me.Top = AppContext.ExtensionHost.Top
         Me.Left = AppContext.ExtensionHost.Left

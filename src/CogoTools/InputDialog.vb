@@ -40,7 +40,7 @@ Friend Class InputDialog
         Dim modResult As System.Windows.Forms.DialogResult
         Dim pApp As IApplication
         pApp = AppContext.MxApplication
-        Dim truecom As Long = AppContext.SetWindowLong(Me.Handle.ToInt32, -8, pApp.hWnd)
+        Dim truecom As Long = AppContext.SetWindowLong(Me.Handle.ToInt32, AppContext.GWL_HWNDPARENT, pApp.hWnd)
         modResult = Me.ShowDialog()
         ' IsNumeric and CDbl follow the current culture's number format.
         If IsNumeric(InputTextBox.Text) Then

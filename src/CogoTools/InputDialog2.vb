@@ -46,7 +46,7 @@ Partial Friend Class InputDialog2
 
         Dim pApp As IApplication
         pApp = AppContext.MxApplication
-        AppContext.SetWindowLong(Me.Handle.ToInt32, -8, pApp.hWnd)
+        AppContext.SetWindowLong(Me.Handle.ToInt32, AppContext.GWL_HWNDPARENT, pApp.hWnd)
 
         If Me.ShowDialog() = DialogResult.OK Then
             getModalResult = FirstInput.Text & "/" & SecondInput.Text

@@ -75,7 +75,7 @@ Friend Class InputForm
         w = gxApp.hWnd
         ' Attaches the dialog to the host application's window before it is shown, so it stays
         ' tied to that window while modal.
-        AppContext.SetWindowLong(Me.Handle.ToInt32, -8, w)
+        AppContext.SetWindowLong(Me.Handle.ToInt32, AppContext.GWL_HWNDPARENT, w)
 
         ' Blocks until the dialog closes, so the fields below are read afterwards.
         Me.ShowDialog()

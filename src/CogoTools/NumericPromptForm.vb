@@ -35,7 +35,7 @@ Partial Friend Class NumericPromptForm
         lHwnd = pApp.hWnd
         ' Index -8 is GWL_HWNDPARENT in Win32, which makes the ArcMap window the dialog's owner so
         ' it stays above the map.
-        Dim lRet As Long = AppContext.SetWindowLong(Me.Handle.ToInt32(), -8, lHwnd)
+        Dim lRet As Long = AppContext.SetWindowLong(Me.Handle.ToInt32(), AppContext.GWL_HWNDPARENT, lHwnd)
 
         Dim retMsg As System.Windows.Forms.DialogResult = ShowDialog()
         If IsNumeric(InputTextBox.Text) Then

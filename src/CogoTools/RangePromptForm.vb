@@ -44,7 +44,7 @@ Partial Friend Class RangePromptForm
         lHwnd = pApp.hWnd
         ' This is the same owner setup as the numeric prompt: index -8 makes the ArcMap window the
         ' owner.
-        Dim lRet As Long = AppContext.SetWindowLong(Me.Handle.ToInt32(), -8, lHwnd)
+        Dim lRet As Long = AppContext.SetWindowLong(Me.Handle.ToInt32(), AppContext.GWL_HWNDPARENT, lHwnd)
 
         ShowDialog()
         getModalResult = FirstCombo.Text + "|" + SecondCombo.Text

@@ -243,7 +243,7 @@ Namespace CytaRen
                 pPnt = pEnv.UpperLeft
                 ' Setting GWL_HWNDPARENT (-8) makes the ArcMap window the dialog's owner, so the
                 ' dialog stays above ArcMap.
-                lHandle = AppContext.SetWindowLong(pFrmSelect.Handle.ToInt32, -8, pMxApp.hWnd) 'GWL_HWNDPARENT
+                lHandle = AppContext.SetWindowLong(pFrmSelect.Handle.ToInt32, AppContext.GWL_HWNDPARENT, pMxApp.hWnd)
 
                 '04/12/2010
                 Dim bCheck1 As Boolean

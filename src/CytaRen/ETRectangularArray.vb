@@ -188,7 +188,7 @@ Public NotInheritable Class ETRectangularArray
             Dim nResult As Long
             ' Fetching Dialog1.Handle creates the dialog's window. That window is then linked to
             ' the ArcMap main window handle through SetWindowLong index -8.
-            nResult = AppContext.SetWindowLong(Dialog1.Handle.ToInt32, -8, g_hWnd)
+            nResult = AppContext.SetWindowLong(Dialog1.Handle.ToInt32, AppContext.GWL_HWNDPARENT, g_hWnd)
 
 
             ' The dialog is moved to the screen position of the view's upper-left corner only when
