@@ -633,7 +633,6 @@ Partial Module GeometryTools
     Public Sub ET_TriDiag(a() As Double, b() As Double, c() As Double, ff() As ETPoint, ByRef s() As ETPoint, NPI_2 As Integer)
 
         Dim hx As Double
-        Dim _gf_ As ETPoint
         Dim m As Integer = NPI_2
         Dim x(m) As Double
 
@@ -647,8 +646,7 @@ Partial Module GeometryTools
             End If
 
             hx = b(1)
-            _gf_ = New ETPoint(ff(1).X / hx, ff(1).Y / hx)
-            s(1) = _gf_
+            s(1) = New ETPoint(ff(1).X / hx, ff(1).Y / hx)
 
             For i As Integer = 2 To m
                 x(i) = c(i - 1) / hx
@@ -657,8 +655,7 @@ Partial Module GeometryTools
                 If (hx = 0) Then
                     Exit Sub
                 End If
-                _gf_ = New ETPoint((ff(i).X - a(i) * s(i - 1).X) / hx, (ff(i).Y - a(i) * s(i - 1).Y) / hx)
-                s(i) = _gf_
+                s(i) = New ETPoint((ff(i).X - a(i) * s(i - 1).X) / hx, (ff(i).Y - a(i) * s(i - 1).Y) / hx)
             Next
 
             ' Back substitution uses the factors x stored in the forward sweep.

@@ -351,9 +351,7 @@ Public NotInheritable Class ETDrawPolygon
             eT_editor.InvertAgent(pMovePoint, 0)
 
             If Not pPolygonFeedback Is Nothing Then
-                Dim ApplePoint As IPoint
-                ApplePoint = pMovePoint
-                pPolygonFeedback.MoveTo(ApplePoint)
+                pPolygonFeedback.MoveTo(pMovePoint)
             End If
         Catch ex As Exception
             Dim result As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number _
