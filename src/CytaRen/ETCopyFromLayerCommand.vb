@@ -161,8 +161,6 @@ Namespace CytaRen
             Dim lApplication As IApplication = CType(AppContext.MxApplication, IApplication)
             docMxDocument = CType(lApplication.Document, IMxDocument)
             mapCurrentMap = docMxDocument.FocusMap
-            Dim rndtoolsspf As ISpatialReference
-            Dim excelspf As ISpatialReference = mapCurrentMap.SpatialReference
             pEnvelope = docMxDocument.ActiveView.Extent
 
             editlayers = CType(m_pEditor, IEditLayers)
@@ -174,7 +172,6 @@ Namespace CytaRen
                 IsPolyLayer = True
             End If
             iGeoDataset = CType(fClass, IGeoDataset)
-            rndtoolsspf = iGeoDataset.SpatialReference
             fn = New ComboPromptWithFlagsForm
             Dim sourceLayer As IFeatureLayer
             Dim b As String

@@ -319,7 +319,6 @@ Densify", dTol1, dTol2, "", "", "", "", , , pEnv)
             Toolx = pApp.Document
             pMap = Toolx.FocusMap
 
-            Dim feadi As IArea
             Dim pMapRef As ISpatialReference = pMap.SpatialReference
             pActiveView = pMap
             pEditlayers = pEditor
@@ -401,7 +400,6 @@ Densify", ptx, pty, "", "", "", "", , , rEnv)
                 Exit Sub
             End If
 
-            feadi = rEnv
             ivap = New InvalidArea
             ivap.Display = pEditor.Display
 

@@ -415,7 +415,6 @@ Namespace CytaRen
             Dim hitEnvlp As IEnvelope
             Dim hitPnt As IPoint
             Try
-                Dim boolTed As Boolean = ArcObjectHelpers.ET_IsValidCurrEditSession(m_Editor)
                 m_pFeedback = New NewCircleFeedback
                 m_pFeedback.Display = m_Editor.Display
                 pStartPoint = pNewPnt

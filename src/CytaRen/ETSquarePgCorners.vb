@@ -268,7 +268,6 @@ Public NotInheritable Class ETSquarePgCorners
                     pPoint.Project(intmp)
                     pInvalidArea = New InvalidArea
                     pInvalidArea.Display = m_Editor.Display
-                    Dim ED_SnapMesaageAoF As Boolean = SettingsAccess.Settings.AddressOver
                     ' Squaring all selected features falls inside one operation and undoes as one
                     ' step.
                     m_Editor.StartOperation()

@@ -49,7 +49,6 @@ Namespace CytaRen
     Dim rs As New System.Runtime.InteropServices.RegistrationServices
     Dim hey As String
     rs.RegisterAssembly(Me.GetType().Assembly, AssemblyRegistrationFlags.SetCodeBase)
-    Dim arcgisd As String = ArcObjectHelpers.GetArcGISVersion()
     Dim regprocid As String
 
     hey = ArcObjectHelpers.GetArcGISInstallDir()
@@ -82,7 +81,6 @@ Namespace CytaRen
     Dim rs As New System.Runtime.InteropServices.RegistrationServices
     Dim hey As String
     rs.UnregisterAssembly(Me.GetType().Assembly)
-    Dim arcgisd As String = ArcObjectHelpers.GetArcGISVersion()
     Dim regprocid As String
 
     hey = ArcObjectHelpers.GetArcGISInstallDir()
