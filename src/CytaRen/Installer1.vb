@@ -47,27 +47,27 @@ Namespace CytaRen
   Public Overrides Sub Install(ByVal stateSaver As System.Collections.IDictionary)
     MyBase.Install(stateSaver)
     Dim rs As New System.Runtime.InteropServices.RegistrationServices
-    Dim hey As String
+    Dim installDir As String
     rs.RegisterAssembly(Me.GetType().Assembly, AssemblyRegistrationFlags.SetCodeBase)
-    Dim regprocid As String
+    Dim regToolPath As String
 
-    hey = ArcObjectHelpers.GetArcGISInstallDir()
+    installDir = ArcObjectHelpers.GetArcGISInstallDir()
     ' Keeps the first four characters of the version string. For example, "10.2.1" becomes "10.2".
-    Dim Mero As String = Left(ArcObjectHelpers.GetArcGISVersion(), 4)
+    Dim versionPrefix As String = Left(ArcObjectHelpers.GetArcGISVersion(), 4)
 
     ' The external tool path depends on the install directory: a fixed path for one value,
     ' otherwise a path built on that directory.
-    If hey = StringTable.GetString(37538) Then
-      regprocid = StringTable.GetString(132859)
+    If installDir = StringTable.GetString(37538) Then
+      regToolPath = StringTable.GetString(132859)
     Else
-      regprocid = hey + StringTable.GetString(132970)
+      regToolPath = installDir + StringTable.GetString(132970)
     End If
 
-    Dim targePath As String
-    targePath = Me.GetType().Assembly.Location
-    Dim Somethingtost As String = StringTable.GetString(133007) + Mero + StringTable.GetString(133036) + targePath + StringTable.GetString(34988)
+    Dim targetPath As String
+    targetPath = Me.GetType().Assembly.Location
+    Dim regArguments As String = StringTable.GetString(133007) + versionPrefix + StringTable.GetString(133036) + targetPath + StringTable.GetString(34988)
     ' Process.Start returns without waiting, so Install can finish before the external step ends.
-    Using qw As Process = Process.Start(regprocid, Somethingtost)
+    Using regProcess As Process = Process.Start(regToolPath, regArguments)
     End Using
   End Sub    'Install
 
@@ -79,24 +79,24 @@ Namespace CytaRen
   Public Overrides Sub Uninstall(ByVal savedState As System.Collections.IDictionary)
     MyBase.Uninstall(savedState)
     Dim rs As New System.Runtime.InteropServices.RegistrationServices
-    Dim hey As String
+    Dim installDir As String
     rs.UnregisterAssembly(Me.GetType().Assembly)
-    Dim regprocid As String
+    Dim regToolPath As String
 
-    hey = ArcObjectHelpers.GetArcGISInstallDir()
+    installDir = ArcObjectHelpers.GetArcGISInstallDir()
 
-    Dim Mero As String = Left(ArcObjectHelpers.GetArcGISVersion(), 4)
+    Dim versionPrefix As String = Left(ArcObjectHelpers.GetArcGISVersion(), 4)
 
-    If hey = StringTable.GetString(37538) Then
-      regprocid = StringTable.GetString(132859)
+    If installDir = StringTable.GetString(37538) Then
+      regToolPath = StringTable.GetString(132859)
     Else
-      regprocid = hey + StringTable.GetString(132970)
+      regToolPath = installDir + StringTable.GetString(132970)
     End If
 
-    Dim targePath As String
-    targePath = Me.GetType().Assembly.Location
-    Dim Somethingtost As String = StringTable.GetString(133007) + Mero + StringTable.GetString(133047) + targePath + StringTable.GetString(34988)
-    Using qw As Process = Process.Start(regprocid, Somethingtost)
+    Dim targetPath As String
+    targetPath = Me.GetType().Assembly.Location
+    Dim regArguments As String = StringTable.GetString(133007) + versionPrefix + StringTable.GetString(133047) + targetPath + StringTable.GetString(34988)
+    Using regProcess As Process = Process.Start(regToolPath, regArguments)
     End Using
 
   End Sub     'Uninstall
