@@ -218,13 +218,13 @@ Public NotInheritable Class ETExtendPolyline
                 Case Keys.S
                     pEnv = ArcObjectHelpers.ComputeExtentTolerance(dataFSet)
                 Case Keys.A
-                    Dim rsut As String
+                    Dim sResult As String
                     strAction = SettingsAccess.Settings.Extend_Action
-                    rsut = actions.getModalResult(StringTable.GetString(86640), StringTable.GetString(1117), strAction, dataFSet, StringTable.GetString(86671))
+                    sResult = actions.getModalResult(StringTable.GetString(86640), StringTable.GetString(1117), strAction, dataFSet, StringTable.GetString(86671))
                     ' An empty result means nothing was chosen, so the saved setting is left
                     ' unchanged.
-                    If Len(rsut) > 0 Then
-                        SettingsAccess.Settings.Extend_Action = rsut
+                    If Len(sResult) > 0 Then
+                        SettingsAccess.Settings.Extend_Action = sResult
                         SettingsAccess.Settings.Save()
                     End If
 
@@ -279,7 +279,7 @@ Public NotInheritable Class ETExtendPolyline
         Dim pLayer As IFeatureLayer
         Dim pFC As IFeatureClass
 
-        Dim puncho As IFeatureCursor = Nothing
+        Dim pFeatureCursor As IFeatureCursor = Nothing
         Dim nofchangeofappl As Boolean
         Dim editorOk As Boolean
         Dim tpMap As IMap = Nothing
@@ -370,7 +370,7 @@ Public NotInheritable Class ETExtendPolyline
 
             j = 6
 
-            puncho = LayerUtilities.ET_SearchByGeometry(searchEnv, pFC, searchSpatialRef, StringTable.GetString(266), StringTable.GetString(287))
+            pFeatureCursor = LayerUtilities.ET_SearchByGeometry(searchEnv, pFC, searchSpatialRef, StringTable.GetString(266), StringTable.GetString(287))
 
             j = 61
             ' Everything between StartOperation and StopOperation becomes a single undo step.
@@ -378,7 +378,7 @@ Public NotInheritable Class ETExtendPolyline
             opOpen = True
 
             j = 7
-            result = PolylineOperations.ET_ExtendPolyline2(puncho, pLayer, searchSpatialRef, m_startPoint, m_endPoint, searchEnv, fuz, pInvalidArea, nofchangeofappl, SettingsAccess.Settings.AddressOver, CType(AppContext.HookApplication, AppRef))
+            result = PolylineOperations.ET_ExtendPolyline2(pFeatureCursor, pLayer, searchSpatialRef, m_startPoint, m_endPoint, searchEnv, fuz, pInvalidArea, nofchangeofappl, SettingsAccess.Settings.AddressOver, CType(AppContext.HookApplication, AppRef))
 
             m_editor.StopOperation(StringTable.GetString(86909))
             opOpen = False
@@ -395,13 +395,13 @@ Public NotInheritable Class ETExtendPolyline
 
             Exit Sub
         Finally
-            ' The Finally block also runs on the early exits, so puncho can still be Nothing when
+            ' The Finally block also runs on the early exits, so pFeatureCursor can still be Nothing when
             ' it is released here.
             Dim pl As Object = pDoc
             ArcObjectHelpers.ET_ReleaseObject(pl)
             pl = tpMap
             ArcObjectHelpers.ET_ReleaseObject(pl)
-            pl = puncho
+            pl = pFeatureCursor
             ArcObjectHelpers.ET_ReleaseObject(pl)
             pMouseCursor = Nothing
             pEditLayers = Nothing
