@@ -244,7 +244,7 @@ Public NotInheritable Class ETInsertVertex
         Dim invalidArea As IInvalidArea
         Dim pMouseCursor As IMouseCursor
         Dim pMouseLocation As IPoint
-        Dim pFy As ESRI.ArcGIS.Geodatabase.IFeatureCursor = Nothing
+        Dim pFeatureCursor As ESRI.ArcGIS.Geodatabase.IFeatureCursor = Nothing
         Dim pFeature As IFeature
         Dim bIsExtracted As Boolean
 
@@ -296,10 +296,10 @@ Public NotInheritable Class ETInsertVertex
 
             invalidArea = New ESRI.ArcGIS.Carto.InvalidAreaClass
             invalidArea.Display = g_pEditor.Display
-            pFy = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFC, pSR, "", StringTable.GetString(287))
+            pFeatureCursor = LayerUtilities.ET_SearchByGeometry(pEnvelope, pFC, pSR, "", StringTable.GetString(287))
             pMouseCursor = New ESRI.ArcGIS.Framework.MouseCursorClass
             pMouseCursor.SetCursor(2)
-            pFeature = pFy.NextFeature()
+            pFeature = pFeatureCursor.NextFeature()
 
             pnt = Nothing
 
@@ -323,7 +323,7 @@ Public NotInheritable Class ETInsertVertex
                             g_pEditor.StartOperation()
                             bOpStarted = True
 
-                            bInserted = PolygonEditor.ET_InsertVertexRun(pFy, pFL, pFeature, pMouseLocation, searchRadius, invalidArea, pnt, bIsExtracted, CType(CogoTools.AppContext.MxApplication, AppRef))
+                            bInserted = PolygonEditor.ET_InsertVertexRun(pFeatureCursor, pFL, pFeature, pMouseLocation, searchRadius, invalidArea, pnt, bIsExtracted, CType(CogoTools.AppContext.MxApplication, AppRef))
 
                         ' Shared boundary: both polygons must get the vertex. The second run moves
                         ' to the next feature from the same cursor and places its vertex at pnt,
@@ -332,11 +332,11 @@ Public NotInheritable Class ETInsertVertex
                             bIsExtracted = False
                             g_pEditor.StartOperation()
                             bOpStarted = True
-                            bInserted = PolygonEditor.ET_InsertVertexRun(pFy, pFL, pFeature, pMouseLocation, searchRadius, invalidArea, pnt, bIsExtracted, CType(CogoTools.AppContext.MxApplication, AppRef))
-                            pFeature = pFy.NextFeature()
+                            bInserted = PolygonEditor.ET_InsertVertexRun(pFeatureCursor, pFL, pFeature, pMouseLocation, searchRadius, invalidArea, pnt, bIsExtracted, CType(CogoTools.AppContext.MxApplication, AppRef))
+                            pFeature = pFeatureCursor.NextFeature()
                             bIsExtracted = True
                             pMouseLocation.PutCoords(pnt.X, pnt.Y)
-                            bInserted = PolygonEditor.ET_InsertVertexRun(pFy, pFL, pFeature, pMouseLocation, searchRadius, invalidArea, pnt, bIsExtracted, CType(CogoTools.AppContext.MxApplication, AppRef))
+                            bInserted = PolygonEditor.ET_InsertVertexRun(pFeatureCursor, pFL, pFeature, pMouseLocation, searchRadius, invalidArea, pnt, bIsExtracted, CType(CogoTools.AppContext.MxApplication, AppRef))
 
                     End Select
 
@@ -349,7 +349,7 @@ Public NotInheritable Class ETInsertVertex
                             bIsExtracted = False
                             g_pEditor.StartOperation()
                             bOpStarted = True
-                            bInserted = PolygonEditor.ET_InsertVertexRun(pFy, pFL, pFeature, pMouseLocation, searchRadius, invalidArea, pnt, bIsExtracted, CType(CogoTools.AppContext.MxApplication, AppRef))
+                            bInserted = PolygonEditor.ET_InsertVertexRun(pFeatureCursor, pFL, pFeature, pMouseLocation, searchRadius, invalidArea, pnt, bIsExtracted, CType(CogoTools.AppContext.MxApplication, AppRef))
                         Case Else
                             Exit Sub
                     End Select
@@ -370,7 +370,7 @@ Public NotInheritable Class ETInsertVertex
             ' Released in Finally so the COM references are dropped even after an error.
             ArcObjectHelpers.ET_ReleaseObject(pM)
             ArcObjectHelpers.ET_ReleaseObject(pmap)
-            ArcObjectHelpers.ET_ReleaseObject(pFy)
+            ArcObjectHelpers.ET_ReleaseObject(pFeatureCursor)
             pEditor = Nothing
             pA = Nothing
             pEnvelope = Nothing
