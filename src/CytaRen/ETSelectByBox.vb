@@ -204,7 +204,7 @@ Public NotInheritable Class ETSelectByBox
 
 
 
-        Dim ippE As IEditor
+        Dim pEditor As IEditor
         Dim pEditLay As ESRI.ArcGIS.Editor.IEditLayers
         Dim pSelSet As ESRI.ArcGIS.Geodatabase.ISelectionSet
         Dim pFeatCurLayer As ESRI.ArcGIS.Carto.IFeatureLayer
@@ -220,20 +220,20 @@ Public NotInheritable Class ETSelectByBox
         Dim pFeatureLayer As IFeatureLayer
         Try
             'Get the active view from the ArcMap document
-            ippE = EditorAccess.getEditor()
+            pEditor = EditorAccess.getEditor()
             Dim bBox As Integer
             Dim pApp As IApplication = CType(AppContext.MxApplication, IApplication)
 
             pMxDocument = CType(pApp.Document, IMxDocument)
             pMap = pMxDocument.FocusMap
             pActiveView = pMap
-            pEditLay = CType(ippE, IEditLayers)
+            pEditLay = CType(pEditor, IEditLayers)
             pFeatureLayer = pEditLay.CurrentLayer
 
             Dim bFoundLayer As String = SettingsAccess.Settings.Selection_Layer
             Select Case (bFoundLayer)
                 Case "<none>"
-                    Select Case ippE.EditState
+                    Select Case pEditor.EditState
                         Case ESRI.ArcGIS.Editor.esriEditState.esriStateEditing
                             pFeatCurLayer = pFeatureLayer
                         Case Else
@@ -348,7 +348,7 @@ Public NotInheritable Class ETSelectByBox
             ArcObjectHelpers.ET_ReleaseObject(pMxDocument)
             ArcObjectHelpers.ET_ReleaseObject(pMap)
             ArcObjectHelpers.ET_ReleaseObject(pActiveView)
-            ippE = Nothing
+            pEditor = Nothing
             pEditLay = Nothing
             pFeatCurLayer = Nothing
             pFeatureLayer = Nothing
