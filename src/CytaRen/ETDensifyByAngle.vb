@@ -295,7 +295,7 @@ Densify", dTol1, dTol2, "", "", "", "", , , pEnv)
         Dim pRef As ISpatialReference
         Dim pMap As ESRI.ArcGIS.Carto.IMap = Nothing
         Dim cursor As IMouseCursor
-        Dim Toolx As ESRI.ArcGIS.ArcMapUI.IMxDocument = Nothing
+        Dim pMxDoc As ESRI.ArcGIS.ArcMapUI.IMxDocument = Nothing
         Dim ivap As ESRI.ArcGIS.Geodatabase.IInvalidArea
         Dim pRubberBand As IRubberBand
 
@@ -316,8 +316,8 @@ Densify", dTol1, dTol2, "", "", "", "", , , pEnv)
 
             'Initialize
             pApp = AppContext.MxApplication
-            Toolx = pApp.Document
-            pMap = Toolx.FocusMap
+            pMxDoc = pApp.Document
+            pMap = pMxDoc.FocusMap
 
             Dim pMapRef As ISpatialReference = pMap.SpatialReference
             pActiveView = pMap
@@ -438,7 +438,7 @@ Densify", ptx, pty, "", "", "", "", , , rEnv)
             errMsg = MsgBox("Nr " & Err.Number & vbNewLine & Err.Description & vbNewLine & Err.Source & vbLf & "Error within: OnMouseDown", MsgBoxStyle.OkOnly)
         Finally
             'Clean up
-            ArcObjectHelpers.ET_ReleaseObject(Toolx)
+            ArcObjectHelpers.ET_ReleaseObject(pMxDoc)
             ArcObjectHelpers.ET_ReleaseObject(pMap)
             ArcObjectHelpers.ET_ReleaseObject(FeatColl)
             pEditor = Nothing
