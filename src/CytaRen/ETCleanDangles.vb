@@ -310,13 +310,13 @@ Public NotInheritable Class ETCleanDangles
             pEditor.StartOperation()
             bOperationOpen = True
             Dim bTest As Boolean = SettingsAccess.Settings.AddressOver
-            Dim bTesty As Boolean
+            Dim bResult As Boolean
 
-            bTesty = PolylineOperations.ET_SelectAndIntersect2(pFLayer, pFeatureCursor, i_Selected_Check, pInvalidArea, m_fuzzy, bTest)
+            bResult = PolylineOperations.ET_SelectAndIntersect2(pFLayer, pFeatureCursor, i_Selected_Check, pInvalidArea, m_fuzzy, bTest)
 
             ' If the intersect step fails, the operation is closed with whatever it already
             ' changed, and dangle removal is skipped.
-            If bTesty = False Then
+            If bResult = False Then
                 pEditor.StopOperation(StringTable.GetString(76298))
                 bOperationOpen = False
                 TableWindowHelper.ET_RefreshTable(pFLayer)
@@ -325,7 +325,7 @@ Public NotInheritable Class ETCleanDangles
 
             Dim dDangleTolerance As Double
             dDangleTolerance = SettingsAccess.Settings.DangleTol
-            bTesty = PolylineOperations.ET_DeleteSelectedDangles(pFC, pSpatialRef, pGeometry, dDangleTolerance, AppContext.MxApplication)
+            bResult = PolylineOperations.ET_DeleteSelectedDangles(pFC, pSpatialRef, pGeometry, dDangleTolerance, AppContext.MxApplication)
             ' -2 invalidates all screen caches, so the whole edited area redraws, not only the top
             ' cache.
             pInvalidArea.Invalidate(-2)
