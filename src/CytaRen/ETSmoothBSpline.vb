@@ -228,11 +228,11 @@ Namespace CytaRen
                         Dim f As Short
                         s = SettingsAccess.Settings.BSmoothness 'get the default value
                         f = SettingsAccess.Settings.BFreedom 'get the default value
-                        Dim MyCautTest As New RangePromptForm
+                        Dim rangeForm As New RangePromptForm
                         ' The returned string holds smoothness and freedom joined by separator
                         ' 28128. The ranges 2–20 and 3–10 given to the form match the clamps
                         ' below.
-                        TrStr = MyCautTest.getModalResult(StringTable.GetString(28302), CType(s, String), CType(f, String), StringTable.GetString(28092), StringTable.GetString(28319), 2, 20, 3, 10, refEnvelope)
+                        TrStr = rangeForm.getModalResult(StringTable.GetString(28302), CType(s, String), CType(f, String), StringTable.GetString(28092), StringTable.GetString(28319), 2, 20, 3, 10, refEnvelope)
 
                         ' A non-numeric entry ends the key handler before anything is saved. A bad
                         ' freedom value therefore also discards a valid smoothness.
@@ -317,8 +317,8 @@ Namespace CytaRen
                 ' With per-drag prompting on, the values entered here also become the saved
                 ' defaults for later drags and for the S key.
                 If SettingsAccess.Settings.BParEach Then
-                    Dim MyCautTest As New RangePromptForm
-                    TrStr = MyCautTest.getModalResult(StringTable.GetString(28302), CType(BSmoothness, String), CType(BFreeDom, String), StringTable.GetString(28092), StringTable.GetString(28319), 2, 20, 3, 10, theEnv)
+                    Dim rangeForm As New RangePromptForm
+                    TrStr = rangeForm.getModalResult(StringTable.GetString(28302), CType(BSmoothness, String), CType(BFreeDom, String), StringTable.GetString(28092), StringTable.GetString(28319), 2, 20, 3, 10, theEnv)
 
                     If IsNumeric(Split(TrStr, StringTable.GetString(28128))(0)) Then
                         BSmoothness = CType(Split(TrStr, StringTable.GetString(28128))(0), Short)
