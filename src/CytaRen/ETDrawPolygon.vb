@@ -250,9 +250,9 @@ Public NotInheritable Class ETDrawPolygon
     End Sub
 
     Public Overrides Sub OnKeyUp(ByVal keyCode As Integer, ByVal shift As Integer)
-        Dim wizard As New ComboPromptOptionsForm
+        Dim promptForm As New ComboPromptOptionsForm
         Try
-            Dim passing As String
+            Dim sReply As String
             Dim vLegend As String
             Dim env As IEnvelope
             Dim eT_point As IPoint
@@ -267,23 +267,23 @@ Public NotInheritable Class ETDrawPolygon
                     ' other layers it edits the polygon action.
                     If eT_IsLine Then
                         vLegend = ArcObjectHelpers.FormatPriority(SettingsAccess.Settings.Priority)
-                        passing = wizard.getModalResult(StringTable.GetString(1997), StringTable.GetString(2020), _
+                        sReply = promptForm.getModalResult(StringTable.GetString(1997), StringTable.GetString(2020), _
                                                         vLegend, _
                                                         env, StringTable.GetString(2051))
                         ' An empty result means the prompt was cancelled, and the saved value
                         ' stays.
-                        If Len(passing) > 0 Then
-                            SettingsAccess.Settings.Priority = ArcObjectHelpers.ParsePriority(passing)
+                        If Len(sReply) > 0 Then
+                            SettingsAccess.Settings.Priority = ArcObjectHelpers.ParsePriority(sReply)
                         End If
 
                     Else
                         vLegend = SettingsAccess.Settings.Pl_PolygonAction
-                        passing = wizard.getModalResult(StringTable.GetString(79309), _
+                        sReply = promptForm.getModalResult(StringTable.GetString(79309), _
                                                         StringTable.GetString(1117), _
                                                         vLegend, _
                                                         env, StringTable.GetString(79348))
-                        If Len(passing) > 0 Then
-                            SettingsAccess.Settings.Pl_PolygonAction = passing
+                        If Len(sReply) > 0 Then
+                            SettingsAccess.Settings.Pl_PolygonAction = sReply
                         End If
                     End If
                     ' Settings are saved after either prompt, even when nothing changed.
