@@ -144,7 +144,7 @@ Public NotInheritable Class ETSelectByPolyline
         Dim newEnvelope As IEnvelope = Nothing
         Dim strSaveMode As String
         Dim pFeatureLayerName As String
-        Dim energyAreaQuery As ComboPromptWithFlagsForm
+        Dim promptForm As ComboPromptWithFlagsForm
         Dim pScreenDisplay As IScreenDisplay = Nothing
         Dim pPoint As IPoint = Nothing
         pPoint = Nothing
@@ -152,14 +152,14 @@ Public NotInheritable Class ETSelectByPolyline
             Select Case keyCode
                 Case 83 ' KEY - S , Change featurelayer
                     pFeatureLayerName = SettingsAccess.Settings.Selection_Layer
-                    energyAreaQuery = New ComboPromptWithFlagsForm
+                    promptForm = New ComboPromptWithFlagsForm
                     pScreenDisplay = AppContext.MxApplication.Display
                     ' The map point under the last known pointer position gives the envelope
                     ' handed to the layer dialog.
                     pPoint = pScreenDisplay.DisplayTransformation.ToMapPoint(currMouseX, currMouseY)
                     newEnvelope = pPoint.Envelope
                     newEnvelope.Expand(1.1, 1.1, True)
-                    strSaveMode = energyAreaQuery.getModalResult(StringTable.GetString(96707), StringTable.GetString(96720), pFeatureLayerName, newEnvelope, StringTable.GetString(69472), True, True)
+                    strSaveMode = promptForm.getModalResult(StringTable.GetString(96707), StringTable.GetString(96720), pFeatureLayerName, newEnvelope, StringTable.GetString(69472), True, True)
                     ' An empty result, such as a cancelled dialog, stores the same value as the D
                     ' key. OnMouseDown then falls back to the edit layer.
                     If Len(strSaveMode) > 0 Then
