@@ -175,7 +175,7 @@ Namespace CytaRen
             fn = New ComboPromptWithFlagsForm
             Dim sourceLayer As IFeatureLayer
             Dim b As String
-            Dim prival As String
+            Dim sPriority As String
             Dim plpolygonoption As String
             Dim polygonoption As String
             Dim polylineoption As String
@@ -219,7 +219,7 @@ Namespace CytaRen
             polygonoption = SettingsAccess.Settings.Pl_PolygonAction
             plpolygonoption = SettingsAccess.Settings.Polyline_To_Polygon
             ' Priority is passed on as a whole-number string.
-            prival = CStr(CInt(SettingsAccess.Settings.Priority))
+            sPriority = CStr(CInt(SettingsAccess.Settings.Priority))
             bufferdistance = SettingsAccess.Settings.Buffer_Distance
             ' The buffer prompt appears only for polyline source into polygon destination with the
             ' "Buffer" option. Otherwise the saved distance is passed unchanged.
@@ -251,7 +251,7 @@ Namespace CytaRen
             m_pEditor.StartOperation()
             bOperationOpen = True
             AddressOver = SettingsAccess.Settings.AddressOver
-            DoCopy = PolygonEditor.ET_CopySelectedFromLayer(flayer, sourceLayer.Name, invalidarea, Nothing, polylineoption, polygonoption, plpolygonoption, prival, bufferdistance, CType(AppContext.MxApplication, AppRef), AddressOver, i)
+            DoCopy = PolygonEditor.ET_CopySelectedFromLayer(flayer, sourceLayer.Name, invalidarea, Nothing, polylineoption, polygonoption, plpolygonoption, sPriority, bufferdistance, CType(AppContext.MxApplication, AppRef), AddressOver, i)
             ' Redraws the whole destination extent, not just the copied features.
             invalidarea.Add(iGeoDataset.Extent)
             invalidarea.Invalidate(-2)
