@@ -212,11 +212,11 @@ Namespace CytaRen
                 ' Width of the extent visible at click time, so the value passed to the cleanup
                 ' depends on the current zoom.
                 EnvExtentX = ArcObjectHelpers.ComputeExtentTolerance(pEnvelope)
-                Dim AreaRed As Double = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pTargetFeatureClass)
+                Dim dXYTolerance As Double = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pTargetFeatureClass)
 
                 Dim numpolys As Integer = pTargetFeatureClass.FeatureCount(Nothing)
                 ' One less than the division count derived from the feature class size.
-                Dim n As Integer = ArcObjectHelpers.GetDecimalDigits(AreaRed) - 1
+                Dim n As Integer = ArcObjectHelpers.GetDecimalDigits(dXYTolerance) - 1
                 pFeatCursor = pTargetFeatureClass.Search(Nothing, False)
 
                 ' The layer's attribute rules are read before the edit operation starts, so the
