@@ -664,10 +664,10 @@ Namespace CytaRen
                 polycurve.SpatialReference = pMap.SpatialReference
                 polycurve.Project(pTargetSpRef)
                 Dim polymod As IPolygon = polycurve
-                Dim ClipT As ITopologicalOperator2 = polymod
+                Dim pTopoOp As ITopologicalOperator2 = polymod
                 'Ensure geometry is simple
-                ClipT.IsKnownSimple = False
-                ClipT.Simplify()
+                pTopoOp.IsKnownSimple = False
+                pTopoOp.Simplify()
                 ' The feature class code is worked out before StartOperation, so only the feature
                 ' write falls inside the edit operation.
                 lngFC = LayerUtilities.ET_GetFeatureCountByGeometry(polymod, pFeatclass, pTargetSpRef, StringTable.GetString(266))
