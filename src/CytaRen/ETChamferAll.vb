@@ -235,10 +235,10 @@ Public NotInheritable Class ETChamferAll
     Public Overrides Sub OnKeyUp(ByVal keyCode As Integer, ByVal shift As Integer)
         Dim frm As New NumericPromptForm
         Dim pEnv As IEnvelope
-        Dim pbetAt As IPoint
+        Dim pMousePoint As IPoint
         Try
-            pbetAt = m_pDisplayTransformation.ToMapPoint(m_MouseX, m_MouseY)
-            pEnv = pbetAt.Envelope
+            pMousePoint = m_pDisplayTransformation.ToMapPoint(m_MouseX, m_MouseY)
+            pEnv = pMousePoint.Envelope
             pEnv.Expand(1.1, 1.1, True)
 
             Select Case keyCode
