@@ -428,7 +428,7 @@ Public NotInheritable Class ETReshapePolygon
     Private Sub ET_ReshapeFromSketch()
 
 
-        Dim bla As Boolean
+        Dim bReshaped As Boolean
         Dim lSelection As Integer
         Dim pVal As Short
         Dim bOpStarted As Boolean = False
@@ -504,7 +504,7 @@ Public NotInheritable Class ETReshapePolygon
                 ' by the string passed to StopOperation.
                 pEditor.StartOperation()
                 bOpStarted = True
-                bla = PolygonBuilder.ET_ReshapeLayerPoly(pFeatureLayer, polygon, pVal, pEnvelope, newPoint, AppContext.MxApplication)
+                bReshaped = PolygonBuilder.ET_ReshapeLayerPoly(pFeatureLayer, polygon, pVal, pEnvelope, newPoint, AppContext.MxApplication)
                 pEditor.StopOperation(StringTable.GetString(94158))
                 bOpStarted = False
                 TableWindowHelper.ET_RefreshTable(pFeatureLayer)
