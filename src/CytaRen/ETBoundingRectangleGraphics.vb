@@ -199,7 +199,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
     Dim pMxApplication As ESRI.ArcGIS.Framework.IApplication
     Dim pMxDoc As IMxDocument = Nothing
     Dim in_map As ESRI.ArcGIS.Carto.IMap = Nothing
-    Dim go_next As Boolean
+    Dim bDrawn As Boolean
     Dim sf_fld As String
     ' This local shadows the field, so clearing it in Finally leaves the field untouched.
     Dim pActiveView As ESRI.ArcGIS.Carto.IActiveView
@@ -269,7 +269,7 @@ Public NotInheritable Class ETBoundingRectangleGraphics
       pMouseCursorReset = New MouseCursor
       pMouseCursorReset.SetCursor(2)
 
-      go_next = GraphicsGenerators.ET_BoundingRectangleGraphics(feat_cur, sf_fld, fld_idx, CType(AppContext.MxApplication, AppRef))
+      bDrawn = GraphicsGenerators.ET_BoundingRectangleGraphics(feat_cur, sf_fld, fld_idx, CType(AppContext.MxApplication, AppRef))
 
     Catch ex As Exception
       qm_res = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(1214))
