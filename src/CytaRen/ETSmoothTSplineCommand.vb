@@ -168,7 +168,7 @@ Public NotInheritable Class ETSmoothTSplineCommand
         Dim sPGeoDataset As IGeoDataset
         Dim pInvalidArea As IInvalidArea
         Dim etMouseCursor As IMouseCursor
-        Dim ext_contract As Boolean
+        Dim bSmoothed As Boolean
         Dim currentCount As Integer
         Dim blnOpStarted As Boolean = False
 
@@ -246,7 +246,7 @@ Public NotInheritable Class ETSmoothTSplineCommand
             etEditor.StartOperation()
             blnOpStarted = True
 
-            ext_contract = PolylineOperations.ET_SmoothRun(pFClass, etFeatureCursor, StringTable.GetString(23344), tempSmT, tempTens, currentCount, pInvalidArea, sPSpatialRef, AppContext.MxApplication)
+            bSmoothed = PolylineOperations.ET_SmoothRun(pFClass, etFeatureCursor, StringTable.GetString(23344), tempSmT, tempTens, currentCount, pInvalidArea, sPSpatialRef, AppContext.MxApplication)
 
             ' The whole feature class extent is redrawn, so every smoothed line is refreshed
             ' wherever it moved.
