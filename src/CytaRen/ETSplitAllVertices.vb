@@ -280,7 +280,7 @@ Public NotInheritable Class ETSplitAllVertices
             etCurEditor = EditorAccess.GetEditor
             m_PutPoints = True
 
-            Dim ext_contract, UseExactRecords As Boolean
+            Dim bSplit, UseExactRecords As Boolean
 
             Dim pInvalidArea As IInvalidArea
 
@@ -350,7 +350,7 @@ Public NotInheritable Class ETSplitAllVertices
 
             etMouseCursor.SetCursor(2)
 
-            ext_contract = PolylineSplitter.ET_SplitInPoint2(pFeatLayer, soSplitCursor, etActivePt, pInvalidArea, StringTable.GetString(24342), dblFuzzyDistance, pSpatialRef, etRefProj, Nothing, AppContext.MxApplication, UseExactRecords, 0)
+            bSplit = PolylineSplitter.ET_SplitInPoint2(pFeatLayer, soSplitCursor, etActivePt, pInvalidArea, StringTable.GetString(24342), dblFuzzyDistance, pSpatialRef, etRefProj, Nothing, AppContext.MxApplication, UseExactRecords, 0)
 
             ' Nothing is added to the area here, so the redraw covers only what the split routine
             ' recorded.
