@@ -95,7 +95,7 @@ Public NotInheritable Class s_regular
     ''' </summary>
     Public Overrides Sub OnClick()
         Dim ThisStep As Long
-        Dim Stylus As ICommandItem
+        Dim pCmdItem As ICommandItem
         Try
 
             Dim pCmdBar As ICommandBar
@@ -137,29 +137,29 @@ Public NotInheritable Class s_regular
 
             ' Every variant is removed, including the one added below, so repeated clicks leave
             ' one copy instead of stacking duplicates. Items that are absent are skipped.
-            Stylus = pCmdBar.Find(puID_ET_UID_HorizonalSelectionFeedback, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_HorizonalSelectionFeedback, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_HorizontalSpline1, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_HorizontalSpline1, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_HorizonalSpline2, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_HorizonalSpline2, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_HorizonalSpline3, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_HorizonalSpline3, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_HorizonalSpline4, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_HorizonalSpline4, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_HorizonalSpline5, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_HorizonalSpline5, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_SetHorSplineStep, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_SetHorSplineStep, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_SetHor2SplineStep, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_SetHor2SplineStep, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
 
             ' The bar is refreshed before the anchor's Index is read, so the index reflects the
