@@ -96,7 +96,7 @@ Public NotInheritable Class s_spline
     Public Overrides Sub OnClick()
 
         Dim ThisStep As Long
-        Dim Stylus As ICommandItem
+        Dim pCmdItem As ICommandItem
 
         Try
             Dim pCmdBar As ICommandBar
@@ -137,29 +137,29 @@ Public NotInheritable Class s_spline
 
             ' All variants go, including HorizonalSpline2 itself, so clicking twice still leaves a
             ' single copy. Items that are absent are skipped.
-            Stylus = pCmdBar.Find(puID_ET_UID_HorizonalSelectionFeedback, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_HorizonalSelectionFeedback, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_HorizonalSpline1, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_HorizonalSpline1, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_HorizonalSpline2, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_HorizonalSpline2, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_HorizonalSpline3, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_HorizonalSpline3, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_HorizonalSpline4, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_HorizonalSpline4, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_HorizonalSpline5, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_HorizonalSpline5, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_SetHorSplineStep, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_SetHorSplineStep, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_SetHor2SplineStep, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_SetHor2SplineStep, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
 
             ' The bar is refreshed so the anchor's Index is read from the bar after the deletions.
