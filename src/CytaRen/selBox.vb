@@ -93,7 +93,7 @@ Public NotInheritable Class selBox
     ''' </summary>
     Public Overrides Sub OnClick()
         Dim ThisStep As Long
-        Dim Stylus As ICommandItem
+        Dim pCmdItem As ICommandItem
         Try
             Dim pCmdBar As ICommandBar
             Dim pDoc As IDocument
@@ -126,17 +126,17 @@ Public NotInheritable Class selBox
 
             ' All selection variants are removed, including SelectBox, so repeated clicks do not
             ' add duplicates. The anchor is not in this list.
-            Stylus = pCmdBar.Find(puID_ET_UID_SelectCircle, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_SelectCircle, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_SelectBox, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_SelectBox, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_SelectFreeHand, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_SelectFreeHand, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_SelectQuadrilateral, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_SelectQuadrilateral, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
             CType(pCmdBar, ICommandItem).Refresh()
 
