@@ -90,7 +90,7 @@ Public NotInheritable Class selCircle
     Public Overrides Sub OnClick()
 
         Dim ThisStep As Long
-        Dim Stylus As ICommandItem
+        Dim pCmdItem As ICommandItem
         Try
             Dim pCmdBar As ICommandBar
             Dim pDoc As IDocument
@@ -122,17 +122,17 @@ Public NotInheritable Class selCircle
 
             ' Every selection variant is removed, SelectCircle included, so clicking again leaves
             ' a single copy.
-            Stylus = pCmdBar.Find(puID_ET_UID_SelectCircle, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_SelectCircle, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_SelectBox, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_SelectBox, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_SelectFreeHand, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_SelectFreeHand, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
-            Stylus = pCmdBar.Find(puID_ET_UID_SelectQuadrilateral, False)
-            If Not Stylus Is Nothing Then Stylus.Delete()
+            pCmdItem = pCmdBar.Find(puID_ET_UID_SelectQuadrilateral, False)
+            If Not pCmdItem Is Nothing Then pCmdItem.Delete()
 
             CType(pCmdBar, ICommandItem).Refresh()
 
