@@ -90,11 +90,11 @@ Public NotInheritable Class offSingle
         ' AppContext.MxApplication is shared with the other two commands. Whichever OnCreate runs
         ' last sets it, and OnClick uses that value.
         AppContext.MxApplication = hook
-        Dim monitor As IMxApplication
+        Dim pMxApp As IMxApplication
         ' TryCast gives Nothing unless the host is ArcMap, and the command is enabled only in
         ' ArcMap.
-        monitor = TryCast(hook, IMxApplication)
-        If Not monitor Is Nothing Then
+        pMxApp = TryCast(hook, IMxApplication)
+        If Not pMxApp Is Nothing Then
             Me.m_enabled = True
         Else
             Me.m_enabled = False
