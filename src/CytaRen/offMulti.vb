@@ -90,11 +90,11 @@ Public NotInheritable Class offMulti
         ' AppContext.MxApplication is shared by all three commands. The last OnCreate to run sets
         ' it, and OnClick reads it from there.
         AppContext.MxApplication = hook
-        Dim monitor As IMxApplication
+        Dim pMxApp As IMxApplication
         ' TryCast yields Nothing for any host that is not ArcMap, and then the command is
         ' disabled.
-        monitor = TryCast(hook, IMxApplication)
-        If Not monitor Is Nothing Then
+        pMxApp = TryCast(hook, IMxApplication)
+        If Not pMxApp Is Nothing Then
             Me.m_enabled = True
         Else
             Me.m_enabled = False
