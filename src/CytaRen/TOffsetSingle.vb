@@ -202,7 +202,7 @@ Namespace CytaRen
 
         Dim OffDist As Double
         Dim retval As Double = Nothing
-        Dim LSF As New NumericPromptForm
+        Dim offsetForm As New NumericPromptForm
         Try
             Dim pGeo As IEnvelope
             Dim pPoint As IPoint
@@ -216,7 +216,7 @@ Namespace CytaRen
                 ' Shift+S.
                 Case Asc("S")
                     OffDist = SettingsAccess.Settings.OffDist
-                    retval = LSF.getModalResult("Offset Distance", OffDist, "Enter a value > 0 for the Offset Distance", False, pGeo)
+                    retval = offsetForm.getModalResult("Offset Distance", OffDist, "Enter a value > 0 for the Offset Distance", False, pGeo)
                     ' Only a positive value replaces and saves the distance. Zero or less keeps
                     ' the previous one.
                     If retval > 0 Then
@@ -285,8 +285,8 @@ Namespace CytaRen
         Dim mc As IMouseCursor
         Dim pApp As IApplication
         Dim pMxDoc As IMxDocument = Nothing
-        Dim LSF As New NumericPromptForm
-        Dim QP As IPointCollection
+        Dim offsetForm As New NumericPromptForm
+        Dim pPointColl As IPointCollection
         Dim pLine As IPolyline
         Dim pEnv As IEnvelope
         Dim pEnvP As IEnvelope
@@ -350,10 +350,10 @@ Namespace CytaRen
             Cnt = 22
 
             ' The press-to-release segment is used both to find the line and to select it.
-            QP = New Multipoint
-            QP.AddPoint(mFirstPT)
-            QP.AddPoint(mSecondPT)
-            pLine = ArcObjectHelpers.CreatePolyline(QP)
+            pPointColl = New Multipoint
+            pPointColl.AddPoint(mFirstPT)
+            pPointColl.AddPoint(mSecondPT)
+            pLine = ArcObjectHelpers.CreatePolyline(pPointColl)
 
 
             Dim LayerC As Long
@@ -371,7 +371,7 @@ Namespace CytaRen
             ' When asking each time, a distance of zero or less aborts before the edit operation
             ' starts.
             If SettingsAccess.Settings.OffParEach Then
-                OffDist = LSF.getModalResult("Offset Distance", OffDist, "Enter a value > 0 for the Offset Distance", False, pEnv)
+                OffDist = offsetForm.getModalResult("Offset Distance", OffDist, "Enter a value > 0 for the Offset Distance", False, pEnv)
                 If OffDist <= 0 Then
                     MsgBox("Please enter appropriate offset. Exit Operation")
                     Exit Sub
