@@ -274,7 +274,7 @@ Namespace CytaRen
             Dim pMarkerSymbol As ESRI.ArcGIS.Display.ISimpleMarkerSymbol
             Dim pColor As ESRI.ArcGIS.Display.IRgbColor
             Dim dMarkSize As Double
-            Dim pras As tagRECT
+            Dim deviceFrame As tagRECT
             Dim dMapPix As Long
             Dim dEnvWidth, dMapWd As Double
             Dim pSpatialRef As ESRI.ArcGIS.Geometry.ISpatialReference
@@ -311,8 +311,8 @@ Namespace CytaRen
                     dMarkSize = 7
 
                     If pMxDoc.FocusMap.ReferenceScale > 0 Then
-                        pras = pDisplayTransform.DeviceFrame
-                        dMapPix = pras.right - pras.left
+                        deviceFrame = pDisplayTransform.DeviceFrame
+                        dMapPix = deviceFrame.right - deviceFrame.left
                         pEnv = pDisplayTransform.VisibleBounds
                         dMapWd = pEnv.Width
                         dEnvWidth = (72.0 / pDisplayTransform.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
