@@ -272,7 +272,7 @@ Namespace CytaRen
             Dim pPolylineSymbol As ESRI.ArcGIS.Display.ISimpleLineSymbol
             Dim pColor As ESRI.ArcGIS.Display.IRgbColor
             Dim dPolylineWd As Double
-            Dim pras As tagRECT
+            Dim deviceFrame As tagRECT
             Dim dMapPix As Long
             Dim dEnvWidth, dMapWd As Double
             Dim pSpatialRef As ESRI.ArcGIS.Geometry.ISpatialReference
@@ -309,8 +309,8 @@ Namespace CytaRen
                     dPolylineWd = CogoTools.SettingsAccess.Settings.DupWidth
 
                     If pMxDoc.FocusMap.ReferenceScale > 0 Then
-                        pras = pDisplayTransform.DeviceFrame
-                        dMapPix = pras.right - pras.left
+                        deviceFrame = pDisplayTransform.DeviceFrame
+                        dMapPix = deviceFrame.right - deviceFrame.left
                         pEnv = pDisplayTransform.VisibleBounds
                         dMapWd = pEnv.Width
                         dEnvWidth = (72.0 / pDisplayTransform.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
