@@ -272,15 +272,15 @@ Module ChamferTools
             'Look for the ring in the polygon that is closest to the clicked point
             Dim pGCpl As IGeometryCollection : pGCpl = pPg
             pProx = pP
-            Dim doorDist As Double : doorDist = 999999999999.0#
+            Dim dMinDist As Double : dMinDist = 999999999999.0#
             For lCount = 0 To pGCpl.GeometryCount - 1
                 pR = pGCpl.Geometry(lCount)
                 Dim pPLm As ISegmentCollection : pPLm = New Polyline
                 Dim pSCXX As ISegmentCollection : pSCXX = pR
                 pPLm.AddSegmentCollection(pSCXX)
                 Dim dDist As Double = pProx.ReturnDistance(pPLm)
-                If dDist < doorDist Then
-                    doorDist = dDist
+                If dDist < dMinDist Then
+                    dMinDist = dDist
                     lIR1 = lCount
                 End If
             Next lCount
@@ -1174,7 +1174,7 @@ nextba:
         Dim pPC As IPointCollection
         Dim pGCr As IGeometryCollection
         Dim pPgq As IPolygon
-        Dim sngr As Boolean = False
+        Dim bFromNearest As Boolean = False
 
         Try
             pTPg = pPg
@@ -1193,16 +1193,16 @@ nextba:
             Next lCount
             pPC = New RingClass
             pSCnew = New RingClass
-            sngr = False
+            bFromNearest = False
             ' Segments from the nearest one onward are emitted first, then the earlier ones wrap
             ' around. For example, with five segments and nearest index 2, the order is 2, 3, 4,
             ' 0, 1.
             For lCount = 0 To pSC.SegmentCount - 1
                 pSeg = pSC.Segment(lCount)
                 If lCount = lIR1 Then
-                    sngr = True
+                    bFromNearest = True
                 End If
-                If sngr = True Then
+                If bFromNearest = True Then
                     ' The ring is rebuilt from points only, so arcs become straight segments.
                     pPC.AddPoint(pSeg.FromPoint)
                 Else
