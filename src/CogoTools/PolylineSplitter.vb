@@ -785,7 +785,7 @@ ErrHandler:
         Dim pGeometryCollection As IGeometryCollection
         Dim iProgressBarMax As Integer
         Dim pTopologyOperator As ITopologicalOperator
-        Dim pjpp As Integer
+        Dim iGeom As Integer
         Dim iStep As Integer
         Dim iProgPos As Integer
         Dim iProgSplitCount As Long
@@ -829,15 +829,15 @@ ErrHandler:
                 If pGeometryCollection.GeometryCount > 0 Then
                     iProgSplitCount = 3
                     ReDim Preserve newPArray(Math.Max(UBound(newPArray), iStep + pGeometryCollection.GeometryCount))
-                    For pjpp = 0 To pGeometryCollection.GeometryCount - 1
-                        pIntPoint = pGeometryCollection.Geometry(pjpp)
+                    For iGeom = 0 To pGeometryCollection.GeometryCount - 1
+                        pIntPoint = pGeometryCollection.Geometry(iGeom)
                         newPArray(iStep) = New etVertex(0, 0, 0, 0, -1, -1)
                         newPArray(iStep).X = pIntPoint.X
                         newPArray(iStep).Y = pIntPoint.Y
                         newPArray(iStep).Pos = GeometryBuilder.ET_GetFraction(pFeatureGeometry, pIntPoint, esriSegmentExtension.esriNoExtension, True, StringTable.GetString(17533))
                         newPArray(iStep).FID = inum2
                         iStep += 1
-                    Next pjpp
+                    Next iGeom
 
                     iProgSplitCount = 4
                 Else
@@ -847,8 +847,8 @@ ErrHandler:
 
                     If pGeometryCollection.GeometryCount > 0 Then
                         ReDim Preserve newPArray(Math.Max(UBound(newPArray), iStep + 2 * pGeometryCollection.GeometryCount))
-                        For pjpp = 0 To pGeometryCollection.GeometryCount - 1
-                            pIntPath = pGeometryCollection.Geometry(pjpp)
+                        For iGeom = 0 To pGeometryCollection.GeometryCount - 1
+                            pIntPath = pGeometryCollection.Geometry(iGeom)
                             pIntPoint = New PointClass
                             pIntPath.QueryFromPoint(pIntPoint)
                             newPArray(iStep) = New etVertex(0, 0, 0, 0, -1, -1)
@@ -865,7 +865,7 @@ ErrHandler:
                             newPArray(iStep).Pos = GeometryBuilder.ET_GetFraction(pFeatureGeometry, pIntPoint, esriSegmentExtension.esriNoExtension, True, StringTable.GetString(17533))
                             newPArray(iStep).FID = inum2
                             iStep += 1
-                        Next pjpp
+                        Next iGeom
                     End If
                 End If
 
