@@ -53,7 +53,7 @@ Module TopologyCleanup
             pGeoDataset = pFeatureClass
             Dim pSpaRef As ISpatialReference = pGeoDataset.SpatialReference
 
-            Dim pNidgeIds As New Dictionary(Of Integer, String)
+            Dim pEdgeIds As New Dictionary(Of Integer, String)
             Dim pPolylineColl As New Dictionary(Of Integer, IPolyline)
             Dim pTypeIds As New Dictionary(Of Integer, String)
             pEnv = pGeoDataset.Extent
@@ -75,13 +75,13 @@ Module TopologyCleanup
                 Return False
             End If
 
-            bReturn = TopologyHelper.ET_GetTopoDics(pTopoGraph, pNidgeIds, pPolylineColl, pTypeIds)
+            bReturn = TopologyHelper.ET_GetTopoDics(pTopoGraph, pEdgeIds, pPolylineColl, pTypeIds)
 
             If bReturn = True Then
                 pInvalidArea = New InvalidAreaClass
                 pInvalidArea.Display = pEditor.Display
 
-                bReturn1 = TopologyHelper.ET_TopoGetCleanPl(pFeatureClass, pNidgeIds, pPolylineColl, updateDic) ' 补点
+                bReturn1 = TopologyHelper.ET_TopoGetCleanPl(pFeatureClass, pEdgeIds, pPolylineColl, updateDic) ' 补点
 
                 ' The whole dataset extent is redrawn in every screen cache, so every edited
                 ' feature shows its new geometry.
@@ -142,7 +142,7 @@ Module TopologyCleanup
             Dim pSpaRef As ISpatialReference = pGeoDataset.SpatialReference
 
             Dim pTypeIds As New Dictionary(Of Integer, String)
-            Dim pNidgeIds As New Dictionary(Of Integer, String)
+            Dim pEdgeIds As New Dictionary(Of Integer, String)
             pEnv = pGeoDataset.Extent
             pEnv.SpatialReference = pSpaRef
 
