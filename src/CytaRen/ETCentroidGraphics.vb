@@ -113,7 +113,7 @@ Public NotInheritable Class ETCentroidGraphics
                 End If
             End If
         Catch ex As Exception
-            Dim ke As MsgBoxResult = MsgBox(Err.Description, , StringTable.GetString(71))
+            Dim msgResult As MsgBoxResult = MsgBox(Err.Description, , StringTable.GetString(71))
         End Try
 
 
@@ -152,7 +152,7 @@ Public NotInheritable Class ETCentroidGraphics
             End If
 
         Catch ex As Exception
-            Dim ke As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4644))
+            Dim msgResult As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4644))
 
 
         End Try
@@ -261,7 +261,7 @@ Public NotInheritable Class ETCentroidGraphics
 
             Exit Sub
         Catch ex As Exception
-            Dim ke As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(1214))
+            Dim msgResult As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(1214))
             Exit Sub
 
         Finally
@@ -289,7 +289,7 @@ Public NotInheritable Class ETCentroidGraphics
             m_mouseY = Y
 
         Catch ex As Exception
-            Dim ke As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4754))
+            Dim msgResult As MsgBoxResult = MsgBox(StringTable.GetString(339) & Err.Number & StringTable.GetString(352) & Err.Description & StringTable.GetString(357) & Err.Source & StringTable.GetString(4754))
 
         End Try
     End Sub
