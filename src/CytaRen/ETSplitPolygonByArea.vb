@@ -127,7 +127,7 @@ Public NotInheritable Class ETSplitPolygonByArea
             End If
             ' ------------------------------------------------------------------------------------- '
         Catch ex As Exception
-            Dim rta As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, _
+            Dim msgResult As MsgBoxResult = MsgBox(Err.Description, MsgBoxStyle.OkOnly, _
               mod_Constants.TOOL_CATEGORY_M)
         End Try
     End Sub
@@ -158,7 +158,7 @@ Public NotInheritable Class ETSplitPolygonByArea
         Try
             m_bEnabled = LayerUtilities.IsValidEditLayer(EXTENSION_Editor_UID, False, False)
         Catch ex As Exception
-            Dim rta As MsgBoxResult = MsgBox("Error " & CStr(Err.Number) & ": " & Err.Description & " (" & Err.Source & ")" & " OnStopEditing", MsgBoxStyle.OkOnly)
+            Dim msgResult As MsgBoxResult = MsgBox("Error " & CStr(Err.Number) & ": " & Err.Description & " (" & Err.Source & ")" & " OnStopEditing", MsgBoxStyle.OkOnly)
         End Try
     End Sub
 
@@ -172,7 +172,7 @@ Public NotInheritable Class ETSplitPolygonByArea
                 msStatus = "Done"
             End If
         Catch ex As Exception
-            Dim rta As MsgBoxResult = MsgBox("Error " & CStr(Err.Number) & ": " & Err.Description & " (" & Err.Source & ")" & " AfterDraw", MsgBoxStyle.OkOnly)
+            Dim msgResult As MsgBoxResult = MsgBox("Error " & CStr(Err.Number) & ": " & Err.Description & " (" & Err.Source & ")" & " AfterDraw", MsgBoxStyle.OkOnly)
         End Try
     End Sub
 
@@ -422,7 +422,7 @@ Public NotInheritable Class ETSplitPolygonByArea
             ' ------------------------------------------------------------------------------------- '
         Catch ex As Exception
             If bOpStarted Then p_Editor.AbortOperation()
-            Dim rta As MsgBoxResult = MsgBox("Error " & CStr(Err.Number) & ": " & Err.Description & " (" & Err.Source & ")" & " Main " & CStr(ValNumErr), MsgBoxStyle.OkOnly)
+            Dim msgResult As MsgBoxResult = MsgBox("Error " & CStr(Err.Number) & ": " & Err.Description & " (" & Err.Source & ")" & " Main " & CStr(ValNumErr), MsgBoxStyle.OkOnly)
             Exit Sub
         Finally
             ' Finally also runs on the early Exit Sub after the feature count, so the COM
@@ -496,7 +496,7 @@ Public NotInheritable Class ETSplitPolygonByArea
             ' In area mode the requested area must be strictly smaller than the total, so a value
             ' equal to the polygon area is rejected too.
             If CDbl(AppContext.CurrentForm.RequiredTextBox.Text) >= CDbl(AppContext.CurrentForm.TotAreaLabel.Text) Then
-                Dim rta As MsgBoxResult = MsgBox("WARNING: Split Area Value can't be larger than Polygon Area")
+                Dim msgResult As MsgBoxResult = MsgBox("WARNING: Split Area Value can't be larger than Polygon Area")
                 get_SplitDistance = False
             Else
                 get_SplitDistance = True
@@ -509,7 +509,7 @@ Public NotInheritable Class ETSplitPolygonByArea
             ' splits off a quarter; bByArea False tells the split-line search to read dArea as a
             ' percentage.
             If CDbl(AppContext.CurrentForm.RequiredTextBox.Text) >= 100 Then
-                Dim rta As MsgBoxResult = MsgBox("WARNING: Split Value Percentage can't be larger or equal than 100%")
+                Dim msgResult As MsgBoxResult = MsgBox("WARNING: Split Value Percentage can't be larger or equal than 100%")
                 get_SplitDistance = False
             ElseIf CDbl(AppContext.CurrentForm.RequiredTextBox.Text) <= 0 Then
                 MsgBox("WARNING: Split Value Percentage can't be zero or negative")
