@@ -289,7 +289,7 @@ Namespace CytaRen
 
             Dim lViewWidthPixel As Long
             Dim dMapWidth As Double
-            Dim dUnitsPerPixel As Double
+            Dim dOnePixelPoints As Double
 
             Dim pSpRef As ISpatialReference
             Dim pGeoDS As IGeoDataset
@@ -360,10 +360,10 @@ Namespace CytaRen
                             dMapWidth = pEnvTL.Width
 
                             'Compute the size in points that draws as one pixel at the reference scale.
-                            dUnitsPerPixel = (72.0 / pDT.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
+                            dOnePixelPoints = (72.0 / pDT.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
 
                             'we need this to fit symbol on new scale........
-                            If pMarkerSize < dUnitsPerPixel Then pMarkerSize = dUnitsPerPixel * 1.1
+                            If pMarkerSize < dOnePixelPoints Then pMarkerSize = dOnePixelPoints * 1.1
 
                         End If
 
