@@ -276,7 +276,7 @@ Namespace CytaRen
             Dim dMarkSize As Double
             Dim deviceFrame As tagRECT
             Dim dMapPix As Long
-            Dim dEnvWidth, dMapWd As Double
+            Dim dOnePixelPoints, dMapWd As Double
             Dim pSpatialRef As ESRI.ArcGIS.Geometry.ISpatialReference
             Dim iMaxDups As Integer
             Dim dFuzzy As Double
@@ -315,9 +315,9 @@ Namespace CytaRen
                         dMapPix = deviceFrame.right - deviceFrame.left
                         pEnv = pDisplayTransform.VisibleBounds
                         dMapWd = pEnv.Width
-                        dEnvWidth = (72.0 / pDisplayTransform.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
-                        If dMarkSize < dEnvWidth Then
-                            dMarkSize = dEnvWidth * 1.1
+                        dOnePixelPoints = (72.0 / pDisplayTransform.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
+                        If dMarkSize < dOnePixelPoints Then
+                            dMarkSize = dOnePixelPoints * 1.1
                         End If
                     End If
 
