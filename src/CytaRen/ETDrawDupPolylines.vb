@@ -274,7 +274,7 @@ Namespace CytaRen
             Dim dPolylineWd As Double
             Dim deviceFrame As tagRECT
             Dim dMapPix As Long
-            Dim dEnvWidth, dMapWd As Double
+            Dim dOnePixelPoints, dMapWd As Double
             Dim pSpatialRef As ESRI.ArcGIS.Geometry.ISpatialReference
             Dim pEnv As ESRI.ArcGIS.Geometry.IEnvelope
             Dim j As Integer
@@ -313,9 +313,9 @@ Namespace CytaRen
                         dMapPix = deviceFrame.right - deviceFrame.left
                         pEnv = pDisplayTransform.VisibleBounds
                         dMapWd = pEnv.Width
-                        dEnvWidth = (72.0 / pDisplayTransform.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
-                        If dPolylineWd < dEnvWidth Then
-                            dPolylineWd = dEnvWidth * 1.1
+                        dOnePixelPoints = (72.0 / pDisplayTransform.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
+                        If dPolylineWd < dOnePixelPoints Then
+                            dPolylineWd = dOnePixelPoints * 1.1
                         End If
                     End If
 
