@@ -200,7 +200,7 @@ Public NotInheritable Class ETDrawArrows
         Dim pRGB As IRgbColor
         Dim pEnv As IEnvelope
         Dim dXmin As Double
-        Dim dHalfMapXmin As Double
+        Dim dOnePixelPoints As Double
         Dim dDevXmax As Long
         Dim pDeviceRect As ET.tagRECT
         Dim dOverSize As Double
@@ -248,9 +248,9 @@ Public NotInheritable Class ETDrawArrows
                         dDevXmax = pDeviceRect.right - pDeviceRect.left
                         pEnv = pTransf.VisibleBounds
                         dXmin = pEnv.Width
-                        dHalfMapXmin = (72.0 / pTransf.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
-                        If dOverSize < (dHalfMapXmin * 2) Then
-                            dOverSize = (dHalfMapXmin * 2)
+                        dOnePixelPoints = (72.0 / pTransf.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
+                        If dOverSize < (dOnePixelPoints * 2) Then
+                            dOverSize = (dOnePixelPoints * 2)
                         End If
                     End If
 
