@@ -296,18 +296,18 @@ Public NotInheritable Class ETDrawGaps
             lwrupdatecount = 313
             If mxdoc.FocusMap.ReferenceScale > 0 Then
                 Dim devicerect As ESRI.ArcGIS.esriSystem.tagRECT
-                Dim vardistance, mapunitsperpixel As System.Double
+                Dim vardistance, dOnePixelPoints As System.Double
                 Dim devicedistance As Long
                 devicerect = m_pDispTrans.DeviceFrame
                 devicedistance = (devicerect.right - devicerect.left)
                 vardistance = m_pDispTrans.VisibleBounds.Width
                 ' The width in points that draws as one pixel at the reference scale.
-                mapunitsperpixel = (72.0 / m_pDispTrans.Resolution) * mxdoc.FocusMap.MapScale / mxdoc.FocusMap.ReferenceScale
+                dOnePixelPoints = (72.0 / m_pDispTrans.Resolution) * mxdoc.FocusMap.MapScale / mxdoc.FocusMap.ReferenceScale
                 'if it is a black outline, don't draw the selected geometry widths that large, because it covers up square corners, etc.
-                If theoutlinewidth < mapunitsperpixel Then
+                If theoutlinewidth < dOnePixelPoints Then
                     ' This only runs when the map has a reference scale; outlines narrower than
                     ' one pixel are widened to just over a pixel.
-                    theoutlinewidth = mapunitsperpixel * 1.1
+                    theoutlinewidth = dOnePixelPoints * 1.1
                 End If
             End If
 
