@@ -1101,7 +1101,7 @@ Ber:
     ''' +-7.07) around the centre, 14.14 wide. Nothing for fewer than 3 sides, a size not above 0 or
     ''' an empty point.
     ''' </summary>
-    Public Function cv(pPoint As IPoint, iSides As Integer, dSize As Double, sSizeType As String, dAngle As Double) As IPolygon
+    Public Function ETCreateRegularPolygon(pPoint As IPoint, iSides As Integer, dSize As Double, sSizeType As String, dAngle As Double) As IPolygon
 
         Try
 

@@ -301,13 +301,13 @@ Namespace CogoTools
         End Function
 
         ''' <summary>
-        ''' A regular polygon as GeometryTools.cv builds it (iSides sides of size dSize of the size
+        ''' A regular polygon as GeometryTools.ETCreateRegularPolygon builds it (iSides sides of size dSize of the size
         ''' type sSizeType, first vertex at dAngle degrees), made ready for the feature class.
         ''' </summary>
         Public Function dt(ByVal pFClass As IFeatureClass, ByVal pPoint As IPoint, ByVal iSides As Integer, ByVal dSize As Double, _
                            ByVal sSizeType As String, ByVal dAngle As Double) As IPolygon
 
-            Return ForFeatureClass(GeometryTools.cv(pPoint, iSides, dSize, sSizeType, dAngle), pFClass)
+            Return ForFeatureClass(GeometryTools.ETCreateRegularPolygon(pPoint, iSides, dSize, sSizeType, dAngle), pFClass)
 
         End Function
 

@@ -555,7 +555,7 @@ Public NotInheritable Class ETDrawRegularPolygon
                     refPt = m_pMouseLocation
                 End If
 
-                Dim returnPolygon As IPolygon = CogoTools.GeometryTools.cv(refPt, polySide, polyRadius, partype, polyAngle)
+                Dim returnPolygon As IPolygon = CogoTools.GeometryTools.ETCreateRegularPolygon(refPt, polySide, polyRadius, partype, polyAngle)
                 If Not returnPolygon Is Nothing Then
 
                     m_pMoveGeomFeedback = New MoveGeometryFeedback
