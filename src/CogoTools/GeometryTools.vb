@@ -1154,7 +1154,7 @@ Ber:
     ''' of the unturned rectangle. Example: 10 by 4 centred on (0, 0) at angle 0 gives (-5,-2) to
     ''' (5, 2). Nothing for a width not above 0, a negative height or an empty point.
     ''' </summary>
-    Public Function dd(pPoint As IPoint, dWidth As Double, dHeight As Double, sInsertion As String, dAngle As Double) As IPolygon
+    Public Function ETCreateRectangle(pPoint As IPoint, dWidth As Double, dHeight As Double, sInsertion As String, dAngle As Double) As IPolygon
 
         Try
 

@@ -289,14 +289,14 @@ Namespace CogoTools
         End Function
 
         ''' <summary>
-        ''' A rectangle as GeometryTools.dd builds it (centre or corner insertion, turned by dAngle
+        ''' A rectangle as GeometryTools.ETCreateRectangle builds it (centre or corner insertion, turned by dAngle
         ''' degrees), made ready for the feature class: projected into its spatial reference and
         ''' given Z (0) and M awareness where the class has them.
         ''' </summary>
         Public Function ds(ByVal pFClass As IFeatureClass, ByVal pPoint As IPoint, ByVal dWidth As Double, ByVal dHeight As Double, _
                            ByVal sInsertion As String, ByVal dAngle As Double) As IPolygon
 
-            Return ForFeatureClass(GeometryTools.dd(pPoint, dWidth, dHeight, sInsertion, dAngle), pFClass)
+            Return ForFeatureClass(GeometryTools.ETCreateRectangle(pPoint, dWidth, dHeight, sInsertion, dAngle), pFClass)
 
         End Function
 

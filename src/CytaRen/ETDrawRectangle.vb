@@ -530,10 +530,10 @@ Public NotInheritable Class ETDrawRectangle
                 ' Falls back to the snapped point when db returns no point for the current extent.
                 If pInPoint Is Nothing Then pInPoint = m_snapPoint
 
-                ' The preview comes from GeometryTools.dd, while OnMouseDown builds the feature
+                ' The preview comes from GeometryTools.ETCreateRectangle, while OnMouseDown builds the feature
                 ' with PolygonBuilder.ds from the same settings. Keep both in step if the preview
                 ' is to match what gets placed.
-                Dim pPol As ESRI.ArcGIS.Geometry.IPolygon = CogoTools.GeometryTools.dd(pInPoint, dblX, dblHeight, strAction, dblArc)
+                Dim pPol As ESRI.ArcGIS.Geometry.IPolygon = CogoTools.GeometryTools.ETCreateRectangle(pInPoint, dblX, dblHeight, strAction, dblArc)
                 If Not pPol Is Nothing Then
                     m_pMoveGeometryFeedback = New ESRI.ArcGIS.Display.MoveGeometryFeedback
                     With m_pMoveGeometryFeedback
