@@ -91,7 +91,7 @@ Namespace CogoTools
                     ' Empty parts take no part number. Parts [A, empty, B] are numbered 0 and 1.
                     If pIPolyLine.IsEmpty Then GoTo skipPart
                     pETPnts = New List(Of CytaRen.clsET_Point)
-                    bIsArc = GeometryTools.de(pIPolyLine)
+                    bIsArc = GeometryTools.ET_HasCircularArcs(pIPolyLine)
                     If bIsArc Then
                         pSegColl = pIPolyLine
                         numPts = pSegColl.SegmentCount * 2

@@ -1257,7 +1257,7 @@ Ber:
     ''' <summary>
     ''' True when any segment of the polyline is a circular arc.
     ''' </summary>
-    Public Function de(pPolyline As IPolyline4) As Boolean
+    Public Function ET_HasCircularArcs(pPolyline As IPolyline4) As Boolean
 
         Try
 
