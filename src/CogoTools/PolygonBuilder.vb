@@ -293,7 +293,7 @@ Namespace CogoTools
         ''' degrees), made ready for the feature class: projected into its spatial reference and
         ''' given Z (0) and M awareness where the class has them.
         ''' </summary>
-        Public Function ds(ByVal pFClass As IFeatureClass, ByVal pPoint As IPoint, ByVal dWidth As Double, ByVal dHeight As Double, _
+        Public Function ETCreateRectangleForFeatureClass(ByVal pFClass As IFeatureClass, ByVal pPoint As IPoint, ByVal dWidth As Double, ByVal dHeight As Double, _
                            ByVal sInsertion As String, ByVal dAngle As Double) As IPolygon
 
             Return ForFeatureClass(GeometryTools.ETCreateRectangle(pPoint, dWidth, dHeight, sInsertion, dAngle), pFClass)

@@ -471,9 +471,9 @@ Public NotInheritable Class ETDrawRectangle
             Dim pFClass As ESRI.ArcGIS.Geodatabase.IFeatureClass = pFLayer.FeatureClass
 
             Dim pPolygon As ESRI.ArcGIS.Geometry.IPolygon
-            pPolygon = CogoTools.PolygonBuilder.ds(pFClass, pPoint, dblX, dblHeight, strAction, dblArc)
+            pPolygon = CogoTools.PolygonBuilder.ETCreateRectangleForFeatureClass(pFClass, pPoint, dblX, dblHeight, strAction, dblArc)
 
-            ' If ds returns Nothing, nothing is added and no message is shown.
+            ' If ETCreateRectangleForFeatureClass returns Nothing, nothing is added and no message is shown.
             If Not pPolygon Is Nothing Then
                 bDidAdd = ET_AddPolygon(pPolygon)
             End If
@@ -531,7 +531,7 @@ Public NotInheritable Class ETDrawRectangle
                 If pInPoint Is Nothing Then pInPoint = m_snapPoint
 
                 ' The preview comes from GeometryTools.ETCreateRectangle, while OnMouseDown builds the feature
-                ' with PolygonBuilder.ds from the same settings. Keep both in step if the preview
+                ' with PolygonBuilder.ETCreateRectangleForFeatureClass from the same settings. Keep both in step if the preview
                 ' is to match what gets placed.
                 Dim pPol As ESRI.ArcGIS.Geometry.IPolygon = CogoTools.GeometryTools.ETCreateRectangle(pInPoint, dblX, dblHeight, strAction, dblArc)
                 If Not pPol Is Nothing Then
