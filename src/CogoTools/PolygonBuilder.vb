@@ -304,7 +304,7 @@ Namespace CogoTools
         ''' A regular polygon as GeometryTools.ETCreateRegularPolygon builds it (iSides sides of size dSize of the size
         ''' type sSizeType, first vertex at dAngle degrees), made ready for the feature class.
         ''' </summary>
-        Public Function dt(ByVal pFClass As IFeatureClass, ByVal pPoint As IPoint, ByVal iSides As Integer, ByVal dSize As Double, _
+        Public Function ETCreateRegularPolygonForFeatureClass(ByVal pFClass As IFeatureClass, ByVal pPoint As IPoint, ByVal iSides As Integer, ByVal dSize As Double, _
                            ByVal sSizeType As String, ByVal dAngle As Double) As IPolygon
 
             Return ForFeatureClass(GeometryTools.ETCreateRegularPolygon(pPoint, iSides, dSize, sSizeType, dAngle), pFClass)

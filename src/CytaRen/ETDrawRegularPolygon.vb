@@ -501,7 +501,7 @@ Public NotInheritable Class ETDrawRegularPolygon
             pFeatClass = pFeatLayer.FeatureClass
 
             'create the polygon using the library
-            Dim pPolygon As IPolygon = CogoTools.PolygonBuilder.dt(pFeatClass, ptCenter, polySide, polyRadius, partype, polyAngle)
+            Dim pPolygon As IPolygon = CogoTools.PolygonBuilder.ETCreateRegularPolygonForFeatureClass(pFeatClass, ptCenter, polySide, polyRadius, partype, polyAngle)
             ' When the builder returns nothing, the click is ignored without a message.
             If pPolygon Is Nothing Then Exit Sub
             Call CopyPolygon(pPolygon)
