@@ -260,7 +260,7 @@ Namespace CogoTools
         ''' union of both shapes and keeps its attributes, the second one is deleted. Both shapes
         ''' are added to pRefresh. True when two different polygons were merged.
         ''' </summary>
-        Public Function dq(ByVal pFLayer As IFeatureLayer, ByVal pPoint1 As IPoint, ByVal pPoint2 As IPoint, _
+        Public Function ET_MergePolygons(ByVal pFLayer As IFeatureLayer, ByVal pPoint1 As IPoint, ByVal pPoint2 As IPoint, _
                            ByVal pRefresh As IInvalidArea, ByVal pApp As IApplication) As Boolean
 
             Try

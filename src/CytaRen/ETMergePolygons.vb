@@ -348,7 +348,7 @@ Public NotInheritable Class ETMergePolygons
             bOpStarted = True
 
             lngError = 6
-            bGreska = PolygonBuilder.dq(m_pFLayer, m_pPt, m_pPt2, pInvalidArea, CType(AppContext.MxApplication, AppRef))
+            bGreska = PolygonBuilder.ET_MergePolygons(m_pFLayer, m_pPt, m_pPt2, pInvalidArea, CType(AppContext.MxApplication, AppRef))
 
             lngError = 7
             pEditor.StopOperation(StringTable.GetString(89388))
