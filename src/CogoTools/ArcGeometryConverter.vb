@@ -49,7 +49,7 @@ Namespace CogoTools
                 lNumGeoms = pGeomCollection.GeometryCount
                 ' The progress text and the cancel check are refreshed only on every lScale-th
                 ' geometry. A cancel can therefore take effect up to lScale - 1 geometries late.
-                lScale = ArcObjectHelpers.fx(lNumGeoms)
+                lScale = ArcObjectHelpers.ProgressInterval(lNumGeoms)
                 sTitleMsg = StringTable.GetString(13146)
                 sProgMsg = StringTable.GetString(13207)
 
@@ -193,7 +193,7 @@ skipPart:
                 Dim pCirArc2 As ESRI.ArcGIS.Geometry.ICircularArc, pSeg2 As ESRI.ArcGIS.Geometry.ISegment
                 Dim l2, begIndex, j2, k2 As Integer
                 'Instantiate a new step progressor
-                lNumPolygons = polygonList.Count : lScale = ArcObjectHelpers.fx(lNumPolygons)
+                lNumPolygons = polygonList.Count : lScale = ArcObjectHelpers.ProgressInterval(lNumPolygons)
                 sTitleMsg = StringTable.GetString(13146)
                 sProgMsg = StringTable.GetString(13360)
                 bEndOK = ArcObjectHelpers.ET_InitProgDlg(pProgDlg, pStepProg, pTrackCancel, lNumPolygons, _

@@ -237,7 +237,7 @@ Namespace CogoTools
         ''' How many items pass between two progress updates: one update per hundredth of the count,
         ''' and never less than every item.
         ''' </summary>
-        Friend Function fx(ByVal lCount As Integer) As Integer
+        Friend Function ProgressInterval(ByVal lCount As Integer) As Integer
             Return Math.Max(1, lCount \ 100)
         End Function
 
