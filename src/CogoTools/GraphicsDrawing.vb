@@ -147,7 +147,7 @@ Namespace CogoTools
             Dim pScreenDisplay As IScreenDisplay
             Try
                 pEnvelope = pPoint.Envelope
-                pMarkerSymbol = CType(ko(StringTable.GetString(9124)), IMarkerSymbol)
+                pMarkerSymbol = CType(SymbolOfKind(StringTable.GetString(9124)), IMarkerSymbol)
                 Dim pApp As IApplication = CType(AppContext.MxApplication, IApplication)
                 pMxDoc = CType(pApp.Document, IMxDocument)
                 pActiveView = CType(pMxDoc.FocusMap, IActiveView)
@@ -194,7 +194,7 @@ Namespace CogoTools
             Dim pScreenDisplay As IScreenDisplay
             Try
                 pEnvelope = pPolygon.Envelope
-                pFillSymbol = CType(ko(StringTable.GetString(9092)), IFillSymbol)
+                pFillSymbol = CType(SymbolOfKind(StringTable.GetString(9092)), IFillSymbol)
                 Dim pTopoOperator As ITopologicalOperator
                 Dim pApp As IApplication = CType(AppContext.MxApplication, IApplication)
                 pMxDoc = CType(pApp.Document, IMxDocument)
@@ -232,7 +232,7 @@ Namespace CogoTools
         End Sub
 
         ''' <summary>
-        ''' Adds a named line element to the focus map, using the symbol from ko for that table
+        ''' Adds a named line element to the focus map, using the symbol from SymbolOfKind for that table
         ''' entry.
         ''' </summary>
         Public Sub ET_DrawPolylineGraphic(ByVal pPl As IPolyline, Optional ByVal sName As String = "")
@@ -248,7 +248,7 @@ Namespace CogoTools
             Dim pLineElement As ILineElement
             Dim pScreenDisplay As IScreenDisplay
             Try
-                pLineSymbol = CType(ko(StringTable.GetString(9107)), ILineSymbol)
+                pLineSymbol = CType(SymbolOfKind(StringTable.GetString(9107)), ILineSymbol)
                 pEnvelope = pPl.Envelope
                 Dim pApp As IApplication = CType(AppContext.MxApplication, IApplication)
                 pMxDoc = CType(pApp.Document, IMxDocument)
@@ -606,7 +606,7 @@ Namespace CogoTools
         ''' points (9124). The names are hidden strings: a name this build cannot read (empty) or does
         ''' not know names no symbol, and the element keeps its own.
         ''' </summary>
-        Private Function ko(ByVal sKind As String) As ISymbol
+        Private Function SymbolOfKind(ByVal sKind As String) As ISymbol
             If String.IsNullOrEmpty(sKind) Then Return Nothing
             Dim pRed As IRgbColor = New RgbColorClass
             pRed.Red = 255
