@@ -429,7 +429,7 @@ Namespace CogoTools
                 End If
                 Select Case pShape.GeometryType
                     Case esriGeometryType.esriGeometryPolyline
-                        pSymbol = ku(0, 128, 0, 4)
+                        pSymbol = LineSymbolOf(0, 128, 0, 4)
                     Case esriGeometryType.esriGeometryPoint, esriGeometryType.esriGeometryMultipoint
                         pSymbol = kv(0, 128, 0, 12)
                     Case Else
@@ -643,7 +643,7 @@ Namespace CogoTools
         End Function
 
         ''' <summary>A solid line of the colour (red, green, blue) and the width in points.</summary>
-        Private Function ku(ByVal iRed As Integer, ByVal iGreen As Integer, ByVal iBlue As Integer, ByVal iWidth As Integer) As ISymbol
+        Private Function LineSymbolOf(ByVal iRed As Integer, ByVal iGreen As Integer, ByVal iBlue As Integer, ByVal iWidth As Integer) As ISymbol
             Dim pColor As IRgbColor = New RgbColorClass
             pColor.Red = iRed
             pColor.Green = iGreen
