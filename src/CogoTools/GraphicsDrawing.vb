@@ -431,7 +431,7 @@ Namespace CogoTools
                     Case esriGeometryType.esriGeometryPolyline
                         pSymbol = LineSymbolOf(0, 128, 0, 4)
                     Case esriGeometryType.esriGeometryPoint, esriGeometryType.esriGeometryMultipoint
-                        pSymbol = kv(0, 128, 0, 12)
+                        pSymbol = MarkerSymbolOf(0, 128, 0, 12)
                     Case Else
                         Return
                 End Select
@@ -656,7 +656,7 @@ Namespace CogoTools
         End Function
 
         ''' <summary>A circle marker of the colour (red, green, blue) and the size in points.</summary>
-        Private Function kv(ByVal iRed As Integer, ByVal iGreen As Integer, ByVal iBlue As Integer, ByVal iSize As Integer) As ISymbol
+        Private Function MarkerSymbolOf(ByVal iRed As Integer, ByVal iGreen As Integer, ByVal iBlue As Integer, ByVal iSize As Integer) As ISymbol
             Dim pColor As IRgbColor = New RgbColorClass
             pColor.Red = iRed
             pColor.Green = iGreen
