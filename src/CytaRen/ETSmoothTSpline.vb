@@ -75,7 +75,7 @@ Public NotInheritable Class ETSmoothTSpline
     Public Const ClassId As String = "679f2a46-e7eb-45c7-af2b-2c6a39aef3a1"
     Public Const InterfaceId As String = "0c1654bc-e5cf-4731-8d31-71a68e24fd88"
     Public Const EventsId As String = "21cb7285-2f2c-4e09-b95e-b4ea4ac44da7"
-    Dim ghmmPE As IEditor
+    Dim m_pEditor As IEditor
     Private WithEvents m_pEditorEvents As ESRI.ArcGIS.Editor.Editor
     Private WithEvents m_pActiveViewEvents As ESRI.ArcGIS.Carto.Map
     Dim eg_blnEnabled As Boolean
@@ -105,11 +105,11 @@ Public NotInheritable Class ETSmoothTSpline
                 If Not m_pApp Is Nothing Then
                     'Variables required for this subrutine
                     AppContext.MxApplication = DirectCast(hook, IMxApplication)
-                    ghmmPE = EditorAccess.GetEditor()
-                    m_pEditorEvents = CType(ghmmPE, Editor)
+                    m_pEditor = EditorAccess.GetEditor()
+                    m_pEditorEvents = CType(m_pEditor, Editor)
                     ' The license is checked only if an edit session is already running. Otherwise
                     ' eg_blnEnabled stays False.
-                    If ghmmPE.EditState = esriEditState.esriStateEditing Then
+                    If m_pEditor.EditState = esriEditState.esriStateEditing Then
                         eg_blnEnabled = LayerUtilities.IsValidEditLayer("Jmap")
                     End If
                     m_enabled = eg_blnEnabled
