@@ -71,7 +71,7 @@ Namespace CytaRen
         End Sub
 #End Region
 
-        Private Obj_VelriVan_Editor As IEditor
+        Private m_pEditor As IEditor
         Private WithEvents m_pEditorEvents As Editor
 
         Private m_ToolEnabled As Boolean
@@ -131,8 +131,8 @@ Namespace CytaRen
                         ' read the application from AppContext.HookApplication.
                         AppContext.HookApplication = CType(hook, IMxApplication)
 
-                        Obj_VelriVan_Editor = EditorAccess.getEditor()
-                        m_pEditorEvents = CType(Obj_VelriVan_Editor, Editor)
+                        m_pEditor = EditorAccess.getEditor()
+                        m_pEditorEvents = CType(m_pEditor, Editor)
 
 
                         m_enabled = m_ToolEnabled
