@@ -24,7 +24,7 @@ Namespace CytaRen
     Public Const InterfaceId As String = "cdd88c85-a948-48e6-b443-1a85fd61660e"
     Public Const EventsId As String = "4401d2bc-87dd-4ecb-9c98-348f7ab0d773"
 
-    Private use_pubic_functions As Boolean
+    Private m_bEnabled As Boolean
     Private m_refreshactive As String
     Private m_pActiveView As IActiveView
     Private WithEvents m_pActiveViewEvents As ESRI.ArcGIS.Carto.Map 'ActiveView Event Handler
@@ -89,7 +89,7 @@ Namespace CytaRen
         If hook IsNot Nothing Then
           If TypeOf hook Is IMxApplication Then
             AppContext.MxApplication = CType(hook, IMxApplication)
-            MyBase.m_enabled = use_pubic_functions
+            MyBase.m_enabled = m_bEnabled
           Else
             MyBase.m_enabled = False
           End If
@@ -104,22 +104,22 @@ Namespace CytaRen
       Get
 
         ' The tool is enabled only when the layer named in the list exists and passes the
-        ' attribute check. The result is cached in use_pubic_functions, which OnCreate reads.
+        ' attribute check. The result is cached in m_bEnabled, which OnCreate reads.
         If Len(Trim(AppContext.AppSession.ET_ListeLayers.Text)) > 0 Then
 
           Dim pFeatLayer As IFeatureLayer = LayerUtilities.GetFeatureLayerByName(Trim(AppContext.AppSession.ET_ListeLayers.Text))
 
           If pFeatLayer Is Nothing Then
-            use_pubic_functions = False
+            m_bEnabled = False
             ' Leaving here returns the default False.
             Exit Property
           End If
-          use_pubic_functions = LayerUtilities.FeatureClassHasGeometry(StringTable.GetString(1992), pFeatLayer)
+          m_bEnabled = LayerUtilities.FeatureClassHasGeometry(StringTable.GetString(1992), pFeatLayer)
         Else
-          use_pubic_functions = False
+          m_bEnabled = False
         End If
 
-        Enabled = use_pubic_functions
+        Enabled = m_bEnabled
       End Get
     End Property
 
