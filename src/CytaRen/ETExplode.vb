@@ -51,7 +51,7 @@ Public NotInheritable Class ETExplode
     Public Const EventsId As String = "687343b3-41d2-410f-9739-6498184b87dc"
     Private m_pEditor As ESRI.ArcGIS.Editor.IEditor
     Private WithEvents m_pEditorEvents As ESRI.ArcGIS.Editor.Editor
-    Private vbwYerlesik As Boolean
+    Private m_bEnabled As Boolean
     '
     Public Sub New()
         MyBase.New()
@@ -97,7 +97,7 @@ Public NotInheritable Class ETExplode
                     ' WithEvents needs the Editor class type rather than the IEditor interface to
                     ' receive editor events.
                     m_pEditorEvents = CType(m_pEditor, ESRI.ArcGIS.Editor.Editor)
-                    Me.m_enabled = vbwYerlesik
+                    Me.m_enabled = m_bEnabled
                 Else
                     Me.m_enabled = False
                 End If
@@ -110,12 +110,12 @@ Public NotInheritable Class ETExplode
     End Sub
 
     ''' <summary>
-    ''' Availability comes from vbwYerlesik, so the m_enabled values set in OnCreate do not decide
+    ''' Availability comes from m_bEnabled, so the m_enabled values set in OnCreate do not decide
     ''' it.
     ''' </summary>
     Public Overrides ReadOnly Property Enabled() As Boolean
         Get
-            Return vbwYerlesik
+            Return m_bEnabled
         End Get
     End Property
 
@@ -128,9 +128,9 @@ Public NotInheritable Class ETExplode
         Try
 
             'Enable it 
-            vbwYerlesik = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
+            m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch
-            vbwYerlesik = False
+            m_bEnabled = False
             Dim stEx As String
             stEx = StringTable.GetString(339) & Err.Number
             stEx = stEx & StringTable.GetString(352) & Err.Description
@@ -144,14 +144,14 @@ Public NotInheritable Class ETExplode
 
 
     ''' <summary>
-    ''' Same check as test, but on error vbwYerlesik keeps its previous value and a different
+    ''' Same check as test, but on error m_bEnabled keeps its previous value and a different
     ''' closing message is shown.
     ''' </summary>
     Private Sub test2() Handles m_pEditorEvents.OnStopEditing
         Try
 
             'Enable it 
-            vbwYerlesik = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
+            m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch
 
             Dim stEx As String
