@@ -56,7 +56,7 @@ Public NotInheritable Class ETExplodeCommand
     Public Const EventsId As String = "9f65ff7e-cab0-4514-a80b-5cdef37cbf94"
     Private m_pEditor As ESRI.ArcGIS.Editor.IEditor
     Private WithEvents m_pEditorEvents As ESRI.ArcGIS.Editor.Editor
-    Private vbwYerlesik As Boolean
+    Private m_bEnabled As Boolean
     ''' <summary>
     ''' Unlike the rectangle tool, no bitmap or cursor is set here.
     ''' </summary>
@@ -97,7 +97,7 @@ Public NotInheritable Class ETExplodeCommand
                     m_pEditor = EditorAccess.GetEditor()
                     ' WithEvents needs the Editor class type to receive editor events.
                     m_pEditorEvents = CType(m_pEditor, ESRI.ArcGIS.Editor.Editor)
-                    Me.m_enabled = vbwYerlesik
+                    Me.m_enabled = m_bEnabled
                 Else
                     Me.m_enabled = False
                 End If
@@ -120,9 +120,9 @@ Public NotInheritable Class ETExplodeCommand
     ''' <returns>Boolean</returns>
     Public Overrides ReadOnly Property Enabled() As Boolean
         Get
-            ' Availability comes from vbwYerlesik, so the m_enabled values set in OnCreate do not
+            ' Availability comes from m_bEnabled, so the m_enabled values set in OnCreate do not
             ' decide it.
-            Return vbwYerlesik
+            Return m_bEnabled
         End Get
     End Property
     ''' <summary>
@@ -132,9 +132,9 @@ Public NotInheritable Class ETExplodeCommand
     Private Sub Test() Handles m_pEditorEvents.OnStartEditing
         Try
             'Enable it 
-            vbwYerlesik = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
+            m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch
-            vbwYerlesik = False
+            m_bEnabled = False
             Dim stEx As String
             stEx = StringTable.GetString(339) & Err.Number
             stEx = stEx & StringTable.GetString(352) & Err.Description
@@ -144,13 +144,13 @@ Public NotInheritable Class ETExplodeCommand
         End Try
     End Sub
     ''' <summary>
-    ''' On error, vbwYerlesik keeps its previous value and a different closing message is shown.
+    ''' On error, m_bEnabled keeps its previous value and a different closing message is shown.
     ''' </summary>
     Private Sub test2() Handles m_pEditorEvents.OnStopEditing
         Try
 
             'Enable it 
-            vbwYerlesik = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
+            m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
         Catch
 
             Dim stEx As String
