@@ -124,7 +124,7 @@ Public NotInheritable Class ETExplode
     ''' Sets availability from the product authorization check. On error, it turns the tool off and
     ''' shows the error number, description and source.
     ''' </summary>
-    Private Sub test() Handles m_pEditorEvents.OnStartEditing
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
 
             'Enable it 
@@ -144,10 +144,10 @@ Public NotInheritable Class ETExplode
 
 
     ''' <summary>
-    ''' Same check as test, but on error m_bEnabled keeps its previous value and a different
+    ''' Same check as m_pEditorEvents_OnStartEditing, but on error m_bEnabled keeps its previous value and a different
     ''' closing message is shown.
     ''' </summary>
-    Private Sub test2() Handles m_pEditorEvents.OnStopEditing
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
 
             'Enable it 
