@@ -129,7 +129,7 @@ Public NotInheritable Class ETExplodeCommand
     ''' Sets availability from the product authorization check. On error, it turns the command off
     ''' and reports the error.
     ''' </summary>
-    Private Sub Test() Handles m_pEditorEvents.OnStartEditing
+    Private Sub m_pEditorEvents_OnStartEditing() Handles m_pEditorEvents.OnStartEditing
         Try
             'Enable it 
             m_bEnabled = LayerUtilities.IsValidEditLayer(StringTable.GetString(4483))
@@ -146,7 +146,7 @@ Public NotInheritable Class ETExplodeCommand
     ''' <summary>
     ''' On error, m_bEnabled keeps its previous value and a different closing message is shown.
     ''' </summary>
-    Private Sub test2() Handles m_pEditorEvents.OnStopEditing
+    Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
 
             'Enable it 
