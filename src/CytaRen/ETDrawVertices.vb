@@ -211,7 +211,6 @@ Namespace CytaRen
             Dim pMxDoc As IMxDocument = Nothing
             Dim pPointCol As IPointCollection
             Dim pActiveView As IActiveView
-            Dim pEnvelope As IEnvelope
             Dim pDispTrans As IDisplayTransformation
             Dim pRectangle As tagRECT
             Dim pSimpleMarkerSymbol As ISimpleMarkerSymbol
@@ -222,7 +221,6 @@ Namespace CytaRen
             Dim i As Integer
             Dim pGeoDataset As IGeoDataset
             Dim pEditLayers As IEditLayers
-            Dim pPixelSizeReal As Double
             Dim pPixelSizeApprox As Double
             Dim pFeatLayer As IFeatureLayer
             Dim iMaxVertices As Integer
@@ -260,8 +258,6 @@ Namespace CytaRen
                         'and out.
                         pRectangle = pDispTrans.DeviceFrame
                         lWidth = pRectangle.right - pRectangle.left
-                        pEnvelope = pDispTrans.VisibleBounds
-                        pPixelSizeReal = pEnvelope.Width
                         ' This is the symbol size in points that draws as one device pixel once
                         ' the reference scale is applied at the current scale.
                         pPixelSizeApprox = (72.0 / pDispTrans.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
@@ -342,7 +338,6 @@ Namespace CytaRen
                 pFeatLayer = Nothing
                 pEditLayers = Nothing
                 pDispTrans = Nothing
-                pEnvelope = Nothing
                 pPoint = Nothing
                 pPointCol = Nothing
                 pGeoDataset = Nothing
