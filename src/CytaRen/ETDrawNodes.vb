@@ -279,16 +279,12 @@ Namespace CytaRen
 
             Dim pMarkerSize As Double
 
-            Dim pEnvTL As IEnvelope
             Dim pMap As IMap = Nothing
             Dim pIndex As Integer
 
             Dim pFeatLyr As IFeatureLayer
             Dim pLyrArr As IEditLayers
-            Dim pRect As tagRECT
 
-            Dim lViewWidthPixel As Long
-            Dim dMapWidth As Double
             Dim dOnePixelPoints As Double
 
             Dim pSpRef As ISpatialReference
@@ -353,11 +349,6 @@ Namespace CytaRen
                         'Here we check if the referencescale for the focus map is larger than 0
                         '    if so the symbol size is kept at least as large as one pixel
                         If (pMxDoc.FocusMap.ReferenceScale > 0) Then
-
-                            pRect = pDT.DeviceFrame
-                            lViewWidthPixel = pRect.right - pRect.left
-                            pEnvTL = pDT.VisibleBounds
-                            dMapWidth = pEnvTL.Width
 
                             'Compute the size in points that draws as one pixel at the reference scale.
                             dOnePixelPoints = (72.0 / pDT.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
@@ -531,7 +522,6 @@ Namespace CytaRen
                 pPseudoColor = Nothing
 
                 pDT = Nothing
-                pEnvTL = Nothing
                 pPt = Nothing
                 pNodes = Nothing
 
