@@ -260,7 +260,6 @@ Namespace CytaRen
         Private Sub ET_ActiveViewEvents_OnAfterDraw(ByVal display As ESRI.ArcGIS.Display.IDisplay, ByVal phasedrawn As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
             Dim lLineNumber As Long
             Dim pActivePoint As ESRI.ArcGIS.Geometry.IPoint
-            Dim pEnv As ESRI.ArcGIS.Geometry.IEnvelope
 
             Dim pPointCollection As ESRI.ArcGIS.Geometry.IPointCollection
 
@@ -274,9 +273,7 @@ Namespace CytaRen
             Dim pMarkerSymbol As ESRI.ArcGIS.Display.ISimpleMarkerSymbol
             Dim pColor As ESRI.ArcGIS.Display.IRgbColor
             Dim dMarkSize As Double
-            Dim deviceFrame As tagRECT
-            Dim dMapPix As Long
-            Dim dOnePixelPoints, dMapWd As Double
+            Dim dOnePixelPoints As Double
             Dim pSpatialRef As ESRI.ArcGIS.Geometry.ISpatialReference
             Dim iMaxDups As Integer
             Dim dFuzzy As Double
@@ -311,10 +308,6 @@ Namespace CytaRen
                     dMarkSize = 7
 
                     If pMxDoc.FocusMap.ReferenceScale > 0 Then
-                        deviceFrame = pDisplayTransform.DeviceFrame
-                        dMapPix = deviceFrame.right - deviceFrame.left
-                        pEnv = pDisplayTransform.VisibleBounds
-                        dMapWd = pEnv.Width
                         dOnePixelPoints = (72.0 / pDisplayTransform.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
                         If dMarkSize < dOnePixelPoints Then
                             dMarkSize = dOnePixelPoints * 1.1
@@ -389,7 +382,6 @@ p10:
                 pFeatureLayer = Nothing
                 pEditLayers = Nothing
                 pDisplayTransform = Nothing
-                pEnv = Nothing
                 pActivePoint = Nothing
                 pPointCollection = Nothing
                 pGeoDataset = Nothing
