@@ -198,11 +198,7 @@ Public NotInheritable Class ETDrawArrows
         Dim pMrkerSymb As IArrowMarkerSymbol
         Dim pTransf As IDisplayTransformation
         Dim pRGB As IRgbColor
-        Dim pEnv As IEnvelope
-        Dim dXmin As Double
         Dim dOnePixelPoints As Double
-        Dim dDevXmax As Long
-        Dim pDeviceRect As ET.tagRECT
         Dim dOverSize As Double
         Dim dMaxArrows As Integer
         Dim sPosition As String
@@ -244,10 +240,6 @@ Public NotInheritable Class ETDrawArrows
                     ' With a reference scale set, the arrow size has a lower limit of two device
                     ' pixels, in points at the reference scale.
                     If pMxDoc.FocusMap.ReferenceScale > 0 Then
-                        pDeviceRect = pTransf.DeviceFrame
-                        dDevXmax = pDeviceRect.right - pDeviceRect.left
-                        pEnv = pTransf.VisibleBounds
-                        dXmin = pEnv.Width
                         dOnePixelPoints = (72.0 / pTransf.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
                         If dOverSize < (dOnePixelPoints * 2) Then
                             dOverSize = (dOnePixelPoints * 2)
