@@ -272,11 +272,8 @@ Namespace CytaRen
             Dim pPolylineSymbol As ESRI.ArcGIS.Display.ISimpleLineSymbol
             Dim pColor As ESRI.ArcGIS.Display.IRgbColor
             Dim dPolylineWd As Double
-            Dim deviceFrame As tagRECT
-            Dim dMapPix As Long
-            Dim dOnePixelPoints, dMapWd As Double
+            Dim dOnePixelPoints As Double
             Dim pSpatialRef As ESRI.ArcGIS.Geometry.ISpatialReference
-            Dim pEnv As ESRI.ArcGIS.Geometry.IEnvelope
             Dim j As Integer
 
             Try
@@ -309,10 +306,6 @@ Namespace CytaRen
                     dPolylineWd = CogoTools.SettingsAccess.Settings.DupWidth
 
                     If pMxDoc.FocusMap.ReferenceScale > 0 Then
-                        deviceFrame = pDisplayTransform.DeviceFrame
-                        dMapPix = deviceFrame.right - deviceFrame.left
-                        pEnv = pDisplayTransform.VisibleBounds
-                        dMapWd = pEnv.Width
                         dOnePixelPoints = (72.0 / pDisplayTransform.Resolution) * pMxDoc.FocusMap.MapScale / pMxDoc.FocusMap.ReferenceScale
                         If dPolylineWd < dOnePixelPoints Then
                             dPolylineWd = dOnePixelPoints * 1.1
