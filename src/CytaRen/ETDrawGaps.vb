@@ -295,12 +295,7 @@ Public NotInheritable Class ETDrawGaps
 
             lwrupdatecount = 313
             If mxdoc.FocusMap.ReferenceScale > 0 Then
-                Dim devicerect As ESRI.ArcGIS.esriSystem.tagRECT
-                Dim vardistance, dOnePixelPoints As System.Double
-                Dim devicedistance As Long
-                devicerect = m_pDispTrans.DeviceFrame
-                devicedistance = (devicerect.right - devicerect.left)
-                vardistance = m_pDispTrans.VisibleBounds.Width
+                Dim dOnePixelPoints As System.Double
                 ' The width in points that draws as one pixel at the reference scale.
                 dOnePixelPoints = (72.0 / m_pDispTrans.Resolution) * mxdoc.FocusMap.MapScale / mxdoc.FocusMap.ReferenceScale
                 'if it is a black outline, don't draw the selected geometry widths that large, because it covers up square corners, etc.
