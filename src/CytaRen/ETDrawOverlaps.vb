@@ -265,11 +265,6 @@ Public NotInheritable Class ETDrawOverlaps
             ' The outline is only widened when the map has a reference scale. With no reference
             ' scale the width from settings is used as is.
             If pMxDocument.FocusMap.ReferenceScale > 0# Then
-                Dim pDevRect As ESRI.ArcGIS.esriSystem.tagRECT = m_pDisplayTrans.DeviceFrame
-                Dim pVisibleBounds As ESRI.ArcGIS.Geometry.IEnvelope
-                Dim lngDeviceFrameWidth As Long = pDevRect.right - pDevRect.left
-                pVisibleBounds = m_pDisplayTrans.VisibleBounds
-                Dim dblVisibleBoundsWidth As Double = pVisibleBounds.Width
                 ' The width in points that draws as one screen pixel at the reference scale.
                 Dim dblPixelWidth As Double = (72.0 / m_pDisplayTrans.Resolution) * pMxDocument.FocusMap.MapScale / pMxDocument.FocusMap.ReferenceScale
 
