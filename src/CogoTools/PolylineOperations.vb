@@ -1585,7 +1585,6 @@ HaveNexTk0:
         Catch
 
             MsgBox(Err.Description & My.Resources.str23631 & lJuns)
-            ReDim pVertexArray(0)
             ET_GetIntFeatures2 = Nothing
             Exit Function
         End Try

@@ -593,7 +593,7 @@ HARD_ERROR:
             Dim pInSpRef As ISpatialReference = pGeoDs.SpatialReference
 
             Dim pApp As IApplication = CType(AppContext.MxApplication, IApplication)
-            Dim plOutRing, pPolygonBag, pGeomCollection As IGeometryCollection
+            Dim plOutRing, pGeomCollection As IGeometryCollection
             Dim pPolygonGeom As IPolygon
             Dim pPt As IPoint
 
@@ -633,7 +633,6 @@ HARD_ERROR:
                 End If
 
                 plOutRing = New GeometryBagClass
-                pPolygonBag = plDic(lKey)
 
                 pGeomCollection = pFacesDic(lKey)
 
