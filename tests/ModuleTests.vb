@@ -61,4 +61,13 @@ Public Class ModuleTests
         Assert.Equal(4, lengths(0), 6)
         Assert.Equal(6, lengths(1), 6)
     End Sub
+
+    <Fact>
+    Public Sub ReorderingByTheLongestSegmentKeepsEveryRing()
+        Dim rings As IGeometryCollection = Host.Shape(Of Polygon)(0, 0, 0, 10, 20, 10, 20, 0, 0, 0)
+        rings.AddGeometry(CType(Host.Shape(Of Polygon)(40, 0, 40, 10, 50, 10, 50, 0, 40, 0), IGeometryCollection).Geometry(0))
+        Dim result As IPolygon = ChamferTools.ET_ReorderSegmentsLongest(CType(rings, IPolygon))
+        Assert.Equal(2, CType(result, IGeometryCollection).GeometryCount)
+        Assert.Equal(300, CType(result, IArea).Area, 6)
+    End Sub
 End Class

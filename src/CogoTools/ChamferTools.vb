@@ -1256,8 +1256,8 @@ nextba:
             pTPg.IsKnownSimple = False
             pTPg.Simplify()
             pGC = pPg
+            pGCr = New Polygon
             For lCount = 0 To pGC.GeometryCount - 1
-                pGCr = New Polygon
                 pSCr = pGC.Geometry(lCount)
                 dhLen = 0#
                 For iFlag = 0 To pSCr.SegmentCount - 1
