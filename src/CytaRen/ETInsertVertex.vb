@@ -264,7 +264,7 @@ Public NotInheritable Class ETInsertVertex
             pEditLayers = g_pEditor
             fuzzyDistance = SettingsAccess.Settings.Fuzzy
             If (fuzzyDistance <= 0) Then
-                fuzzyDistance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFC)
+                fuzzyDistance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pEditLayers.CurrentLayer.FeatureClass)
             End If
             pMouseLocation = pA.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)
             pEnvelope = pMouseLocation.Envelope

@@ -297,7 +297,7 @@ Public NotInheritable Class ETSplitAllVertices
             etEditLayers = CType(etEditor, IEditLayers)
 
             dblFuzzyDistance = SettingsAccess.Settings.Fuzzy
-            If dblFuzzyDistance <= 0 Then dblFuzzyDistance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFClass)
+            If dblFuzzyDistance <= 0 Then dblFuzzyDistance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(etEditLayers.CurrentLayer.FeatureClass)
 
             Dim etActivePt As IPoint = etActiveView.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)
             pEnvelope = etActivePt.Envelope

@@ -321,9 +321,9 @@ Public NotInheritable Class ETSplitDistance
             dblSearchTolerance = SettingsAccess.Settings.Fuzzy
 
             ' A positive configured tolerance is used as is; zero or a negative value falls back
-            ' to fnFuzzy.
+            ' to the current layer's XY tolerance.
             If dblSearchTolerance <= 0 Then
-                dblSearchTolerance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFeatureClass)
+                dblSearchTolerance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pEditLayer.CurrentLayer.FeatureClass)
             End If
 
             '     --- ONE-SPLIT---

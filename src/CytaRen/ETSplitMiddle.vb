@@ -295,7 +295,7 @@ Public NotInheritable Class ETSplitMiddle
 
             Dim dblFuzzy As Double = SettingsAccess.Settings.Fuzzy
             If dblFuzzy <= 0 Then
-                dblFuzzy = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFeatureClass)
+                dblFuzzy = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pEdit.CurrentLayer.FeatureClass)
 
             End If
             'Define the rectangle

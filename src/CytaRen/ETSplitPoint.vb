@@ -262,9 +262,9 @@ Public NotInheritable Class ETSplitPoint
             pActiveView = pMap
             pEditLayer = mEditor
             ' A zero or negative Fuzzy setting means none is configured, and a tolerance derived
-            ' from the view is used.
+            ' from the current layer's feature class is used.
             dTolerance = SettingsAccess.Settings.Fuzzy
-            If dTolerance <= 0 Then dTolerance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFeatCls)
+            If dTolerance <= 0 Then dTolerance = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pEditLayer.CurrentLayer.FeatureClass)
             pActivePoint = pActiveView.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)
             pActiveEnv = pActivePoint.Envelope
             ' The expansion is additive on each side. A search tolerance of 2 turns the click

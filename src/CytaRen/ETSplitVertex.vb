@@ -310,7 +310,7 @@ Public NotInheritable Class ETSplitVertex
             ' A Fuzzy setting of zero or less means no user value, so the tolerance falls back to
             ' a computed one.
             If dSearchTol <= 0 Then
-                dSearchTol = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFeatureClass)
+                dSearchTol = ArcObjectHelpers.ET_SpatRef_GetXYTolerance(pFEdLayers.CurrentLayer.FeatureClass)
             End If
 
             Dim pPoint As IPoint
