@@ -271,7 +271,7 @@ Public Class DrawingTests
     End Sub
 
     <Fact>
-    Public Sub PolylineWithAttributesIsOffWhileNoEditSessionRuns()
+    Public Sub ToolsWithAttributesAreOffWhileNoEditSessionRuns()
         Dim tool As New CytaRen.ETDrawPolylineA()
         host.HandOver(tool)
         host.StartEditing(host.LineLayer)
@@ -280,6 +280,14 @@ Public Class DrawingTests
         Assert.False(tool.Enabled)
         host.StartEditing(host.LineLayer)
         Assert.True(tool.Enabled)
+        host.Editor.StopEditing(True)
+        For Each other In {Tuple.Create(Of BaseTool, FeatureLayer)(New CytaRen.ETDrawPointA(), host.PointLayer), Tuple.Create(Of BaseTool, FeatureLayer)(New CytaRen.ETDrawPolygonA(), host.PolygonLayer)}
+            host.HandOver(other.Item1)
+            host.StartEditing(other.Item2)
+            Assert.True(other.Item1.Enabled)
+            host.Editor.StopEditing(True)
+            Assert.False(other.Item1.Enabled)
+        Next
     End Sub
 
     <Fact>

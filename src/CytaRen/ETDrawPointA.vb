@@ -180,11 +180,12 @@ Public NotInheritable Class ETDrawPointA
     End Sub
 
     ''' <summary>
-    ''' When editing stops, the attribute window is closed and dropped, so the next use builds a new
-    ''' one.
+    ''' When editing stops, the tool turns off, and the attribute window is closed and dropped, so the
+    ''' next use builds a new one.
     ''' </summary>
     Private Sub SetButtons2() Handles m_pEditorEvents.OnStopEditing
         Try
+            bEditing = False
             If AppContext.ToolHost IsNot Nothing Then
                 AppContext.ToolHost.Close()
                 AppContext.ToolHost = Nothing

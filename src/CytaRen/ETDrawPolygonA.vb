@@ -197,6 +197,7 @@ Public NotInheritable Class ETDrawPolygonA
 
     Private Sub m_pEditorEvents_OnStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
+            m_bEnabled = False
             If (Not (AppContext.ToolHost) Is Nothing) Then
                 AppContext.ToolHost.Close()
                 AppContext.ToolHost = Nothing
