@@ -316,8 +316,8 @@ Public NotInheritable Class ETDrawRectangle
                 pInputForm.Option1.Text = CogoTools.StringTable.GetString(17914)
                 pInputForm.Option2.Text = CogoTools.StringTable.GetString(17919)
                 pInputForm.Option3.Text = CogoTools.StringTable.GetString(83945)
-                pInputForm.Option5.Text = CogoTools.StringTable.GetString(17909)
-                pInputForm.Option4.Text = CogoTools.StringTable.GetString(17924)
+                pInputForm.Option5.Text = CogoTools.StringTable.GetString(17924)
+                pInputForm.Option4.Text = CogoTools.StringTable.GetString(17909)
                 pInputForm.OptionGroup.Text = CogoTools.StringTable.GetString(83958)
 
                 Select Case UCase(strAction)
