@@ -241,12 +241,17 @@ Public Class SplitOffsetTests
     <Fact>
     Public Sub SquareCornersSquaresTheNearRightAnglesOfTheClickedPolygon()
         host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 30, 31, 30, 30, 10, 10, 10))
-        host.Click(host.Ready(New CytaRen.ETSquarePgCorners(), host.PolygonLayer), 20, 10)
-        Dim ring As ISegmentCollection = CType(Shapes(host.Polygons).Single(), ISegmentCollection)
-        For i As Integer = 0 To ring.SegmentCount - 1
-            Dim a As ILine = CType(ring.Segment(i), ILine)
-            Dim b As ILine = CType(ring.Segment((i + 1) Mod ring.SegmentCount), ILine)
-            Assert.Contains(Math.Abs(Math.Round((a.Angle - b.Angle) * 180 / Math.PI, 6)), {90.0, 270.0})
+        ' Its left leg points just east of north and is squared to just west of it.
+        host.Polygons.AddFeature(Host.Shape(Of Polygon)(50, 9, 50.5, 30, 71, 30, 70, 10, 50, 9))
+        Dim tool = host.Ready(New CytaRen.ETSquarePgCorners(), host.PolygonLayer)
+        host.Click(tool, 20, 10)
+        host.Click(tool, 60, 9.5)
+        For Each ring As ISegmentCollection In Shapes(host.Polygons)
+            For i As Integer = 0 To ring.SegmentCount - 1
+                Dim a As ILine = CType(ring.Segment(i), ILine)
+                Dim b As ILine = CType(ring.Segment((i + 1) Mod ring.SegmentCount), ILine)
+                Assert.Contains(Math.Abs(Math.Round((a.Angle - b.Angle) * 180 / Math.PI, 6)), {90.0, 270.0})
+            Next
         Next
     End Sub
 

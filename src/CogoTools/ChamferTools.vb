@@ -1483,8 +1483,9 @@ nextba:
                 el_p1 = 68
                 pLineSeg2 = CogoFunctions.CreateLineFromSegment(pLineSeg1, 360 - ang, patt(ipiC).dist)
                 ' If the leg built from the snapped angle points more than 80 degrees away from
-                ' the original leg, it is rebuilt on the original bearing.
-                If Math.Abs(dirs - ArcObjectHelpers.GetLineDirection(pLineSeg2)) > 80 Then
+                ' the original leg, either way round through north, it is rebuilt on the original
+                ' bearing.
+                If Math.Abs(Math.IEEERemainder(dirs - ArcObjectHelpers.GetLineDirection(pLineSeg2), 360)) > 80 Then
                     pLineSeg2 = CogoFunctions.CreateLineByDirection(pLineSeg1.ToPoint.X, pLineSeg1.ToPoint.Y, dirs, patt(ipiC).dist)
                 End If
                 el_p1 = 69
@@ -1754,9 +1755,9 @@ nextba:
                 End If
                 pLineSeg2 = CogoFunctions.CreateLineFromSegment(pLineSeg1, 360 - ang, patt(ipiC).dist)
                 ' If the leg built from the snapped angle turns more than dAngTol away from the
-                ' original leg's direction, the original bearing is used instead, so a bad snap
-                ' cannot swing a leg around.
-                If Math.Abs(dirs - ArcObjectHelpers.GetLineDirection(pLineSeg2)) > dAngTol Then
+                ' original leg's direction, either way round through north, the original bearing
+                ' is used instead, so a bad snap cannot swing a leg around.
+                If Math.Abs(Math.IEEERemainder(dirs - ArcObjectHelpers.GetLineDirection(pLineSeg2), 360)) > dAngTol Then
                     pLineSeg2 = CogoFunctions.CreateLineByDirection(pLineSeg1.ToPoint.X, pLineSeg1.ToPoint.Y, dirs, patt(ipiC).dist)
                 End If
                 pPLi.AddSegment(pLineSeg2)
