@@ -351,9 +351,21 @@ Public Class CleaningTests
         host.Lines.AddFeature(Host.Shape(Of Polyline)(30, 10, 50, 10))
         host.Lines.AddFeature(Host.Shape(Of Polyline)(30, 10, 30, 30))
         Dim sr As ISpatialReference = CType(host.Lines, IGeoDataset).SpatialReference
-        Dim nodes As IPointCollection = GeometryChecks.ET_AnalyseNodes(host.Map, host.LineLayer, sr, StringTable.GetString(17033), "All", False, 1000, True)
-        Dim found = Enumerable.Range(0, nodes.PointCount).Select(Function(i) nodes.Point(i).X & " " & nodes.Point(i).Y & " " & nodes.Point(i).ID).OrderBy(Function(s) s, StringComparer.Ordinal)
-        Assert.Equal({"10 10 0", "30 10 2", "30 30 0", "50 10 0"}, found)
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Dim shown = MessageBoxes.Watch()
+        For Each name In {"en-US", "de-DE"}
+            Dim nodes As IPointCollection
+            Try
+                ' A culture with a decimal comma finds the same nodes.
+                Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(name)
+                nodes = GeometryChecks.ET_AnalyseNodes(host.Map, host.LineLayer, sr, StringTable.GetString(17033), "All", False, 1000, True)
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = culture
+            End Try
+            Dim found = Enumerable.Range(0, nodes.PointCount).Select(Function(i) nodes.Point(i).X & " " & nodes.Point(i).Y & " " & nodes.Point(i).ID).OrderBy(Function(s) s, StringComparer.Ordinal)
+            Assert.Equal({"10 10 0", "30 10 2", "30 30 0", "50 10 0"}, found)
+        Next
+        Assert.Equal(0, shown())
     End Sub
 
     <Fact>

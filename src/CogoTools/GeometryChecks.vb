@@ -705,11 +705,12 @@ Namespace CogoTools
                         ' Ends are formatted to iPrecision decimals, so ends closer than the
                         ' rounding step usually share a key and count as one node. Ends just
                         ' either side of a rounding boundary stay apart. For example, with
-                        ' iPrecision 2, 5.121 and 5.118 both become 5.12.
-                        sFromLocF = FormatNumber(ePoint.X, iPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) 'pPolyline.ToPoint.X
-                        sToLocF = FormatNumber(ePoint.Y, iPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) 'pPolyline.ToPoint.Y
-                        sFromLoc2F = FormatNumber(sPoint.X, iPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) 'pPolyline.FromPoint.X
-                        sToLoc2F = FormatNumber(sPoint.Y, iPrecision, TriState.UseDefault, TriState.UseDefault, TriState.False) 'pPolyline.FromPoint.Y
+                        ' iPrecision 2, 5.121 and 5.118 both become 5.12. The invariant culture
+                        ' keeps the decimal point apart from the comma between X and Y.
+                        sFromLocF = ePoint.X.ToString("F" & iPrecision, Globalization.CultureInfo.InvariantCulture) 'pPolyline.ToPoint.X
+                        sToLocF = ePoint.Y.ToString("F" & iPrecision, Globalization.CultureInfo.InvariantCulture) 'pPolyline.ToPoint.Y
+                        sFromLoc2F = sPoint.X.ToString("F" & iPrecision, Globalization.CultureInfo.InvariantCulture) 'pPolyline.FromPoint.X
+                        sToLoc2F = sPoint.Y.ToString("F" & iPrecision, Globalization.CultureInfo.InvariantCulture) 'pPolyline.FromPoint.Y
                         'Build the to and from points as strings
                         FirstCombin = sFromLocF & conDELIM_COMMA & sToLocF
                         SecondCombin = sFromLoc2F & conDELIM_COMMA & sToLoc2F
@@ -738,8 +739,8 @@ Namespace CogoTools
                 'Build a point for each node
                 For Each sFromLoc In pDicPoints.Keys
                     ' Split is limited to 2 parts, so everything after the first delimiter is kept
-                    ' as the Y text. Keys were formatted with TriState.False for digit grouping,
-                    ' so group separators never add further delimiters.
+                    ' as the Y text. Keys were formatted in the invariant culture with no digit
+                    ' grouping, so no separator adds further delimiters.
                     strOIDs = Split(sFromLoc, conDELIM_COMMA, 2)
                     sToLoc = pDicPoints.Item(sFromLoc)
                     PointArray = Split(sToLoc, conDELIM_COMMA)
@@ -752,7 +753,7 @@ Namespace CogoTools
                     pFromPoint = New Point
                     ' The key strings are converted back to numbers, so each node point sits at
                     ' the rounded coordinates, not at the exact line end.
-                    pFromPoint.PutCoords(strOIDs(0), strOIDs(1)) 'Set From Point
+                    pFromPoint.PutCoords(Double.Parse(strOIDs(0), Globalization.CultureInfo.InvariantCulture), Double.Parse(strOIDs(1), Globalization.CultureInfo.InvariantCulture)) 'Set From Point
                     ' ID holds the end count minus one, as worked out above. Anyone reading it
                     ' must add one to get the number of line ends at the node.
                     pFromPoint.ID = lRowID 'Use ID to store number of lines at node
