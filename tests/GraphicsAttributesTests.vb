@@ -238,6 +238,8 @@ Public Class GraphicsAttributesTests
     <Fact>
     Public Sub RandomPointsFallInsideThePolygon()
         host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 30, 30, 10, 10, 10))
+        ' A polygon without area gets no points.
+        host.Polygons.AddFeature(Host.Shape(Of Polygon)(20, 20, 25, 20, 30, 20, 20, 20))
         AppContext.AppSession.ET_ListeLayers.Text = "Polygons"
         AppContext.AppSession.ET_ListeTypeField.Text = ""
         Dim tool As New CytaRen.ETRandomPntInPgGraphic()

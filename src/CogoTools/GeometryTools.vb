@@ -48,6 +48,9 @@ Partial Module GeometryTools
 
             Dim pPts As IPointCollection = New Multipoint
 
+            ' No point can fall inside a polygon without area, so it gets none.
+            If CType(pPolygon, IArea).Area = 0 Then Return pPts
+
             ' The loop ends only once lNumberPoints points have fallen inside the polygon, and it
             ' has no attempt limit.
             Do While i < lNumberPoints
@@ -191,8 +194,8 @@ Partial Module GeometryTools
                     If WKSPointZ_IsEmpty(pPoint) = False Then
 
                         Dim dRatio As Double
-                        ' The ratio is taken against the whole pPoly, not the single path.
-                        dRatio = GeometryBuilder.ET_GetFraction(pPoly, pPoint, 0, True)
+                        ' The ratio is taken along this path alone, as its start and end M are.
+                        dRatio = GeometryBuilder.ET_GetFraction(pPath, pPoint, 0, True)
                         Dim dM As Double
                         ' M is interpolated linearly between the path's start M and end M by the
                         ' point's ratio. Example: start M 10, end M 30 and ratio 0.25 give 15.
@@ -689,6 +692,8 @@ Partial Module GeometryTools
 
             For i = 0 To pGC.GeometryCount - 1
 
+                ' Only the inner rings are holes.
+                If CType(pGC.Geometry(i), IRing).IsExterior Then Continue For
                 Dim pGCN As IGeometryCollection = New Polygon
                 pGCN.AddGeometry(pGC.Geometry(i))
                 Dim pRO As IRelationalOperator

@@ -138,6 +138,7 @@ Namespace ESRI.ArcGIS.Geometry
     Public Interface IRing
         Inherits IPath
         Sub Close()
+        ReadOnly Property IsExterior As Boolean
     End Interface
 
     Public Interface IPolycurve

@@ -341,6 +341,13 @@ Namespace ESRI.ArcGIS.Geometry
             m_segs.Add(ln)
         End Sub
 
+        ''' <summary>A clockwise ring, the orientation of an outer ring.</summary>
+        Public ReadOnly Property IsExterior As Boolean Implements IRing.IsExterior
+            Get
+                Return Area > 0
+            End Get
+        End Property
+
         Public ReadOnly Property Area As Double Implements IArea.Area
             Get
                 Return -SignedArea(m_segs)
