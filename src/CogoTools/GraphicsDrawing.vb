@@ -464,6 +464,12 @@ Namespace CogoTools
                 ' With asRatio True, the envelope is scaled about its center. For example, 10 by 4
                 ' becomes 20 by 8, so the repaint covers the symbol's width beyond the geometry.
                 pEnvelope.Expand(2, 2, True)
+                ' A point's envelope has no size to scale, so a marker's envelope also grows by the
+                ' marker's size, in points turned to pixels and then to map units, on each side.
+                If TypeOf pSymbol Is IMarkerSymbol Then
+                    Dim dMarker As Double = pDisplay.DisplayTransformation.ToMapDistance(CType(pSymbol, IMarkerSymbol).Size * pDisplay.DisplayTransformation.Resolution / 72)
+                    pEnvelope.Expand(dMarker, dMarker, False)
+                End If
                 ' Repainting this area clears what the flash left on screen.
                 pDisplay.Invalidate(pEnvelope, True, nCacheId)
             Catch ex As Exception
