@@ -71,16 +71,16 @@ Public NotInheritable Class ETFilletSingle
     End Sub
 
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As System.Type)
-        ' The GUID is wrapped in braces for category registration, e.g.
-        ' "{caf46c21-81ae-4b1d-af46-fc3ce2c5e14c}".
-        Dim thisCATID As String = String.Format("{{{0}}}", registerType.GUID)
+        ' The category key is the class's CLSID registry key, with the GUID in braces, e.g.
+        ' "HKEY_CLASSES_ROOT\CLSID\{caf46c21-81ae-4b1d-af46-fc3ce2c5e14c}".
+        Dim thisCATID As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
 
         MxCommands.Register(thisCATID)
 
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As System.Type)
-        Dim thisCATID As String = String.Format("{{{0}}}", registerType.GUID)
+        Dim thisCATID As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
 
         MxCommands.Unregister(thisCATID)
 

@@ -35,15 +35,15 @@ Public NotInheritable Class ETRemoveDupPolylines
     End Sub
 
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
-        ' The doubled braces are literal, so the GUID is wrapped as
-        ' {91ae725d-aa5c-4afe-9ac7-e79dca63133e}.
+        ' The doubled braces are literal, so the key is the class's CLSID registry key,
+        ' HKEY_CLASSES_ROOT\CLSID\{91ae725d-aa5c-4afe-9ac7-e79dca63133e}.
         Dim sCATID As String = _
-        String.Format("{{{0}}}", registerType.GUID)
+        String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         MxCommands.Register(sCATID)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim sCATID As String = String.Format("{{{0}}}", registerType.GUID)
+        Dim sCATID As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         MxCommands.Unregister(sCATID)
     End Sub
 #End Region

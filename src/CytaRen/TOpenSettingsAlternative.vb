@@ -66,12 +66,12 @@ Namespace CytaRen
     End Sub
 
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As System.Type)
-        Dim sKey As String = String.Format("CLSID\{0}", registerType.GUID)
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         MxCommands.Register(sKey)
     End Sub
 
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As System.Type)
-        Dim sKey As String = String.Format("CLSID\{0}", registerType.GUID)
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         MxCommands.Unregister(sKey)
     End Sub
 

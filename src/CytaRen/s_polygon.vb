@@ -30,13 +30,13 @@ Public NotInheritable Class s_polygon
 #Region "ArcGIS Component Category Registrar generated code"
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
         ' The doubled braces are literal braces, so for this class the key reads
-        ' CLSID\{027adea1-8132-48e0-970f-fab9cfe27d60}.
-        Dim sKey As String = String.Format("CLSID\{{{0}}}", registerType.GUID)
+        ' HKEY_CLASSES_ROOT\CLSID\{027adea1-8132-48e0-970f-fab9cfe27d60}.
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         ' Listing the CLSID under the MxCommands category is what lets ArcMap offer the command.
         ESRI.ArcGIS.ADF.CATIDs.MxCommands.Register(sKey)
     End Sub
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim sKey As String = String.Format("CLSID\{{{0}}}", registerType.GUID)
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         ESRI.ArcGIS.ADF.CATIDs.MxCommands.Unregister(sKey)
     End Sub
 

@@ -34,13 +34,13 @@ Public NotInheritable Class s_rectangle
 #Region "ArcGIS Component Category Registrar generated code"
     Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
         ' The doubled braces are literal braces, so for this class the key reads
-        ' CLSID\{9f4e5cb5-394b-44b9-871a-c3b6e2184e94}.
-        Dim sKey As String = String.Format("CLSID\{{{0}}}", registerType.GUID)
+        ' HKEY_CLASSES_ROOT\CLSID\{9f4e5cb5-394b-44b9-871a-c3b6e2184e94}.
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         ' Listing the CLSID under the MxCommands category is what lets ArcMap offer the command.
         MxCommands.Register(sKey)
     End Sub
     Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-        Dim sKey As String = String.Format("CLSID\{{{0}}}", registerType.GUID)
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
         MxCommands.Unregister(sKey)
     End Sub
 
