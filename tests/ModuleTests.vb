@@ -70,4 +70,44 @@ Public Class ModuleTests
         Assert.Equal(2, CType(result, IGeometryCollection).GeometryCount)
         Assert.Equal(300, CType(result, IArea).Area, 6)
     End Sub
+
+    <Fact>
+    Public Sub OnlyAPointInAnInnerRingIsInAHole()
+        Dim rings As IGeometryCollection = Host.Shape(Of Polygon)(0, 0, 0, 30, 30, 30, 30, 0, 0, 0)
+        rings.AddGeometry(CType(Host.Shape(Of Polygon)(10, 10, 20, 10, 20, 20, 10, 20, 10, 10), IGeometryCollection).Geometry(0))
+        Assert.False(GeometryTools.ET_PointInHole(Host.Pt(5, 5), CType(rings, IPolygon2)))
+        Assert.True(GeometryTools.ET_PointInHole(Host.Pt(15, 15), CType(rings, IPolygon2)))
+    End Sub
+
+    <Fact>
+    Public Sub MsAreInterpolatedAlongEachPathOnItsOwn()
+        Dim line As New Polyline()
+        CType(line, IMAware).MAware = True
+        For Each path In {({0.0, 0, 10, 0, 20, 0}), ({0.0, 10, 10, 10, 20, 10})}
+            Dim part As IPointCollection = New ESRI.ArcGIS.Geometry.Path()
+            For i As Integer = 0 To 4 Step 2
+                Dim p = Host.Pt(path(i), path(i + 1))
+                p.M = If(i = 4, 100, 0)
+                part.AddPoint(p)
+            Next
+            CType(line, IGeometryCollection).AddGeometry(CType(part, IGeometry))
+        Next
+        Dim result As IGeometryCollection = CType(GeometryTools.ET_InterpolateMs(line), IGeometryCollection)
+        Assert.Equal(50, CType(result.Geometry(1), IPointCollection).Point(1).M, 6)
+    End Sub
+
+    <Fact>
+    Public Sub FlashingAPointRepaintsAroundItsMarker()
+        GraphicsDrawing.ETFlashGeometry(host.Map.Display, Host.Pt(50, 50), 1)
+        Assert.True(host.Map.Display.LastInvalidated.Width > 0)
+    End Sub
+
+    <Fact>
+    Public Sub CommandsRegisterUnderTheirClassKey()
+        For Each commandType As Type In {GetType(CytaRen.ETRemoveDupPolylines), GetType(CytaRen.ETFilletSingle), GetType(CytaRen.s_polyline), GetType(CytaRen.s_polygon),
+                             GetType(CytaRen.s_rectangle), GetType(CytaRen.ETOpenSettingsAlternative), GetType(CytaRen.ETOffsetSingle)}
+            commandType.GetMethod("RegisterFunction").Invoke(Nothing, {commandType})
+            Assert.True(ESRI.ArcGIS.ADF.CATIDs.CategoryRegistry.IsRegistered("MxCommands", "HKEY_CLASSES_ROOT\CLSID\{" & commandType.GUID.ToString() & "}"), commandType.Name)
+        Next
+    End Sub
 End Class
