@@ -272,21 +272,17 @@ Public Class DrawingTests
 
     <Fact>
     Public Sub ToolsWithAttributesAreOffWhileNoEditSessionRuns()
-        Dim tool As New CytaRen.ETDrawPolylineA()
-        host.HandOver(tool)
-        host.StartEditing(host.LineLayer)
-        Assert.True(tool.Enabled)
-        host.Editor.StopEditing(True)
-        Assert.False(tool.Enabled)
-        host.StartEditing(host.LineLayer)
-        Assert.True(tool.Enabled)
-        host.Editor.StopEditing(True)
-        For Each other In {Tuple.Create(Of BaseTool, FeatureLayer)(New CytaRen.ETDrawPointA(), host.PointLayer), Tuple.Create(Of BaseTool, FeatureLayer)(New CytaRen.ETDrawPolygonA(), host.PolygonLayer)}
-            host.HandOver(other.Item1)
-            host.StartEditing(other.Item2)
-            Assert.True(other.Item1.Enabled)
+        For Each tool In {Tuple.Create(Of BaseTool, FeatureLayer)(New CytaRen.ETDrawPolylineA(), host.LineLayer),
+                          Tuple.Create(Of BaseTool, FeatureLayer)(New CytaRen.ETDrawPointA(), host.PointLayer),
+                          Tuple.Create(Of BaseTool, FeatureLayer)(New CytaRen.ETDrawPolygonA(), host.PolygonLayer)}
+            host.HandOver(tool.Item1)
+            host.StartEditing(tool.Item2)
+            Assert.True(tool.Item1.Enabled)
             host.Editor.StopEditing(True)
-            Assert.False(other.Item1.Enabled)
+            Assert.False(tool.Item1.Enabled)
+            host.StartEditing(tool.Item2)
+            Assert.True(tool.Item1.Enabled)
+            host.Editor.StopEditing(True)
         Next
     End Sub
 
