@@ -68,9 +68,14 @@ Public Class SplitOffsetTests
     End Sub
 
     <Fact>
-    Public Sub SplitVertexCutsTheClickedLineInTwo()
+    Public Sub SplitVertexFollowsTheEditSessionAndCutsTheClickedLineInTwo()
         host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 30, 50, 30, 70), "NAME", "road")
-        host.Click(host.Ready(New CytaRen.ETSplitVertex(), host.LineLayer), 20, 50)
+        Dim tool = host.Ready(New CytaRen.ETSplitVertex(), host.LineLayer)
+        host.Editor.StopEditing(True)
+        Assert.False(tool.Enabled)
+        host.StartEditing(host.LineLayer)
+        Assert.True(tool.Enabled)
+        host.Click(tool, 20, 50)
         Assert.Equal({10.0, 30.0}, host.Lengths(host.Lines))
     End Sub
 

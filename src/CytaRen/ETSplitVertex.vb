@@ -163,9 +163,10 @@ Public NotInheritable Class ETSplitVertex
     End Property
 
     ''' <summary>
-    ''' Enablement is recomputed on every editor selection change. Any failure disables the tool.
+    ''' Enablement is recomputed on every editor selection change, and when editing starts or
+    ''' stops. Any failure disables the tool.
     ''' </summary>
-    Private Sub m_pEditorEvents_OnSelectionChanged() Handles m_pEditorEvents.OnSelectionChanged
+    Private Sub m_pEditorEvents_OnSelectionChanged() Handles m_pEditorEvents.OnSelectionChanged, m_pEditorEvents.OnStartEditing, m_pEditorEvents.OnStopEditing
         'Update the enable state of the command
         Try
             m_ToolState = LayerUtilities.IsValidEditLayer(et_Resources.ET_SPLITVERTICES)
