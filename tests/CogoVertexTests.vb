@@ -193,6 +193,19 @@ Public Class CogoVertexTests
     End Sub
 
     <Fact>
+    Public Sub InsertVertexLeavesPolygonsAloneWhereNoneOrMoreThanTwoAreClicked()
+        host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 10, 10, 30, 30, 30, 30, 10, 10, 10))
+        host.Polygons.AddFeature(Host.Shape(Of Polygon)(30, 10, 30, 30, 50, 30, 50, 10, 30, 10))
+        host.Polygons.AddFeature(Host.Shape(Of Polygon)(10, 30, 10, 50, 50, 50, 50, 30, 10, 30))
+        Dim tool = host.Ready(New CytaRen.ETInsertVertex(), host.PolygonLayer)
+        Dim shown = MessageBoxes.Watch()
+        ClickAt(tool, 80, 80)
+        Assert.Equal(0, shown())
+        ClickAt(tool, 30, 29.9)
+        Assert.Empty(host.Editor.Operations)
+    End Sub
+
+    <Fact>
     Public Sub InsertVertexPutsAVertexOnTheClickedLine()
         Dim oid As Integer = host.Lines.AddFeature(Host.Shape(Of Polyline)(10, 50, 50, 50))
         Dim tool = host.Ready(New CytaRen.ETInsertVertex(), host.LineLayer)

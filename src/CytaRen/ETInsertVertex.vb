@@ -300,6 +300,8 @@ Public NotInheritable Class ETInsertVertex
             pMouseCursor = New ESRI.ArcGIS.Framework.MouseCursorClass
             pMouseCursor.SetCursor(2)
             pFeature = pFeatureCursor.NextFeature()
+            ' A click where no feature lies leaves the layer as it is.
+            If pFeature Is Nothing Then Exit Sub
 
             pnt = Nothing
 
@@ -338,6 +340,9 @@ Public NotInheritable Class ETInsertVertex
                             pMouseLocation.PutCoords(pnt.X, pnt.Y)
                             bInserted = PolygonEditor.ET_InsertVertexRun(pFeatureCursor, pFL, pFeature, pMouseLocation, searchRadius, invalidArea, pnt, bIsExtracted, CType(CogoTools.AppContext.MxApplication, AppRef))
 
+                        ' Any other count opens no operation and inserts nothing.
+                        Case Else
+                            Exit Sub
                     End Select
 
                 Case ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolyline
