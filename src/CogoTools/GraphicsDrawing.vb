@@ -162,7 +162,12 @@ Namespace CogoTools
                     pElementProperties.Name = sName
                     pGraphicsContainer.AddElement(pElement, 0)
                     ' Only the area of the new element's envelope is repainted, not the whole
-                    ' view.
+                    ' view. A point's envelope has no size, so it grows by the marker's size (points
+                    ' to pixels, then to map units) on each side.
+                    If pMarkerSymbol IsNot Nothing Then
+                        Dim dMarker As Double = pActiveView.ScreenDisplay.DisplayTransformation.ToMapDistance(pMarkerSymbol.Size * pActiveView.ScreenDisplay.DisplayTransformation.Resolution / 72)
+                        pEnvelope.Expand(dMarker, dMarker, False)
+                    End If
                     pActiveView.PartialRefresh(esriViewDrawPhase.esriViewBackground, Nothing, pEnvelope)
                 End If
             Catch ex As Exception
