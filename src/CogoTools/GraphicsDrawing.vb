@@ -165,7 +165,7 @@ Namespace CogoTools
                     ' view. A point's envelope has no size, so it grows by the marker's size (points
                     ' to pixels, then to map units) on each side.
                     If pMarkerSymbol IsNot Nothing Then
-                        Dim dMarker As Double = pActiveView.ScreenDisplay.DisplayTransformation.ToMapDistance(pMarkerSymbol.Size * pActiveView.ScreenDisplay.DisplayTransformation.Resolution / 72)
+                        Dim dMarker As Double = MarkerSizeInMapUnits(pActiveView.ScreenDisplay, pMarkerSymbol)
                         pEnvelope.Expand(dMarker, dMarker, False)
                     End If
                     pActiveView.PartialRefresh(esriViewDrawPhase.esriViewBackground, Nothing, pEnvelope)
@@ -472,7 +472,7 @@ Namespace CogoTools
                 ' A point's envelope has no size to scale, so a marker's envelope also grows by the
                 ' marker's size, in points turned to pixels and then to map units, on each side.
                 If TypeOf pSymbol Is IMarkerSymbol Then
-                    Dim dMarker As Double = pDisplay.DisplayTransformation.ToMapDistance(CType(pSymbol, IMarkerSymbol).Size * pDisplay.DisplayTransformation.Resolution / 72)
+                    Dim dMarker As Double = MarkerSizeInMapUnits(pDisplay, CType(pSymbol, IMarkerSymbol))
                     pEnvelope.Expand(dMarker, dMarker, False)
                 End If
                 ' Repainting this area clears what the flash left on screen.
@@ -610,6 +610,14 @@ Namespace CogoTools
                 ArcObjectHelpers.ET_ReleaseObject(CObj(pMxDoc))
             End Try
         End Sub
+
+        ''' <summary>
+        ''' The marker's size on the display in map units: its points are turned to pixels at the
+        ''' display's resolution (dots per inch, 72 points to the inch), then to map units.
+        ''' </summary>
+        Private Function MarkerSizeInMapUnits(ByVal pDisplay As IDisplay, ByVal pMarker As IMarkerSymbol) As Double
+            Return pDisplay.DisplayTransformation.ToMapDistance(pMarker.Size * pDisplay.DisplayTransformation.Resolution / 72)
+        End Function
 
         ''' <summary>
         ''' The symbol the graphics of the named kind are drawn with: a hollow fill with a red
